@@ -1,0 +1,45 @@
+Imports ValmeZo
+Imports Sydadex.Sql
+
+Public Class DeployProjectAction
+    Inherits Common.EngineAction
+
+    Private ReadOnly Project As Proyecto
+    Friend ReadOnly Instructions As List(Of Sql.IInstruccion)
+
+    Public Sub New(pyto As Proyecto)
+        Me.Project = pyto
+        ' All deploy files are parsed once here. Every step filters this one list by type.
+        Me.Instructions = Me.Project.DeployFiles.SelectMany(Function(f) pyto.GetInstructions(f.ReadAllText, True)).ToList
+    End Sub
+
+    Public Overrides Sub Invoke(engine As Common.EngineContext)
+        MyBase.SubActions.Execute(engine)
+    End Sub
+
+    Protected Overrides Function CreateActions() As IEnumerable(Of Common.EngineAction)
+        ' The order matters. Later steps rely on objects created earlier: tables need types
+        ' and schemas, foreign keys and indexes need their tables, procedures follow
+        ' functions, and triggers run last.
+        Dim queries = New List(Of Common.EngineAction)({New DeployStepAction(Me, Sql.InstructionType.Types),
+                       New DeployStepAction(Me, Sql.InstructionType.Schemas),
+                       New DeployStepAction(Me, Sql.InstructionType.Sequences),
+                       New DeployStepAction(Me, Sql.InstructionType.Types_ColumnsTypes),
+                       New DeployStepAction(Me, Sql.InstructionType.Types_TableTypes),
+                       New DeployStepAction(Me, Sql.InstructionType.Tables),
+                       New DeployStepAction(Me, Sql.InstructionType.Tables_Views),
+                       New DeployStepAction(Me, Sql.InstructionType.Tables_Fks),
+                       New DeployStepAction(Me, Sql.InstructionType.Tables_Indexes),
+                       New DeployStepAction(Me, Sql.InstructionType.Functions),
+                       New DeployProceduresAction(Me),
+                       New DeployStepAction(Me, Sql.InstructionType.Triggers)})
+
+        ' A step that found no instructions of its type is left out.
+        Return queries.Where(Function(i) Not i.SubActions.IsEmpty)
+    End Function
+
+    Public Overrides Function ToString() As String
+        Return Common.Language.Literals.DeployProject
+    End Function
+
+End Class

@@ -1,0 +1,23 @@
+Imports Crono.Sql
+
+''' <summary>
+''' Tags this class with CREATE_SCHEMA; the shown type name comes from
+''' Common.Language.Literals.Scheme.
+''' </summary>
+<TipoCreate(InstructionType.CREATE_SCHEMA)>
+Public Class Esquema
+    Inherits InstruccionBase
+    Public Sub New(file As CronoFile, create As IInstruccion)
+        MyBase.New(file, create)
+    End Sub
+
+    Public Overrides ReadOnly Property Icon As Common.Images16
+        Get
+            Return ValmeZo.Images16.Schema
+        End Get
+    End Property
+
+    Public Overrides Function GetInstructionType() As String
+        Return Common.Language.Literals.Scheme
+    End Function
+End Class

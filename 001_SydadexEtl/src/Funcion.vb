@@ -1,0 +1,23 @@
+Imports Crono.Sql
+
+''' <summary>
+''' Tags this class with CREATE_FUNCTION; shown with the function icon and the literal type name.
+''' </summary>
+<TipoCreate(InstructionType.CREATE_FUNCTION)>
+Public Class Funcion
+    Inherits InstruccionBase
+
+    Public Overrides ReadOnly Property Icon As Common.Images16
+        Get
+            Return Common.Images16.Function_
+        End Get
+    End Property
+
+    Public Sub New(file As CronoFile, create As IInstruccion)
+        MyBase.New(file, create)
+    End Sub
+
+    Public Overrides Function GetInstructionType() As String
+        Return Common.Language.Literals._Function
+    End Function
+End Class

@@ -1,0 +1,19 @@
+''' <summary>
+''' Entidad Tabla
+''' </summary>
+<TipoCreate(Sql.InstructionType.Strategy)>
+Public Class Strategy
+    Inherits InstruccionBase
+
+    Public Sub New(file As SydadexFile, i As Sql.IInstruccion)
+        MyBase.New(file, i)
+    End Sub
+
+    ''' <summary>
+    ''' The label comes from the localized Literals resource, not a fixed string.
+    ''' </summary>
+    Public Overrides Function GetInstructionType() As String
+        Return Common.Language.Literals.Strategy
+    End Function
+
+End Class

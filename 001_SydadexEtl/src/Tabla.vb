@@ -1,0 +1,123 @@
+Imports ValmeZo
+Imports Sydadex.Sql
+
+''' <summary>
+''' Entidad Tabla
+''' </summary>
+<TipoCreate(Sql.InstructionType.Table)>
+Public Class Tabla
+    Inherits TableInstructionBase
+
+    Public Sub New(file As SydadexFile, i As Sql.IInstruccion)
+        MyBase.New(file, i)
+    End Sub
+    Public ReadOnly Property IsAutocreatedTable As Boolean
+        Get
+            ' Any instruction that is not a CREATE TABLE counts as auto-created; such tables
+            ' have no fact-table flag and no foreign tables.
+            Return TypeOf Me.Instruccion IsNot Sql.ICreateTable
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Icon As Images16
+        Get
+            If IsAutocreatedTable Then
+                Return Images16.TableSmall
+            Else
+                ' The cast holds here because auto-created tables were handled above.
+                If CType(Me.Instruccion, Sql.ICreateTable).IsFactTable Then
+                    Return Images16.StarSmall
+                Else
+                    Return Images16.TableSmall
+                End If
+            End If
+        End Get
+    End Property
+
+    Public Function TablasForaneas() As IEnumerable(Of String)
+        If IsAutocreatedTable Then
+            Return {}
+        Else
+            Dim createTable = CType(Me.Instruccion, Sql.ICreateTable)
+            If createTable IsNot Nothing Then
+                Return createTable.ForeignTables()
+            Else
+                Return {}
+            End If
+        End If
+    End Function
+
+    Public Overrides Function GetInstructionType() As String
+        If IsAutocreatedTable Then
+            Return Common.Language.Literals.Table
+        Else
+            If CType(Me.Instruccion, Sql.ICreateTable).IsFactTable Then
+                Return Common.Language.Literals.FactTable
+            Else
+                Return Common.Language.Literals.Table
+            End If
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Yields tables whose foreign tables name this one, then procedures and functions that
+    ''' reference it by name. A table with several foreign keys to this one is yielded once per
+    ''' key.
+    ''' </summary>
+    Public Iterator Function Dependencias() As IEnumerable(Of InstruccionBase)
+        'Tal vez sean lo mismo. Nos quedamos con Dependencias, pero, el objetivo inicial de esta función es
+        'añadir esta hoja a todas las que dependen de ella.
+        For Each tbl In Project.AllTables()
+            With CType(tbl.Instruccion, Sql.ICreateTable)
+                For Each foraneTabla In .ForeignTables()
+                    If foraneTabla.EsIgualA(Me.Name) Then
+                        Yield tbl
+                    End If
+                Next
+            End With
+        Next
+
+        For Each prc In Project.AllProcedures()
+            If prc.ContieneReferenciaA(Name) Then
+                Yield prc
+            End If
+        Next
+
+
+        For Each fnc In Project.AllFunctions()
+            If fnc.ContieneReferenciaA(Name) Then
+                Yield fnc
+            End If
+        Next
+    End Function
+
+    ''' <summary>
+    ''' Depth first: each dependent table's own dependents come before it, and the root comes
+    ''' last only when incluirRoot is set. Nothing is deduplicated, so a table reached by two
+    ''' paths appears twice.
+    ''' </summary>
+    Public Iterator Function TodasLasTablasDependientes(incluirRoot As Boolean) As IEnumerable(Of Tabla)
+
+        'Tal vez sean lo mismo. Nos quedamos con Dependencias, pero, el objetivo inicial de esta función es
+        'añadir esta hoja a todas las que dependen de ella.
+        'Pero no incluye procedimientos almacenados, por ahora
+
+        For Each dependencia In Me.Dependencias()
+            ' Procedures and functions from Dependencias are skipped.
+            If TypeOf dependencia Is Tabla Then
+                ' Passes False so each dependent table is yielded once, by the line below, not
+                ' also by its own call.
+                For Each t2 In CType(dependencia, Tabla).TodasLasTablasDependientes(incluirRoot:=False)
+                    Yield t2
+                Next
+                Yield CType(dependencia, Tabla)
+            End If
+        Next
+        If incluirRoot Then
+            Yield Me
+        End If
+
+    End Function
+
+
+End Class

@@ -1,0 +1,8 @@
+''' <summary>
+''' Implemented by diagram nodes, and CargarHijos is its only member.
+''' </summary>
+Public Interface IMindFusionDiagramNode
+
+    Sub CargarHijos()
+
+End Interface

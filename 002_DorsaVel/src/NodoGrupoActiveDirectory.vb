@@ -1,0 +1,23 @@
+Imports ValmeZo
+
+Public Class NodoGrupoActiveDirectory
+    Inherits Nodo
+    Public ReadOnly Group As ActiveDirectoryGroup
+    Public Sub New(group As ActiveDirectoryGroup)
+        Me.Group = group
+        MostrarComoPadre = True
+        AutoLeerHijos = False
+        Me.Texto = group.Name
+        ' Subgroups are built as NodoGrupoActiveDirectory too, which gives a recursive tree.
+        ConstructorNodos = Function(g) New NodoGrupoActiveDirectory(g)
+        ObtenedorHijos = Function() group.Groups
+        ' Any other GroupType keeps the default icon.
+        If group.GroupType = ActiveDirectoryGroupType.Servers Then
+            Icono = Recursos.BitmapImage("/Resources/img/16x16/workstation1.png")
+        ElseIf group.GroupType = ActiveDirectoryGroupType.Users Then
+            Icono = Recursos.BitmapImage("/Resources/img/16x16/users4.png")
+        ElseIf group.GroupType = ActiveDirectoryGroupType.Others Then
+            Icono = Recursos.BitmapImage("/Resources/img/16x16/folder.png")
+        End If
+    End Sub
+End Class

@@ -1,0 +1,5 @@
+Namespace Paneles
+    Partial Public Class PanelEmergencyStart
+
+    End Class
+End Namespace

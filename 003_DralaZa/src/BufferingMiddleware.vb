@@ -1,0 +1,27 @@
+Imports Microsoft.AspNetCore.Http
+
+Imports ValmeZo
+
+Public Class BufferingMiddleware
+    Private ReadOnly NextMiddleware As RequestDelegate
+
+    Public Sub New([next] As RequestDelegate)
+        NextMiddleware = [next]
+    End Sub
+
+    Public Async Function Invoke(context As HttpContext) As Task
+        Using response = New IO.MemoryStream()
+
+            ' Downstream output goes to memory, so the full response exists before it is saved.
+            context.Response.Body = response
+            Await Me.NextMiddleware.Invoke(context)
+
+            ' Runs after the awaited call, once the response has been fully written.
+            Dim httpResponse = context.Response.ToHttpResponseMessage
+            context.Save(httpResponse)
+
+        End Using
+
+    End Function
+
+End Class

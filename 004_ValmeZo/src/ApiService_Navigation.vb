@@ -1,0 +1,48 @@
+Imports System.Net.Http
+Imports Sydadex.Sql
+
+Partial Public Class ApiService
+
+    Friend Function GetResource(req As ApiRequest) As ApiResource
+        Dim Path = req.Path
+        Dim Record = GetResource(path, req.Method)
+        ' Retrying as a plain GET match tells an unknown route (not found) apart from a known
+        ' route that rejects this method.
+        If Record Is Nothing Then
+            Record = GetResource(path)
+            If Record Is Nothing Then Throw New RouteNotFoundApiException
+            Throw New MethodNotAllowedApiException
+        End If
+        ' Appends, so resolving the same request twice duplicates its variables.
+        req.Variables.AddRange(Record.GetVariables(path, req.Method))
+        Return Record
+    End Function
+
+    Public Function GetResource(path As String) As ApiResource
+        ' Empty segments are dropped, so "/a//b/" matches like "a/b". The first resource in tree
+        ' order wins.
+        Dim Parts = path.PathParts.SkipEmpties.ToList
+        Return AllResources.Where(Function(rec) rec.Match(Parts, HttpMethod.Get)).FirstOrDefault
+    End Function
+
+    Public Function GetResource(path As String, method As HttpMethod) As ApiResource
+        Dim Parts = path.PathParts.Where(Function(s) Not s.IsNullOrEmpty).ToList
+        Return AllResources.
+                    Where(Function(rec) rec.allowedMethods.Contains(method)) _
+                    .Where(Function(rec)
+                               Return Rec.Match(Parts, Method)
+                           End Function) _
+                    .FirstOrDefault
+    End Function
+
+
+#Region "Find"
+
+    Public Function GetEntityByName(name As String) As ApiData
+        Dim R = AllEntities.Where(Function(e) e.EntityName = name).FirstOrDefault
+        Return R
+    End Function
+
+#End Region
+
+End Class

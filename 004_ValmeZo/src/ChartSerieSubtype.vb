@@ -1,0 +1,24 @@
+''' <summary>
+''' Members take the implicit values 0 to 17 in order, so inserting one shifts every later
+''' value.
+''' </summary>
+Public Enum ChartSerieSubtype
+    Bar
+    StackedBar
+    FullStackedBar
+    HorizontalBar
+    StackedHorizontalBar
+    FullStackedHorizontalBar
+    Line
+    Spline
+    Area
+    SplineArea
+    StackedArea
+    StackedSplineArea
+    FullStackedArea
+    FullStackedSplineArea
+    Pie
+    Donut
+    PointsXY
+    Bubble
+End Enum

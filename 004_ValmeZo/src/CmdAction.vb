@@ -1,0 +1,29 @@
+Imports Sydadex.Sql
+
+<category("Ejecución"), SDL("CMD")>
+Public Class CmdAction
+    Inherits EngineAction
+
+    'Ejecuta un programa con los argumentos dados
+
+    Public Property File As IO.FileInfo
+
+    Public Property Arguments As IEnumerable(Of String)
+
+    Sub New(cmd As CmdStatement)
+
+        ' The executable is resolved once, when the step is built, rather than each time the
+        ' step runs.
+        Me.File = Files.FindExecutable(cmd.FileName)
+
+        Me.Arguments = cmd.Arguments
+
+    End Sub
+    Public Overrides Sub Invoke(engine As EngineContext)
+
+        Me.File.Start(arguments, engine)
+
+    End Sub
+
+
+End Class

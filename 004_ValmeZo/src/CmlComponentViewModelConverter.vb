@@ -1,0 +1,25 @@
+Imports System.Xml.Linq
+Imports Sydadex.Sql
+
+<NonTranslatableDescription("COMPONENT VIEW MODEL")>
+Public Class CmlComponentViewModelConverter
+    Inherits CmlConverter
+
+    Sub New(ByVal element As ICmlElement)
+        MyBase.New(element)
+        ' Text stays Nothing when the element has no Text attribute.
+        If Me.Element.Attributes.ContainsKey("Text") Then
+            _Text = CType(GetType(IExpression(Of String)).CreateFrom(Me.Element.Attributes("Text")), IExpression(Of String))
+        End If
+    End Sub
+
+    Public ReadOnly Property Text As IExpression(Of String)
+
+    ''' <summary>
+    ''' An empty iterator yields nothing, so a view model renders no markup.
+    ''' </summary>
+    Public Overrides Iterator Function Evaluate(ByVal engine As EngineContext) As IEnumerable(Of XNode)
+
+    End Function
+
+End Class

@@ -1,0 +1,42 @@
+Imports System.Data
+Imports Crono.Sql
+Imports System.IO
+
+<SDL("CSV")>
+<CategoryAttribute("Bulk")>
+Public Class CsvAction
+    Inherits EngineAction
+
+    ''' <summary>
+    ''' The default separator is a comma. The statement constructor overrides it.
+    ''' </summary>
+    Public Property Separator As Char = ","c
+    Public Property FileName As String
+    Public Property Query As IQueryStatement
+
+    Sub New()
+    End Sub
+
+    Public Sub New(csv As CsvStatement)
+        Me.Separator = csv.Separator
+        Me.FileName = csv.File
+        Me.Query = csv.Query
+    End Sub
+
+    Public Overrides Sub Invoke(engine As EngineContext)
+        ' The whole result set is loaded into memory and converted before anything is written to
+        ' the file.
+        Dim file = FileName.ToFileInfo
+        Dim dt = GetDataTable(engine)
+        file.WriteText(dt.ToCSV(Separator))
+        ' The logged row count is the number of data rows, excluding any header line.
+        Me.Logger.WriteLine(String.Format(Language.Literals.ExportFinishedParenthesesParameterRows, dt.Rows.Count))
+    End Sub
+
+    Public Function GetDataTable(engine As EngineContext) As DataTable
+        Dim dt = Query.ExecuteReturningAllRows(engine)
+        Return dt
+    End Function
+
+
+End Class

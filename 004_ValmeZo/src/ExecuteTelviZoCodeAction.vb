@@ -1,0 +1,71 @@
+Imports System.Collections.ObjectModel
+Imports System.IO
+Imports Sydadex.Sql
+
+Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
+
+    Property ActionName As String
+    Property Code As String
+
+    Property StrategyFile As FileInfo
+
+    Sub New(code As String, queryName As String, strategyFile As FileInfo)
+        Me.Code = code
+        Me.QueryName = queryName
+        Me.StrategyFile = strategyFile
+    End Sub
+
+    Sub New(file As FileInfo, Optional strategyFile As FileInfo = Nothing)
+        ' The file name becomes the query name, and the YAML header is removed before the text is
+        ' parsed.
+        Me.New(RemoveYamlHeader(ReadAllText(file)), file.Name, strategyFile)
+    End Sub
+
+    Public ReadOnly _Tables As New ObservableCollection(Of DataTable)
+    Public Overrides ReadOnly Property Tables As ObservableCollection(Of DataTable)
+        Get
+            Return _Tables
+        End Get
+    End Property
+
+    Public ReadOnly _ChartActions As New ObservableCollection(Of ChartAction)
+    Public Overrides ReadOnly Property ChartActions As ObservableCollection(Of ChartAction)
+        Get
+            Return _ChartActions
+        End Get
+    End Property
+
+    Public Overrides Sub Invoke(engine As EngineContext)
+        ' Tables and ChartActions are not cleared here, so each Invoke appends to them. Tables
+        ' ends up with query and chart tables in execution order.
+        For Each a In SubActions()
+            a.Execute(engine)
+            If TypeOf a Is ExecuteQueryAction Then
+                Dim eq = a.Cast(Of ExecuteQueryAction)
+                ' GetDataOnce clears the query's Result, so the table is held only by Tables
+                ' afterwards.
+                Tables.Add(eq.GetDataOnce)
+            ElseIf TypeOf a Is ChartAction Then
+                Dim eq = a.Cast(Of ChartAction)
+                Tables.Add(eq.Table)
+                ChartActions.Add(eq)
+            End If
+        Next
+    End Sub
+
+    Protected Overrides Function CreateActions() As IEnumerable(Of EngineAction)
+        ' Each parsed statement becomes one sub-action, in source order.
+        Return Code.ToInstructions(StrategyFile).Select(Function(stm) stm.ConvertTo(Of EngineAction)).ToList
+    End Function
+
+    Public Sub ChangeSydadexSql(newSydadexSql As String)
+        Me.Code = newSydadexSql
+        ' Sub-actions are derived from Code, so they are dropped to be rebuilt from the new text.
+        Me.ForgetSubActions()
+    End Sub
+
+    Public Overrides Function ToString() As String
+        Return IfIsNull(ActionName, MyBase.ToString)
+    End Function
+
+End Class

@@ -1,0 +1,45 @@
+Public Module ExtensionesDeInteger
+
+    ''' <summary>True if i is between [min, max]</summary>
+    Public Function IsBetween(i As Integer, min As Integer, max As Integer) As Boolean
+        ' Both ends are inclusive, e.g. IsBetween(5, 0, 5) is True.
+        Return (min <= i And i <= max)
+    End Function
+
+    Public Function IsBetween(i As Double, min As Double, max As Double) As Boolean
+        ' The Double overload excludes max, so IsBetween(5.0, 0, 5) is False, unlike the
+        ' Integer overload.
+        Return (min <= i And i < max)
+    End Function
+
+    Public Function ToChar(Ascii As Integer) As Char
+        Return Convert.ToChar(Ascii)
+    End Function
+
+    ''' <summary>Returns the multiple of the specified multiple that is nearest to num without exceeding it
+    ''' (for example, num = 17 and multiple = 5 returns 15).</summary>
+    Public Function RoundMultiple(num As Integer, multiple As Integer) As Integer
+        ' The division is floating-point and Floor rounds toward negative infinity, so num =
+        ' -17 and multiple = 5 gives -20. A multiple of 0 yields NaN, and converting NaN to
+        ' Integer throws OverflowException.
+        Return Math.Floor(num / multiple) * multiple
+    End Function
+
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function ToInt(number As Long) As Integer
+        ' Values outside the Integer range throw OverflowException.
+        Return CInt(number)
+    End Function
+
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function ToInt(number As Decimal) As Integer
+        ' Convert.ToInt32 rounds to the nearest integer with ties to even, so 2.5 gives 2 and
+        ' 3.5 gives 4.
+        Return Convert.ToInt32(number)
+    End Function
+
+    Public Function UnixEpochToDateTime(unixTime As Long) As DateTime
+        ' The UTC instant is converted to the local time zone of the machine running the code.
+        Return DateTimeOffset.FromUnixTimeSeconds(unixTime).LocalDateTime 'Note, To preserve accuracy, the resultant DateTimeOffset instance has an offset value of TimeSpan.Zero.
+    End Function
+End Module

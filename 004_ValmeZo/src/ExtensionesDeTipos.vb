@@ -1,0 +1,46 @@
+Imports Sydadex.Sql
+
+''' <summary>
+''' Each kind has an explicit number, so reordering members keeps every kind's value.
+''' </summary>
+Public Enum SydadexXmlChartType
+    Bars = 0
+    HoritzontalBars = 1
+    Lines = 2
+    Pie = 3
+    Areas = 4
+    CurvedLines = 5
+    Points = 6
+    Bubbles = 7
+    Gauges = 8
+End Enum
+
+''' <summary>
+''' Description holds the content type for the extension. Several extensions share one type, such as
+''' txt/text, jpg/jpeg, xls/xlsx and zip/zipx.
+''' </summary>
+Public Enum MimeType
+    ''' <summary>
+    ''' Listed first, so unknown is the enum's default value, 0.
+    ''' </summary>
+    <Description("application/unknown")> unknown
+    <Description("text/plain")> text
+    <Description("text/plain")> txt
+    <Description("application/msword")> doc
+    <Description("text/js")> js
+    <Description("text/css")> css
+    <Description("text/html")> html
+    <Description("image/jpeg")> jpeg
+    <Description("image/jpeg")> jpg
+    <Description("application/vnd.ms-xpsdocument")> xps
+    <Description("application/vnd.ms-excel")> xls
+    <Description("application/vnd.ms-excel")> xlsx
+    <Description("application/zip")> zip
+    <Description("application/zip")> zipx
+    <Description("application/xml")> xml
+    <Description("application/pdf")> pdf
+    <Description("application/json")> json
+    <Description("application/octet-stream")> stream
+    <Description("image/png")> png
+    <Description("image/x-icon")> ico
+End Enum

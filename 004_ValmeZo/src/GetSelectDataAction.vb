@@ -1,0 +1,23 @@
+Public Class GetSelectDataAction : Inherits EngineAction
+    Private ReadOnly Catalog As ICommonCatalog
+    Private ReadOnly Description As String
+#Region "Data"
+    Public Property Data() As DataTable
+#End Region
+
+#Region "Source"
+    Public Property CronoSqlCode As String
+#End Region
+
+    ''' <summary>
+    ''' The description is only what ToString returns; it defaults to "SELECT DATA".
+    ''' </summary>
+    Public Sub New(catalog As ICommonCatalog, cronoSql As String, Optional descriptino As String = "SELECT DATA")
+        Me.Catalog = catalog
+        CronoSqlCode = cronoSql
+        Me.Description = descriptino
+    End Sub
+    Public Overrides Function ToString() As String
+        Return Description
+    End Function
+End Class

@@ -1,0 +1,15 @@
+Imports Sydadex.Sql
+
+Public Enum HyperlinkMode
+
+    <Description(GetType(Language.Literals), "OpenBrowser")>
+    Browser
+    ''' <summary>
+    ''' Bracketed because Get is a Visual Basic keyword.
+    ''' </summary>
+    <Description(GetType(Language.Literals), "GetCall")>
+    [GET]
+    <Description(GetType(Language.Literals), "PostCall")>
+    POST
+
+End Enum

@@ -1,0 +1,25 @@
+Public Interface ILocation
+    Function Exists() As Boolean
+    Sub Delete()
+    Function ParentDirectory() As IDirectoryLocation
+End Interface
+
+''' <summary>
+''' Adds writing to IReadableFileLocation; code that only reads can take the readable interface.
+''' </summary>
+Public Interface IFileLocation
+    Inherits IReadableFileLocation
+    Sub WriteBytes(bytes As Byte())
+    Sub UpdateReadOnlyState()
+End Interface
+
+Public Interface IReadableFileLocation
+    Inherits ILocation
+    Function ReadAllBytes() As Byte()
+End Interface
+
+Public Interface IRelativePathLocation
+    Inherits ILocation
+
+    Property Path As String
+End Interface

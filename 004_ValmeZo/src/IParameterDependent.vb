@@ -1,0 +1,3 @@
+Public Interface IParameterDependent
+    Sub OnParametersUpdated(updatedParameters As IEnumerable(Of Parameter))
+End Interface

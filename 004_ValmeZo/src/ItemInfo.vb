@@ -1,0 +1,29 @@
+Imports Sydadex.Sql
+
+Public MustInherit Class ItemInfo(Of T)
+
+    ''' <summary>
+    ''' This fills each property whose name matches both a value of T and a column of the row. Null
+    ''' cells and names with no matching column leave the property at its default.
+    ''' </summary>
+    Public Sub New(row As DataRow)
+
+        For Each item As T In GetEnumValues(Of T)()
+
+            Dim n As String = item.ToString
+
+            If row.ContainsColumn(n) Then
+
+                Dim miPropiedadSiguientePaso As Reflection.PropertyInfo = Me.GetType.GetPropertyByName(n)
+                If row.IsNull(n) = False And miPropiedadSiguientePaso IsNot Nothing Then
+                    Dim valor = CreateFrom(miPropiedadSiguientePaso.PropertyType, row.Item(n), Nothing)
+                    miPropiedadSiguientePaso.SetValue(Me, valor)
+                End If
+
+            End If
+
+        Next
+
+
+    End Sub
+End Class

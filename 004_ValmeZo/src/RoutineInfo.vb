@@ -1,0 +1,78 @@
+Imports Sydadex.Sql
+Imports Sydadex.Sql.SydadexViews
+Imports Sydadex.Sql.ExtensionesDeString
+
+''' <summary>
+''' Information about a database routine
+''' </summary>
+Public Class RoutineInfo
+    Inherits ItemInfo(Of Routines)
+
+    Public Property DatabaseName As String
+    Public Property SchemaName As String
+    Public Property RoutineName As String
+    Public Property RoutineType As String
+    Public Property RoutineDefinition As String
+    Public Property LastAltered As Date
+
+    Public Property Parameters As List(Of RoutineParameterInfo)
+    Public Property ReturnParameter As RoutineParameterInfo
+
+    Public Sub New(ByVal row As DataRow, parameters As IEnumerable(Of RoutineParameterInfo))
+        MyBase.New(row)
+        ' The match reads SchemaName and RoutineName, so it has to run after MyBase.New has
+        ' set up this item.
+        Dim lparams_de_esta = parameters.Where(Function(p) p.SchemaName = SchemaName And p.RoutineName = RoutineName).ToList
+        Me.Parameters = lparams_de_esta.Where(Function(p) Not p.IsFunctionReturnValue).OrderBy(Function(p) p.Position).ToList
+        ' Return-mode entries are kept out of Parameters. SingleOrDefault gives Nothing when
+        ' there are none and throws when more than one matches.
+        Me.ReturnParameter = lparams_de_esta.Where(Function(p) p.IsFunctionReturnValue).SingleOrDefault
+
+    End Sub
+
+    Public Function Identifier() As IIdentifier
+        ' For schema dbo and routine GetX this builds "[dbo].[GetX]".
+        Return $"[{SchemaName}].[{RoutineName}]".ToIdentifier
+    End Function
+
+    Public Function IsFunction() As Boolean
+        ' Any RoutineType other than exactly "FUNCTION" is handled as a procedure in
+        ' Declaration and DropSql.
+        Return RoutineType = "FUNCTION"
+    End Function
+
+    Public Function IsSystemRoutine() As Boolean
+        Return SchemaName = "dbo" AndAlso RoutineName.StartsWith("sp_", "fn")
+    End Function
+
+    Public ReadOnly Property FullName As String
+        Get
+            Return Identifier.FullName
+        End Get
+    End Property
+
+    Public ReadOnly Property Declaration As String
+        Get
+            Dim params = Parameters.Select(Function(p) $"{p.ParameterName} {p.DataTypeWithLenght}")
+            Dim params_str = String.Join(", ", params)
+            Dim decl = $"{RoutineType} {FullName}({params_str})"
+
+            ' The RETURNS clause is added only for a function that has a return parameter.
+            ' Otherwise the text ends at the closing parenthesis.
+            If IsFunction() And ReturnParameter IsNot Nothing Then
+                decl = $"{decl} RETURNS {ReturnParameter.DataTypeWithLenght}"
+            End If
+            Return decl
+        End Get
+    End Property
+
+    Public Function DropSql() As String
+        If IsFunction() Then
+            Return $"DROP FUNCTION {FullName}"
+        Else
+            Return $"DROP PROCEDURE {FullName}"
+        End If
+
+    End Function
+
+End Class

@@ -1,0 +1,38 @@
+Imports System.IO
+Imports System.Runtime.CompilerServices
+Imports Crono.Sql
+
+
+''' <summary>
+''' Runs a saved script. The file is deserialized into a single action, which runs as this
+''' action's only sub-action.
+''' </summary>
+<SDL("RUN")>
+<Category("Ejecución")>
+Public Class RunAction
+    Inherits EngineAction
+
+    Public Property File As FileInfo
+
+    Sub New(runStm As RunStatement)
+        File = runStm.FileName.ToFileInfo
+    End Sub
+
+    Public Sub New()
+    End Sub
+
+    Public Overrides Sub Invoke(engine As EngineContext)
+        Execute(SubActions, engine)
+    End Sub
+
+    Public Overrides Function ToString() As String
+        ' File must be set, both here and in CreateActions.
+        Return NoTranslate($"RUN {File.Name}")
+    End Function
+
+    Protected Overrides Iterator Function CreateActions() As IEnumerable(Of EngineAction)
+        Dim action = File.CronoDeserialize(Of EngineAction)()
+        Yield action
+    End Function
+
+End Class

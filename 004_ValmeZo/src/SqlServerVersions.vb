@@ -1,0 +1,12 @@
+Public Enum SqlServerVersions
+    <NonTranslatableDescriptionAttribute("(localdb)\v11.0")>
+    v11
+    <NonTranslatableDescriptionAttribute("(localdb)\v12.0")>
+    v12
+    <NonTranslatableDescriptionAttribute("(localdb)\MSSQLLocalDB")>
+    [MSSQLLocalDB]
+    ''' <summary>
+    ''' Other has no description, unlike the three LocalDB entries.
+    ''' </summary>
+    Other
+End Enum

@@ -1,0 +1,25 @@
+Imports System.IO
+Imports Sydadex.Sql
+Imports ValmeZo.Language
+
+Public Class ZipToAction
+    Inherits EngineAction
+
+    Public Property Source As FileInfo
+    Public Property Target As FileInfo
+    Public Overrides Sub Invoke(engine As EngineContext)
+
+        Logger.WriteLine(String.Format(CompressingParameter, Source.Name))
+        ExtensionesDeFileInfo.VerifyExistence(Source)
+
+        ' These run before the extension check, so the delete and folder creation happen even
+        ' when the check throws.
+        Me.Target.DeleteIfExists()
+        Me.Target.Directory.CreateIfNotExists()
+        If Not ExtensionesDeFileInfo.IsZip(Me.Target) Then Throw New SydadexException(TheFileMustHaveZipExtension)
+
+        ' The archive holds only the single Source file.
+        ExtensionesDeFileInfo.CreateZipArchive(Me.Target, {Source})
+    End Sub
+
+End Class

@@ -1,0 +1,17 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace View
+Partial Public Class PanelDiagram
+    
+    '''<summary>
+    '''RibbonTabInicio control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Friend WithEvents RibbonTabInicio As Global.DevExpress.Xpf.Ribbon.RibbonPage
+End Class
+End Namespace
