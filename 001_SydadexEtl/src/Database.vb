@@ -5,18 +5,9 @@ Imports Crono.Sql
 ''' </summary>
 <TipoCreate(InstructionType.CREATE_DATABASE)>
 Public Class Database
-    Inherits InstruccionBase
-    Public Sub New(file As CronoFile, create As IInstruccion)
+    Inherits DatabaseStatementInfo
+    Public Sub New(file As SydadexFile, create As IStatement)
         MyBase.New(file, create)
     End Sub
 
-    Public Overrides ReadOnly Property Icon As Common.Images16
-        Get
-            Return ValmeZo.Images16.Database
-        End Get
-    End Property
-
-    Public Overrides Function GetInstructionType() As String
-        Return "Database"
-    End Function
 End Class

@@ -15,26 +15,26 @@ Public Class DeployPositionComparer
         ' once.
         Dim ConteoTablasX = CType(x.Tablas.
                 Select(Function(t) t.Name).
-                DistinctInsensitive, List(Of String)).Count
+                DistinctCaseInsensitive.ToList, List(Of String)).Count
         Dim ConteoProcedimientosX = CType(x.Procedures.
                 Select(Function(t) t.CreateProcedureName).
-                DistinctInsensitive, List(Of String)).Count
+                DistinctCaseInsensitive.ToList, List(Of String)).Count
         Dim ConteoVistasX = CType(x.Vistas.
                 Select(Function(t) t.Name).
-                DistinctInsensitive, List(Of String)).Count
+                DistinctCaseInsensitive.ToList, List(Of String)).Count
         Dim ConteoObjetosX = ConteoTablasX +
                 ConteoProcedimientosX +
                 ConteoVistasX
 
         Dim ConteoTablasY = CType(y.Tablas.
             Select(Function(t) t.Name).
-            DistinctInsensitive, List(Of String)).Count
+            DistinctCaseInsensitive.ToList, List(Of String)).Count
         Dim ConteoProcedimientosY = CType(y.Procedures.
                 Select(Function(t) t.CreateProcedureName).
-                DistinctInsensitive, List(Of String)).Count
+                DistinctCaseInsensitive.ToList, List(Of String)).Count
         Dim ConteoVistasY = CType(y.Vistas.
                 Select(Function(t) t.Name).
-                DistinctInsensitive, List(Of String)).Count
+                DistinctCaseInsensitive.ToList, List(Of String)).Count
         Dim ConteoObjetosY = ConteoTablasY +
                 ConteoProcedimientosY +
                 ConteoVistasY

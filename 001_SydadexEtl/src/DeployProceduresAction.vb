@@ -15,9 +15,58 @@ Public Class DeployProceduresAction
         Me.New(deploy.Instructions.OfType(Of Sql.ICreateProcedure))
     End Sub
 
-    Public Sub New(proc As Procedimiento)
+    Public Sub New(proc As ProcedureStatementInfo)
         Me.New(proc.AllProcedureInstruction)
     End Sub
+
+    ''' <summary>
+    ''' The procedures of one flow: those its nodes run, each with the procedures it calls.
+    ''' </summary>
+    Public Sub New(project As Proyecto, wf As Workflow)
+        Me.New(ProceduresOf(project, wf).
+               SelectMany(Function(p) p.AllProcedureInstruction).
+               Distinct.
+               ToList)
+    End Sub
+
+    ''' <summary>
+    ''' The project procedures the node and its children run: a package or procedure node its
+    ''' procedure, a table node the procedures that load the table, a file node the procedures of
+    ''' the file. Names the project does not define are skipped.
+    ''' </summary>
+    Private Shared Iterator Function ProceduresOf(project As Proyecto, wf As Workflow) As IEnumerable(Of ProcedureStatementInfo)
+        If wf Is Nothing Then Return
+        Dim names As New List(Of String)
+        If wf.Procedure IsNot Nothing Then names.Add(wf.Procedure.FullName)
+        If wf.WorkflowType = WorkflowType.Paquete AndAlso wf.ProcedureName IsNot Nothing Then names.Add(wf.ProcedureName)
+        For Each procedureName In names
+            Dim p = project.BuscarProcedimiento(procedureName)
+            If p IsNot Nothing Then Yield p
+        Next
+        If wf.WorkflowType = WorkflowType.ExecuteTable AndAlso wf.Table IsNot Nothing Then
+            Dim loadProcedure = project.BuscarProcedimiento(wf.Table.DefaultLoadProcedureName)
+            If loadProcedure IsNot Nothing Then Yield loadProcedure
+            Dim table = project.BuscarTabla(wf.Table.FullName)
+            If table IsNot Nothing Then
+                For Each p In project.AllProcedures.Where(Function(x) x IsNot loadProcedure AndAlso CBool(x.UsaLaTabla(table)))
+                    Yield p
+                Next
+            End If
+        End If
+        If wf.WorkflowType = WorkflowType.ExecuteFile AndAlso wf.File IsNot Nothing Then
+            Dim file = project.BuscarFile(wf.File)
+            If file IsNot Nothing Then
+                For Each p In file.Procedures
+                    Yield p
+                Next
+            End If
+        End If
+        For Each child In wf.WorkflowItems.EmptyIfNull
+            For Each p In ProceduresOf(project, child)
+                Yield p
+            Next
+        Next
+    End Function
 
     Public Overrides Sub Invoke(engine As Common.EngineContext)
         MyBase.SubActions.Execute(engine)

@@ -21,18 +21,18 @@ Public Class DeployProjectAction
         ' The order matters. Later steps rely on objects created earlier: tables need types
         ' and schemas, foreign keys and indexes need their tables, procedures follow
         ' functions, and triggers run last.
-        Dim queries = New List(Of Common.EngineAction)({New DeployStepAction(Me, Sql.InstructionType.Types),
-                       New DeployStepAction(Me, Sql.InstructionType.Schemas),
-                       New DeployStepAction(Me, Sql.InstructionType.Sequences),
-                       New DeployStepAction(Me, Sql.InstructionType.Types_ColumnsTypes),
-                       New DeployStepAction(Me, Sql.InstructionType.Types_TableTypes),
-                       New DeployStepAction(Me, Sql.InstructionType.Tables),
-                       New DeployStepAction(Me, Sql.InstructionType.Tables_Views),
-                       New DeployStepAction(Me, Sql.InstructionType.Tables_Fks),
-                       New DeployStepAction(Me, Sql.InstructionType.Tables_Indexes),
-                       New DeployStepAction(Me, Sql.InstructionType.Functions),
+        Dim queries = New List(Of Common.EngineAction)({New DeployStepAction(Me, InstructionType.Types),
+                       New DeployStepAction(Me, InstructionType.Schemas),
+                       New DeployStepAction(Me, InstructionType.Sequences),
+                       New DeployStepAction(Me, InstructionType.Types_ColumnsTypes),
+                       New DeployStepAction(Me, InstructionType.Types_TableTypes),
+                       New DeployStepAction(Me, InstructionType.Tables),
+                       New DeployStepAction(Me, InstructionType.Tables_Views),
+                       New DeployStepAction(Me, InstructionType.Tables_Fks),
+                       New DeployStepAction(Me, InstructionType.Tables_Indexes),
+                       New DeployStepAction(Me, InstructionType.Functions),
                        New DeployProceduresAction(Me),
-                       New DeployStepAction(Me, Sql.InstructionType.Triggers)})
+                       New DeployStepAction(Me, InstructionType.Triggers)})
 
         ' A step that found no instructions of its type is left out.
         Return queries.Where(Function(i) Not i.SubActions.IsEmpty)

@@ -9,7 +9,7 @@ Public Class DropTableConstraintsAction
     ''' <summary>
     ''' Uses the table's main identifier as the drop target.
     ''' </summary>
-    Public Sub New(table As Tabla, fks As IEnumerable(Of Common.TableConstraint))
+    Public Sub New(table As TableStatementInfo, fks As IEnumerable(Of Common.TableConstraint))
         Me.New(table.MainIdentifier, fks)
     End Sub
 

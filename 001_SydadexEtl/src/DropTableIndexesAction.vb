@@ -6,7 +6,7 @@ Public Class DropTableIndexesAction
     Private ReadOnly Table As Sql.IIdentifier
     Private ReadOnly Indexes As IEnumerable(Of Common.TableIndex)
 
-    Public Sub New(table As Tabla, indexes As IEnumerable(Of Common.TableIndex))
+    Public Sub New(table As TableStatementInfo, indexes As IEnumerable(Of Common.TableIndex))
         Me.New(table.MainIdentifier, indexes)
     End Sub
 

@@ -1,14 +1,17 @@
 Imports ValmeZo
 Imports Crono.Sql
 
-Public Class Entorno
-    Implements ValmeZo.IEnvironment
+''' <summary>
+''' One environment of an ETL project (Entorno is its old name).
+''' </summary>
+Partial Public Class EtlEnvironment
+    Implements IEnvironment
 
     ''' <summary>
     ''' Set by Entornos when the item is inserted; Nothing until then. EliminarEntorno and Duplicar
     ''' require it set.
     ''' </summary>
-    Public Entornos As Entornos
+    Public Entornos As EtlEnvironments
     Public ReadOnly Property EsEntornoActivo As Boolean
         Get
             Return Entornos?.EntornoActivo Is Me
@@ -16,7 +19,7 @@ Public Class Entorno
     End Property
 
     Public Event NameChanged(sender As Object, e As EventArgs)
-    Public Property Name As String Implements Common.IEnvironment.Name
+    Public Property Name As String Implements IEnvironment.Name
         Set(value As String)
             _Name = value
             RaiseEvent NameChanged(Me, EventArgs.Empty)
@@ -36,7 +39,8 @@ Public Class Entorno
     ''' Builds a new list on each get, so adding to the returned list leaves Variables unchanged.
     ''' The setter casts every item, so each must be a Sql.Replacement.
     ''' </summary>
-    Property Replacements As List(Of Sql.IReplacement) Implements Common.IEnvironment.Replacements
+    <NoSerialize>
+    Property Replacements As List(Of Sql.IReplacement) Implements IEnvironment.Replacements
         Get
             Return Variables.Select(Function(v) DirectCast(v, Sql.IReplacement)).ToList
         End Get
@@ -45,7 +49,7 @@ Public Class Entorno
         End Set
     End Property
 
-    Public Property Datasource As Sql.IDataSource Implements Common.IEnvironment.Datasource
+    Public Property Datasource As Sql.IDataSource Implements IEnvironment.Datasource
 
     Public Event BackgroundColorChanged(newColor As Common.NamedColor)
     Private _BackgroundColor As Common.NamedColor
@@ -53,7 +57,7 @@ Public Class Entorno
     ''' Nothing or transparent reads as White. The event passes the getter's result, so setting
     ''' Nothing reports White.
     ''' </summary>
-    Public Property BackgroundColor As Common.NamedColor Implements Common.IEnvironment.BackgroundColor
+    Public Property BackgroundColor As Common.NamedColor Implements IEnvironment.BackgroundColor
         Get
             If IsNothing(_BackgroundColor) OrElse _BackgroundColor.IsTransparent Then
                 Return Common.NamedColors.White
@@ -68,9 +72,10 @@ Public Class Entorno
     End Property
 
 
-    Public Function Duplicar() As Entorno
-        Dim duplicado As Entorno = New Entorno With {
-            .BackgroundColor = Me.BackgroundColor
+    Public Function Duplicar() As EtlEnvironment
+        Dim duplicado As EtlEnvironment = New EtlEnvironment With {
+            .BackgroundColor = Me.BackgroundColor,
+            .Dialect = Me.Dialect
         }
         If Not IsNothing(Datasource) Then 'no se pueden copiar con lo que se rompe la referencia a variables
             duplicado.Datasource = Datasource.CronoSerialize.CronoDeserialize(Of Sql.IDataSource)
@@ -81,7 +86,7 @@ Public Class Entorno
         duplicado.Variables = Variables.CronoSerialize.CronoDeserialize(Of List(Of Sql.Replacement))
         ' The duplicate is not in the collection yet; the name is chosen against the current
         ' names, starting from this one.
-        duplicado.Name = Entornos.NextAvaliableName(Function(e As Entorno) e.Name, Me.Name)
+        duplicado.Name = Entornos.NextAvaliableName(Function(e As EtlEnvironment) e.Name, Me.Name)
 
         Return duplicado
     End Function
@@ -98,11 +103,19 @@ Public Class Entorno
 
     End Sub
 
-    Public ReadOnly Property StrategyFile As IO.FileInfo Implements Common.IEnvironment.StrategyFile
+    <NoSerialize>
+    Public ReadOnly Property StrategyFile As IO.FileInfo
         Get
             ' Nothing when not in a collection or the collection has no project.
             Return Entornos?.Proyecto?.StrategyFile
         End Get
     End Property
 
+End Class
+
+''' <summary>
+''' Old name of EtlEnvironment.
+''' </summary>
+Public Class Entorno
+    Inherits EtlEnvironment
 End Class

@@ -3,11 +3,11 @@
 ''' </summary>
 Public Class EntornoActivoCambiadoEventArgs
     Inherits EventArgs
-    Public Property OldEntorno As Entorno
-    Public Property NewEntorno As Entorno
+    Public Property OldEntorno As EtlEnvironment
+    Public Property NewEntorno As EtlEnvironment
 
 
-    Public Sub New(old As Entorno, nuevo As Entorno)
+    Public Sub New(old As EtlEnvironment, nuevo As EtlEnvironment)
         OldEntorno = old
         NewEntorno = nuevo
     End Sub

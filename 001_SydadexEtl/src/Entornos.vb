@@ -1,8 +1,11 @@
 Imports System.Collections.ObjectModel
 Imports System.Collections.Specialized
 
-Public Class Entornos
-    Inherits ObservableCollection(Of Entorno)
+''' <summary>
+''' The environments of a project (Entornos is its old name).
+''' </summary>
+Public Class EtlEnvironments
+    Inherits ObservableCollection(Of EtlEnvironment)
     Public ReadOnly Proyecto As Proyecto
 
     Public Sub New(p As Proyecto)
@@ -16,7 +19,7 @@ Public Class Entornos
     ''' Every item added through Add or Insert gets its back-reference here, which EsEntornoActivo,
     ''' EliminarEntorno, Duplicar and StrategyFile rely on.
     ''' </summary>
-    Protected Overrides Sub InsertItem(index As Integer, item As Entorno)
+    Protected Overrides Sub InsertItem(index As Integer, item As EtlEnvironment)
         item.Entornos = Me
         MyBase.InsertItem(index, item)
     End Sub
@@ -25,7 +28,7 @@ Public Class Entornos
     ''' Adds straight to Items to avoid one notification per item, then raises a single Count change
     ''' and a Reset. Empty input still raises both.
     ''' </summary>
-    Public Sub AddRange(ents As IEnumerable(Of Entorno))
+    Public Sub AddRange(ents As IEnumerable(Of EtlEnvironment))
         For Each e In ents
             e.Entornos = Me
             Items.Add(e)
@@ -35,12 +38,12 @@ Public Class Entornos
     End Sub
 
     Public Event EntornoActivoCambiado(e As EntornoActivoCambiadoEventArgs)
-    Private _EntornoActivo As Entorno
-    Public Property EntornoActivo As Entorno
+    Private _EntornoActivo As EtlEnvironment
+    Public Property EntornoActivo As EtlEnvironment
         Get
             Return _EntornoActivo
         End Get
-        Set(value As Entorno)
+        Set(value As EtlEnvironment)
             ' Captures the previous value before overwriting, so the event carries both old and
             ' new.
             Dim ev = New EntornoActivoCambiadoEventArgs(_EntornoActivo, value)
@@ -65,7 +68,7 @@ Public Class Entornos
     ''' <summary>
     ''' The copy goes through Add, so InsertItem sets its back-reference.
     ''' </summary>
-    Public Sub Duplicar(e As Entorno)
+    Public Sub Duplicar(e As EtlEnvironment)
         Dim dup = e.Duplicar
         MyBase.Add(dup)
     End Sub
@@ -74,9 +77,20 @@ Public Class Entornos
         OnCollectionChanged(New NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset))
     End Sub
 
-    Public Function NuevoEntorno(entorno As Entorno) As Entorno
+    Public Function NuevoEntorno(entorno As EtlEnvironment) As EtlEnvironment
         MyBase.Add(entorno)
         Return entorno
     End Function
 
+End Class
+
+''' <summary>
+''' Old name of EtlEnvironments.
+''' </summary>
+Public Class Entornos
+    Inherits EtlEnvironments
+
+    Public Sub New(p As Proyecto)
+        MyBase.New(p)
+    End Sub
 End Class

@@ -6,8 +6,8 @@ Imports Crono.Sql
 ''' </summary>
 <TipoCreate(InstructionType.CREATE_SCHEMA)>
 Public Class Esquema
-    Inherits InstruccionBase
-    Public Sub New(file As CronoFile, create As IInstruccion)
+    Inherits StatementInfo
+    Public Sub New(file As SydadexFile, create As IStatement)
         MyBase.New(file, create)
     End Sub
 

@@ -4,9 +4,9 @@
 Public MustInherit Class EtlAction
     Inherits Common.EngineAction
 
-    Public ReadOnly EtlEnvironment As Entorno
+    Public ReadOnly EtlEnvironment As EtlEnvironment
 
-    Public Sub New(etlEnvironment As Entorno)
+    Public Sub New(etlEnvironment As EtlEnvironment)
         Me.EtlEnvironment = etlEnvironment
     End Sub
 

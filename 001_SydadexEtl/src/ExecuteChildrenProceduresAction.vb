@@ -4,14 +4,14 @@ Imports Crono.Sql
 
 Public Class ExecuteChildrenProceduresAction
     Inherits EtlAction
-    Public Sub New(procedure As Procedimiento, procedurefrom As Procedimiento)
+    Public Sub New(procedure As ProcedureStatementInfo, procedurefrom As ProcedureStatementInfo)
         MyBase.New(procedure.Project.EntornoActivo)
         Me.Procedure = procedure
         Me.ProcedureFrom = procedurefrom
         If procedure Is Nothing Then Throw New CronoException(Literals.TheParentProcedureCannotBeNull)
     End Sub
-    Public Property Procedure As Procedimiento
-    Public Property ProcedureFrom As Procedimiento
+    Public Property Procedure As ProcedureStatementInfo
+    Public Property ProcedureFrom As ProcedureStatementInfo
 
 
     Public Overrides Sub Invoke(engine As EngineContext)

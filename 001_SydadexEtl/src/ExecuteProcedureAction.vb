@@ -1,20 +1,24 @@
 Imports ValmeZo
 
+''' <summary>
+''' Runs a procedure of the project (or one named), through the engine's EXECUTE PROCEDURE action:
+''' the name goes into the statement unquoted, and no parameters are passed.
+''' </summary>
 Public Class ExecuteProcedureAction
-    Inherits EngineAction
-    Public Sub New(i As InstruccionBase)
+    Inherits ValmeZo.ExecuteProcedureAction
+    Public Sub New(i As StatementInfo)
         Me.Procedure = i
+        Me.Name = i.Name
     End Sub
 
-    Public Property Procedure As InstruccionBase
+    Public Sub New(name As String)
+        Me.Name = name
+    End Sub
+
+    Public Property Procedure As StatementInfo
 
     Public Overrides Function ToString() As String
-        Return Procedure.Name
+        Return If(Procedure?.Name, Name)
     End Function
 
-    Public Overrides Sub Invoke(engine As EngineContext)
-        ' The name goes into the statement unquoted, and no parameters are passed.
-        Dim consulta = "EXEC " & Procedure.Name
-        Call New ExecuteNonQueryAction(consulta).Execute(engine)
-    End Sub
 End Class

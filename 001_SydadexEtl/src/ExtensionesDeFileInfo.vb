@@ -20,7 +20,7 @@ Public Module ExtensionesDeFileInfo
         Return fileExtensions.Extensions.Any(Function(ext) ext.EsEquivalente(file.Extension))
     End Function
     Public Function EsEtlFile(file As IO.FileInfo) As Boolean
-        Return Es(file, FileExtensions.Etl)
+        Return Es(file, FileExtensions.EtlFiles)
     End Function
     Public Sub CreateIfNotExists(fi As IO.FileInfo, template As IO.FileInfo)
         ' The template's @@TABLENAME becomes the file's name without its extension, so

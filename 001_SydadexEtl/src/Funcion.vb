@@ -5,19 +5,10 @@ Imports Crono.Sql
 ''' </summary>
 <TipoCreate(InstructionType.CREATE_FUNCTION)>
 Public Class Funcion
-    Inherits InstruccionBase
+    Inherits FunctionStatementInfo
 
-    Public Overrides ReadOnly Property Icon As Common.Images16
-        Get
-            Return Common.Images16.Function_
-        End Get
-    End Property
-
-    Public Sub New(file As CronoFile, create As IInstruccion)
+    Public Sub New(file As SydadexFile, create As IStatement)
         MyBase.New(file, create)
     End Sub
 
-    Public Overrides Function GetInstructionType() As String
-        Return Common.Language.Literals._Function
-    End Function
 End Class

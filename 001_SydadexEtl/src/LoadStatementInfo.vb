@@ -29,7 +29,7 @@ Public Class LoadStatementInfo
 	Public ReadOnly Property Tabla As TableStatementInfo
 		Get
 			Return Project.Tablas.
-				Where(Function(t) t.Name.EsIgualA(MainIdentifier)).
+				Where(Function(t) MainIdentifier.EsIgualA(t.Name)).
 				FirstOrDefault
 		End Get
 	End Property

@@ -2,14 +2,10 @@ Imports Crono.Sql
 
 <TipoCreate(InstructionType.CREATE_LOGGER)>
 Public Class Logger
-    Inherits InstruccionBase
+    Inherits LoggerStatementInfo
 
-    Sub New(file As CronoFile, i As IInstruccion)
+    Sub New(file As SydadexFile, i As IStatement)
         MyBase.New(file, i)
     End Sub
-
-    Public Overrides Function GetInstructionType() As String
-        Return "Logger"
-    End Function
 
 End Class

@@ -1,8 +1,7 @@
 Imports ValmeZo
 Imports Sydadex.Sql
 
-Public Class Proyecto
-    Implements IEtlProject
+Partial Public Class Proyecto
     Implements ISaveable
 
     Public Function BuscarFile(fi As IO.FileInfo) As SydadexFile
@@ -80,7 +79,7 @@ Public Class Proyecto
         End Get
     End Property
 
-    Public Function BuscarTablaOVista(name As String) As InstruccionBase
+    Public Function BuscarTablaOVista(name As String) As TableOrViewStatementInfo
         ' A table wins over a view with the same name.
         Dim tbl = BuscarTabla(name)
         If tbl Is Nothing Then
@@ -90,7 +89,7 @@ Public Class Proyecto
         End If
     End Function
 
-    Public Function Buscar(name As String) As InstruccionBase
+    Public Function Buscar(name As String) As StatementInfo
         ' Returns the first match in load order, not in the sorted SydadexFiles order.
         Return _ProjectFiles.Select(Function(f) New With {f, .i = f.Buscar(name)}).Where(Function(d) d.i IsNot Nothing).Select(Function(d) d.i).FirstOrDefault
     End Function
@@ -133,7 +132,7 @@ Public Class Proyecto
         Return GetInstrucciones(Of Funcion)()
     End Function
 
-    Private Function GetInstrucciones(Of T As InstruccionBase)() As List(Of T)
+    Private Function GetInstrucciones(Of T As StatementInfo)() As List(Of T)
         ' Runs across files in parallel, but the OrderBy on Name makes the order repeatable. Each
         ' call builds a new list, so the collection properties that use it return snapshots, and
         ' changing one does not change the project.
@@ -143,7 +142,7 @@ Public Class Proyecto
 
     Public Sub CheckTablesUsedByCatalogs()
 
-        Dim listaTodasTablas As List(Of TableInstructionBase) = Tablas.Cast(Of TableInstructionBase).Concat(Vistas).ToList
+        Dim listaTodasTablas As List(Of TableOrViewStatementInfo) = Tablas.Cast(Of TableOrViewStatementInfo).Concat(Vistas).ToList
 
         listaTodasTablas.ForEach(Sub(t)
                                      Dim al = t.CatalogsWithReference
@@ -213,13 +212,18 @@ Public Class Proyecto
                                             .EtlOptions = EtlResources.DefaultEtlOptions}
 
             If connection IsNot Nothing Then
-                pr.Entornos.Add(New Entorno() With {.Name = Device.ComputerName, .Datasource = connection})
+                pr.Entornos.Add(New EtlEnvironment() With {.Name = Device.ComputerName, .Datasource = connection})
             End If
 
         End If
 
         ' Set before TrySave, because SaveLocation is derived from Carpeta.
         pr.Carpeta = projectDir
+
+        ' The default project's strategies file is the project's one.
+        If String.IsNullOrEmpty(pr.StrategiesFileName) AndAlso projectDir.Combine(DefaultStrategiesFileName).Exists Then
+            pr.StrategiesFileName = DefaultStrategiesFileName
+        End If
 
         pr.TrySave()
 
@@ -242,7 +246,7 @@ Public Class Proyecto
             EtlResources.ExtractDefaultProjectTo(tempDir)
 
             Dim mandatoryFiles = New List(Of String) From {
-                "Procedures\Strategies.sql",
+                DefaultStrategiesFileName,
                 "Tables\audit.Logs.sql",
                 "Tables\audit.LogStatements.sql",
                 "Tables\dwh.DimDates.sql"}
@@ -280,6 +284,7 @@ Public Class Proyecto
 
     End Function
 
+    <NoSerialize>
     Public Property Carpeta As IO.DirectoryInfo
 
     Public Shared Function Read(projectFile As IO.FileInfo) As Proyecto
@@ -333,7 +338,8 @@ Public Class Proyecto
             ' skipped.
             Return _CatalogFiles.EmptyIfNull _
                 .Where(Function(catFile) catFile.Catalog IsNot Nothing) _
-                .Select(Function(catFile) catFile.Catalog)
+                .Select(Function(catFile) catFile.Catalog) _
+                .Concat(LocationCatalogs)
         End Get
     End Property
 
@@ -344,7 +350,7 @@ Public Class Proyecto
     End Property
 
     Private Sub SetCatalogFiles()
-        Me._CatalogFiles = Me.Carpeta.GetAllVisibleFiles(FileExtensions.SydadexCatalog) _
+        Me._CatalogFiles = Me.Carpeta.GetAllVisibleFiles(FileExtensions.metadata) _
             .Select(Function(file) New CatalogFile(file)) _
                 .ToList
     End Sub
@@ -361,6 +367,7 @@ Public Class Proyecto
     Private _ProjectFiles As List(Of SydadexFile)
     Private _CatalogFiles As List(Of CatalogFile)
     Private Const DefaultJobsFolderPath As String = "Jobs"
+    Private Const DefaultStrategiesFileName As String = "Procedures\Strategies.sql"
 
     Public Property JobsFolderPath As String = DefaultJobsFolderPath
 
@@ -384,11 +391,12 @@ Public Class Proyecto
         End Get
     End Property
 
-    Public Property EntornoActivo As Entorno
+    <NoSerialize>
+    Public Property EntornoActivo As EtlEnvironment
         Get
             Return Entornos.EntornoActivo
         End Get
-        Set(value As Entorno)
+        Set(value As EtlEnvironment)
             Entornos.EntornoActivo = value
             _EngineContext = Nothing 'tiene que recalcularlo al proximo intento de uso
         End Set
@@ -398,7 +406,7 @@ Public Class Proyecto
         Return ActiveReplacements(EntornoActivo)
     End Function
 
-    Public Function Replacements(Optional ent As Entorno = Nothing,
+    Public Function Replacements(Optional ent As EtlEnvironment = Nothing,
                                  Optional incluirTodasSustituciones As Boolean = True) As List(Of Replacement)
 
 
@@ -423,7 +431,7 @@ Public Class Proyecto
         Return SydadexFiles.Where(Function(f) f.ContieneReferenciaA(name)).OrderBy(Function(f) f.FileInfo.Name).GroupBy(Function(f) f.FileInfo.FullName, Function(f) f, Function(groupName, d) New With {groupName, .Group = d}).Select(Function(d) d.Group.First)
     End Function
 
-    Public Function ActiveReplacements(entorno As Entorno) As IEnumerable(Of Replacement)
+    Public Function ActiveReplacements(entorno As EtlEnvironment) As IEnumerable(Of Replacement)
 
         Dim databaseName = EntornoActivo?.Datasource.TryCast(Of DatasourceSqlServer)?.DatabaseName
 
@@ -445,13 +453,13 @@ Public Class Proyecto
     End Function
 
     Public Function CheckSydadexSql(code As String) As ExecutionResult
-        Dim res As New ExecutionResult
+        Dim res As New ExecutionResult(String.Empty, ExecutionResultType.Correct)
         Try
             ' Parsed only to see whether it throws, and the instructions are discarded. Any
             ' exception becomes an Error result carrying its message.
             code.ApplyReplacements(Replacements(EntornoActivo, incluirTodasSustituciones:=True)).ToInstructions()
 
-            res.ResultType = ExecutionResultType.Ok
+            res.ResultType = ExecutionResultType.Correct
 
         Catch ex As Exception
             res.ResultType = ExecutionResultType.Error
@@ -462,19 +470,19 @@ Public Class Proyecto
     End Function
 
     Public Function EsCodigoSydadexSqlValido(codigo As String) As Boolean
-        Return CheckSydadexSql(codigo).ResultType = ExecutionResultType.Ok
+        Return CheckSydadexSql(codigo).ResultType = ExecutionResultType.Correct
     End Function
 
     Public Function GetInstructions(sydadexSql As String, Optional applyStrategy As Boolean = True) As IEnumerable(Of IInstruccion)
         ' With applyStrategy False, or with no strategy file, the parse runs without a strategies
         ' file.
-        Dim estrategiaFile As IO.FileInfo = If(applyStrategy, StrategiesFile?.FileInfo, Nothing)
+        Dim estrategiaFile As IO.FileInfo = If(applyStrategy, StrategiesFile, Nothing)
 
         ' Empty code returns no instructions without calling the parser.
         If sydadexSql.IsEmptyCode Then
             Return {}
         Else
-            Return Sydadex.Sql.ExtensionesDeString.ToInstructions(sydadexSql, estrategiaFile)
+            Return sydadexSql.ToInstructions(estrategiaFile)
         End If
 
     End Function
@@ -508,7 +516,7 @@ Public Class Proyecto
     End Function
 
     Public Function Datasource() As IDataSource
-        Dim ent As Entorno = Me.EntornoActivo
+        Dim ent As EtlEnvironment = Me.EntornoActivo
 
         If ent IsNot Nothing Then
             Return ent.Datasource.ActualDatasource
@@ -541,7 +549,7 @@ Public Class Proyecto
         context.MaxRows = MaxRowsEfectivo
         context.Replacements = Replacements(EntornoActivo, incluirTodasSustituciones:=True)
         context.Catalogs = Catalogs
-        context.ParseOptions = AuthenticatedUser.DefaultParseOptions
+        context.ParseOptions = Device.CurrentWindowsUser.DefaultParseOptions
 
         Return context
 
@@ -550,19 +558,19 @@ Public Class Proyecto
 
     Public Property Dialect As SqlDialect
 
-    Private Property Environments As List(Of IEnvironment) Implements IProject.Environments
+    Private Property Environments As List(Of IEnvironment)
         Get
             Return Entornos.Select(Function(e) DirectCast(e, IEnvironment)).ToList
         End Get
         Set(value As List(Of IEnvironment))
             ' Adds to the existing environments rather than replacing them.
-            Entornos.AddRange(value.Select(Function(ent) CType(ent, Entorno)))
+            Entornos.AddRange(value.Select(Function(ent) CType(ent, EtlEnvironment)))
         End Set
     End Property
 
     Private _MaxRows As Integer = 100000
 
-    Public Property MaxRows As Integer Implements IProject.MaxRows
+    Public Property MaxRows As Integer
         Get
             Return _MaxRows
         End Get
@@ -582,9 +590,9 @@ Public Class Proyecto
         End Get
     End Property
 
-    Public Property EtlOptions As IEtlOptions Implements IEtlProject.EtlOptions
+    Public Property EtlOptions As IEtlOptions
 
-    Public Property AllowSaveWithErrors As Boolean Implements IProject.AllowSaveWithErrors
+    Public Property AllowSaveWithErrors As Boolean
 
     Public Event TableFilterChanged As EventHandler
 
@@ -683,7 +691,7 @@ Public Class Proyecto
             Return existente.SydadexFile
         End If
 
-        Dim exist As InstruccionBase = BuscarTabla(name)
+        Dim exist As StatementInfo = BuscarTabla(name)
 
         If exist Is Nothing Then
             exist = BuscarVista(name)
@@ -708,6 +716,8 @@ Public Class Proyecto
         ' A path that is already excluded is ignored, and no event is raised for it.
         If Not ExcludedFiles.Contains(subjectFile.FilePath) Then
             ExcludedFiles.Add(subjectFile.FilePath)
+            ' The file leaves the project's lists now, as it would on the next load.
+            _ProjectFiles.RemoveAll(Function(f) f.FilePath.EsEquivalente(subjectFile.FilePath))
             Me.RaiseProjectFilesChanged()
         End If
     End Sub
@@ -727,15 +737,20 @@ Public Class Proyecto
         Return sydadexFile
     End Function
 
-    Public ReadOnly Property StrategiesFile As SydadexFile
+    ''' <summary>
+    ''' The file named by StrategiesFileName; without a name, the first project file that holds
+    ''' strategies.
+    ''' </summary>
+    Public ReadOnly Property StrategiesFile As IO.FileInfo
         Get
-            Return Me.SydadexFiles.Where(Function(d) d.IsStrategyFile).FirstOrDefault
+            If Not String.IsNullOrEmpty(StrategiesFileName) Then Return Carpeta.Combine(StrategiesFileName)
+            Return Me.SydadexFiles.Where(Function(d) d.IsStrategyFile).FirstOrDefault?.FileInfo
         End Get
     End Property
 
     Public ReadOnly Property StrategyFile As IO.FileInfo
         Get
-            Return Me.StrategiesFile?.FileInfo
+            Return Me.StrategiesFile
         End Get
     End Property
 

@@ -3,9 +3,9 @@
 ''' </summary>
 <TipoCreate(Sql.InstructionType.Strategy)>
 Public Class Strategy
-    Inherits InstruccionBase
+    Inherits StatementInfo
 
-    Public Sub New(file As SydadexFile, i As Sql.IInstruccion)
+    Public Sub New(file As SydadexFile, i As Sql.IStatement)
         MyBase.New(file, i)
     End Sub
 

@@ -103,6 +103,17 @@ Public Class SydadexFile
     End Property
     Friend Excepcion As Exception
 
+    ''' <summary>
+    ''' Why HasErrors is True: the file is missing, or the message of its parse error. Nothing
+    ''' when the file has no errors.
+    ''' </summary>
+    Public ReadOnly Property [Error] As String
+        Get
+            If Not FileInfo.ExistsNow() Then Return String.Format(Language.Literals.FileNotFoundParameter, FilePath)
+            Return Excepcion?.Message
+        End Get
+    End Property
+
     Public ReadOnly Property Instrucciones As IEnumerable(Of IInstruccion)
         Get
             If _Instrucciones Is Nothing Then
@@ -111,7 +122,7 @@ Public Class SydadexFile
                 If Not ExistsNow(FileInfo) Then Return {}
                 Me.ActualizarWatcher()
                 Try
-                    Dim sf = Me.Project?.StrategiesFile?.FileInfo
+                    Dim sf = Me.Project?.StrategiesFile
                     ' Other files are parsed against the project's strategies file, with
                     ' RootReplacement passed to the header step. A strategy file is parsed on its
                     ' own, so it is never applied to itself.
@@ -142,7 +153,7 @@ Public Class SydadexFile
         End Get
     End Property
 
-    Private DicInstrucciones As New Dictionary(Of Type, IEnumerable(Of InstruccionBase))
+    Private DicInstrucciones As New Dictionary(Of Type, IEnumerable(Of StatementInfo))
 
     Friend Function Tablas() As IEnumerable(Of Tabla)
         Return GetInstrucciones(Of Tabla)()
@@ -156,8 +167,8 @@ Public Class SydadexFile
         Return GetInstrucciones(Of Procedimiento)()
     End Function
 
-    Public Function Buscar(name As String) As InstruccionBase
-        Dim p As InstruccionBase
+    Public Function Buscar(name As String) As StatementInfo
+        Dim p As StatementInfo
         p = Buscar(Of Tabla)(name)
         If p Is Nothing Then p = Buscar(Of Vista)(name)
         If p Is Nothing Then p = Buscar(Of Procedimiento)(name)
@@ -166,7 +177,7 @@ Public Class SydadexFile
     End Function
 
 #Region "Funcion que cachea los elementos"
-    Friend Function Buscar(Of T As InstruccionBase)(name As String) As InstruccionBase
+    Friend Function Buscar(Of T As StatementInfo)(name As String) As StatementInfo
         Return Me.
             GetInstrucciones(Of T)().
             Where(Function(i) i.Name.EsIgualA(name)).
@@ -178,24 +189,24 @@ Public Class SydadexFile
     ''' Each instruction type's list is built once per file content. The cache is keyed by type and
     ''' emptied by ClearInstructions.
     ''' </summary>
-    Private Function GetInstructionsInternal(Of T As {InstruccionBase})() As IEnumerable(Of T)
+    Private Function GetInstructionsInternal(Of T As {StatementInfo})() As IEnumerable(Of T)
         Dim t1 As Type = GetType(T)
         If Not DicInstrucciones.ContainsKey(t1) Then
             'Busco el atributo del tipo para poder obtener las diferentes instrucciones
             Dim att As TipoCreateAttribute = CType(t1, Type).GetAttribute(Of TipoCreateAttribute)
             'Busco el constructor para poder instanciar el nuevo objeto
-            Dim ctor = t1.GetConstructor({GetType(SydadexFile), GetType(IInstruccion)})
+            Dim ctor = t1.GetConstructor({GetType(SydadexFile), GetType(IStatement)})
             'Realizo una consulta en la instrucciones del archivo en busca de todas las instrucciones 
             '    del tipo actual para disparar el contructor e ir agregando instancias a una colección
             Dim li = Instrucciones.
                     Where(Function(i) att.Contains(i.Type)).
-                    Select(Function(i) CType(ctor.Invoke({Me, i}), InstruccionBase)).
+                    Select(Function(i) CType(ctor.Invoke({Me, i}), StatementInfo)).
                     ToList
             ' Tables also include those declared by loads inside procedures. A load's CreateTable
             ' becomes a table, or the load itself does when AddCreateTable is set.
             If t1 Is GetType(Tabla) Then
                 Dim etlS = Me.GetInstructionsInternal(Of Procedimiento)().SelectMany(Function(p) p.Loads)
-                For Each etl In etlS
+                For Each etl As IEtlStatement In etlS
                     If etl.CreateTable IsNot Nothing Then
                         li.Add(New Tabla(Me, CType(etl.CreateTable, IInstruccion)))
                     ElseIf etl.AddCreateTable Then
@@ -208,7 +219,7 @@ Public Class SydadexFile
         Return DicInstrucciones(t1).Cast(Of T)
     End Function
 
-    Public Iterator Function GetInstrucciones(Of T As {InstruccionBase})() As IEnumerable(Of T)
+    Public Iterator Function GetInstrucciones(Of T As {StatementInfo})() As IEnumerable(Of T)
         Dim l As IEnumerable(Of T) = Nothing
         ' Only building the cached list is locked. The items are yielded after the lock is
         ' released.
@@ -289,7 +300,7 @@ Public Class SydadexFile
 
     Public ReadOnly Property IsExcluded As Boolean
         Get
-            Return Not Project.ExcludedFiles.
+            Return Project.ExcludedFiles.
                 Any(Function(f) f.EsEquivalente(Me.FilePath))
         End Get
     End Property

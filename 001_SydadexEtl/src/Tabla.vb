@@ -6,34 +6,11 @@ Imports Sydadex.Sql
 ''' </summary>
 <TipoCreate(Sql.InstructionType.Table)>
 Public Class Tabla
-    Inherits TableInstructionBase
+    Inherits TableStatementInfo
 
-    Public Sub New(file As SydadexFile, i As Sql.IInstruccion)
+    Public Sub New(file As SydadexFile, i As Sql.IStatement)
         MyBase.New(file, i)
     End Sub
-    Public ReadOnly Property IsAutocreatedTable As Boolean
-        Get
-            ' Any instruction that is not a CREATE TABLE counts as auto-created; such tables
-            ' have no fact-table flag and no foreign tables.
-            Return TypeOf Me.Instruccion IsNot Sql.ICreateTable
-        End Get
-    End Property
-
-    Public Overrides ReadOnly Property Icon As Images16
-        Get
-            If IsAutocreatedTable Then
-                Return Images16.TableSmall
-            Else
-                ' The cast holds here because auto-created tables were handled above.
-                If CType(Me.Instruccion, Sql.ICreateTable).IsFactTable Then
-                    Return Images16.StarSmall
-                Else
-                    Return Images16.TableSmall
-                End If
-            End If
-        End Get
-    End Property
-
     Public Function TablasForaneas() As IEnumerable(Of String)
         If IsAutocreatedTable Then
             Return {}
@@ -47,34 +24,20 @@ Public Class Tabla
         End If
     End Function
 
-    Public Overrides Function GetInstructionType() As String
-        If IsAutocreatedTable Then
-            Return Common.Language.Literals.Table
-        Else
-            If CType(Me.Instruccion, Sql.ICreateTable).IsFactTable Then
-                Return Common.Language.Literals.FactTable
-            Else
-                Return Common.Language.Literals.Table
-            End If
-        End If
-    End Function
-
     ''' <summary>
     ''' Yields tables whose foreign tables name this one, then procedures and functions that
     ''' reference it by name. A table with several foreign keys to this one is yielded once per
     ''' key.
     ''' </summary>
-    Public Iterator Function Dependencias() As IEnumerable(Of InstruccionBase)
+    Public Iterator Function Dependencias() As IEnumerable(Of StatementInfo)
         'Tal vez sean lo mismo. Nos quedamos con Dependencias, pero, el objetivo inicial de esta función es
         'añadir esta hoja a todas las que dependen de ella.
         For Each tbl In Project.AllTables()
-            With CType(tbl.Instruccion, Sql.ICreateTable)
-                For Each foraneTabla In .ForeignTables()
-                    If foraneTabla.EsIgualA(Me.Name) Then
-                        Yield tbl
-                    End If
-                Next
-            End With
+            For Each foraneTabla In tbl.TablasForaneas()
+                If foraneTabla.EsIgualA(Me.Name) Then
+                    Yield tbl
+                End If
+            Next
         Next
 
         For Each prc In Project.AllProcedures()

@@ -30,9 +30,9 @@ Public Class TelviZoCodeAction
         End Get
     End Property
 
-    Public Overrides ReadOnly Property CollectionActions As ObservableCollection(Of ExecuteCollectionAction)
+    Public Overrides ReadOnly Property ChartActions As ObservableCollection(Of ChartAction)
         Get
-            Return If(TypeOf Me.Action Is ExecuteTelviZoCodeAction, Me.Action.Cast(Of ExecuteTelviZoCodeAction).CollectionActions, Nothing)
+            Return If(TypeOf Me.Action Is ExecuteTelviZoCodeAction, Me.Action.Cast(Of ExecuteTelviZoCodeAction).ChartActions, Nothing)
         End Get
     End Property
 

@@ -10,7 +10,7 @@ Public Class TipoCreateAttribute
         Me.Tipos = {tipo}
     End Sub
 
-    Public Sub New(tipos As Sql.InstructionType())
+    Public Sub New(ParamArray tipos As Sql.InstructionType())
         Me.Tipos = tipos
     End Sub
 

@@ -36,7 +36,7 @@ Public Class DragDropHelper
     ''' (0,0) means no press is recorded. A press exactly on X = 0 or Y = 0 of the window root
     ''' also counts as no press.
     ''' </summary>
-    Private _startPoint As New Windows.Point(0, 0)
+    Private _startPoint As New System.Windows.Point(0, 0)
 
     Private ReadOnly Elemento As FrameworkElement
     Private ReadOnly Predicado As Func(Of Boolean)
@@ -73,7 +73,7 @@ Public Class DragDropHelper
     ''' A press that starts on a scrollbar never starts a drag, so dragging a thumb still
     ''' scrolls.
     ''' </summary>
-    Private Shared Function IsWithinScrollBar(e As Windows.Input.MouseEventArgs) As Boolean
+    Private Shared Function IsWithinScrollBar(e As System.Windows.Input.MouseEventArgs) As Boolean
         If TypeOf e.OriginalSource Is FrameworkElement Then
             Return DirectCast(e.OriginalSource, FrameworkElement).VisualTreeAncestor(Of System.Windows.Controls.Primitives.ScrollBar)() IsNot Nothing
         End If
@@ -83,14 +83,14 @@ Public Class DragDropHelper
     ''' Both points are taken with GetPosition(Nothing), relative to the same root, so the
     ''' distance compares like with like. Movement past the minimum on either axis is enough.
     ''' </summary>
-    Public Function CanDoDragDrop(e As Windows.Input.MouseEventArgs) As Boolean
-        If e.LeftButton = Windows.Input.MouseButtonState.Pressed Then
+    Public Function CanDoDragDrop(e As System.Windows.Input.MouseEventArgs) As Boolean
+        If e.LeftButton = System.Windows.Input.MouseButtonState.Pressed Then
             If _startPoint.X.CompareTo(0) <> 0 AndAlso
                _startPoint.Y.CompareTo(0) <> 0 AndAlso
                Not IsWithinScrollBar(e) AndAlso
                Predicado.Invoke Then
 
-                Dim mousePos As Windows.Point = e.GetPosition(Nothing)
+                Dim mousePos As System.Windows.Point = e.GetPosition(Nothing)
                 Return Math.Abs(mousePos.X - _startPoint.X) > SystemParameters.MinimumHorizontalDragDistance Or
                        Math.Abs(mousePos.Y - _startPoint.Y) > SystemParameters.MinimumVerticalDragDistance
             End If
@@ -151,13 +151,13 @@ Public Class DragDropHelper
                           )
         ' Resetting here means the same press cannot start a second drag on the next mouse
         ' move.
-        _startPoint = New Windows.Point(0, 0)
+        _startPoint = New System.Windows.Point(0, 0)
         _DraggingObject = o
 
         AddAdorner()
 
         Try
-            Windows.DragDrop.DoDragDrop(Elemento, data, DragDropEffects.Copy Or DragDropEffects.Move Or DragDropEffects.Scroll)
+            System.Windows.DragDrop.DoDragDrop(Elemento, data, DragDropEffects.Copy Or DragDropEffects.Move Or DragDropEffects.Scroll)
         Catch ex As Exception
 
             ' Outside development the error is logged; during development it is shown through
@@ -176,7 +176,7 @@ Public Class DragDropHelper
 
 #Region "Eventos"
     Private Sub PreviewMouseLeftButtonDown(sender As Object,
-                                           e As Windows.Input.MouseEventArgs
+                                           e As System.Windows.Input.MouseEventArgs
                                           )
         _startPoint = e.GetPosition(Nothing)
     End Sub
@@ -189,11 +189,11 @@ Public Class DragDropHelper
         Ventana = Elemento.VisualTreeAncestor(Of Window)()
     End Sub
     Private Sub DragOverHandler(sender As Object,
-                                e As Windows.DragEventArgs
+                                e As System.Windows.DragEventArgs
                                )
         ' Measured against the window content, the same element the preview is attached to, so
         ' both use one coordinate space.
-        Dim current As Windows.Point = e.GetPosition(Ventana.Content)
+        Dim current As System.Windows.Point = e.GetPosition(Ventana.Content)
         Adorner.UpdateLocation(current)
     End Sub
     Private Sub AddAdorner()

@@ -49,7 +49,7 @@ Public Class ExchangeListsHelper(Of T)
 
 #Region "Eventos"
 #Region "List views"
-    Protected Overrides Sub ListView_PreviewMouseMove(sender As Object, e As Windows.Input.MouseEventArgs) Handles ListViewSource.PreviewMouseMove
+    Protected Overrides Sub ListView_PreviewMouseMove(sender As Object, e As System.Windows.Input.MouseEventArgs) Handles ListViewSource.PreviewMouseMove
 
         Dim listView As ListView = sender
 
@@ -65,7 +65,7 @@ Public Class ExchangeListsHelper(Of T)
     ''' A drop from the source that lands on empty space, not on an item of T, is appended at
     ''' the end of the target.
     ''' </summary>
-    Protected Overrides Function GetNewPosition(e As Windows.DragEventArgs) _
+    Protected Overrides Function GetNewPosition(e As System.Windows.DragEventArgs) _
                                                 As Integer
 
         If DragSource Is ListViewTarget OrElse

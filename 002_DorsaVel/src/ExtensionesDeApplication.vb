@@ -4,7 +4,7 @@ Imports ValmeZo
 Public Module ExtensionesDeApplication
 
    <Runtime.CompilerServices.Extension()>
-   Public Function GetActiveWindow(ByVal app As Windows.Application) As Window
+   Public Function GetActiveWindow(ByVal app As System.Windows.Application) As Window
       Try
             If app Is Nothing Then Return Nothing
             ' With no open windows the main window is returned, and that may itself be Nothing.
@@ -35,7 +35,7 @@ Public Module ExtensionesDeApplication
    ''' resolver
    ''' </summary>
    <Runtime.CompilerServices.Extension()>
-   Public Function WindowsWithErrors(ByVal app As Windows.Application) As IEnumerable(Of Window)
+   Public Function WindowsWithErrors(ByVal app As System.Windows.Application) As IEnumerable(Of Window)
       ' The query runs and is materialised with ToList on the dispatcher thread, so callers on
       ' other threads receive a finished list.
       Return app.Dispatcher.Invoke(Function()

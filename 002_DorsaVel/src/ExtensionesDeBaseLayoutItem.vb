@@ -48,12 +48,12 @@ Public Module ExtensionesDeBaseLayoutItem
    End Sub
 
    <Runtime.CompilerServices.Extension()>
-   Public Function WindowsOrientation(layout As ILayout) As Windows.Controls.Orientation
+   Public Function WindowsOrientation(layout As ILayout) As System.Windows.Controls.Orientation
       ' Any orientation other than Horizontal, including Panel and Tabbed, maps to Vertical.
       If layout.Orientation = LayoutOrientation.Horizontal Then
-         Return Windows.Controls.Orientation.Horizontal
+         Return System.Windows.Controls.Orientation.Horizontal
       Else
-         Return Windows.Controls.Orientation.Vertical
+         Return System.Windows.Controls.Orientation.Vertical
       End If
    End Function
 

@@ -32,7 +32,7 @@ Public Module ExtensionesDeColor
    ''' Convierte un color de System.Drawing en un color de mdia
    ''' </summary>
    <Runtime.CompilerServices.Extension()>
-   Public Function ToMediaColor(color As Drawing.Color) As System.Windows.Media.Color
+   Public Function ToMediaColor(color As System.Drawing.Color) As System.Windows.Media.Color
       Return Media.Color.FromArgb(color.A, color.R, color.G, color.B)
    End Function
 
@@ -40,8 +40,8 @@ Public Module ExtensionesDeColor
    ''' Convierte un color de media en un color de System.Drawing
    ''' </summary>
    <Runtime.CompilerServices.Extension()>
-   Public Function ToDrawingColor(color As Media.Color) As Drawing.Color
-      Return Drawing.Color.FromArgb(color.A, color.R, color.G, color.B)
+   Public Function ToDrawingColor(color As Media.Color) As System.Drawing.Color
+      Return System.Drawing.Color.FromArgb(color.A, color.R, color.G, color.B)
    End Function
 
    <Runtime.CompilerServices.Extension()>
@@ -55,12 +55,12 @@ Public Module ExtensionesDeColor
    End Function
 
    <Runtime.CompilerServices.Extension()>
-   Public Function InterpolateThemeColor(ByVal color As Drawing.Color, ByVal themeMaincolor As Drawing.Color, ByVal themeSecondaryColor As Drawing.Color) As Drawing.Color
+   Public Function InterpolateThemeColor(ByVal color As System.Drawing.Color, ByVal themeMaincolor As System.Drawing.Color, ByVal themeSecondaryColor As System.Drawing.Color) As System.Drawing.Color
       Return InterpolateThemeColor(color.ToMediaColor, themeMaincolor.ToMediaColor, themeSecondaryColor.ToMediaColor).ToDrawingColor
    End Function
 
    <Runtime.CompilerServices.Extension()>
-   Public Function Subtract(ByVal color1 As Drawing.Color, ByVal color2 As Drawing.Color) As Drawing.Color
+   Public Function Subtract(ByVal color1 As System.Drawing.Color, ByVal color2 As System.Drawing.Color) As System.Drawing.Color
       Return Media.Color.Subtract(color1.ToMediaColor, color2.ToMediaColor).ToDrawingColor
    End Function
 

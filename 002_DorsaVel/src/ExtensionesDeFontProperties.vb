@@ -11,10 +11,10 @@ Public Module ExtensionesDeFontProperties
         Dim ret As New List(Of Setter)
         ' A setter is added only when the font differs from the system message font. A null
         ' FontName falls back to that font, so null and the default both add nothing.
-        If Common.ExtensionesDeEnumerable.FirstNotNull(New String() {fontProperties.FontName, Windows.SystemFonts.MessageFontFamily.Source}) <> Windows.SystemFonts.MessageFontFamily.Source Then ret.Add(New Setter(fontFamilyProperty, New FontFamily(fontProperties.FontName)))
+        If Common.ExtensionesDeEnumerable.FirstNotNull(New String() {fontProperties.FontName, System.Windows.SystemFonts.MessageFontFamily.Source}) <> System.Windows.SystemFonts.MessageFontFamily.Source Then ret.Add(New Setter(fontFamilyProperty, New FontFamily(fontProperties.FontName)))
         ' Same rule for size. A null FontSize yields the default and adds nothing, so .Value
         ' is read only when a size exists.
-        If Common.ExtensionesDeEnumerable.FirstNotNull(New Double?() {fontProperties.FontSize, Windows.SystemFonts.MessageFontSize}) <> Windows.SystemFonts.MessageFontSize Then ret.Add(New Setter(fontSizeProperty, fontProperties.FontSize.Value))
+        If Common.ExtensionesDeEnumerable.FirstNotNull(New Double?() {fontProperties.FontSize, System.Windows.SystemFonts.MessageFontSize}) <> System.Windows.SystemFonts.MessageFontSize Then ret.Add(New Setter(fontSizeProperty, fontProperties.FontSize.Value))
         If fontProperties.IsItalic Then ret.Add(New Setter(fontStyleProperty, FontStyles.Italic))
         If fontProperties.IsBold Then ret.Add(New Setter(fontWeightProperty, FontWeights.Bold))
         If fontProperties.ForegroundColor IsNot Nothing Then ret.Add(New Setter(foregroundProperty, New SolidColorBrush(fontProperties.ForegroundColor.ToMediaColor)))
@@ -44,8 +44,8 @@ Public Module ExtensionesDeFontProperties
         cp.AllCaps = fontProperties.AllCapitals
         ' A null name or size falls back to the system message font, so the editor always
         ' receives a concrete value.
-        cp.FontName = Common.ExtensionesDeEnumerable.FirstNotNull(New String() {fontProperties.FontName, Windows.SystemFonts.MessageFontFamily.Source})
-        cp.FontSize = Common.ExtensionesDeEnumerable.FirstNotNull(New Double?() {fontProperties.FontSize, Windows.SystemFonts.MessageFontSize})
+        cp.FontName = Common.ExtensionesDeEnumerable.FirstNotNull(New String() {fontProperties.FontName, System.Windows.SystemFonts.MessageFontFamily.Source})
+        cp.FontSize = Common.ExtensionesDeEnumerable.FirstNotNull(New Double?() {fontProperties.FontSize, System.Windows.SystemFonts.MessageFontSize})
         cp.Subscript = fontProperties.Subscript
         cp.Superscript = fontProperties.Superscript
         If fontProperties.ForegroundColor IsNot Nothing Then cp.ForeColor = fontProperties.ForegroundColor.ToDrawingColor

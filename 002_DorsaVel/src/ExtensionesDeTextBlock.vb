@@ -47,7 +47,7 @@ Public Module ExtensionesDeTextBlock
     <Extension>
     Public Function GetTextSize(ByVal textBlock As TextBlock,
                                 ByVal text As String
-                               ) As Size
+                               ) As System.Windows.Size
         Dim typeface As New Typeface(textBlock.FontFamily,
                                      textBlock.FontStyle,
                                      textBlock.FontWeight,
@@ -61,7 +61,7 @@ Public Module ExtensionesDeTextBlock
                                                textBlock.Foreground,
                                                VisualTreeHelper.GetDpi(textBlock).PixelsPerDip
                                               )
-        Return New Size(formattedText.Width, formattedText.Height)
+        Return New System.Windows.Size(formattedText.Width, formattedText.Height)
     End Function
 #End Region
 

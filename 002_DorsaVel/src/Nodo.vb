@@ -901,9 +901,9 @@ Public MustInherit Class Nodo
         For Each n In elementos.TodosLosSubNodos(Of Nodo)(False)
             If Not foundNodes.Contains(n) AndAlso Not n.TodosLosSubNodos(Of Nodo)(False).Any(Function(nod) foundNodes.Contains(nod)) _
                 Then
-                n.Visibility = Windows.Visibility.Collapsed
+                n.Visibility = System.Windows.Visibility.Collapsed
             Else
-                n.Visibility = Windows.Visibility.Visible
+                n.Visibility = System.Windows.Visibility.Visible
             End If
         Next
     End Sub

@@ -62,7 +62,7 @@ Public MustInherit Class Start
         ' ToList takes a snapshot now, so assemblies loaded later are not in this list.
         LoadedAssembliesOnMainStartTime = AppDomain.CurrentDomain.GetAssemblies.ToList
 
-        App = CType(ExtensionesDeType.GetConstructor(GetType(T), Nothing).Invoke(Nothing), SydadexApplication)
+        App = CType(GetType(T).GetConstructor(Type.EmptyTypes).Invoke(Nothing), SydadexApplication)
 
         ' Holding Ctrl+Shift opens only the emergency panel. No splash, update check or main
         ' window follows.

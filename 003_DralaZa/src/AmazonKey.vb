@@ -17,7 +17,7 @@ Public Class AmazonKey
     End Sub
 
     Public Property UseAnonymousAccess As Boolean Implements IAmazonKey.UseAnonymousAccess
-    Public Property Name As String Implements IAmazonKey.Name
+    Public Property Name As String Implements IAmazonKey.Name, IDriveCredentials.Name
     Public Property AccessKey As String Implements IAmazonKey.AccessKey
     Public Property SecretKey As String Implements IAmazonKey.SecretKey
 
@@ -31,17 +31,17 @@ Public Class AmazonKey
 
         ' Anonymous access ignores AccessKey and SecretKey.
         If Me.UseAnonymousAccess Then
-            Return New AmazonS3Client(New AnonymousAWSCredentials(), bucket.Region.ToRegionEndpoint())
+            Return New AmazonS3Client(New AnonymousAWSCredentials(), bucket.Region.ToAmazonS3Config())
         End If
 
-        Return New AmazonS3Client(Me.AccessKey, Me.SecretKey, bucket.Region.ToRegionEndpoint())
+        Return New AmazonS3Client(Me.AccessKey, Me.SecretKey, bucket.Region.ToAmazonS3Config())
 
     End Function
 
     ''' <summary>
     ''' This always builds key-based credentials, even when UseAnonymousAccess is set.
     ''' </summary>
-    Public Function Credentials() As AWSCredentials Implements IAmazonKey.Credentials
+    Public Function Credentials() As AWSCredentials
         Return New BasicAWSCredentials(AccessKey, SecretKey)
     End Function
 

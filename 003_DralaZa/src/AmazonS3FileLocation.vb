@@ -34,7 +34,7 @@ Public Class AmazonS3FileLocation
     End Sub
 #End Region
 
-    Public Overloads Sub WriteBytes(bytes() As Byte, permission As S3CannedACL) Implements IFileLocation.WriteBytes
+    Public Overloads Sub WriteBytes(bytes() As Byte, permission As S3CannedACL)
         ' The size is shown in MB with two decimals, e.g. 3,145,728 bytes / 1024 / 1024 = 3.00. If
         ' Upload throws, si.Stop is not reached.
         Dim si As SessionInformationItem = SessionInformation.Add(Language.Literals.FileOfParameterMbUploadedToColonParameter.ApplyTo("{0:N2}".ApplyFormatTo(bytes.Length / 1024 / 1024), Localizator))
@@ -42,7 +42,7 @@ Public Class AmazonS3FileLocation
         si.Stop
     End Sub
 
-    Public Overloads Sub WriteBytes(bytes() As Byte) Implements IFileLocation.WriteBytes, IFileLocationFileWritable.WriteBytes
+    Public Overloads Sub WriteBytes(bytes() As Byte) Implements IFileLocationFileWritable.WriteBytes
         ' Writes without an explicit ACL upload as private.
         WriteBytes(bytes, UploadToS3Action.PrivateACL)
     End Sub
@@ -51,7 +51,7 @@ Public Class AmazonS3FileLocation
         Return Bucket.GetBytes(Path)
     End Function
 
-    Public Sub UpdateReadOnlyState()
+    Public Sub UpdateReadOnlyState() Implements IFileLocationFileWritable.UpdateReadOnlyState
         Try
             Dim fileServer As IFileServer
             fileServer = Me.FindRegisteredServer
@@ -68,7 +68,7 @@ Public Class AmazonS3FileLocation
         End Try
     End Sub
     <NoSerialize>
-    Public ReadOnly Property AbsoluteUri As Uri Implements IFileLocation.AbsoluteUri
+    Public ReadOnly Property AbsoluteUri As Uri
         Get
             Return Bucket.Uri.CombineUrl(Path)
         End Get
@@ -97,7 +97,7 @@ Public Class AmazonS3FileLocation
             Return Name
         End Get
     End Property
-    Public Property IsReadOnly As Boolean Implements ILocation.IsReadOnly, ISerializeLocation.IsReadOnly
+    Public Property IsReadOnly As Boolean Implements IFileLocationFileWritable.IsReadOnly
 #End Region
 
 End Class

@@ -31,7 +31,7 @@ Public MustInherit Class AmazonS3LocationBase
     End Property
 
     <NoSerialize>
-    Public ReadOnly Property Name As String Implements IRelativePathLocation.Name
+    Public ReadOnly Property Name As String
         Get
             Return Me.GetName()
         End Get

@@ -10,11 +10,11 @@ Public Class GitHubClient
     Public Sub New()
         ' ProductHeaderValue becomes the User-Agent header, which the GitHub API requires on each
         ' request.
-        Client = New Octokit.GitHubClient(New ProductHeaderValue("Sydadex"))
+        Client = New Octokit.GitHubClient(New ProductHeaderValue("Sydadex"), RemoteServicesSettings.GitHubApiUrl)
     End Sub
 
     Public Sub New(credentials As Octokit.Credentials)
-        Client = New Octokit.GitHubClient(New ProductHeaderValue("Sydadex"))
+        Client = New Octokit.GitHubClient(New ProductHeaderValue("Sydadex"), RemoteServicesSettings.GitHubApiUrl)
         Client.Credentials = credentials
     End Sub
 

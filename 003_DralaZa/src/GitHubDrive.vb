@@ -3,6 +3,7 @@ Imports Sydadex.Sql
 
 Public Class GitHubDrive
     Implements IGitHubDrive
+    Implements IDriveFileWritable
 
     Friend Shared ReadOnly ProductHeader As New Octokit.ProductHeaderValue("Sydadex")
 
@@ -14,7 +15,7 @@ Public Class GitHubDrive
         End Get
     End Property
 
-    ReadOnly Property FilesUri As Uri Implements IDrive.FilesUri
+    ReadOnly Property FilesUri As Uri
         Get
             ' Builds the same "owner.repo.branch" host that the private constructor splits, so
             ' this URI can rebuild the drive.
@@ -47,7 +48,7 @@ Public Class GitHubDrive
     ReadOnly Property DefaultCredentials As IDriveCredentials Implements IDrive.DefaultCredentials
         Get
             ' Nothing when no environment is configured.
-            Return Config.Common.Environment?.GitHubToken
+            Return TryCast(Config.Common.Environment, EngineContext)?.GitHubToken
         End Get
     End Property
 
@@ -93,7 +94,7 @@ Public Class GitHubDrive
         Return New GitHubDirectoryLocation(Me, path)
     End Function
 
-    Public Sub DeleteDirectory(location As GitHubDirectoryLocation) Implements IDrive.DeleteDirectory
+    Public Sub DeleteDirectory(location As GitHubDirectoryLocation)
         Dim cliente = CreateClient()
         ' Git keeps no empty folders, so a directory exists only through its files. Deleting
         ' its only file removes it, and with no files nothing is sent.
@@ -107,7 +108,7 @@ Public Class GitHubDrive
         End If
     End Sub
 
-    Public Sub DeleteFile(location As GitHubFileLocation) Implements IDrive.DeleteFile
+    Public Sub DeleteFile(location As GitHubFileLocation)
         Dim cliente = CreateClient()
         DeleteFile(cliente, location, location.Sha)
     End Sub
@@ -262,11 +263,11 @@ Public Class GitHubDrive
     End Function
 
 
-    Function TryExists(location As IRelativePathLocation) As Boolean Implements Common.IDrive.TryExists
+    Function TryExists(location As IRelativePathLocation) As Boolean
         Return CoreModule.Try(Function() Exists(location), False)
     End Function
 
-    Function Exists(location As IRelativePathLocation) As Boolean Implements Common.IDrive.Exists
+    Function Exists(location As IRelativePathLocation) As Boolean
         Dim resultado As Boolean
         Dim client = CreateClient()
         If location.IsRoot Then
@@ -312,15 +313,15 @@ Public Class GitHubDrive
         Return GetFiles(Nothing, String.Empty, IO.SearchOption.AllDirectories)
     End Function
 
-    Function GetFiles(dir As GitHubDirectoryLocation, pattern As String, mode As IO.SearchOption) As IEnumerable(Of IFileLocation) Implements IDrive.GetFiles
+    Function GetFiles(dir As GitHubDirectoryLocation, pattern As String, mode As IO.SearchOption) As IEnumerable(Of IFileLocation)
         Return GetFiles(CreateClient(), dir, mode).Where(Function(content) content.Type() <> Octokit.ContentType.Dir AndAlso content.Path().MatchWildCards(pattern)).Select(Function(content) CreateFileLocation(content.Path())).ToList()
     End Function
 
-    Function GetDirectories(dir As GitHubDirectoryLocation) As IEnumerable(Of IDirectoryLocation) Implements IDrive.GetDirectories
+    Function GetDirectories(dir As GitHubDirectoryLocation) As IEnumerable(Of IDirectoryLocation)
         Return GetFiles(CreateClient(), dir, IO.SearchOption.TopDirectoryOnly).Where(Function(content) content.Type() = Octokit.ContentType.Dir).Select(Function(content) CreateDirectoryLocation(content.Path())).ToList()
     End Function
 
-    Function GenerateAccessiblePath(dir As GitHubDirectoryLocation) As AccessiblePath Implements IDrive.GenerateAccessiblePath
+    Function GenerateAccessiblePath(dir As GitHubDirectoryLocation) As AccessiblePath
         Return GetFiles(CreateClient(), dir, IO.SearchOption.AllDirectories).Select(Function(content) content.UsablePath()).ToAccessiblePath()
     End Function
 

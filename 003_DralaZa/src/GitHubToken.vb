@@ -14,7 +14,7 @@ Public Class GitHubToken
 
     Public Property Token As String Implements IGitHubDriveCredentials.Token
 
-    Public Property Name As String Implements IDriveCredentials.Name
+    Public Property Name As String Implements IDriveCredentials.Name, IGitHubToken.Name
 
     Function Verify() As ExecutionResult Implements IDriveCredentials.Verify
         Dim resultado As ExecutionResult

@@ -34,7 +34,7 @@ Public Class DirectoryLocationSerializer
                 Return New DirectoryLocation(path)
             Case CustomProtocols.GitHub.ToString()
                 Return New GitHubDirectoryLocation(path)
-            Case CustomProtocols.AmazonS3.ToString()
+            Case CustomProtocols.s3.ToString()
                 Return New AmazonS3DirectoryLocation(path)
             Case Else
                 Return Nothing
@@ -101,7 +101,7 @@ Public Class FileLocationSerializer ' one field because many keeping proprs with
                 Return New FileLocation(path)
             Case CustomProtocols.GitHub.ToString()
                 Return New GitHubFileLocation(path)
-            Case CustomProtocols.AmazonS3.ToString()
+            Case CustomProtocols.s3.ToString()
                 Return New AmazonS3FileLocation(path)
             Case Else
                 Return Nothing

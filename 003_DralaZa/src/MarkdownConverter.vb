@@ -6,13 +6,15 @@ Public Class MarkdownConverter
     Implements IMarkdownConverter
 
     Private Function MarkDownTransform(markdownText As String, uriResolver As Func(Of String, String)) As String Implements IMarkdownConverter.MarkDownTransform
-        ' Cloned so that setting the resolver leaves the shared default settings untouched.
-        Dim settings = CommonMark.CommonMarkSettings.Default.Clone()
+        ' The resolver rewrites the address of every link and image before the HTML is written.
+        Dim document = Markdig.Markdown.Parse(If(markdownText, String.Empty))
         If uriResolver IsNot Nothing Then
-            settings.UriResolver = uriResolver
+            For Each link In Markdig.Syntax.MarkdownObjectExtensions.Descendants(Of Markdig.Syntax.Inlines.LinkInline)(document)
+                If link.Url IsNot Nothing Then link.Url = uriResolver(link.Url)
+            Next
         End If
         ' Trailing whitespace, such as the final newline, is trimmed.
-        Return CommonMark.CommonMarkConverter.Convert(markdownText, settings).TrimEnd()
+        Return Markdig.Markdown.ToHtml(document).TrimEnd()
     End Function
 
 End Class

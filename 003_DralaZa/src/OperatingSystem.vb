@@ -90,7 +90,7 @@ Public Class OperatingSystem
         End Get
     End Property
 
-    Public ReadOnly Property FullName As String
+    Public ReadOnly Property FullName As String Implements IOperatingSystem.FullName
         Get
             Dim s = Environment.OSVersion.ToString
             Dim p = MicrosoftWindowsNTCurrentVersionRegistryKey.ProductName

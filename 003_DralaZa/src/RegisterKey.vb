@@ -130,7 +130,7 @@ Public MustInherit Class RegisterKey(Of T)
         ElseIf TypeOf value Is IO.FileSystemInfo Then
             valueString = DirectCast(value, IO.FileSystemInfo).FullName
         Else
-            valueString = SydadexSerialize(value).EmptyIfNull
+            valueString = SydadexConvert.SydadexSerialize(value).EmptyIfNull
         End If
         ' Registry.SetValue goes through the process's default view and creates the key if it is
         ' missing.

@@ -268,7 +268,7 @@ Public Class ReleaseProjectAction
             ' A deferred query over r, so each Contains sees the projects added so far and skips
             ' assembly names that are already listed.
             Dim militar As IEnumerable(Of String) = r.Select(Function(i) i.AssemblyName)
-            For Each i In ExtensionesDeEnumerable.SkipNulls({Project})
+            For Each i In Sydadex.Sql.ExtensionesDeEnumerable.SkipNulls({Project})
                 If Not militar.Contains(i.AssemblyName) Then r.Add(i)
                 For Each j In i.AllReferences
                     If Not militar.Contains(j.AssemblyName) Then

@@ -145,7 +145,7 @@ Public Class UploadFileToS3Action
     End Property
 
     Public Overrides Sub Invoke(engine As EngineContext)
-        Dim action = New UploadToS3Action(Me.File, Me.Path.ToWebSlashes, Me.Bucket, Me.Permission)
+        Dim action = New UploadToS3Action(Me.File, Me.Path.Value.ToWebSlashes, Me.Bucket, Me.Permission)
         action.Execute(engine)
     End Sub
 

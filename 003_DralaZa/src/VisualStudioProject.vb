@@ -88,32 +88,32 @@ Public Class VisualStudioProject
     Public ReadOnly Property ProjectType As ProjectType
         Get
             If Properties Is Nothing Then
-                Return Data.ProjectType.None
+                Return DralaZa.ProjectType.None
             End If
             ' Only the first target decides the type. For example, "net6.0;net48" gives NetCore,
             ' and any moniker not listed below, such as "net7.0", gives None.
             Dim fw As String = TargetFrameworks.FirstOrDefault
             ' A file without an sdk attribute is NetFramework regardless of any target it lists.
             If Not (File.ReadXDocument()?.Root).HasAttribute("sdk") Then
-                Return Data.ProjectType.NetFramework
+                Return DralaZa.ProjectType.NetFramework
             ElseIf fw = "netstandard2.0" Then
-                Return Data.ProjectType.NetStandard
+                Return DralaZa.ProjectType.NetStandard
             ElseIf fw = "netstandard2.1" Then
-                Return Data.ProjectType.NetStandard
+                Return DralaZa.ProjectType.NetStandard
             ElseIf fw = "netcoreapp3.1" Then
-                Return Data.ProjectType.NetCore
+                Return DralaZa.ProjectType.NetCore
             ElseIf fw = "net5.0" Then
-                Return Data.ProjectType.NetCore
+                Return DralaZa.ProjectType.NetCore
             ElseIf fw = "net6.0" Then
-                Return Data.ProjectType.NetCore
+                Return DralaZa.ProjectType.NetCore
             ElseIf fw = "net6.0-windows" Then
-                Return Data.ProjectType.NetCore
+                Return DralaZa.ProjectType.NetCore
             ElseIf fw = "net6.0-windows7.0" Then
-                Return Data.ProjectType.NetCore
+                Return DralaZa.ProjectType.NetCore
             ElseIf fw = "net48" Then
-                Return Data.ProjectType.NetFramework
+                Return DralaZa.ProjectType.NetFramework
             Else
-                Return Data.ProjectType.None
+                Return DralaZa.ProjectType.None
             End If
         End Get
     End Property

@@ -90,7 +90,7 @@ Public Class WixModel
         Dim component As XElement
         Dim feature As XElement
 
-        For Each directory In InstallDir.AllDirectories
+        For Each directory As WixDirectory In InstallDir.AllDirectories
             Dim directoryRef = product.AddElement(<DirectoryRef Id=<%= directory.Id %>/>, ns)
 
             For Each [file] In directory.Files
@@ -220,7 +220,7 @@ Public Class WixModel
         rv.AddAttribute("Id", wixDirectory.Id)
         rv.AddAttribute("Name", wixDirectory.Name)
 
-        For Each directory In wixDirectory.Directories
+        For Each directory As WixDirectory In wixDirectory.Directories
             rv.AddElement(DirectoryOf(directory, ns))
         Next
 

@@ -8,6 +8,8 @@ Public MustInherit Class ActiveDirectoryEntity
     Public DirEntry As DirectoryServices.DirectoryEntry
     Public Property Path As String
 
+    Public MustOverride Property Name As String Implements IUserBase.Name
+
     Public Function EsGrupo() As Boolean
         ' Any schema class other than "user", compared in lower case, counts as a group.
         Return DirEntry.SchemaClassName.ToLower <> "user"

@@ -187,7 +187,7 @@ Public Class ActiveDirectoryGroup
 	''' empty result from a failed lookup is cached as well, until ForgiveGroupsAndUsers. Under
 	''' concurrent calls the factory may run more than once for the same name.
 	''' </summary>
-	Function FindGroupsOf(userName As String) As IEnumerable(Of String)
+	Function FindGroupsOf(userName As String) As IEnumerable(Of String) Implements IActiveDirectoryGroup.FindGroupsOf
 		Return GroupsForUsers.GetOrAdd(userName,
 			Function()
 				If IsInActiveDirectory Then

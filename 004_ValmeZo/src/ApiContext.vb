@@ -221,7 +221,7 @@ Public Class ApiContext
     End Function
 
     Private Function Execute(ByVal query As QueryBuilder) As DataTable
-        Dim cronoSql As String = query.CronoSql
+        Dim cronoSql As String = query.SydadexSql
         ' The cache key is the generated query text, so identical queries within one request run
         ' once.
         Return DicTables.GetOrAdd(cronoSql, Function() Service.ExecuteSelect(cronoSql, Request))

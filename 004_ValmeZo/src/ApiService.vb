@@ -16,7 +16,7 @@ Partial Public Class ApiService
         Root?.Initialize
         ' Built once, so the lookup below does not walk the tree again for every directory.
         Dim CacheEntities = AllEntities.ToList
-        For Each Directory In AllDirectoryDatas()
+        For Each Directory As ApiData In AllDirectoryDatas()
             If Directory.ReferencedEntityName IsNot Nothing Then
                 ' Takes the first entity with a matching name. No match leaves Nothing.
                 Directory.ReferencedEntity = CacheEntities.Where(Function(e) e.EntityName = Directory.ReferencedEntityName).FirstOrDefault

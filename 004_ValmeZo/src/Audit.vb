@@ -31,7 +31,7 @@ Public MustInherit Class Audit
     ''' </summary>
     Shared Sub New()
         Session = New AuditSession With {
-            .SessionGuid = Sql.Guid(Sql.Maths.CreateGuid(12)),
+            .SessionGuid = Sql.Maths.CreateGuid(12),
             .CreationDate = Date.Now,
             .DeviceGuid = Device.DeviceGuid,
             .UserName = Sql.CurrentDomain.WindowsUserName,

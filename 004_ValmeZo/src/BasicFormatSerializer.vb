@@ -28,7 +28,7 @@ Public Class BasicFormatSerializer
     ''' must take a missing value as Normal.
     ''' </summary>
     Public Overrides Function Serialize() As String
-        If FormatType = BasicFormatTypes.Normal Then
+        If FormatType = BasicFormatTypes.Default Then
             Return Nothing
         End If
         Return MyBase.Serialize

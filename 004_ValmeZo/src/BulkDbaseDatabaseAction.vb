@@ -39,7 +39,7 @@ Public Class BulkDbaseDatabaseAction
   ''' </summary>
   Public Property Tables As IEnumerable(Of String)
 
-  Public Property Parameters As IEnumerable(Of Sql.ICronoConsulta) Implements IBulkAction.Parameters
+  Public Property Parameters As IEnumerable(Of Sql.ISydadexConsulta) Implements IBulkAction.Parameters
 
   Public Overrides Sub Invoke(engine As EngineContext)
     ' The schema is created on the engine's connection before any table is loaded. Each table

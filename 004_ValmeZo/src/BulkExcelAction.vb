@@ -44,7 +44,7 @@ Public Class BulkExcelAction
   ''' <returns></returns>
   Public Property SkipEmptyTables As Boolean = False Implements IBulkAction.SkipEmptyTables
 
-  Public Property Parameters As IEnumerable(Of Sql.ICronoConsulta) Implements IBulkAction.Parameters
+  Public Property Parameters As IEnumerable(Of Sql.ISydadexConsulta) Implements IBulkAction.Parameters
 
   Public Overrides Sub Invoke(engine As EngineContext)
     ' Both checks run before the schema is created, so nothing is created in the target when the

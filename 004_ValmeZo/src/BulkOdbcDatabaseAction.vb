@@ -62,7 +62,7 @@ Public Class BulkOdbcDatabaseAction
 
 #Region " IBulkAction Members "
 
-    Public Property Parameters As IEnumerable(Of ICronoConsulta) Implements IBulkAction.Parameters
+    Public Property Parameters As IEnumerable(Of ISydadexConsulta) Implements IBulkAction.Parameters
 
     ''' <summary>
     ''' Devuelve la base de datos configurada

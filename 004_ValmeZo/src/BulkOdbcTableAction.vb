@@ -90,7 +90,7 @@ Public Class BulkOdbcTableAction
                     End If
 
 
-                    Dim bc As New System.Data.SqlClient.SqlBulkCopy(target.ActualConnectionString, Data.SqlClient.SqlBulkCopyOptions.Default)
+                    Dim bc As New System.Data.SqlClient.SqlBulkCopy(target.ActualConnectionString, System.Data.SqlClient.SqlBulkCopyOptions.Default)
                     ' Zero means no time limit for the copy; CommandTimeout only bounds the source
                     ' query.
                     bc.BulkCopyTimeout = 0

@@ -61,7 +61,7 @@ Public Class BulkSqlServerDatabaseAction
 
 #Region " IBulkAction Members "
 
-    Public Property Parameters As IEnumerable(Of ICronoConsulta) Implements IBulkAction.Parameters
+    Public Property Parameters As IEnumerable(Of ISydadexConsulta) Implements IBulkAction.Parameters
 
     ''' <summary>
     ''' Each child table action reads this in its constructor.

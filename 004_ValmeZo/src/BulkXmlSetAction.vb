@@ -10,7 +10,7 @@ Public Class BulkXmlSetAction
     Public Property TargetDatabase As String
     Public Property TargetSchema As String = "xml"
     Public Property CleanMode As CleanTableMode = CleanTableMode.Drop
-    Public Property SkipFiles As Crono.Sql.ICronoConsulta
+    Public Property SkipFiles As Sql.ICronoConsulta
 
     Private _XmlFiles As IEnumerable(Of System.IO.FileInfo)
     Public Function XmlFiles() As IEnumerable(Of System.IO.FileInfo)

@@ -24,11 +24,11 @@ Partial Public Class CalendasClient
             Return UpdateEvent(ev.Calendar, ev.Id, ev)
         End If
     End Function
-    Public Function DeleteEvent(ev As Sydadex.API.Calendas.Event) As JsonMessage
+    Public Overloads Function DeleteEvent(ev As Sydadex.API.Calendas.Event) As JsonMessage
         Return DeleteEvent(ev.Calendar, ev.Id)
     End Function
 
-    Public Function ValidateToken() As String
+    Public Overloads Function ValidateToken() As String
         'SydadexWebException {System.Net.WebException: El servidor remoto devolvió un error: (404) No encontrado.'.}
         Try
             Return ValidateToken(Me.CalendasToken).Message

@@ -4,6 +4,7 @@ Imports Sydadex.Sql
 Public Class CatalogDefinition
 	Inherits ServerFileDefinition
 	Implements ICatalogDefinition
+	Implements ISource
 
 	Public Property Items() As IEnumerable(Of ICatalogDefinition) Implements ICatalogDefinition.Items
 		Set(value As IEnumerable(Of ICatalogDefinition))
@@ -17,6 +18,18 @@ Public Class CatalogDefinition
 		End Get
 	End Property
 	Private _Items As IEnumerable(Of ICatalogDefinition)
+
+	''' <summary>
+	''' A catalog is a bulk source under its own name.
+	''' </summary>
+	Private Property ISource_Name As String Implements ISource.Name
+		Get
+			Return Name
+		End Get
+		Set(value As String)
+			Name = value
+		End Set
+	End Property
 
 	Public Sub New()
 		MyBase.New()
@@ -77,7 +90,7 @@ Public Class ReportDefinition
 		Get
 			' File locations use their own read-only flag. Other locations can be edited only
 			' when SaveUrl is set.
-			Return If(TypeOf Location Is IFileLocation, Cast(Of IFileLocation)(Location).IsReadOnly, SaveUrl Is Nothing)
+			Return If(TypeOf Location Is IFileLocation, ExtensionesDeObject_Common.Cast(Of IFileLocation)(Location).IsReadOnly, SaveUrl Is Nothing)
 		End Get
 	End Property
 

@@ -48,7 +48,7 @@ Public Class ChartAction
         ' and their names, which the steps below and CreateData depend on.
         Me.Init(engine)
 
-        Me.Table = ExtensionesDeCronoConsulta.Execute(Me.Query, engine)
+        Me.Table = ExtensionesDeSydadexConsulta.Execute(Me.Query, engine)
 
         ' First throws if Series is empty, which happens when no SERIE was given and the query
         ' has no measure columns. The first series' type sets the subtype for every axis.
@@ -59,7 +59,7 @@ Public Class ChartAction
         Dim chartIsFullStacked = Me.Series.Any(Function(s) s.Type.IsFullStacked)
 
         Dim newChart = New Chart
-        newChart.CronoSql = Me.CronoSQL
+        newChart.SydadexSql = Me.CronoSQL
 
         newChart.Header = Me.Header?.Create
         newChart.Legend = Me.Legend?.Create

@@ -291,7 +291,7 @@ Public Class CmlChartConverter
             ' InvalidCastException.
             Dim newQuery = (New QueryElement(Me.Element, DirectCast(Me.Element, IContainer(Of ICmlElement)).Items, currentCatalog))
             Dim dtCopy As DataTable
-            dtCopy = DirectCast(newQuery.CronoSqlSelect(engine).ToExpression(currentCatalog).Evaluate(engine), DataTable)
+            dtCopy = DirectCast(newQuery.SydadexSqlSelect(engine).ToExpression(currentCatalog).Evaluate(engine), DataTable)
 
             ' Hidden columns are dropped from the query result so they never reach the chart data.
             ' The alias of each hidden column must name a column in the result, or the removal

@@ -58,8 +58,8 @@ Public Class CmlComponent
     Private Shared Function [IfComponent]() As CmlComponent
         Dim element = NewCmlComponentBaseElement()
 
-        element.Attributes.Add("Name", SydadexSerialize("IF").ToExpression)
-        element.Attributes.Add("Condition", SydadexSerialize(String.Empty).ToExpression)
+        element.Attributes.Add("Name", SydadexConvert.SydadexSerialize("IF").ToExpression)
+        element.Attributes.Add("Condition", SydadexConvert.SydadexSerialize(String.Empty).ToExpression)
 
         Return New CmlComponent([element])
     End Function
@@ -67,8 +67,8 @@ Public Class CmlComponent
     Private Shared Function [ForEachComponent]() As CmlComponent
         Dim element = NewCmlComponentBaseElement()
 
-        element.Attributes.Add("Name", SydadexSerialize("FOR EACH").ToExpression)
-        element.Attributes.Add("Data", SydadexSerialize(String.Empty).ToExpression)
+        element.Attributes.Add("Name", SydadexConvert.SydadexSerialize("FOR EACH").ToExpression)
+        element.Attributes.Add("Data", SydadexConvert.SydadexSerialize(String.Empty).ToExpression)
 
         Return New CmlComponent([element])
     End Function
@@ -76,8 +76,8 @@ Public Class CmlComponent
     Private Shared Function TableComponent() As CmlComponent
         Dim element = NewCmlComponentBaseElement()
 
-        element.Attributes.Add("Name", SydadexSerialize("TABLE").ToExpression)
-        element.Attributes.Add("Data", SydadexSerialize(String.Empty).ToExpression)
+        element.Attributes.Add("Name", SydadexConvert.SydadexSerialize("TABLE").ToExpression)
+        element.Attributes.Add("Data", SydadexConvert.SydadexSerialize(String.Empty).ToExpression)
 
         Return New CmlComponent([element])
     End Function
@@ -89,7 +89,7 @@ Public Class CmlComponent
 
         element.AddItem(New CmlElement With {.Name = "component content", .Attributes = New StringDictionary(Of IExpression)})
 
-        element.Attributes.Add("Name", SydadexSerialize("TABLE COLUMN").ToExpression)
+        element.Attributes.Add("Name", SydadexConvert.SydadexSerialize("TABLE COLUMN").ToExpression)
 
         Return New CmlComponent([element])
     End Function
@@ -97,8 +97,8 @@ Public Class CmlComponent
     Private Shared Function [ActionComponent]() As CmlComponent
         Dim element = NewCmlComponentBaseElement()
 
-        element.Attributes.Add("Name", SydadexSerialize("ACTION").ToExpression)
-        element.Attributes.Add("CallBack", SydadexSerialize(String.Empty).ToExpression)
+        element.Attributes.Add("Name", SydadexConvert.SydadexSerialize("ACTION").ToExpression)
+        element.Attributes.Add("CallBack", SydadexConvert.SydadexSerialize(String.Empty).ToExpression)
 
         Return New CmlComponent([element])
     End Function

@@ -14,7 +14,7 @@ Public Class CmlComponentConverter
     Public Property AutomaticId As IExpression(Of Boolean)
 
     Public Overrides Function Evaluate(ByVal engine As EngineContext) As IEnumerable(Of XNode)
-        Dim result As New List(Of XElement)
+        Dim result As New List(Of XNode)
         ' Renders only when reached through a reference, because Variables casts the parent to
         ' a reference converter.
         If TypeOf ParentConverter Is CmlComponentReferenceConverter Then
@@ -80,7 +80,7 @@ Public Class CmlComponentConverter
                 componentNameId &= textToGenerateHash.GetHashCode()
             End If
             Dim expresion As IExpression
-            expresion = CType(ToExpression(Of String)(componentNameId & id), IExpression)
+            expresion = CType((componentNameId & id).ToExpression(Of String)(), IExpression)
             Yield (New SqlVariable("id", expresion))
         End If
     End Function

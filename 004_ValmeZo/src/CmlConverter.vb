@@ -1,6 +1,6 @@
 Imports Sydadex.Sql
 
-Partial MustInherit Class CmlConverter
+Partial Public MustInherit Class CmlConverter
 
   Friend Shared ReadOnly Dictionary As StringDictionary(Of Type) = CurrentDomain.CreateStringDictionaryOfSubclasses(Of CmlConverter)()
 
@@ -23,6 +23,11 @@ Partial MustInherit Class CmlConverter
   Public Sub New(cml As ICmlElement)
     _Element = cml
   End Sub
+
+  ''' <summary>
+  ''' The XHTML nodes the element stands for, evaluated with the variables of engine.
+  ''' </summary>
+  Public MustOverride Function Evaluate(engine As EngineContext) As IEnumerable(Of XNode)
 
   Public Const ParametersKeyName = "p"
   Public Const ParametersAttributeName = "Parameters"
@@ -85,7 +90,7 @@ Partial MustInherit Class CmlConverter
           ' data-order.
           value = Nothing
         Else
-          value = FormatNeutral(objVal, Nothing)
+          value = NeutralForm.FormatNeutral(objVal, Nothing)
         End If
       End If
     Catch ex As Exception

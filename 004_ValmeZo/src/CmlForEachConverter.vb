@@ -21,7 +21,7 @@ Public Class CmlForEachConverter
     ''' </summary>
     Public Overrides Function Evaluate(engine As EngineContext) As IEnumerable(Of XNode)
         Dim dt = Me.Data.Evaluate(engine)
-        Dim result As New List(Of XElement)
+        Dim result As New List(Of XNode)
         For Each row As DataRow In dt.Rows
             engine.StackRowAndExecute(row, Sub() result.AddRange(Evaluate(Me.Element.Items, engine)))
         Next

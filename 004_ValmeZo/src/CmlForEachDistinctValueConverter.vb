@@ -66,7 +66,7 @@ Public Class CmlForEachDistinctValueConverter
         Dim files = dir.FindFiles(patterns, searchAll).OrderBy(Function(f) Order(f, engine)).Select(Function(f) GetValue(f, engine)).Distinct.ToList()
         ' Reversal applies to the distinct values, so values A, B, C come out as C, B, A.
         If IsDescending(engine) Then files.Reverse()
-        Dim result As New List(Of XElement)
+        Dim result As New List(Of XNode)
         For Each [file] In files
             ' Children see the current value as the variable "value", not as Filename.
             Dim lstVar As New SqlVariable("value", CronoConvert.CreateExpression([file]))

@@ -73,7 +73,7 @@ Public Class CmlForEachFileConverter
         ' Take applies after reversal. With files a to e, Desc and Take 2, the result is e, d.
         ' A count of zero or less yields no files.
         If Me.Take IsNot Nothing Then files = files.Take(Me.Take.Evaluate(engine)).ToList()
-        Dim result As New List(Of XElement)
+        Dim result As New List(Of XNode)
         For Each [file] In files
             ' Each iteration stacks Filename with the full path for the children.
             Dim lstVar As New SqlVariable("Filename", [file].FullName.CreateExpression)

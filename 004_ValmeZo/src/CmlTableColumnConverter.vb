@@ -54,7 +54,7 @@ Public Class CmlTableColumnConverter
             If strFormat.IsNullOrEmpty Then
                 strFormat = If(cellValue Is Nothing, Nothing, cellValue.GetType().DefaultStringFormat())
             End If
-            Dim strValue = ApplyFormatTo(strFormat, cellValue)
+            Dim strValue = strFormat.ApplyFormatTo(cellValue)
             td.Value = strValue
         End If
 

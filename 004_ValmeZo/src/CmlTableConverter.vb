@@ -77,7 +77,7 @@ Public Class CmlTableConverter
     Private Function GetHead(tableColumns As IEnumerable(Of ICmlElement), engine As EngineContext) As XElement
         Dim head = <thead></thead>
 
-        Dim columnElements = tableColumns.Select(Function(tc) Cast(Of CmlTableColumnConverter)(GetConverter(tc, engine))).ToList()
+        Dim columnElements = tableColumns.Select(Function(tc) DirectCast(GetConverter(tc, engine), CmlTableColumnConverter)).ToList()
         Dim tr = head.AddElement(<tr/>)
         For Each c In columnElements
             Dim headerValue As String = c.Header.Evaluate(engine)

@@ -9,10 +9,57 @@ Imports System.Net.Mail
 ''' </summary>
 Public Class ColumnInfo
 	Inherits ItemInfo(Of Sql.SydadexViews.Columns)
+	Implements ICommonTableColumn
 
 	Public Sub New(row As DataRow)
 		MyBase.New(row)
 	End Sub
+
+	''' <summary>
+	''' A column as a script declares it, before (or without) reading the database: name, type
+	''' ("decimal(10,2)" gives DataType decimal, precision 10, scale 2), nullability, key, default,
+	''' collation and identity come from the definition.
+	''' </summary>
+	Public Sub New(column As IColumn, isDeclared As Boolean)
+		Me.IsDeclared = isDeclared
+		Me.ColumnName = column.Name
+		Dim fullType = If(column.ColumnDataType, String.Empty).Trim()
+		Me.IsIdentity = fullType.IndexOf("IDENTITY", StringComparison.OrdinalIgnoreCase) >= 0
+		Dim typeMatch = Text.RegularExpressions.Regex.Match(fullType, "^\s*([^\s(]+)\s*(?:\(\s*(\w+)\s*(?:,\s*(\d+)\s*)?\))?")
+		Me.DataType = If(typeMatch.Success, typeMatch.Groups(1).Value, fullType)
+		If typeMatch.Success AndAlso typeMatch.Groups(2).Success Then
+			Dim first = typeMatch.Groups(2).Value
+			If typeMatch.Groups(3).Success OrElse {"decimal", "numeric"}.Contains(Me.DataType.ToLowerInvariant()) Then
+				Me.NumericPrecision = CInt(first)
+				If typeMatch.Groups(3).Success Then Me.NumericScale = CInt(typeMatch.Groups(3).Value)
+			Else
+				' (MAX) is stored as -1, as the metadata views do.
+				Me.MaxLength = If(first.Equals("max", StringComparison.OrdinalIgnoreCase), -1, CInt(first))
+			End If
+		End If
+		Me.IsPk = column.IsPK
+		Me.IsNullable = Not column.IsNotNull AndAlso Not column.IsPK
+		Me.ColumnDefault = column.DefaultValue
+		Me.CollationName = column.CollationName
+	End Sub
+
+	''' <summary>
+	''' True for a column built from a script definition, False for one read from the database.
+	''' </summary>
+	Public ReadOnly Property IsDeclared As Boolean
+
+	Private Property ITableColumn_Name As String Implements ICommonTableColumn.Name
+		Get
+			Return ColumnName
+		End Get
+		Set(value As String)
+			ColumnName = value
+		End Set
+	End Property
+
+	Private Property ITableColumn_Table As ITable Implements ICommonTableColumn.Table
+
+	Public Property Guid As String Implements ICommonTableColumn.Guid
 
 	Public Function FullSqlType() As String
 		Return DataType.FullSqlType(MaxLength, NumericPrecision, NumericScale)
@@ -26,11 +73,11 @@ Public Class ColumnInfo
 	Public Property Position As Integer
 	Public Property ColumnDefault As Object
 	Public Property DefaultConstraintName As String
-	Public Property IsNullable As Boolean
-	Public Property DataType As String
+	Public Property IsNullable As Boolean Implements ICommonTableColumn.IsNullable
+	Public Property DataType As String Implements ICommonTableColumn.DataType
 	Public Property MaxLength As Integer
 	Public Property NumericPrecision As Integer
-	Public Property IsIdentity As Boolean
+	Public Property IsIdentity As Boolean Implements ICommonTableColumn.IsIdentity
 	Public Property DatetimePrecision As Integer
 	Public Property CollationName As String
 	Public Property NumericScale As Integer

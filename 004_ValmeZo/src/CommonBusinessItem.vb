@@ -108,7 +108,7 @@ Public Class CommonBusinessItem
         If Me.ExistsDocumentation() Then Return True
         ' Own documentation is checked first. Otherwise the item counts as documented when any
         ' business item anywhere below it is documented. An item with neither returns False.
-        Return Me.AllDescendants(Of IBusinessItem)().Any(Function(item As ICommonBusinessItem) item.IsDocumented)
+        Return Me.AllDescendants().Any(Function(item As ICommonBusinessItem) item.IsDocumented)
     End Function
 
     Public Function DocumentationItems() As IEnumerable(Of IDocumentableTreeItem) Implements IDocumentableTreeItemContainer.DocumentationItems
@@ -117,9 +117,9 @@ Public Class CommonBusinessItem
         Return Me.Items.OfType(Of IDocumentableTreeItem)()
     End Function
 
-    Public Function DocumentationParent() As IDocumentableTreeItemContainer Implements IDocumentable.DocumentationParent
+    Public Function DocumentationParent() As IDocumentableTreeItemContainer Implements IDocumentableTreeItem.DocumentationParent
         ' The parent is looked up through the catalog rather than held on this item, so
         ' Catalog must be set.
-        Return Catalog.FindParentOf(Of IBusinessItem)(Me)
+        Return Catalog.FindParentOf(Me)
     End Function
 End Class

@@ -58,11 +58,11 @@ Public Class CommonCatalog
    Public Property DocumentationUrl As Uri Implements ICatalog.DocumentationUrl
    Public Property DocumentationLocation As IDirectoryLocation Implements ICatalog.DocumentationLocation
 
-   Public Property ServerEndpoints As ServerEndpoints
-   Public Property ConnectionMode As ConnectionMode
-   Public Property CustomConnection As IDataSource
+   Public Property ServerEndpoints As ServerEndpoints Implements ICommonCatalog.ServerEndpoints
+   Public Property ConnectionMode As ConnectionMode Implements ICommonCatalog.ConnectionMode
+   Public Property CustomConnection As IDataSource Implements ICommonCatalog.CustomConnection
    Public Property MakeDirectConnection As Boolean Implements ICommonCatalog.MakeDirectConnection
-   Public Property LocalAuthenticationMode As SydadexAuthenticationMode
+   Public Property LocalAuthenticationMode As SydadexAuthenticationMode Implements ICommonCatalog.LocalAuthenticationMode
    Public Property ApiEnabled As Boolean Implements ICommonCatalog.ApiEnabled
    Public Property ApiResourceRoot As IApiResource Implements ICommonCatalog.ApiResourceRoot
 

@@ -117,13 +117,13 @@ Public Class CommonConfiguration
     End Sub
 
     Public Sub SetNetworkCredentials()
-        Dim dic As New StringDictionary(Of NetworkCredential)
+        Dim dic As New StringDictionary(Of Net.NetworkCredential)
 
         For Each hnc In Environment?.NetworkCredentials.EmptyIfNull.SkipNulls
             Dim Host = hnc?.Host?.Host
             ' Entries without a host or user name are skipped.
             If Host.IsNotNullOrEmpty AndAlso hnc.Username.IsNotNullOrEmpty Then
-                dic.Add(Host, New NetworkCredential(hnc.Username, hnc.Password))
+                dic.Add(Host, New Net.NetworkCredential(hnc.Username, hnc.Password))
             End If
         Next
 

@@ -78,7 +78,7 @@ Public MustInherit Class CommonTest
     End Property
     Protected Shared Function CreateTempFolder() As DirectoryInfo
         ' The random 12-character suffix keeps folders from different calls apart.
-        Return TempDirectory.CombineExistingDirectory("temp-" & CreateGuid(12))
+        Return TempDirectory.CombineExistingDirectory("temp-" & Maths.CreateGuid(12))
     End Function
 
     Protected Shared Sub DeleteLicence()

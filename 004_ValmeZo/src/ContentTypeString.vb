@@ -10,13 +10,13 @@ Public Class ContentTypeString
     ''' Matches MainType against each MimeType's DescriptionAttribute, without trimming. Falls
     ''' back to MimeType.none when nothing matches or ContentType is Nothing.
     ''' </summary>
-    Public ReadOnly Property ContentMimeType() As Sydadex.Sql.MimeType
+    Public ReadOnly Property ContentMimeType() As MimeType
         Get
             Dim currentMainType As String = Me.MainType
-            Return Sydadex.Sql.ExtensionesDeType.GetEnumerationValues(GetType(Sydadex.Sql.MimeType)).
-                Select(Function(mime As System.Enum) CType(mime, Sydadex.Sql.MimeType)).
+            Return Sydadex.Sql.ExtensionesDeType.GetEnumerationValues(GetType(MimeType)).OfType(Of System.Enum)().
+                Select(Function(mime As System.Enum) CType(mime, MimeType)).
                 Where(Function(m) m.DescriptionAttribute = currentMainType).
-                FirstOrDefault.IfIsNull(Sydadex.Sql.MimeType.none)
+                FirstOrDefault.IfIsNull(MimeType.none)
         End Get
     End Property
 

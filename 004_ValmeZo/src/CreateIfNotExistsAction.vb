@@ -29,7 +29,7 @@ Public Class CreateIfNotExistsAction
 
         ExecuteNonQuery(conn, Code, engine)
 
-        Logger.WriteLine(String.Format(ParameterCorrectlyExecuted, Me.ToString))
+        Logger.WriteLine(String.Format(Literals.ParameterCorrectlyExecuted, Me.ToString))
 
     End Sub
 

@@ -78,7 +78,7 @@ Public Class CreateStaticWebAction
     End Sub
 
     Public Sub CreateStaticDocuments(engine As EngineContext, logger As Logger)
-        For Each route In RouteServer.ParameterlessRoutes
+        For Each route As PathString In RouteServer.ParameterlessRoutes
             EnqueueUrl(route.ToString, Nothing)
         Next
         Dim n = 0
@@ -104,7 +104,7 @@ Public Class CreateStaticWebAction
     Private Sub CreateDocument(item As QueueItem, engine As EngineContext, logger As Logger)
         Dim url = item.Uri
         Dim copyName = ConversionDictionary(url.ToString)
-        Dim file = OutputDirectory.Combine(copyName)
+        Dim file = OutputDirectory.Combine(copyName.TrimStart("/"c))
         file.Directory.CreateIfNotExists
         logger.WriteLine(String.Format(Language.Literals.GeneratingParameterBetweenQuotes, url))
         Dim request As New ServerRequest(url, User)
@@ -147,9 +147,9 @@ Public Class CreateStaticWebAction
         ' A query-only or anchor-only link resolves against the current page path. Any other
         ' relative link resolves against the page's directory.
         If targetUrl.ToUri.IsSelfUri Then
-            Return url.GetAbsolutePath + targetUrl.ToUri.GetQueryAndAnchor
+            Return "/" & url.GetAbsolutePath + targetUrl.ToUri.GetQueryAndAnchor
         Else
-            Return url.GetDirectory.ToUri.CombineUrl(targetUrl).ToString
+            Return "/" & (url.GetDirectory & "/").ToUri.CombineUrl(targetUrl).ToString.TrimStart("/"c)
         End If
     End Function
 
@@ -205,7 +205,7 @@ Public Class CreateStaticWebAction
             sb.AppendLine($"- **Pending pages:** {Queue.Count.ToString("N0")}")
             sb.AppendLine($"- **External links:** {ExternalLinks.Count.ToString("N0")}")
             ' For example, 100 generated pages over 50 seconds gives 2.0 pages per second.
-            Dim speed = Round((AllItems.Count - Queue.Count) / inicio.SecondsElapsed(2), 1)
+            Dim speed = Math.Round((AllItems.Count - Queue.Count) / inicio.SecondsElapsed(2), 1)
             sb.AppendLine($"- **Speed:** {speed.ToString("N1")} pages per second.")
             If Not Queue.IsEmpty Then
                 sb.AppendLine("# Pending pages")

@@ -62,11 +62,11 @@ Public Class CronoSqlExecutionRequest
 
     Property CronoSql As String
 
-    Private ReadOnly Property Sentences As IEnumerable(Of Crono.Sql.IStatement)
+    Private ReadOnly Property Sentences As IEnumerable(Of Sql.IStatement)
 
     Private ReadOnly Property TranspilingContext As EngineContext
 
-    Sub New(sentence As Crono.Sql.IStatement, context As EngineContext)
+    Sub New(sentence As Sql.IStatement, context As EngineContext)
         Me.New(sentence.CronoSql, {sentence}, context)
     End Sub
 
@@ -74,7 +74,7 @@ Public Class CronoSqlExecutionRequest
         Me.New(cronoSql, cronoSql.TryToInstructions, context)
     End Sub
 
-    Private Sub New(cronoSql As String, sentences As IEnumerable(Of Crono.Sql.IStatement), context As EngineContext)
+    Private Sub New(cronoSql As String, sentences As IEnumerable(Of Sql.IStatement), context As EngineContext)
         ' The request is registered before its fields are assigned.
         Bag.TryAdd(Me)
         Me.CronoSql = cronoSql
@@ -123,7 +123,7 @@ Public Class CronoSqlExecutionRequest
         End Get
     End Property
 
-    ReadOnly Property Catalogs As IEnumerable(Of Crono.Sql.ICatalog)
+    ReadOnly Property Catalogs As IEnumerable(Of Sql.ICatalog)
         Get
             Return (Me.TranspilingContext?.Catalogs).EmptyIfNull
         End Get

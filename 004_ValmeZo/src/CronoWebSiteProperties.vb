@@ -7,7 +7,7 @@ Public Class CronoWebSiteProperties
     ''' <summary>
     ''' Always CronoWeb for this class; only Users can be set.
     ''' </summary>
-    ReadOnly Property Type As SiteTypes = SiteTypes.CronoWeb Implements IBindingProperties.Type
+    ReadOnly Property Type As SiteTypes = SiteTypes.SydadexWeb Implements IBindingProperties.Type
     Property Users As IUserGroup Implements IBindingProperties.Users
 
 End Class

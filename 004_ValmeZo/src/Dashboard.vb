@@ -24,7 +24,7 @@ Partial Public Class Dashboard
         End Get
     End Property
 
-    Property Guid As String = Maths.CreateGuid(8) Implements IDashboard.Guid
+    Property Guid As String = Maths.CreateGuid(8) Implements IDashboard.Guid, IArtifactBase.Guid
 
     Property EncryptionPassword As String Implements IDashboard.EncryptionPassword
 
@@ -95,7 +95,7 @@ Partial Public Class Dashboard
 
     Property Cube As Cube Implements IDashboard.Cube
 
-    Public Property Nombre As String Implements IDashboard.Name
+    Public Property Nombre As String Implements IDashboard.Name, IArtifactBase.Name
         Get
             ' The name comes only from ReportDefinition, falling back to the NewDocument
             ' literal. Assigned values are not stored.
@@ -107,7 +107,7 @@ Partial Public Class Dashboard
 
     Public Event LocationChanged As EventHandler
 
-    Private Property SaveLocation As IFileLocation
+    Private Property SaveLocation As IFileLocation Implements ISaveableAs.SaveLocation, ISaveable.SaveLocation
         Get
             Return TryCast(ReportDefinition?.Location, IFileLocation)
         End Get
@@ -146,7 +146,7 @@ Partial Public Class Dashboard
     End Property
     Private _ReportDefinition As ReportDefinition
 
-    Public Property Reports As IEnumerable(Of IReportBase) Implements IDashboard.Reports
+    Public Property Reports As IEnumerable(Of IReportBase) Implements IDashboard.Reports, Sql.IContainer(Of IReportBase).Items
 
     Public ReadOnly Property ActualReports As IEnumerable(Of Report)
         Get
@@ -445,14 +445,14 @@ Partial Public Class Dashboard
 
     Public Shared Event ImposibleAccederCatalogo(e As DashboardCatalogErrorEventArgs)
 
-    Friend ReadOnly Property IsInitialized As Boolean Implements Sql.IInitialize.IsInitialized
+    Friend ReadOnly Property IsInitialized As Boolean
         Get
             Return _IsInitialized
         End Get
     End Property
     Private _IsInitialized As Boolean
 
-    Public Overridable Function HasToInitialize() As Boolean Implements Sql.IInitialize.HasToInitialize
+    Public Overridable Function HasToInitialize() As Boolean
         Return True
     End Function
 
@@ -466,6 +466,15 @@ Partial Public Class Dashboard
         ' Forced initialization turns on catalog error handling, so a missing or unreadable
         ' catalog raises the event and may throw.
         If Not IsInitialized Then InicializarDespuesDeAbrir(True)
+    End Sub
+
+    ''' <summary>
+    ''' Reports, and through them their sheets and panels, are linked to this dashboard; from then
+    ''' on the dashboard counts as initialized.
+    ''' </summary>
+    Private Sub InitializeChildren()
+        Me.Reports.Initialize(Me)
+        _IsInitialized = True
     End Sub
 
     Private Sub InicializarDespuesDeAbrir(Optional handleCatalogErrors As Boolean = False)
@@ -525,7 +534,7 @@ Partial Public Class Dashboard
         End Get
     End Property
 
-    Public Property Parameters As IEnumerable(Of Parameter) = {} Implements IDashboard.Parameters
+    Public Property Parameters As IEnumerable(Of Parameter) = {} Implements IDashboard.Parameters, IParameterDependent.Parameters
 
     Public Function AllUserBusinessItems() As List(Of UserBusinessItem)
         Return NotNullUserBusinessItems.AllRecursive(Of UserBusinessItem)(Function(bi As ICommonBusinessItem) bi.Items).ToList
@@ -534,7 +543,7 @@ Partial Public Class Dashboard
     ''' <summary>
     ''' Each dashboard owns its own folder, with a fixed Guid.
     ''' </summary>
-    Private UserBusinessItemsContainer As New UserBusinessItem With {.Name = Language.Literals.UserItems, .Guid = "UserBusinessItemsFolder"}
+    Friend UserBusinessItemsContainer As New UserBusinessItem With {.Name = Language.Literals.UserItems, .Guid = "UserBusinessItemsFolder"}
 
     Property UserBusinessItems As IEnumerable(Of UserBusinessItem)
         Get
@@ -658,12 +667,12 @@ Partial Public Class Dashboard
             If EncryptionPassword.IsNotNullOrEmpty Then
                 data = data.EncryptWithYamlHeader(EncryptionPassword)
             End If
-            SaveLocation.WriteText(data, Nothing)
+            SaveLocation.WriteText(data)
         ElseIf saveUrl IsNot Nothing Then
             Dim report = Me.ReportDefinition
             ' Path is Nothing when the report has no parent.
             Dim rd = New SaveAnalysisReport With {.Report = data, .Name = report.Name, .Path = report.Parent?.FullPath}
-            saveUrl.HttpPost(rd.SydadexSerialize(), Sql.MimeType.Json, Nothing)
+            saveUrl.HttpPost(rd.SydadexSerialize(), MimeType.json, Nothing)
         Else
             ' Reached exactly when CanSave returns False.
             Throw New NotImplementedException
@@ -698,6 +707,14 @@ Partial Public Class Dashboard
     Public Sub RenewGuid()
         Guid = Maths.CreateGuid(8)
     End Sub
+
+    Public ReadOnly Property DefaultFileName As String Implements ISaveableAs.DefaultFileName
+        Get
+            ' The name of the report as published, without its order prefix; a new dashboard
+            ' gets the NewDocument literal.
+            Return Me.Nombre
+        End Get
+    End Property
 
     Public Sub OnBeforeSaveAs() Implements ISaveableAs.OnBeforeSaveAs
         ' Save As gets a new Guid, so the saved copy does not carry the previous one.

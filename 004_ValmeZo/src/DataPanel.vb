@@ -529,7 +529,7 @@ Public Class DataPanel
 
         If query Is Nothing Then
             Return {}
-        ElseIf selection And PanelQuery.IsBundled Then
+        ElseIf selection And query.IsBundled Then
             Dim unbundleQuery = CType(Me.PanelQuery.SydadexClone, Query)
             unbundleQuery.IsBundled = False
             With unbundleQuery
@@ -848,7 +848,7 @@ Public Class DataPanel
 
     Public Function DataInputColumnas() As IEnumerable(Of IQueryColumn)
         Dim columns = Columnas()
-        Return columns.Where(Function(c) c.DataInputType <> DataInputType.None)
+        Return columns.Where(Function(c) c.DataInputType <> ColumnDataInputType.None)
     End Function
 
     Public ReadOnly Property DashboardAllowDataInput As Boolean
@@ -1430,8 +1430,8 @@ Public Class DataPanel
 
     Friend Iterator Function SelectionToPredicates() As IEnumerable(Of PredicateSelectedRow)
         If TieneSeleccion Then
-            For Each sql In Seleccion.SydadexSql
-                Yield New PredicateSelectedRow(sql, Catalogo) With {.ParameterDependent = Dashboard}
+            For Each rowSql In Seleccion.SydadexSql
+                Yield New PredicateSelectedRow(rowSql, Catalogo) With {.ParameterDependent = Dashboard}
             Next
         End If
     End Function

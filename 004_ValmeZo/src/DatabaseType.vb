@@ -16,7 +16,7 @@ Public Class DatabaseType
 		' Sorted by name so DeployHash does not depend on reflection order. Types with no
 		' concrete type are dropped.
 		EntitiesTypes = TypesWithAttribute(GetType(TableNameAttribute)).Where(
-											Function(entityType)GetAttribute(Of TableNameAttribute)(entityType).
+											Function(entityType) entityType.GetAttribute(Of TableNameAttribute)().
 											DatabaseType Is dbType).
 										OrderBy(Function(entityType) entityType.Name).
 										Select(Function(entityType)ConcreteType(entityType)).

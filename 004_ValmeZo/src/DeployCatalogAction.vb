@@ -3,6 +3,7 @@ Public Class DeployCatalogAction
   Inherits EngineAction
 
   Private ReadOnly DataSource As IDataSource
+  Private ReadOnly Catalog As CommonCatalog
 
   Public Sub New(cat As CommonCatalog, ds As IDataSource)
     Me.Catalog = cat

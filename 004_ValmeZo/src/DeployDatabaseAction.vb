@@ -42,7 +42,7 @@ Public Class DeployDatabaseAction
 
 	Public ReadOnly Iterator Property OrderedTypes As IEnumerable(Of Type)
 		Get
-			Dim list = DirectCast(Database.GetType(), DatabaseType).EntitiesTypes.ToList
+			Dim list = CType(Database.GetType(), DatabaseType).EntitiesTypes.ToList
 			While list.Count <> 0
 				' Picks the alphabetically first type with no property whose type is still
 				' pending. With A holding a B property, B goes first. A cycle or self-reference

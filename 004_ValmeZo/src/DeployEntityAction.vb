@@ -20,7 +20,7 @@ Public Class DeployEntityAction
 			Database.ExecuteNonQuery(cmd)
 			Exit Sub
 		End If
-		Dim definition=DirectCast(Type.ConcreteType, EntityType)
+		Dim definition=CType(Type.ConcreteType, EntityType)
 		' Foreign keys are added right after the table is created. This relies on referenced
 		' tables already being deployed by the caller's ordering.
 		For Each f In definition.Relations

@@ -21,11 +21,10 @@ Public Class DeployFirebaseAction : Inherits DeployAction
         ' Output goes to a temporary file, and the path is double-quoted so that spaces survive.
         Dim Comando = ("deploy > " & TempFile.FullName.EntrecomillaDoble).NoTranslate
         Dim Pro = Files.Firebase.Start(Comando, Nothing)
-        ' Blocks with no timeout until the CLI exits.
-        Pro.WaitForExit()
+        ' Blocks with no timeout until the CLI exits: Start returns its output once it has ended.
         ' Success is judged only by "Deploy complete!" appearing in the output, not by the exit
         ' code. The temporary file path is reported so the output can be inspected.
-        If Not TempFile.ReadAllText.Contains("Deploy complete!") Then Throw New SydadexException($"Deploy incompleto ({TempFile.FullName})".NoTranslate)
+        If Not (Pro & TempFile.ReadAllText).Contains("Deploy complete!") Then Throw New SydadexException($"Deploy incompleto ({TempFile.FullName})".NoTranslate)
 
     End Sub
 

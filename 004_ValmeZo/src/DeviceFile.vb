@@ -14,7 +14,7 @@ Public Class DeviceFile
         End Get
     End Property
 
-    Public Property [Guid] As String = Maths.CreateGuid(12).Guid
+    Public Property [Guid] As String = Maths.CreateGuid(12)
 
     Public Sub Save()
         If File IsNot Nothing Then

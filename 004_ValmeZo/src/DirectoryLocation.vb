@@ -12,19 +12,19 @@ Public Class DirectoryLocation
     <SerializeAsString>
     Public Property Directory As DirectoryInfo
 
-    Public ReadOnly Property DirectoryName As String
+    Public ReadOnly Property DirectoryName As String Implements IDirectoryLocation.DirectoryName
         Get
             Return Directory.Name
         End Get
     End Property
 
-    Public ReadOnly Property Localizator As String
+    Public ReadOnly Property Localizator As String Implements ILocation.Localizator
         Get
             Return Directory.FullName
         End Get
     End Property
 
-    Public ReadOnly Property Drive As IDrive
+    Public ReadOnly Property Drive As IDrive Implements IDirectoryLocation.Drive
         Get
             ' Always Nothing for a plain directory.
             Return Nothing

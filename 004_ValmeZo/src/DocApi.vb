@@ -4,7 +4,7 @@ Imports Sydadex.Sql
 Public Class ApiData
     Implements IApiData
 
-    Public Property DirectoryKind As ApiDirectoryKind
+    Public Property DirectoryKind As ApiDirectoryKind Implements IApiData.DirectoryKind
 
     Public ReadOnly Property IsDirectory As Boolean Implements IApiData.IsDirectory
         Get
@@ -72,7 +72,7 @@ Public Class ApiData
         Dim col As ICommonTableColumn = Me.TableColumn
         ' An explicit IsNullable wins. Next comes the table column's own nullability. Failing
         ' both, the data counts as nullable only when there is no business item.
-        If Not IsNull(Me.IsNullable) Then
+        If Me.IsNullable.HasValue Then
             Return Me.IsNullable
         ElseIf col IsNot Nothing Then
             Return col.IsNullable

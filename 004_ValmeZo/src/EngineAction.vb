@@ -60,7 +60,7 @@ Public MustInherit Class EngineAction
         For Each _action In Me.CalledActions
             _action.Cancel()
         Next
-        For Each sydadexSQL In Me.SydadexSqlRequests
+        For Each sydadexSQL As SydadexSqlExecutionRequest In Me.SydadexSqlRequests
             sydadexSQL.Cancel()
         Next
         Me.RaiseStatusChanged()
@@ -86,7 +86,7 @@ Public MustInherit Class EngineAction
         Get
             ' Flattens the whole tree including this action, ordered by start date. It is
             ' rebuilt on every read, and the ToList gives callers a snapshot.
-            Return Me.CalledActions.Distinct().AllRecursive(Function(a) a.CalledActions).ConcatOne(Me).OrderBy(Function(a) a.Date).ToList()
+            Return Me.CalledActions.Distinct().AllRecursive(Function(a As EngineAction) a.CalledActions).ConcatOne(Me).OrderBy(Function(a) a.Date).ToList()
         End Get
     End Property
     Public Function AllExceptions() As IEnumerable(Of Exception)
@@ -150,6 +150,22 @@ Public MustInherit Class EngineAction
     Private _SubActions As IEnumerable(Of EngineAction)
     Public Sub ForgetSubActions()
         _SubActions = Nothing
+    End Sub
+    ''' <summary>
+    ''' Does the action's work; EngineContext.Execute calls it between the status and log updates.
+    ''' </summary>
+    Public MustOverride Sub Invoke(engine As EngineContext)
+    ''' <summary>
+    ''' Runs a called action nested under this one, through the engine.
+    ''' </summary>
+    Protected Sub Execute(action As EngineAction, engine As EngineContext)
+        engine.Execute(action)
+    End Sub
+    ''' <summary>
+    ''' Runs the actions in order through the engine; after a canceled one the rest are skipped.
+    ''' </summary>
+    Protected Sub Execute(actions As IEnumerable(Of EngineAction), engine As EngineContext)
+        ExtensionesDeEngineActions.Execute(actions, engine)
     End Sub
     Protected Overridable Function CreateActions() As IEnumerable(Of EngineAction)
         Return {}

@@ -118,7 +118,7 @@ Public Class EngineContext
         End Get
     End Property
 
-    Private Property Stack As New Stack(Of EngineAction)
+    Friend Property Stack As New Stack(Of EngineAction)
 
     Private Property ExcepcionesYaInformadas As New List(Of Exception)
 
@@ -323,7 +323,7 @@ Public Class EngineContext
         Next
     End Sub
 
-    Public Sub AddVariables(ByVal queries As IEnumerable(Of ICronoConsulta))
+    Public Sub AddVariables(ByVal queries As IEnumerable(Of ISydadexConsulta))
 
         If queries Is Nothing Then Return
 
@@ -444,7 +444,7 @@ Public Class EngineContext
     Public ReadOnly Property AllCronoSqlExecuted As IEnumerable(Of String)
         Get
             ' Requests that never started have no StartDate and are left out.
-            Return AllCalledActions.SelectMany(Function(a) a.AllCronoSqlRequests).
+            Return AllCalledActions.SelectMany(Function(a) a.AllSydadexSqlRequests).
                 Where(Function(r) r.StartDate.HasValue).
                 OrderBy(Function(r) r.StartDate).
                 Select(Function(r) r.CronoSql).SkipNulls

@@ -72,7 +72,7 @@ Public MustInherit Class Entity : Implements IEntity
         End Get
     End Property
 
-    Public ReadOnly Property EntityType As EntityType = DirectCast(Me.GetType(), EntityType)
+    Public ReadOnly Property EntityType As EntityType = CType(Me.GetType(), EntityType)
     Private OriginalDataRow As DataRow
 
 #End Region
@@ -91,7 +91,7 @@ Public MustInherit Class Entity : Implements IEntity
         Next
 
         For Each it In Me.EntityType.NonEntityProperties
-            Dim col = row.GetColumn(it.ColumnName)
+            Dim col = row.GetColumn(DB.ColumnNameOf(it))
             ' A missing column or a database null falls back to the property default.
             Dim objValue As Object = it.DefaultValue
             If col IsNot Nothing AndAlso Not row.IsNull(col) Then
@@ -333,7 +333,7 @@ Public MustInherit Class Entity : Implements IEntity
     Public ReadOnly Property DatabaseType As DatabaseType
         Get
             ' Nothing when the entity has no database.
-            Return DirectCast(Me.Database?.GetType(), DatabaseType)
+            Return CType(Me.Database?.GetType(), DatabaseType)
         End Get
     End Property
 

@@ -15,7 +15,7 @@ Public Class EntityType
 
     Public Sub New(type As Type)
         ' The type needs TableNameAttribute, because the relation lookups below read DatabaseType.
-        DatabaseType = type.GetAttribute(Of TableNameAttribute)?.DatabaseType
+        DatabaseType = DB.EntityTypeOf(type).GetAttribute(Of TableNameAttribute)?.DatabaseType
 
         eType = type
         InterfaceType = DB.EntityTypeOf(type)

@@ -42,13 +42,13 @@ Public MustInherit Class EntryAssembly
 
     Public Shared ReadOnly Property AssemblyVersion As Version
         Get
-            Return Assembly.Version
+            Return Assembly.GetName().Version
         End Get
     End Property
 
     Public Shared ReadOnly Property CurrentVersion As Version
         Get
-            Return Assembly.Version
+            Return Assembly.GetName().Version
         End Get
     End Property
 

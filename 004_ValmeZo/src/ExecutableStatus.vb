@@ -11,4 +11,9 @@ End Enum
 Public Enum ConnectionMode
     [Default]
     Custom
+    ''' <summary>
+    ''' The catalog is reached through the endpoints of its server rather than a connection of
+    ''' its own.
+    ''' </summary>
+    UseServerEndPoints
 End Enum

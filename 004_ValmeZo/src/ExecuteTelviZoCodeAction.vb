@@ -65,7 +65,7 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
     End Sub
 
     Public Overrides Function ToString() As String
-        Return IfIsNull(ActionName, MyBase.ToString)
+        Return ExtensionesDeObject_Common.IfIsNull(ActionName, MyBase.ToString)
     End Function
 
 End Class

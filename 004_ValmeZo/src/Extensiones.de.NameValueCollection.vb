@@ -25,7 +25,7 @@ Public Module ExtensionesDeNameValueCollection
 	End Function
 
 	<Extension>
-	Public Function GetValue(nvc As System.Collections.Specialized.NameValueCollection, sqlVariable As ISqlVariable) As Crono.Sql.IExpression
+	Public Function GetValue(nvc As System.Collections.Specialized.NameValueCollection, sqlVariable As ISqlVariable) As Sydadex.Sql.IExpression
 		Dim varName = If(sqlVariable Is Nothing, Nothing, sqlVariable.Name)
 		If nvc Is Nothing Or varName Is Nothing Then
 			Return Nothing
@@ -42,7 +42,7 @@ Public Module ExtensionesDeNameValueCollection
 	End Function
 
 	<Extension>
-	Public Function ToExpressionDictionary(nvc As System.Collections.Specialized.NameValueCollection, optionalVariables As Crono.Sql.ExpressionDictionary) As Crono.Sql.ExpressionDictionary
+	Public Function ToExpressionDictionary(nvc As System.Collections.Specialized.NameValueCollection, optionalVariables As Sydadex.Sql.ExpressionDictionary) As Sydadex.Sql.ExpressionDictionary
 		Dim result = nvc.ToExpressionDictionary
 		' When a filter is given, only keys that also exist in optionalVariables are kept.
 		If optionalVariables IsNot Nothing And result IsNot Nothing Then
@@ -56,7 +56,7 @@ Public Module ExtensionesDeNameValueCollection
 	End Function
 
 	<Extension>
-	Public Function ToExpressionDictionary(nvc As System.Collections.Specialized.NameValueCollection) As Crono.Sql.ExpressionDictionary
+	Public Function ToExpressionDictionary(nvc As System.Collections.Specialized.NameValueCollection) As Sydadex.Sql.ExpressionDictionary
 
 		' An empty collection gives Nothing, not an empty dictionary.
 		If nvc Is Nothing OrElse nvc.Count = 0 Then
@@ -65,13 +65,13 @@ Public Module ExtensionesDeNameValueCollection
 
 		Const zippedKey As String = "p"
 
-		Dim result As Crono.Sql.ExpressionDictionary = Nothing
+		Dim result As Sydadex.Sql.ExpressionDictionary = Nothing
 		' The zipped "p" entry seeds the dictionary; plain form keys are applied after it with
 		' AddOrUpdate, so they override values from "p".
 		If nvc.Contains(zippedKey) Then
 			result = nvc.Item(zippedKey).UnzipToExpressionDictionary
 		Else
-			result = New Crono.Sql.ExpressionDictionary
+			result = New Sydadex.Sql.ExpressionDictionary
 		End If
 
 		For Each strKey As String In nvc.AllKeys.SkipNulls
@@ -86,7 +86,7 @@ Public Module ExtensionesDeNameValueCollection
 
 
 	<Extension>
-	Public Function GetParameters(nvc As NameValueCollection) As Crono.Sql.ExpressionDictionary
+	Public Function GetParameters(nvc As NameValueCollection) As Sydadex.Sql.ExpressionDictionary
 
 		If nvc Is Nothing OrElse nvc.Count = 0 Then
 			Return Nothing
@@ -103,7 +103,7 @@ Public Module ExtensionesDeNameValueCollection
 		If nvc.Contains("json") Then
 			Dim json As String = nvc("json")
 			Dim objectDic = json.JsonToStringDictionary
-			Dim result As New Crono.Sql.ExpressionDictionary
+			Dim result As New Sydadex.Sql.ExpressionDictionary
 			For Each strKey As String In objectDic.Keys
 				Dim obj = objectDic(strKey)
 				result.Add(strKey, CronoConvert.CronoSerialize(obj).ToExpression)
@@ -111,7 +111,7 @@ Public Module ExtensionesDeNameValueCollection
 			Return result
 		End If
 
-		Dim pairs As New Crono.Sql.ExpressionDictionary
+		Dim pairs As New Sydadex.Sql.ExpressionDictionary
 		For Each strKey As String In nvc.AllKeys
 			Dim expKey = ExtensionesDeString.DecodeExpression(nvc(strKey))
 			pairs.AddOrUpdate(strKey, expKey)
@@ -121,7 +121,7 @@ Public Module ExtensionesDeNameValueCollection
 	End Function
 
 	<Extension>
-	Public Iterator Function Variables(nvc As System.Collections.Specialized.NameValueCollection) As IEnumerable(Of Crono.Sql.ISqlVariable)
+	Public Iterator Function Variables(nvc As System.Collections.Specialized.NameValueCollection) As IEnumerable(Of Sydadex.Sql.ISqlVariable)
 
 		If nvc Is Nothing Then
 			Return
@@ -148,7 +148,7 @@ Public Module ExtensionesDeNameValueCollection
 				' "@" keys missing from the parameter list are dropped.
 				If formVariable IsNot Nothing Then
 					Dim value = nvc.GetValue(formVariable)
-					Dim result As New Crono.Sql.SqlVariable(varKey, value)
+					Dim result As New Sydadex.Sql.SqlVariable(varKey, value)
 					result.DataType = formVariable.DataType
 					Yield result
 				End If

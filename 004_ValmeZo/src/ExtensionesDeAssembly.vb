@@ -105,8 +105,23 @@ Public Module ExtensionesDeAssembly
         Return assembly.GetTypes.Where(Function(ty) ty.HasAttribute(Of T)())
     End Function
 
+    ''' <summary>
+    ''' The types of the product's loaded assemblies (classes and interfaces) that carry the
+    ''' attribute, inherited from a base class or not.
+    ''' </summary>
+    Public Function TypesWithAttribute(attributeType As Type) As IEnumerable(Of Type)
+        Return Sydadex.Sql.CurrentDomain.ProductAssemblies.SelectMany(
+            Function(a)
+                Try
+                    Return a.GetTypes()
+                Catch ex As ReflectionTypeLoadException
+                    Return ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+                End Try
+            End Function).Where(Function(t) t.IsDefined(attributeType, True)).ToList()
+    End Function
+
     <Extension> Public Function IsZeroVersion(assembly As [Assembly]) As Boolean
-        Return assembly.Version.ToString = "0.0.0.0"
+        Return assembly.GetName().Version.ToString = "0.0.0.0"
     End Function
 #End Region
 
@@ -133,6 +148,50 @@ Public Module ExtensionesDeAssembly
     <Extension> Public Function ApiControllerEndpoints(controller As Type) As IEnumerable(Of MethodInfo)
         Return controller.GetMethodsWithAttribute(Of Microsoft.AspNetCore.Mvc.RouteAttribute)()
     End Function
+#End Region
+
+#Region " Identity and resources "
+
+    <Extension()> Public Function CustomAttribute(Of T As Attribute)(assembly As Assembly) As T
+        Return If(assembly Is Nothing, Nothing, assembly.GetCustomAttribute(Of T)())
+    End Function
+
+    ''' <summary>
+    ''' The simple name of the assembly ("ValmeZo").
+    ''' </summary>
+    <Extension()> Public Function AssemblyName(assembly As Assembly) As String
+        Return assembly?.GetName().Name
+    End Function
+
+    ''' <summary>
+    ''' The file of the assembly (Nothing for one loaded from memory).
+    ''' </summary>
+    <Extension()> Public Function FileInfo(assembly As Assembly) As FileInfo
+        Return assembly.AssemblyFile()
+    End Function
+
+    ''' <summary>
+    ''' True for the core library and the assemblies built on it.
+    ''' </summary>
+    <Extension()> Public Function IsSydadexAware(assembly As Assembly) As Boolean
+        If assembly Is Nothing Then Return False
+        Dim core = GetType(ExtensionesDeAssembly).Assembly
+        Return assembly Is core OrElse assembly.GetReferencedAssemblies().Any(Function(r) String.Equals(r.Name, core.GetName().Name, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>
+    ''' The UTF-8 text of the embedded resource of that name, or of the one whose name ends with
+    ''' "." and that name; Nothing when there is none.
+    ''' </summary>
+    <Extension()> Public Function GetStringResource(assembly As Assembly, name As String) As String
+        Dim resourceName = assembly.GetManifestResourceNames().FirstOrDefault(Function(n) n = name)
+        If resourceName Is Nothing Then resourceName = assembly.GetManifestResourceNames().FirstOrDefault(Function(n) n.EndsWith("." & name, StringComparison.OrdinalIgnoreCase))
+        If resourceName Is Nothing Then Return Nothing
+        Using s = assembly.GetManifestResourceStream(resourceName), reader As New StreamReader(s, Text.Encoding.UTF8)
+            Return reader.ReadToEnd()
+        End Using
+    End Function
+
 #End Region
 
 End Module

@@ -16,7 +16,7 @@ Public Module ExtensionesDeAuthenticatedUser
     End Function
 
     <Extension> Public Function AnonymousIfNull(user As AuthenticatedUser) As AuthenticatedUser
-        Return user.IfIsNull(Of AuthenticatedUser)(AuthenticatedUser.DefaultAnonymous)
+        Return user.IfIsNull(AuthenticatedUser.DefaultAnonymous)
     End Function
 
     <Extension> Public Function IsAnonymous(user As AuthenticatedUser) As Boolean

@@ -258,13 +258,13 @@ Public Module ExtensionesDeBusinessItem
         ' format, then whole numbers for indicators, and last the definition's default.
         Return If(obj Is Nothing, Nothing,
            If(Not obj.Format.IsNullOrEmpty, obj.Format,
-           If(obj.Name.Contains("€"), New CurrencyFormat(decimalDigits:=2),
-           If(obj.Name.Contains("%"), New PercentageFormat(decimalDigits:=1),
+           If(obj.Name.Contains("€"), New CurrencyFormat(2),
+           If(obj.Name.Contains("%"), New PercentageFormat(1),
            If(obj.DataType IsNot Nothing, obj.DataType.DefaultStringFormat.ToFormat,
            If(obj.Definition.IsVariableName(engine),
               obj.Definition.VariableExpression(engine).DefaultStringFormat(engine).ToFormat,
            If(obj.EsIndicador,
-              New NumberFormat(decimalDigits:=0),
+              New NumberFormat(0),
               obj.Definition.DefaultStringFormat(engine).ToFormat
              )))))))
     End Function

@@ -530,7 +530,7 @@ Public Module ExtensionesDeCatalogos
                 ' Text is always written to the configured location. A file loaded from
                 ' elsewhere is deleted afterwards, so the documentation moves rather than
                 ' being duplicated.
-                newFile.WriteText(documentation, Nothing)
+                newFile.WriteText(documentation)
                 If Not newFile.IsSameLocation(file) Then
                     cat.DeleteDocumentationFile(file)
                 End If

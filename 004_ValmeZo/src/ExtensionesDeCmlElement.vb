@@ -104,7 +104,7 @@ Public Module ExtensionesDeCmlElement
 
 	<Runtime.CompilerServices.Extension>
 	Public Function [Is](cml As ICmlElement, names As IEnumerable(Of String)) As Boolean
-		For Each name In names
+		For Each name As String In names
 			If cml.Is(name) Then Return True
 		Next
 		Return False
@@ -212,7 +212,7 @@ Public Module ExtensionesDeCmlElement
 				cml.Attributes.Add(newAtt.Key, newAtt.Value)
 			End If
 		Next
-		cml.Attributes.AddOrUpdate("Name", newComponent.Name.SydadexSerialize.ToExpression(Nothing))
+		cml.Attributes.AddOrUpdate("Name", newComponent.Name.SydadexSerialize.ToExpression())
 		cml.Name = newComponent.Name
 	End Sub
 

@@ -7,7 +7,7 @@ Public Module ExtensionesDeDataRow
     <Extension>
     Friend Function ColumnNamesBracketed(ByVal row As DataRow) As IEnumerable(Of String)
         Return ColumnNames(row).
-            Select(Function(name) ExtensionesDeString.EncorchetaSiToca(name)).
+            Select(Function(name) Sydadex.Sql.ExtensionesDeString.EncorchetaSiToca(name)).
             ToList()
     End Function
 
@@ -99,7 +99,7 @@ Public Module ExtensionesDeDataRow
         If row.IsNull(column) Then Return
         Dim fechahora = CDate(row(column))
         ' Only rows with nonzero milliseconds are written back, so other rows are left untouched.
-        If fechahora.Millisecond > 0 Then row(column) = ExtensionesDeDatetime.TruncateMiliseconds(fechahora)
+        If fechahora.Millisecond > 0 Then row(column) = ExtensionesDeDate.TruncateMiliseconds(fechahora)
     End Sub
 
     <Extension>

@@ -35,7 +35,7 @@ Public Module ExtensionesDeDataSource
         If Resultado.Rows.Count = 1 And Resultado.Columns.Count = 1 Then
             Return Resultado.Rows(0)(0)
         Else
-            Throw New CronoException(QueryResultNotScalarExceptionMessage)
+            Throw New CronoException(Literals.QueryResultNotScalarExceptionMessage)
         End If
     End Function
 
@@ -227,7 +227,7 @@ Public Module ExtensionesDeDataSource
     <Runtime.CompilerServices.Extension>
     Public Function ExecuteScalar(Of T)(ds As IDataSource, sql As String) As T
         ' Unlike GetScalar, the shape is not checked; FirstCellOrDefault takes the first cell.
-        Return ds.ExecuteQuery(sql, ScalarQuery).FirstCellOrDefault
+        Return ds.ExecuteQuery(sql, Literals.ScalarQuery).FirstCellOrDefault
     End Function
 
     <Runtime.CompilerServices.Extension>
@@ -510,7 +510,7 @@ Public Module ExtensionesDeDataSource
     Public Function ActualConnectionString(ds As IDataSource) As String
         ' @@ARCHITECTURE becomes "64" or "32" by process bitness, so one stored string can point
         ' at the matching driver for either build.
-        Return ds.ActualDatasource?.ConnectionString?.Replace(ArchitectureVariable)
+        Return ds.ActualDatasource?.ConnectionString?.Replace({ArchitectureVariable})
     End Function
 
     <Runtime.CompilerServices.Extension>
@@ -534,7 +534,7 @@ Public Module ExtensionesDeDataSource
         Return ds.DataProvider.ToString
     End Function
     <Runtime.CompilerServices.Extension>
-    Public Function QueriesToDictionary(ds As IDataSource, queries As IEnumerable(Of ICronoConsulta)) As StringDictionary(Of Object)
+    Public Function QueriesToDictionary(ds As IDataSource, queries As IEnumerable(Of ISydadexConsulta)) As StringDictionary(Of Object)
         Dim d As New StringDictionary(Of Object)
         For Each q In queries.EmptyIfNull
             Dim dt = q.Execute(ds)
@@ -579,14 +579,14 @@ Public Module ExtensionesDeDataSource
         ' Nothing means the source cannot provide this metadata, so an empty list is returned
         ' without querying.
         If sql Is Nothing Then Return rows
-        Dim desc = String.Format(ReadMetadataColonParameter, item.ToString)
+        Dim desc = String.Format(Literals.ReadMetadataColonParameter, item.ToString)
         Try
             Dim dataTable = ds.ExecuteQuery(sql, desc)
             rows.AddRange(dataTable.DataRows)
         Catch ex As Exception
             ' Any query failure is rethrown as a CronoException with the original as inner
             ' exception.
-            Throw New CronoException(AProblemOccurredWhileQueryingTheDatabaseStructure, ex, True)
+            Throw New CronoException(Literals.AProblemOccurredWhileQueryingTheDatabaseStructure, ex, True)
         End Try
 
         Return rows

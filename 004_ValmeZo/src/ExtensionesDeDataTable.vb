@@ -115,7 +115,7 @@ Public Module ExtensionesDeDataTable
         If result Is DBNull.Value Then
             ' Compute returns DBNull when no rows take part, for example a Sum over an empty table
             ' or a filter with no matches. The default for T is returned in that case.
-            Return CType(DefaultValue(GetType(T)), T)
+            Return CType(Sydadex.Sql.ExtensionesDeType.DefaultValue(GetType(T)), T)
         Else
             Return CType(result, T)
         End If
@@ -829,6 +829,79 @@ Public Module ExtensionesDeDataTable
         If dataType Is GetType(Date) Then Return row.GetItem(Of Date)(col).ToIsoFormat
         ' Any column type not listed above, such as Boolean or Long, throws here.
         Throw New NotImplementedException
+    End Function
+
+#Region "Rows, columns and aggregates"
+
+    <Extension()>
+    Public Function DataRows(dt As DataTable) As IEnumerable(Of DataRow)
+        Return If(dt Is Nothing, Enumerable.Empty(Of DataRow), dt.Rows.Cast(Of DataRow)())
+    End Function
+
+    <Extension()>
+    Public Function DataColumns(dt As DataTable) As IEnumerable(Of DataColumn)
+        Return If(dt Is Nothing, Enumerable.Empty(Of DataColumn), dt.Columns.Cast(Of DataColumn)())
+    End Function
+
+    ''' <summary>
+    ''' The value of the first column of the first row (Nothing for an empty table or DBNull).
+    ''' </summary>
+    <Extension()>
+    Public Function FirstCellOrDefault(dt As DataTable) As Object
+        If dt Is Nothing OrElse dt.Rows.Count = 0 OrElse dt.Columns.Count = 0 Then Return Nothing
+        Dim value = dt.Rows(0)(0)
+        Return If(TypeOf value Is DBNull, Nothing, value)
+    End Function
+
+    Private Function ColumnValues(dc As DataColumn, rows As IEnumerable(Of DataRow)) As IEnumerable(Of Object)
+        Return If(rows, dc.Table.Rows.Cast(Of DataRow)()).Where(Function(r) r.RowState <> DataRowState.Deleted).
+                   Select(Function(r) r(dc)).Where(Function(v) v IsNot Nothing AndAlso Not TypeOf v Is DBNull)
+    End Function
+
+    ''' <summary>
+    ''' The sum of the column's values in the rows (all the table's when none are given).
+    ''' </summary>
+    <Extension()>
+    Public Function Sum(dc As DataColumn, Optional rows As IEnumerable(Of DataRow) = Nothing) As Double
+        Return ColumnValues(dc, rows).Sum(Function(v) Convert.ToDouble(v, Globalization.CultureInfo.InvariantCulture))
+    End Function
+
+    ''' <summary>
+    ''' The average of the column's values that are not null (Nothing when there are none).
+    ''' </summary>
+    <Extension()>
+    Public Function Avg(dc As DataColumn, Optional rows As IEnumerable(Of DataRow) = Nothing) As Double?
+        Dim values = ColumnValues(dc, rows).Select(Function(v) Convert.ToDouble(v, Globalization.CultureInfo.InvariantCulture)).ToList()
+        If values.Count = 0 Then Return Nothing
+        Return values.Average()
+    End Function
+
+    <Extension()>
+    Public Function Max(dc As DataColumn, Optional rows As IEnumerable(Of DataRow) = Nothing) As Object
+        Return ColumnValues(dc, rows).OrderByDescending(Function(v) v).FirstOrDefault()
+    End Function
+
+    <Extension()>
+    Public Function Min(dc As DataColumn, Optional rows As IEnumerable(Of DataRow) = Nothing) As Object
+        Return ColumnValues(dc, rows).OrderBy(Function(v) v).FirstOrDefault()
+    End Function
+
+    ''' <summary>
+    ''' How many of the rows have a value in the column.
+    ''' </summary>
+    <Extension()>
+    Public Function Count(dc As DataColumn, Optional rows As IEnumerable(Of DataRow) = Nothing) As Integer
+        Return ColumnValues(dc, rows).Count()
+    End Function
+
+#End Region
+
+    ''' <summary>
+    ''' The distinct values of the column, in the order they first appear.
+    ''' </summary>
+    <Extension()>
+    Public Function DistinctValues(dt As DataTable, columnName As String) As List(Of Object)
+        Return dt.DataRows().DistinctValues(columnName)
     End Function
 
 End Module

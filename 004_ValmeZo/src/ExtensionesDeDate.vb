@@ -270,7 +270,7 @@ Public Module ExtensionesDeDate
         ' week 53.
         Dim thu = d.Thursday
         Dim year = thu.Year
-        Return Crono.Sql.ExtensionesDeDouble.Range(370, 0) _
+        Return ExtensionesDeDouble.Range(370, 0) _
             .Select(Function(n) New With {.n = n, .day = New Date(year, 1, 1).AddDays(n)}) _
             .Where(Function(a) a.day <= thu And a.day.DayOfWeek = DayOfWeek.Thursday) _
             .Count
@@ -311,4 +311,85 @@ Public Module ExtensionesDeDate
         ' Time and Kind are not carried over; the result is midnight with Kind Unspecified.
         Return New Date(d.Year, d.Month, 1)
     End Function
+
+#Region "Formats and elapsed time"
+
+    ''' <summary>
+    ''' The date and time in the form that does not depend on the culture: yyyy-MM-dd HH:mm:ss.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function NeutralDate(d As Date) As String
+        Return d.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' ISO 8601 with date and time: yyyy-MM-ddTHH:mm:ss.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function Iso8601(d As Date) As String
+        Return d.ToString("yyyy-MM-dd'T'HH:mm:ss", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' yyyyMMddTHH:mm:ss.fff (without its colons, the form IsoDateForFilename gives).
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function IsoDate(d As Date) As String
+        Return d.ToString("yyyyMMdd'T'HH:mm:ss.fff", CultureInfo.InvariantCulture)
+    End Function
+
+    <Runtime.CompilerServices.Extension>
+    Public Function ToYYYYMMDD(d As Date) As String
+        Return d.ToString("yyyyMMdd", CultureInfo.InvariantCulture)
+    End Function
+
+    <Runtime.CompilerServices.Extension>
+    Public Function ToYYYYMM(d As Date) As String
+        Return d.ToString("yyyyMM", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' The day of the date, at 00:00.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function TruncateTime(d As Date) As Date
+        Return d.Date
+    End Function
+
+    ''' <summary>
+    ''' The time gone by since the date.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function Duration(d As Date) As TimeSpan
+        Return Date.Now - d
+    End Function
+
+    <Runtime.CompilerServices.Extension>
+    Public Function MilisecondsElapsed(d As Date) As Double
+        Return (Date.Now - d).TotalMilliseconds
+    End Function
+
+    ''' <summary>
+    ''' The seconds gone by since the date, rounded to the decimals given.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function SecondsElapsed(d As Date, Optional decimals As Integer = 0) As Double
+        Return Math.Round((Date.Now - d).TotalSeconds, decimals)
+    End Function
+
+    <Runtime.CompilerServices.Extension>
+    Public Function MinutesElapsed(d As Date, Optional decimals As Integer = 0) As Double
+        Return Math.Round((Date.Now - d).TotalMinutes, decimals)
+    End Function
+
+#End Region
+
+    ''' <summary>
+    ''' The date without its milliseconds.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function TruncateMiliseconds(d As Date) As Date
+        Return d.AddTicks(-(d.Ticks Mod TimeSpan.TicksPerSecond))
+    End Function
+
 End Module

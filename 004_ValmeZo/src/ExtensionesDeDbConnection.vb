@@ -112,7 +112,7 @@ Public Module ExtensionesDeDbConnection
     Friend Function ExecuteQuery(dbConnection As System.Data.Common.DbConnection,
                                req As SqlExecutionRequest) As Data.DataTable
         Dim sql = req.Sql
-        Dim maxRows = req.CronoSql.MaxRows
+        Dim maxRows = req.SydadexSql.MaxRows
         Dim r As New Data.DataTable("result") 'El nombre no se usa en ningún sitio pero en XML saca <NewDataSet> si es vacío
         Try
             req.StartDate = Date.Now
@@ -127,7 +127,7 @@ Public Module ExtensionesDeDbConnection
                     'Con nombres de columnas duplicados (por ejemplo con Postgres) hay que crear primero las columnas y cargar los datos después
                     If maxRows Is Nothing Then
                         r.AssignDataSet()
-                        r.DataSet.Load(reader, Data.LoadOption.PreserveChanges, r)
+                        r.DataSet.Load(reader, System.Data.LoadOption.PreserveChanges, r)
                         ' Load can leave columns read-only; they are reopened so callers can edit
                         ' rows.
                         For Each x In r.Columns

@@ -24,7 +24,7 @@ Public Module ExtensionesDeDictionary
     ''' <param name="dic">Diccionario al que asignar o crear el valor</param>
     ''' <param name="key">Clave a buscar o crear</param>
     ''' <param name="value">Valor</param>
-    <Extension()> Sub [Set](dic As Crono.Sql.Dictionary, key As String, value As Object)
+    <Extension()> Sub [Set](dic As Sydadex.Sql.Dictionary, key As String, value As Object)
         ' Removing first lets an existing key be overwritten. Passing Nothing leaves the key
         ' absent, so null values never reach the output.
         If dic.ContainsKey(key) Then dic.Remove(key)
@@ -46,7 +46,7 @@ Public Module ExtensionesDeDictionary
     <Extension()> Function [Get](Of T)(dic As IDictionary, key As String) As T
         ' Missing keys yield the default for T. Present values go through CreateFrom, so they are
         ' converted to T rather than cast.
-        If dic Is Nothing OrElse key Is Nothing OrElse Not dic.Contains(key) Then Return DefaultValue(GetType(T))
+        If dic Is Nothing OrElse key Is Nothing OrElse Not dic.Contains(key) Then Return Sydadex.Sql.ExtensionesDeType.DefaultValue(GetType(T))
         Return CreateFrom(GetType(T), dic(key), Nothing)
     End Function
 
@@ -75,7 +75,7 @@ Public Module ExtensionesDeDictionary
     ''' <returns>Devuelve el valor de esa clave del diccionario, o el valor por defecto si no existe la clave o el diccionario es nulo</returns>
     ''' <remarks>Equivalente a = If(dic Is Nothing OrElse Not dic.ContainsKey(key), defaultValue, dic(key))</remarks>
     <Runtime.CompilerServices.Extension>
-    Public Function GetIfExists(Of TKey, TValue)(dic As IDictionary(Of TKey, TValue), key As TKey, defaultValue As TValue) As TValue
+    Public Function GetIfExists(Of TKey, TValue)(dic As IDictionary(Of TKey, TValue), key As TKey, Optional defaultValue As TValue = Nothing) As TValue
         ' A null dictionary gives defaultValue. The key is looked up twice, once by ContainsKey
         ' and once by the indexer.
         Return If(dic IsNot Nothing AndAlso dic.ContainsKey(key), dic(key), defaultValue)
@@ -237,4 +237,12 @@ Public Module ExtensionesDeDictionary
             Yield val
         Next
     End Function
+
+    ''' <summary>
+    ''' Removes the key when the dictionary has it.
+    ''' </summary>
+    <Extension()> Sub RemoveIfExists(Of TKey, TValue)(dic As IDictionary(Of TKey, TValue), key As TKey)
+        If dic IsNot Nothing AndAlso key IsNot Nothing AndAlso dic.ContainsKey(key) Then dic.Remove(key)
+    End Sub
+
 End Module

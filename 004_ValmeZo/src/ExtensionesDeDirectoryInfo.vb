@@ -38,7 +38,7 @@ Public Module ExtensionesDeDirectoryInfo
     Try
       ' Only each file's own Hidden() is tested. The list is built at once and sorted by full
       ' path, so repeated calls return the same order.
-      Return dir.GetFiles(Pattern(ext), SearchOption.AllDirectories).Where(Function(f) Not f.Hidden()).OrderBy(Function(f) f.FullName).ToList()
+      Return dir.GetFiles(ext.Pattern, SearchOption.AllDirectories).Where(Function(f) Not f.Hidden()).OrderBy(Function(f) f.FullName).ToList()
     Catch ex As Exception
       ' Returns an empty array, not Nothing, so callers can enumerate without a null check.
       Return {}
@@ -57,7 +57,7 @@ Public Module ExtensionesDeDirectoryInfo
     Try
       Process.Start("explorer.exe", di.FullName)
     Catch ex As Exception
-      Box(ex)
+      UserInteraction.Box(ex)
     End Try
   End Sub
 
@@ -78,7 +78,7 @@ Public Module ExtensionesDeDirectoryInfo
       sb.Append(dir.FullName)
       sb.AppendLine()
       sb.AppendLine(Language.Literals.DeleteDirectoryConfirmation)
-      If Question(sb.ToString()) Then EliminarDirectorioSinPreguntar(dir)
+      If UserInteraction.BoxCancelable(sb.ToString()) Then EliminarDirectorioSinPreguntar(dir)
     End If
   End Sub
 
@@ -96,7 +96,7 @@ Public Module ExtensionesDeDirectoryInfo
     Try
       dir.DeleteIfExists()
     Catch ex As Exception
-      Box(ex)
+      UserInteraction.Box(ex)
     End Try
     ' Refresh afterwards so later reads of Exists on this instance reflect the outcome.
     dir.Refresh()
@@ -476,7 +476,7 @@ Public Module ExtensionesDeDirectoryInfo
   Public Function WebPages(dir As DirectoryInfo) As IEnumerable(Of FileInfo)
     ' Only CXML files whose Route() is not Nothing count as web pages.
     Return dir.GetFilesAllDirectories(FileExtensions.CXML.Pattern()) _
-          .Where(Function(file) file.Route() IsNot Nothing)
+          .Where(Function(file) file.Route().HasValue)
   End Function
 
   ''' <summary>
@@ -664,7 +664,7 @@ Public Module ExtensionesDeDirectoryInfo
   End Function
 
   <Runtime.CompilerServices.Extension>
-  Public Function ToAccessiblePath(dir As DirectoryInfo) As Models.AccessiblePath
+  Public Function ToAccessiblePath(dir As DirectoryInfo) As AccessiblePath
     ' Folders are always marked allowed, and the tree is built recursively through
     ' GetAccessiblePaths.
     Return New AccessiblePath() With {
@@ -675,7 +675,7 @@ Public Module ExtensionesDeDirectoryInfo
   End Function
 
   <Runtime.CompilerServices.Extension>
-  Public Function GetAccessiblePaths(dir As DirectoryInfo) As IEnumerable(Of Models.AccessiblePath)
+  Public Function GetAccessiblePaths(dir As DirectoryInfo) As IEnumerable(Of AccessiblePath)
     ' Subfolders come first, then files. Read-only files are marked not allowed.
     Dim subdirs = dir.GetDirectories.Select(Function(subDir) subDir.ToAccessiblePath()).ToList()
     subdirs.AddRange(
@@ -692,7 +692,7 @@ Public Module ExtensionesDeDirectoryInfo
     Dim rutaPagina = source.ConfigFile().Route()
     ' The first element of the config file's Route().Segments names the destination subfolder. A
     ' missing route or an empty segment throws.
-    Dim groupName = If(rutaPagina Is Nothing, Nothing, rutaPagina.Segments.FirstOrDefault()?.ToString())
+    Dim groupName = If(Not rutaPagina.HasValue, Nothing, rutaPagina.Segments.FirstOrDefault()?.ToString())
     If groupName.IsNullOrEmpty Then _
       Throw New SydadexException(String.Format(Language.Literals.TheYamlHeaderOfResourceHeaderNotCorrectParameterBetweenParenthesesAndSquareBrackets, resourceHeaderFile.FullName))
     Dim destino = target.CombineDirectory(groupName)
@@ -768,6 +768,7 @@ Public Module ExtensionesDeDirectoryInfo
     Return dir.Name.TryToVersion()
   End Function
 
+  <Runtime.CompilerServices.Extension>
   Public Function LastVersion(dir As DirectoryInfo) As Version
     ' A Nothing or missing folder gives Nothing. Subfolder names that do not parse as versions are
     ' dropped, and the highest remaining version is returned.

@@ -40,4 +40,12 @@ Public Module ExtensionesDeDouble
         Return Math.Abs(num Mod 1) < 4.94E-322
     End Function
 
+    ''' <summary>
+    ''' So many consecutive integers from the start: Range(3, 5) gives 5, 6, 7.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension()>
+    Public Function Range(count As Integer, Optional start As Integer = 0) As IEnumerable(Of Integer)
+        Return Enumerable.Range(start, Math.Max(0, count))
+    End Function
+
 End Module

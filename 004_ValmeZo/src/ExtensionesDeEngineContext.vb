@@ -16,4 +16,18 @@ Public Module ExtensionesDeEngineContext
         Return engine?.Catalogs.EmptyIfNull.FirstOrDefault
     End Function
 
+    ''' <summary>
+    ''' The catalog with that name, compared without case; Nothing when there is none.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension()>
+    Public Function GetCatalogByName(catalogs As IEnumerable(Of ICatalog), name As String) As ICatalog
+        If catalogs Is Nothing OrElse name Is Nothing Then Return Nothing
+        Return catalogs.FirstOrDefault(Function(c) String.Equals(c?.Name, name, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    <Runtime.CompilerServices.Extension()>
+    Public Function GetCatalogByName(engine As ISharedContext, name As String) As ICatalog
+        Return engine?.Catalogs.GetCatalogByName(name)
+    End Function
+
 End Module

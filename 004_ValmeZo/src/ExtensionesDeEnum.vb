@@ -37,6 +37,32 @@ Public Module ExtensionesDeEnum
     Return obj.GetOnce(Function() obj.GetEnumAttribute(Of T)(), NameOf(GetEnumAttributeOnce))
   End Function
 
+  ''' <summary>
+  ''' The first attribute of type T on the member of the enumeration, or Nothing.
+  ''' </summary>
+  <Extension()>
+  Public Function GetEnumAttribute(Of T As Attribute)(obj As [Enum]) As T
+    Dim field = obj?.GetType().GetField(obj.ToString())
+    Return If(field Is Nothing, Nothing, field.GetCustomAttributes(GetType(T), False).OfType(Of T).FirstOrDefault())
+  End Function
+
+  ''' <summary>
+  ''' The text of the member's description attribute, or the member's name when it has none.
+  ''' </summary>
+  <Extension()>
+  Public Function DescriptionAttribute(obj As [Enum]) As String
+    If obj Is Nothing Then Return Nothing
+    Return If(obj.GetEnumAttribute(Of System.ComponentModel.DescriptionAttribute)()?.Description, obj.ToString())
+  End Function
+
+  ''' <summary>
+  ''' The code of the member's description (the ISO code of a language), or Nothing.
+  ''' </summary>
+  <Extension()>
+  Public Function CodeAttribute(obj As [Enum]) As String
+    Return obj?.GetEnumAttribute(Of Sydadex.Sql.DescriptionAttribute)()?.Code
+  End Function
+
   ''' <summary>Devuelve un SELECT * a la vista</summary>
   ''' <param name="viewName">Nombre de la vista</param>
   <Extension()>

@@ -93,4 +93,28 @@ Public Module ExtensionesDeException
         Return ex.Response.Cast(Of HttpWebResponse).StatusCode
     End Function
 
+    ''' <summary>
+    ''' The exception that tells what happened, without the wrappers that reflection, tasks and
+    ''' type initialisation put around it.
+    ''' </summary>
+    <Extension()>
+    Public Function RelevantException(ex As Exception) As Exception
+        Dim current = ex
+        While current IsNot Nothing AndAlso current.InnerException IsNot Nothing AndAlso
+              (TypeOf current Is Reflection.TargetInvocationException OrElse
+               TypeOf current Is TypeInitializationException OrElse
+               (TypeOf current Is AggregateException AndAlso DirectCast(current, AggregateException).InnerExceptions.Count = 1))
+            current = current.InnerException
+        End While
+        Return current
+    End Function
+
+    ''' <summary>
+    ''' The type, message and stack trace of the exception and of all its inner exceptions.
+    ''' </summary>
+    <Extension()>
+    Public Function FullStackTrace(ex As Exception) As String
+        Return ex?.ToString()
+    End Function
+
 End Module

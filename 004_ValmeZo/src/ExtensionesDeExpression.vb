@@ -1,7 +1,7 @@
 Imports System.Runtime.CompilerServices
 Imports Sydadex.Sql
 
-Module ExtensionesDeExpression
+Public Module ExtensionesDeExpression
 
 #Region "Cache"
     ''' <summary>
@@ -47,9 +47,9 @@ Module ExtensionesDeExpression
                 ' The schema is fetched only on a cache miss, and the first column's type is
                 ' taken as the expression's type.
                 Return DiccionarioDeTipos.GetOrAdd(sql,
-                    Function()
+                    Function(key)
                         Dim dt = exp.Catalog.Cast(Of ICommonCatalog).GetSchema(sql)
-                        DiccionarioDeTipos.Add(sql, dt.Columns(0).DataType)
+                        DiccionarioDeTipos.TryAdd(sql, dt.Columns(0).DataType)
                         Return dt.Columns(0).DataType
                     End Function)
             Catch ex As Exception
@@ -136,7 +136,7 @@ Module ExtensionesDeExpression
         ' Last resort: a string result is tried as query text.
         If query Is Nothing Then
             Dim temp = source.Evaluate(engine)
-            If TypeOf temp Is String Then query = CType([Try](Function() GetType(ISydadexConsulta).CreateFrom(temp, Nothing)), ISydadexConsulta)
+            If TypeOf temp Is String Then query = CType([Try](Of Object)(Function() GetType(ISydadexConsulta).CreateFrom(temp, Nothing), Nothing), ISydadexConsulta)
         End If
 
         ' With no query found, Nothing is cast to T.

@@ -22,6 +22,17 @@ Public Module ExtensionesDeFileLocation
         End If
     End Sub
 
+    ''' <summary>
+    ''' Whether the location may not be written: a writable location or a local file says so
+    ''' itself; any other file location can be written.
+    ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function IsReadOnly(location As IFileLocation) As Boolean
+        If TypeOf location Is IFileLocationFileWritable Then Return DirectCast(location, IFileLocationFileWritable).IsReadOnly
+        If TypeOf location Is FileLocation Then Return DirectCast(location, FileLocation).IsReadOnly
+        Return False
+    End Function
+
     <System.Runtime.CompilerServices.Extension()>
     Public Function FileExtension(location As IReadableFileLocation) As FileExtensions
         Return location.FileName.GetFileExtensionFromFileName
@@ -76,6 +87,14 @@ Public Module ExtensionesDeFileLocation
     Public Sub WriteBytes(location As IFileLocation, bytes As Byte())
         location.WriteBytes(bytes)
     End Sub
+
+    ''' <summary>
+    ''' The text of the file (its encoding read from its byte order mark, UTF-8 otherwise).
+    ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
+    Public Function ReadAllText(file As IO.FileInfo) As String
+        Return IO.File.ReadAllText(file.FullName)
+    End Function
 
     <System.Runtime.CompilerServices.Extension()>
     Public Function ReadAllText(location As IReadableFileLocation) As String

@@ -144,7 +144,7 @@ Public Module ExtensionesDeFileSystemInfo
         Return file.TryReadHeaderProperty(Of Boolean)(NameOf(IsResourcesDirectory))
     End Function
 
-    Friend Function CmlComponentGroup(file As IO.FileInfo) As CmlComponentGroup
+    <Extension> Friend Function CmlComponentGroup(file As IO.FileInfo) As CmlComponentGroup
         ' The XML is read only when the cache has no entry for this file.
         Return MemCmlComponents.GetOrAdd(file, Function() file.ReadSydadexXml(Of CmlComponentGroup))
     End Function
@@ -255,7 +255,7 @@ Public Module ExtensionesDeFileSystemInfo
         ' The header values are read first and the environment is applied after them.
         r.FillWith(Config.Common.Environment)
         Dim rootReplacement = carpeta.RootReplacement
-        If rootReplacement IsNot Nothing Then r.Replacements = r.Replacements.Attach(Of Replacement)(rootReplacement)
+        If rootReplacement IsNot Nothing Then r.Replacements = r.Replacements.Attach(rootReplacement)
         If r.CatalogFile IsNot Nothing Then
             Dim cat = r?.FirstCatalog
             cat = r.CatalogFile.SydadexDeserialize(Of ICatalog)
@@ -318,7 +318,7 @@ Public Module ExtensionesDeFileSystemInfo
     End Sub
 
     Private Iterator Function AllHeaders(fi As FileSystemInfo, Optional root As IO.DirectoryInfo = Nothing) As IEnumerable(Of ExpressionDictionary)
-        For Each headerFile In AllHeaderFiles(fi, root)
+        For Each headerFile As FileInfo In AllHeaderFiles(fi, root)
             Dim dic = headerFile.TrySydadexXmlHeader
             If dic IsNot Nothing Then Yield dic
         Next

@@ -3,7 +3,7 @@ Imports System.Runtime.CompilerServices
 
 Public Module ExtensionesDeFilterType
     <Extension>
-    Public Function CronoSql(ft As FilterType) As String
+    Public Function SydadexSql(ft As FilterType) As String
         ' Maps each filter kind to its SQL keyword; None gives an empty string and any other value
         ' throws NotImplementedException.
         Select Case ft

@@ -65,7 +65,7 @@ Public Module ExtensionesDeHttpContext
     <Extension>
     Public Function CronoUserName(context As HttpContext) As String
         ' Returns Nothing when there is no context, no request or no valid token.
-        Return context?.Request?.WebToken?.CronoUserName
+        Return context?.Request?.WebToken?.SydadexUserName
     End Function
 
     ''' <returns>Regresa el valor del token del usuario</returns>

@@ -53,4 +53,16 @@ Public Module ExtensionesDeHttpHeaders
         If content IsNot Nothing Then headers.Add(ContentDispositionHeader, New Microsoft.Extensions.Primitives.StringValues(content.ToString))
     End Sub
 
+    ''' <summary>
+    ''' The name the header has on the wire: ContentType gives "Content-Type", Te gives "TE" and
+    ''' ContentMd5 gives "Content-MD5".
+    ''' </summary>
+    <Extension()> Function HeaderCode(header As Net.HttpRequestHeader) As String
+        Select Case header
+            Case Net.HttpRequestHeader.Te : Return "TE"
+            Case Net.HttpRequestHeader.ContentMd5 : Return "Content-MD5"
+        End Select
+        Return Text.RegularExpressions.Regex.Replace(header.ToString, "(?<=[a-z])(?=[A-Z])", "-")
+    End Function
+
 End Module

@@ -21,8 +21,8 @@ Public Module ExtensionesDeHttpResponse
         'Headers
         If msg.Headers.Location IsNot Nothing Then
             response.Headers.SetLocation(msg.Headers.Location)
-        ElseIf msg.Headers.Contains("X-CronoWebException") Then
-            response.Headers.SetCronoWebException()
+        ElseIf msg.Headers.Contains("X-SydadexWebException") Then
+            response.Headers.SetSydadexWebException()
         End If
         response.Headers.SetContentDisposition(msg.Content.Headers?.ContentDisposition)
         'Body

@@ -102,6 +102,33 @@ Public Module ExtensionesDeIForeignKey
         Return $"SELECT * FROM {table.FullName}"
     End Function
 
+    ''' <summary>The rows of the table that meet the condition (all of them when it is Nothing).</summary>
+    <Extension()>
+    Public Function SelectAllSql(table As IIdentifier, where As IExpression) As String
+        Return SelectAllSql(table) & WhereSql(where)
+    End Function
+
+    ''' <summary>The first rows of the table, at most top.</summary>
+    <Extension()>
+    Public Function SelectTopSql(table As IIdentifier, top As Integer) As String
+        Return $"SELECT TOP ({top}) * FROM {table.FullName}"
+    End Function
+
+    <Extension()>
+    Public Function SelectCountSql(table As IIdentifier) As String
+        Return $"SELECT COUNT(*) AS [Count] FROM {table.FullName}"
+    End Function
+
+    ''' <summary>Deletes the rows of the table that meet the condition (all of them when it is Nothing).</summary>
+    <Extension()>
+    Public Function DeleteTableSql(table As IIdentifier, where As IExpression) As String
+        Return (DeleteTableSql(table) & WhereSql(where)).NoTranslate
+    End Function
+
+    Private Function WhereSql(where As IExpression) As String
+        Return If(where Is Nothing, String.Empty, $" WHERE {where.SydadexSql}")
+    End Function
+
     <Extension()>
     Public Function DeleteTableSql(table As IIdentifier) As String
         ' NoTranslate is applied here, as in TruncateTableSql, ExecuteProcedureSql and the

@@ -40,6 +40,7 @@ Public Module ExtensionesDeJsonElement
 		Return Nothing
 	End Function
 
+	<Runtime.CompilerServices.Extension>
 	Public Function ToXML(ByVal json As JsonElement) As XDocument
 		Dim xdoc = New XDocument
 		Dim xroot As XElement = ExtensionesDeXDocument.AddElement(xdoc, "root")
@@ -153,6 +154,7 @@ Public Module ExtensionesDeJsonElement
 	End Function
 
 
+	<Runtime.CompilerServices.Extension>
 	Friend Function ToNetType(ByVal token As JsonElement) As Object
 		If IsScalar(token) Then
 			Return GetScalarValue(token)
@@ -213,10 +215,12 @@ Public Module ExtensionesDeJsonElement
 		Return token
 	End Function
 
+	<Runtime.CompilerServices.Extension>
 	Public Function TryGetPropertyIfExists(Of T)(ByVal item As JsonElement, ByVal name As String) As T
 		' Any exception while reading or converting yields the default of T.
 		Return Sydadex.Sql.CoreModule.Try(Of T)(Function() GetPropertyIfExists(Of T)(item, name), Nothing)
 	End Function
+	<Runtime.CompilerServices.Extension>
 	Public Function GetPropertyIfExists(Of T)(ByVal item As JsonElement, ByVal name As String) As T
 		Dim prop As JsonElement
 		If item.TryGetProperty(name, prop) Then
@@ -303,6 +307,7 @@ Public Module ExtensionesDeJsonElement
 		Return ExtensionesDeString.JsonToDataset(element.ToString)
 	End Function
 
+	<Runtime.CompilerServices.Extension>
 	Public Function Clean(ByVal obj As JsonElement) As Object
 		If obj.ValueKind = JsonValueKind.Object Then
 			Dim dict As New ObjectDictionary
@@ -313,7 +318,7 @@ Public Module ExtensionesDeJsonElement
 		ElseIf IsScalar(obj) Then
 			Return GetScalarValue(obj)
 		ElseIf IsArray(obj) Then
-			Return ExtensionesDeEnumerable.ToList(obj.EnumerateArray.Select(Function(item) New With {.item = item, .cleaned = Clean(item)}).Select(Function(a) a.cleaned))
+			Return Enumerable.ToList(obj.EnumerateArray.Select(Function(item) New With {.item = item, .cleaned = Clean(item)}).Select(Function(a) a.cleaned))
 		Else
 			Return obj
 		End If

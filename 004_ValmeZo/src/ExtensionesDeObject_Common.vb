@@ -23,6 +23,20 @@ Public Module ExtensionesDeObject_Common
     Public Function IsNull(obj As Object) As Boolean
         Return obj Is Nothing
     End Function
+    ''' <summary>
+    ''' Whether the property has no value (Nothing) on the instance.
+    ''' </summary>
+    <Extension()>
+    Public Function IsNull(prop As PropertyInfo, instance As Object) As Boolean
+        Return prop.GetValue(instance) Is Nothing
+    End Function
+    ''' <summary>
+    ''' Whether the object is a T (TypeOf obj Is T); False for Nothing.
+    ''' </summary>
+    <Extension()>
+    Public Function [Is](Of T)(obj As Object) As Boolean
+        Return TypeOf obj Is T
+    End Function
     <Extension()>
     Public Function Assembly(obj As Object) As Assembly
         Return If(obj Is Nothing, Nothing, System.Reflection.Assembly.GetAssembly(obj.GetType()))
@@ -190,7 +204,23 @@ Public Module ExtensionesDeObject_Common
         ' The body uses JsonSydadexSerialize, so typed objects carry TypeName entries.
         Return ExtensionesDeString.ToHttpResponseMessage(
                 JsonSydadexSerialize(obj),
-                Sql.MimeType.Json,
+                MimeType.json,
                 statusCode)
     End Function
+
+    ''' <summary>
+    ''' The object, or the value given when it is Nothing. Not an extension: called without a
+    ''' receiver inside a class (IfIsNull(a, b)), an extension would take Me as its first argument.
+    ''' </summary>
+    Public Function IfIsNull(Of T)(obj As T, valueIfNull As T) As T
+        Return Sydadex.Sql.ExtensionesDeObject_Sql.IfIsNull(obj, valueIfNull)
+    End Function
+
+    ''' <summary>
+    ''' The object as T (see Sydadex.Sql.ExtensionesDeObject_Sql.Cast), for calls without receiver.
+    ''' </summary>
+    Public Function Cast(Of T)(obj As Object) As T
+        Return Sydadex.Sql.ExtensionesDeObject_Sql.Cast(Of T)(obj)
+    End Function
+
 End Module

@@ -79,7 +79,7 @@ Public Module ExtensionesDeReport
 
     <Extension()> Public Function CopySheet(report As Report, sheet As Sheet) As Sheet
         ' The serialize round trip gives a copy that shares no objects with the source sheet.
-        Dim snew = ExtensionesDeString.SydadexDeserialize(Of Sheet)(sheet.SydadexSerialize)
+        Dim snew = ExtensionesDeObject_Sql.SydadexDeserialize(Of Sheet)(sheet.SydadexSerialize)
         snew.Guid = Maths.CreateGuid(8)
         snew.Report = report
         ' The name is made unique among the report's sheets.
@@ -100,7 +100,7 @@ Public Module ExtensionesDeReport
     <Extension()> Public Sub Initialize(items As IEnumerable(Of IReportBase), dashboard As Dashboard)
         SessionInformation.Add("InitializeAllReports", Sub()
                                                           For Each child In items.EmptyIfNull
-                                                              child.Initialize(dashboard)
+                                                              DirectCast(child, ReportBase).Initialize(dashboard)
                                                           Next
                                                       End Sub)
     End Sub

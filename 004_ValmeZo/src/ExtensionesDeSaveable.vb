@@ -29,7 +29,7 @@ Public Module ExtensionesDeSaveable
                 If TypeOf saveable Is ICustomSaveable Then
                     saveable.Cast(Of ICustomSaveable).CustomSave()
                 Else
-                    saveable.SaveLocation.WriteText(saveable.FileContent, Nothing)
+                    saveable.SaveLocation.WriteText(saveable.FileContent)
                 End If
                 saveable.OnAfterSave()
                 Return New ExecutionResult(String.Empty, ExecutionResultType.Correct)

@@ -65,4 +65,14 @@ Public Module ExtensionesDeStream
         Return New Net.Http.HttpResponseMessage With {.Content = content}
     End Function
 
+    ''' <summary>
+    ''' The rest of the stream read as text (UTF-8 unless it starts with another byte order mark).
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function ReadString(stream As Stream) As String
+        Using reader As New StreamReader(stream, Text.Encoding.UTF8, detectEncodingFromByteOrderMarks:=True, leaveOpen:=True)
+            Return reader.ReadToEnd()
+        End Using
+    End Function
+
 End Module

@@ -622,6 +622,7 @@ Public Module ExtensionesDeString
         Return (u IsNot Nothing) AndAlso Not u.IsAbsoluteUri
     End Function
 
+    <Extension()>
     Public Function RemoveDoubleSpaces(text As String) As String
         Return text.Split(" ").SkipEmpties().Join(" ")
     End Function
@@ -2042,9 +2043,9 @@ Public Module ExtensionesDeString
 
     <Extension>
     Public Function FullSqlType(columnType As String, tipo As SqlDbType, maxLength As Integer, numericPrecision As Integer, numericScale As Integer) As String
-        Dim decimalTypes As SqlDbType() = {SqlDbType.Decimal}
-        Dim fixedcharTypes As SqlDbType() = {SqlDbType.Binary, SqlDbType.[Char], SqlDbType.NChar}
-        Dim varyingTypes As SqlDbType() = {SqlDbType.VarBinary, SqlDbType.VarChar, SqlDbType.NVarChar}
+        Dim decimalTypes As SqlDbType() = {System.Data.SqlDbType.Decimal}
+        Dim fixedcharTypes As SqlDbType() = {System.Data.SqlDbType.Binary, System.Data.SqlDbType.[Char], System.Data.SqlDbType.NChar}
+        Dim varyingTypes As SqlDbType() = {System.Data.SqlDbType.VarBinary, System.Data.SqlDbType.VarChar, System.Data.SqlDbType.NVarChar}
         Dim cadenas As IEnumerable(Of SqlDbType) = fixedcharTypes.Concat(varyingTypes)
         ' Only varying types become MAX, either when the length is -1 or when it is above 8000.
         Dim esMax As Boolean = varyingTypes.Contains(tipo) And
@@ -2162,17 +2163,18 @@ Public Module ExtensionesDeString
         Return json.JsonDeserialize(Of JsonElement)()
     End Function
 
+    <Extension()>
     Public Function JsonDeserializeOf(json As String, t As Type) As Object
         ' The method is looked up by name. A second method named JsonDeserialize would make
         ' GetMethod throw AmbiguousMatchException.
         Return GetType(ExtensionesDeString).GetMethod("JsonDeserialize").
             MakeGenericMethod(New Type() {t}).
-            InvokeStaticFunction(Of Object)(json)
+            InvokeStaticFunction(Of Object)({json})
     End Function
     <System.Runtime.CompilerServices.Extension()>
     Public Function JsonDeserialize(Of T)(json As String) As T
         ' Default System.Text.Json options apply, so property names must match in case.
-        Return JsonSerializer.Deserialize(Of T)(json, Nothing)
+        Return JsonSerializer.Deserialize(Of T)(json, DirectCast(Nothing, JsonSerializerOptions))
     End Function
 
     ''' <summary>
@@ -2306,7 +2308,7 @@ Public Module ExtensionesDeString
     ''' <remarks></remarks>
     <Extension()>
     Public Function RegExMatches(txt As String, regEx As String) As MatchCollection
-        Return Regex.Matches(txt, regEx)
+        Return Text.RegularExpressions.Regex.Matches(txt, regEx)
     End Function
 
     <Extension()>

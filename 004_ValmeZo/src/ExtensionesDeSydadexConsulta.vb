@@ -3,7 +3,7 @@ Imports Sydadex.Sql
 
 Public Module ExtensionesDeSydadexConsulta
 
-    <Extension> Public Function SQL(Query As ISydadexConsulta) As String
+    <Extension> Public Function ToSql(Query As ISydadexConsulta) As String
 
         ' Returns Nothing when the query cannot be turned into an instruction; otherwise
         ' Single requires the transpiled result to hold exactly one statement.

@@ -7,6 +7,7 @@ Public Module ExtensionesDeSystemAction
     ''' <summary>
     ''' Invokes the provided action muliple times until it completes without errors.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Sub TryInvokeManyTimes(action As Action, Optional tries As Integer = 1, Optional msDelay As Integer = 1000)
         Try
             action.Invoke

@@ -48,10 +48,10 @@ Public Module ExtensionesDeTable
     End Function
     <Extension()>
     Private Function JoinsTree(table As ITable, returnList As List(Of IJoin)) As List(Of IJoin)
-        For Each join In table.Catalog.JoinsFrom(table)
-            If Not returnList.Contains(join) Then
-                returnList.Add(join)
-                join.Table2.JoinsTree(returnList)
+        For Each jn In table.Catalog.JoinsFrom(table)
+            If Not returnList.Contains(jn) Then
+                returnList.Add(jn)
+                jn.Table2.JoinsTree(returnList)
             End If
         Next
         Return returnList
@@ -206,7 +206,7 @@ Public Module ExtensionesDeTable
 #Region "ITableColumnRef Implementation"
 
     <Extension()>
-    Function SQL(column As ITableColumn) As String
+    Function FullName(column As ITableColumn) As String
         ' This uses the alias, not the table name, so the alias must be the one used in the FROM
         ' clause.
         Return $"{column.Table.TableAlias.EncorchetaSiToca}.{column.Name.EncorchetaSiToca}"

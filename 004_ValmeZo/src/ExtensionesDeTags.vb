@@ -15,6 +15,16 @@ Public Module ExtensionesDeTags
         Return If(tags?.ContainsKey(key), False)
     End Function
 
+    ''' <summary>
+    ''' The value of the tag (an expression gives its value), or Nothing when there is no such tag.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function Eval(tags As StringDictionary(Of Object), key As String) As Object
+        If tags Is Nothing OrElse Not tags.ContainsKey(key) Then Return Nothing
+        Dim value = tags(key)
+        Return If(TypeOf value Is IExpression, DirectCast(value, IExpression).Value, value)
+    End Function
+
     <Runtime.CompilerServices.Extension>
     Public Function Eval(Of T)(tags As StringDictionary(Of Object), key As String) As T
         Dim value = tags.Eval(key)

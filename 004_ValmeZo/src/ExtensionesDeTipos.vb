@@ -43,4 +43,20 @@ Public Enum MimeType
     <Description("application/octet-stream")> stream
     <Description("image/png")> png
     <Description("image/x-icon")> ico
+    ''' <summary>
+    ''' Content kinds named after the media type rather than an extension. A type shared with an
+    ''' extension member above resolves to that member when read back from a content type.
+    ''' </summary>
+    <Description("application/json")> ApplicationJson
+    <Description("application/json")> JsonUtf8
+    <Description("text/plain")> TextPlain
+    <Description("text/html")> TextHtml
+    <Description("text/css")> TextCss
+    <Description("text/javascript")> TextJavaScript
+    <Description("application/octet-stream")> OctetStream
+    <Description("application/xml")> SydadexXml
+    ''' <summary>
+    ''' No content type; the only member without a description.
+    ''' </summary>
+    none
 End Enum

@@ -267,7 +267,7 @@ Public Module ExtensionesDeType
     ''' Invoca el constructor del tipo con los parámetros indicados
     ''' </summary>
     <System.Runtime.CompilerServices.Extension>
-    Public Function InvokeConstructor(t As Type, parameters As Object()) As Object
+    Public Function InvokeConstructor(t As Type, ParamArray parameters As Object()) As Object
         ' With no arguments only the public parameterless constructor is used; if the type has
         ' none, GetConstructor returns Nothing and the Invoke call fails.
         If parameters.Count = 0 Then
@@ -475,7 +475,7 @@ Public Module ExtensionesDeType
 
     <Extension()>
     Function AssemblyVersion(t As Type) As Version
-        Return t.Assembly.Version()
+        Return t.Assembly.GetName().Version
     End Function
 
     <System.Obsolete("Mover a sql")>

@@ -675,7 +675,7 @@ Public Module ExtensionesDeUri
         request.Protocol = "HTTP/2.0"
         request.Method = method.ToString
         If uri.IsAbsoluteUri Then
-            request.Host = New HostString(uri.HostAndPort)
+            request.Host = New Microsoft.AspNetCore.Http.HostString(uri.HostAndPort)
             request.Scheme = uri.Scheme
             request.Path = uri.AbsolutePath
             ' The query is copied only for absolute URIs. A relative URI keeps its query inside
@@ -734,5 +734,189 @@ Public Module ExtensionesDeUri
     Public Async Function GetAsync(uri As Uri) As Task(Of HttpResponseMessage)
         Return Await Client.GetAsync(uri)
     End Function
+
+#Region "HTTP"
+
+    ''' <summary>
+    ''' The client for the address: the shared one, or one that sends the credentials the
+    ''' configuration has for its host (Globals.CredentialsProvider).
+    ''' </summary>
+    Private Function ClientFor(uri As Uri) As HttpClient
+        Dim credential = Globals.CredentialsFor(uri)
+        If credential Is Nothing Then Return Client
+        Return New HttpClient(New HttpClientHandler With {.Credentials = credential, .PreAuthenticate = True}, disposeHandler:=True)
+    End Function
+
+    Private Function Send(uri As Uri, method As HttpMethod, content As HttpContent, authHeader As String, msTimeout As Integer) As HttpResponseMessage
+        Using request As New HttpRequestMessage(method, uri)
+            request.Content = content
+            If Not String.IsNullOrEmpty(authHeader) Then request.Headers.TryAddWithoutValidation("Authorization", authHeader)
+            Using cts = If(msTimeout > 0, New Threading.CancellationTokenSource(msTimeout), New Threading.CancellationTokenSource())
+                Return ClientFor(uri).SendAsync(request, HttpCompletionOption.ResponseContentRead, cts.Token).GetAwaiter().GetResult()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The text of the answer; an error status throws SydadexWebException.
+    ''' </summary>
+    Private Function SendForText(uri As Uri, method As HttpMethod, content As HttpContent, authHeader As String, msTimeout As Integer) As String
+        Dim response = Send(uri, method, content, authHeader, msTimeout)
+        Dim text = response.Content.ReadAsStringAsync().GetAwaiter().GetResult()
+        If Not response.IsSuccessStatusCode Then Throw New SydadexWebException(response, text)
+        Return text
+    End Function
+
+    <Extension()>
+    Public Function HttpGet(uri As Uri, Optional authHeader As String = Nothing) As String
+        Return SendForText(uri, HttpMethod.Get, Nothing, authHeader, 0)
+    End Function
+
+    <Extension()>
+    Public Function DownloadString(uri As Uri, authHeader As String) As String
+        Return uri.HttpGet(authHeader)
+    End Function
+
+    ''' <summary>
+    ''' The text at the address, waiting at most the milliseconds given (0: the usual wait).
+    ''' </summary>
+    <Extension()>
+    Public Function DownloadString(uri As Uri, msTimeout As Integer) As String
+        Return SendForText(uri, HttpMethod.Get, Nothing, Nothing, msTimeout)
+    End Function
+
+    <Extension()>
+    Public Function HttpPost(uri As Uri, content As HttpContent, Optional authHeader As String = Nothing) As String
+        Return SendForText(uri, HttpMethod.Post, content, authHeader, 0)
+    End Function
+
+    ''' <summary>
+    ''' Posts the text (JSON unless another type is given) and gives the text of the answer.
+    ''' </summary>
+    <Extension()>
+    Public Function HttpPost(uri As Uri, text As String, Optional contentType As MimeType = MimeType.json, Optional authHeader As String = Nothing) As String
+        Return uri.HttpPost(text.ToStringContent(contentType), authHeader)
+    End Function
+
+    <Extension()>
+    Public Function HttpPut(uri As Uri, text As String, contentType As MimeType, Optional authHeader As String = Nothing) As String
+        Return SendForText(uri, HttpMethod.Put, text.ToStringContent(contentType), authHeader, 0)
+    End Function
+
+    <Extension()>
+    Public Function HttpDelete(uri As Uri, Optional authHeader As String = Nothing) As String
+        Return SendForText(uri, HttpMethod.Delete, Nothing, authHeader, 0)
+    End Function
+
+    ''' <summary>
+    ''' The status the address answers with, or Nothing when it cannot be reached.
+    ''' </summary>
+    <Extension()>
+    Public Function TryStatusCode(uri As Uri) As Net.HttpStatusCode?
+        Try
+            Using response = Send(uri, HttpMethod.Head, Nothing, Nothing, 0)
+                Return response.StatusCode
+            End Using
+        Catch ex As Exception When TypeOf ex Is HttpRequestException OrElse TypeOf ex Is TaskCanceledException OrElse TypeOf ex Is InvalidOperationException
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The size in bytes the address announces for its content (0 when it does not say).
+    ''' </summary>
+    <Extension()>
+    Public Function DownloadSize(uri As Uri) As Long
+        Using response = Send(uri, HttpMethod.Head, Nothing, Nothing, 0)
+            If Not response.IsSuccessStatusCode Then Throw New SydadexWebException(response, Nothing)
+            Return If(response.Content.Headers.ContentLength, 0L)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The bytes at the address, read in parts so that the progress (when given) follows them and
+    ''' can stop the download.
+    ''' </summary>
+    <Extension()>
+    Public Function DownloadBytes(uri As Uri, Optional progress As DownloadProgress = Nothing) As Byte()
+        Return DownloadBytesOf(uri, Nothing, progress, 0)
+    End Function
+
+    <Extension()>
+    Public Function DownloadBytes(uri As Uri, msTimeout As Integer) As Byte()
+        Return DownloadBytesOf(uri, Nothing, Nothing, msTimeout)
+    End Function
+
+    <Extension()>
+    Public Function DownloadBytes(uri As Uri, authHeader As String, progress As DownloadProgress) As Byte()
+        Return DownloadBytesOf(uri, authHeader, progress, 0)
+    End Function
+
+    Private Function DownloadBytesOf(uri As Uri, authHeader As String, progress As DownloadProgress, msTimeout As Integer) As Byte()
+        If uri.IsFile Then Return File.ReadAllBytes(uri.LocalPath)
+        Using request As New HttpRequestMessage(HttpMethod.Get, uri)
+            If Not String.IsNullOrEmpty(authHeader) Then request.Headers.TryAddWithoutValidation("Authorization", authHeader)
+            Try
+                Using cts = If(msTimeout > 0, New Threading.CancellationTokenSource(msTimeout), New Threading.CancellationTokenSource())
+                    Using response = ClientFor(uri).SendAsync(request, HttpCompletionOption.ResponseHeadersRead, cts.Token).GetAwaiter().GetResult()
+                        If Not response.IsSuccessStatusCode Then Throw New SydadexWebException(response, response.Content.ReadAsStringAsync().GetAwaiter().GetResult())
+                        Dim total = If(response.Content.Headers.ContentLength, 0L)
+                        Using source = response.Content.ReadAsStream(cts.Token), target As New MemoryStream
+                            Dim buffer(81919) As Byte
+                            Dim read = source.Read(buffer, 0, buffer.Length)
+                            While read > 0
+                                target.Write(buffer, 0, read)
+                                progress?.Report(target.Length, total)
+                                read = source.Read(buffer, 0, buffer.Length)
+                            End While
+                            Return target.ToArray()
+                        End Using
+                    End Using
+                End Using
+            Catch ex As Exception When TypeOf ex Is HttpRequestException OrElse TypeOf ex Is IOException OrElse TypeOf ex Is TaskCanceledException
+                Throw New DownloadingException(uri, ex)
+            End Try
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Downloads the file of the address into the directory, unless a file of its name is there
+    ''' already; gives that file.
+    ''' </summary>
+    <Extension()>
+    Public Function DownloadIfNotExistsTo(uri As Uri, directory As DirectoryInfo, progress As DownloadProgress) As FileInfo
+        Dim file = directory.Combine(uri.GetFilename())
+        If file.ExistsNow() Then Return file
+        uri.DownloadTo(file, progress)
+        Return file
+    End Function
+
+    ''' <summary>
+    ''' The address as a String, a file location or another type the address converts to.
+    ''' </summary>
+    <Extension()>
+    Public Function ConvertTo(Of T)(uri As Uri) As T
+        If GetType(T) Is GetType(String) Then Return CType(CObj(uri?.ToString()), T)
+        If GetType(IReadableFileLocation).IsAssignableFrom(GetType(T)) AndAlso uri IsNot Nothing Then Return CType(uri.ToFileLocation(), T)
+        Return CType(GetType(T).CreateFrom(uri), T)
+    End Function
+
+#End Region
+
+    ''' <summary>
+    ''' The error an answer with an error status stands for.
+    ''' </summary>
+    <Extension()>
+    Private Function Exception(response As HttpResponseMessage) As SydadexWebException
+        Return New SydadexWebException(response, response.Content?.ReadAsStringAsync().GetAwaiter().GetResult())
+    End Function
+
+    ''' <summary>
+    ''' Adds a standard header by its enumeration name (UserAgent is "User-Agent").
+    ''' </summary>
+    <Extension()>
+    Private Sub Add(headers As Headers.HttpRequestHeaders, header As Net.HttpRequestHeader, value As String)
+        headers.TryAddWithoutValidation(Text.RegularExpressions.Regex.Replace(header.ToString(), "(?<=[a-z])(?=[A-Z])", "-"), value)
+    End Sub
 
 End Module

@@ -31,7 +31,7 @@ Public Module ExtensionesDeXElement
     ''' <summary>
     ''' Read once when the module is first used, from the description of CmlFileConverter.
     ''' </summary>
-    Private FileLiteral As String = ExtensionesDeType.GetDescription(GetType(CmlFileConverter))
+    Private FileLiteral As String = Sydadex.Sql.ExtensionesDeType.GetDescription(GetType(CmlFileConverter))
 
 
     <Extension()>
@@ -529,6 +529,22 @@ Public Module ExtensionesDeXElement
                 Yield childAttribute
             Next
         Next
+    End Function
+
+    ''' <summary>
+    ''' The value of the attribute of that name, or Nothing when the element does not have it.
+    ''' </summary>
+    ''' <summary>
+    ''' The first element below this one (at any depth) with that local name, or Nothing.
+    ''' </summary>
+    <Runtime.CompilerServices.Extension()>
+    Public Function GetDescendant(element As XElement, name As String) As XElement
+        Return element?.Descendants().FirstOrDefault(Function(e) e.Name.LocalName = name)
+    End Function
+
+    <Runtime.CompilerServices.Extension()>
+    Public Function GetAttribute(element As XElement, name As String) As String
+        Return element?.Attribute(name)?.Value
     End Function
 
 End Module

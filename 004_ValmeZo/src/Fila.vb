@@ -26,7 +26,7 @@ Public Class Fila
     End Function
 
     Public Function FiltroDe(columna As QueryColumn) As String
-        Dim col As String = columna.CronoSqlForFilter
+        Dim col As String = columna.SydadexSqlForFilter
         Dim val As String = Me(columna)
         ' A NULL literal needs IS NULL, because col=NULL never matches in SQL.
         Return String.Format(If(val = "NULL", "{0} IS NULL", "{0}={1}"), col, val)

@@ -4,6 +4,13 @@ Public Class FilasSeleccionadas
     ' Usada para sincronizar
     Friend DataRowsIniciales As List(Of DataRow)
 
+    ''' <summary>
+    ''' The rows selected in the result of the query, read through all its columns.
+    ''' </summary>
+    Public Sub New(query As Query, rows As IEnumerable(Of DataRow))
+        Me.New(query.Columns.Cast(Of QueryColumn).ToList, rows)
+    End Sub
+
     Public Sub New(columns As List(Of QueryColumn), rows As IEnumerable(Of DataRow))
         Me.Columnas = columns
         AddRange(rows.Select(Function(r) New Fila(columns, r)))

@@ -2,7 +2,7 @@ Imports Crono.Sql
 
 Partial Public Class FilasSeleccionadas
 
-    Friend Iterator Function CronoSql() As IEnumerable(Of String)
+    Friend Iterator Function SydadexSql() As IEnumerable(Of String)
         ' Obtenemos las columnas que van a imponer filtros
         Dim columnasQueFiltran As List(Of QueryColumn) = Columnas.Where(Function(col) col.IsFilteringWhenSelected AndAlso col.IsEnabled).ToList
         ' Yields nothing when there are no rows or no enabled filtering columns.
@@ -24,9 +24,9 @@ Partial Public Class FilasSeleccionadas
                 Dim col = g.Single
                 Dim l As List(Of String) = ValoresDistintosEn(col).ToList
                 If l.Contains("NULL") Then
-                    Yield $"({col.CronoSqlForFilter} IS NULL OR {col.CronoSqlForFilter} IN ({String.Join(",", l.Where(Function(v) v <> "NULL"))}))"
+                    Yield $"({col.SydadexSqlForFilter} IS NULL OR {col.SydadexSqlForFilter} IN ({String.Join(",", l.Where(Function(v) v <> "NULL"))}))"
                 Else
-                    Yield $"{col.CronoSqlForFilter} IN ({String.Join(",", l)})"
+                    Yield $"{col.SydadexSqlForFilter} IN ({String.Join(",", l)})"
                 End If
             ElseIf g.Count > 1 Then
                 ' With several varying columns, each row becomes an AND group and the groups are

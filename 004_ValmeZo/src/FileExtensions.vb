@@ -126,4 +126,39 @@ Public Enum FileExtensions
     ''' Unknown is 47 and has no description; an unset value is 0, which is sql, not Unknown.
     ''' </summary>
     Unknown
+    ''' <summary>
+    ''' Other names the ETL program uses for the kinds above: an ETL script is a .sql file, a
+    ''' serialized engine action (cro, YRJ) is a job, a catalog is a .metadata file. Each
+    ''' repeats its kind's description, so either name of the value finds it.
+    ''' </summary>
+    <ExtensionDescription(GetType(Language.Literals), "SqlFiles", "*.sql")>
+    etl = sql
+    <ExtensionDescription(GetType(Language.Literals), "Job", "*.job")>
+    cro = job
+    <ExtensionDescription(GetType(Language.Literals), "Job", "*.job")>
+    YRJ = job
+    <ExtensionDescription("Backup", "*.bak")>
+    BackUp = bak
+    <ExtensionDescription(GetType(Language.Literals), "Catalog", "*.metadata")>
+    SydadexCatalog = metadata
+    <ExtensionDescription("Markdown", "*.md|*.markdown")>
+    MarkdownFile = md
+    <ExtensionDescription("Microsoft Excel", "*.xlsx")>
+    Excel = xlsx
+    ''' <summary>
+    ''' A wrapped script: the extension before .fw (x.sql.fw) says what it holds.
+    ''' </summary>
+    <ExtensionDescription("Framework", "*.fw")>
+    fw
+    <ExtensionDescription("SDL", "*.sdl")>
+    sdl
+    ''' <summary>
+    ''' A serialized data model (a bulk importation model) shown by the data model diagram.
+    ''' </summary>
+    <ExtensionDescription("Data model", "*.model")>
+    DralaZaModel
+    ''' <summary>
+    ''' No extension: a file dialog without a default extension.
+    ''' </summary>
+    Empty
 End Enum

@@ -8,14 +8,14 @@ Public Class FileLocation
 
     Public Property File As FileInfo
 
-    Public ReadOnly Property FileName As String
+    Public ReadOnly Property FileName As String Implements IFileLocation.FileName
         Get
             ' Null-safe, unlike Localizator, which throws while File is Nothing.
             Return File?.Name
         End Get
     End Property
 
-    Public ReadOnly Property Localizator As String
+    Public ReadOnly Property Localizator As String Implements ILocation.Localizator
         Get
             Return File.FullName
         End Get

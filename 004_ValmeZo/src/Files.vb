@@ -247,7 +247,7 @@ Public MustInherit Class Files
 
     Public Shared ReadOnly Property EmergencyStop As FileInfo
         Get
-            Return Assembly.GetEntryAssembly.Location.ToFileInfo.Directory.Combine("stop.txt")
+            Return Reflection.Assembly.GetEntryAssembly.Location.ToFileInfo.Directory.Combine("stop.txt")
         End Get
     End Property
 

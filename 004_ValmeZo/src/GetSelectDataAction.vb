@@ -17,6 +17,17 @@ Public Class GetSelectDataAction : Inherits EngineAction
         CronoSqlCode = cronoSql
         Me.Description = descriptino
     End Sub
+    ''' <summary>
+    ''' Reads the query through the catalog, so its dialect, server endpoints and authorization
+    ''' apply, and keeps the result in Data.
+    ''' </summary>
+    Public Overrides Sub Invoke(engine As EngineContext)
+        Dim req As New SydadexSqlExecutionRequest(Me.CronoSqlCode, Me.Catalog.EngineContext) With {.Name = Me.Description}
+        Me.SydadexSqlRequests.Add(req)
+        Me.Data = Me.Catalog.ExecuteQuery(req)
+        Me.RowCount = Me.Data.Rows.Count
+        Me.Logger.WriteLine(String.Format(Language.Literals.ParameterRowsRead, Me.RowCount))
+    End Sub
     Public Overrides Function ToString() As String
         Return Description
     End Function

@@ -79,7 +79,7 @@ Public Class HierarchyItem
         Else
             ' A non-measure total uses this item's own Rows, or all descendant rows when Rows is
             ' Nothing. It is reduced to the column's distinct values.
-            Return IfIsNull(Rows, AllRows).EmptyIfNull.DistinctValues(col.AliasInterno).SingleIfOnlyOne
+            Return ExtensionesDeObject_Common.IfIsNull(Rows, AllRows).EmptyIfNull.DistinctValues(col.AliasInterno).SingleIfOnlyOne
         End If
     End Function
 

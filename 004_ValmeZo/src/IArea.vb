@@ -107,6 +107,7 @@ End Interface
 Public Interface ISheet
     Inherits IDocumentableTreeItem
 
+    Property Guid As String
     <Sql.NoSerialize> Property Report As IReport
     ''' <summary>
     ''' Report and Panels are excluded from serialization, so both are restored after a sheet is

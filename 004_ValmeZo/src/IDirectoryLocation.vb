@@ -3,6 +3,9 @@ Imports System.IO
 Public Interface IDirectoryLocation
     Inherits ILocation
 
+    ReadOnly Property DirectoryName As String
+    ReadOnly Property Drive As IDrive
+
     Sub Create()
     Function Combine(filePath As String) As IFileLocation
     Function CombineDirectory(directoryPath As String) As IDirectoryLocation

@@ -1,4 +1,5 @@
 Public Interface IDocumentable
+    Inherits IArtifactBase
     ''' <summary>
     ''' Allows a check without reading the whole text.
     ''' </summary>

@@ -27,6 +27,7 @@ End Interface
 Public Interface IUserGroup
     Inherits IUserBase
     Property Path As String
+    Property Users As List(Of IUserBase)
 End Interface
 #End Region
 
@@ -83,6 +84,15 @@ Public Enum Images16
     Loading
     RedLoading
     Delete
+    ActiveDirectoryUserProperty_16x16
+    table_16x16
+    DataTable_Yellow_16x16
+    CubesBlue16x16
+    folder_16x16
+    VisualBasicView_16x16
+    function_16x16
+    Cube_Blue_16x16
+    Schema
 End Enum
 
 ''' <summary>

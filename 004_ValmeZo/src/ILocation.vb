@@ -1,4 +1,8 @@
 Public Interface ILocation
+    ''' <summary>
+    ''' Where it is, as text: a full path or an address.
+    ''' </summary>
+    ReadOnly Property Localizator As String
     Function Exists() As Boolean
     Sub Delete()
     Function ParentDirectory() As IDirectoryLocation
@@ -15,6 +19,10 @@ End Interface
 
 Public Interface IReadableFileLocation
     Inherits ILocation
+    ''' <summary>
+    ''' The name of the file (without its directory).
+    ''' </summary>
+    ReadOnly Property FileName As String
     Function ReadAllBytes() As Byte()
 End Interface
 

@@ -2,12 +2,20 @@ Public Interface ISaveable
     Function FileContent() As String
     Sub OnBeforeSave()
     Sub OnAfterSave()
+    ''' <summary>
+    ''' Where the object is saved; Nothing while it has never been saved.
+    ''' </summary>
+    ReadOnly Property SaveLocation As IFileLocation
 End Interface
 
 Public Interface ISaveableAs
     Inherits ISaveable
     ReadOnly Property DefaultFileName As String
     Sub OnBeforeSaveAs()
+    ''' <summary>
+    ''' Where the object is saved, set when it is saved under another name.
+    ''' </summary>
+    Shadows Property SaveLocation As IFileLocation
 End Interface
 
 ''' <summary>

@@ -6,6 +6,12 @@ Public MustInherit Class ItemInfo(Of T)
     ''' This fills each property whose name matches both a value of T and a column of the row. Null
     ''' cells and names with no matching column leave the property at its default.
     ''' </summary>
+    ''' <summary>
+    ''' An item described in code rather than read from a metadata row.
+    ''' </summary>
+    Protected Sub New()
+    End Sub
+
     Public Sub New(row As DataRow)
 
         For Each item As T In GetEnumValues(Of T)()

@@ -211,7 +211,7 @@ Public Class JobFinalAction
                 Dim currentJob As JobAction = Job
                 Dim mainAction As EngineAction = currentJob.MainAction
                 ' Before the main steps start, the job's own date and status describe the event.
-                Dim action As EngineAction = If(mainAction.Status = ActionStatus.NotStarted, currentJob, mainAction)
+                Dim action As EngineAction = If(mainAction.Status = ActionStatus.Waiting, currentJob, mainAction)
                 Dim eve = New API.Calendas.Event With {
               .Id = CalendasEventId,
               .Calendar = CalendasKey,

@@ -13,6 +13,14 @@ Public Enum Languages
     <Image(Images32.FlagGeneric)>
     <UITranslationAvailable>
     SystemLanguage = 0
+    ''' <summary>
+    ''' No language chosen: the system's. Same attributes as SystemLanguage, so that the name the
+    ''' value shows as does not matter.
+    ''' </summary>
+    <DescriptionAttribute(GetType(Literals), "SystemLanguage")>
+    <Image(Images32.FlagGeneric)>
+    <UITranslationAvailable>
+    None = SystemLanguage
 
     <DescriptionAttribute("es", GetType(Literals), "Spanish")>
     <Image(Images16.FlagSpain, Images32.FlagSpain)>

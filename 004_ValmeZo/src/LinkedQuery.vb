@@ -8,7 +8,7 @@ Public Class LinkedQuery
    Public Property LinkedQueries As LinkedQueries
 
    Private _Items As IEnumerable(Of ILinkedQuery)
-   Public Overloads Property Items As IEnumerable(Of ILinkedQuery) Implements ILinkedQueries.Items
+   Public Overloads Property Items As IEnumerable(Of ILinkedQuery) Implements ILinkedQuery.Items
       Get
          Return _Items
       End Get
@@ -20,6 +20,15 @@ Public Class LinkedQuery
    End Property
 
    Public Property Parent As LinkedQuery Implements ILinkedQuery.Parent
+
+   Private Property ILinkedQuery_Name As String Implements ILinkedQuery.Name
+      Get
+         Return Me.Name
+      End Get
+      Set(value As String)
+         Me.Name = value
+      End Set
+   End Property
 
    Public Sub New()
 

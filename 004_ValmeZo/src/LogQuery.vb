@@ -3,6 +3,17 @@ Public Class LogQuery
     Public Property SheetName As String
     Public Property PanelName As String
     Public Property CronoSqlExecutionRequest As CronoSqlExecutionRequest
+    ''' <summary>
+    ''' Current name of CronoSqlExecutionRequest; both read and write the same request.
+    ''' </summary>
+    Public Property SydadexSqlExecutionRequest As CronoSqlExecutionRequest
+        Get
+            Return CronoSqlExecutionRequest
+        End Get
+        Set(value As CronoSqlExecutionRequest)
+            CronoSqlExecutionRequest = value
+        End Set
+    End Property
     Public Property Exception As Exception
     Public Property Cancelled As Boolean = False
     Public Property Expired As Boolean = False
@@ -20,6 +31,12 @@ Public Class LogQuery
     Public ReadOnly Property CronoSql As String
         Get
             Return CronoSqlExecutionRequest?.CronoSql
+        End Get
+    End Property
+
+    Public ReadOnly Property SydadexSql As String
+        Get
+            Return CronoSql
         End Get
     End Property
 

@@ -1,7 +1,7 @@
 ''' <summary>
-''' Methods only. Mark accepts any value allowed as an attribute argument.
+''' Classes and methods. Mark accepts any value allowed as an attribute argument.
 ''' </summary>
-<AttributeUsage(AttributeTargets.Method)>
+<AttributeUsage(AttributeTargets.Class Or AttributeTargets.Method)>
 Public Class MarkAttributeAttribute
     Inherits Attribute
 

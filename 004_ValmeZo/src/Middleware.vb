@@ -40,7 +40,7 @@ Public MustInherit Class ApiMiddleware
             If TypeOf response Is HttpResponseMessage Then
                 Return DirectCast(response, HttpResponseMessage)
             Else
-                Return response.JsonSerialize.ToJsonTextResponse(HttpStatusCode.Accepted)
+                Return ExtensionesDeObject_Common.JsonSerialize(response).ToJsonTextResponse(HttpStatusCode.Accepted)
             End If
         Catch ex As Exception
             Return New JsonExceptionMessage(HttpStatusCode.InternalServerError, request, ex).ToHttpResponseMessage

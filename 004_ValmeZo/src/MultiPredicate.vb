@@ -29,7 +29,7 @@ Public Class MultiPredicate
     Sub New()
         _Predicados = New Predicados(Me)
         UnionType = TiposUnionFiltros.And
-        AddHandler Predicados.SolicitudActualizar, AddressOf NotifySomePropertiesMightHaveChanges
+        AddHandler Predicados.SolicitudActualizarEvent, AddressOf NotifySomePropertiesMightHaveChanges
     End Sub
 
     Sub New(predicates As IEnumerable(Of IQueryPredicateBase))
@@ -37,7 +37,7 @@ Public Class MultiPredicate
         SubPredicates = predicates
     End Sub
 
-    Sub New(c As ICronoConsulta)
+    Sub New(c As ISydadexConsulta)
         ' c may be Nothing; Nothing is then passed on as the predicates.
         Me.New(c?.Predicates)
     End Sub
@@ -70,11 +70,11 @@ Public Class MultiPredicate
     ''' <summary>
     ''' Disabled predicates are left out of the SQL.
     ''' </summary>
-    Public Overrides Function CronoSql() As String
+    Public Overrides Function SydadexSql() As String
         Return UnionType.ConcatFilters(EnabledPredicates)
     End Function
 
-    Public Function CronoSqlThatAppliesTo(consultaFiltrada As Query) As String
+    Public Function SydadexSqlThatAppliesTo(consultaFiltrada As Query) As String
         ' A missing query throws before any filtering.
         If consultaFiltrada Is Nothing Then Throw New NullReferenceException(Language.Literals.NullQueryParameterExceptionMessage)
         Return UnionType.ConcatFilters(PredicatesCompatiblesWith(consultaFiltrada))
@@ -127,7 +127,7 @@ Public Class MultiPredicate
         ' In the operator pattern, {0} is the column expression with guids and {1} is the value in
         ' SQL format.
         Return Predicate.CreatePredicate(
-            String.Format(op.Pattern(), col.CronoExpression.CronoSqlWithGuids, ObjectToSqlFormat(value)).ToExpression(Catalog)
+            String.Format(op.Pattern(), col.SydadexExpression.SydadexSqlWithGuids, ObjectToSqlFormat(value)).ToExpression(Catalog)
             )
     End Function
 

@@ -40,6 +40,6 @@ Public MustInherit Class NeutralForm : Implements Sydadex.Sql.IStatic
     End Function
 
     Public Shared Function ToNeutralForm(obj As Object) As String
-        Return Sydadex.Sql.Language.ToNeutralForm(obj)
+        Return FormatNeutral(obj, CultureInfo.InvariantCulture)
     End Function
 End Class

@@ -109,5 +109,35 @@ Public Enum OperationsWithCustomName
     <DescriptionAttribute(GetType(Literals), "ParameterAccumulated")>
     AcumulatedSum
 #End Region
+
+#Region "Functions"
+    ''' <summary>
+    ''' Functions of one or two arguments; the description names the result, so Property(a,b)
+    ''' is named "Property(a: b)".
+    ''' </summary>
+    <Pattern("CredentialsOf({0})")>
+    [CredentialsOf]
+    <Pattern("Property({0},{1})")>
+    <NonTranslatableDescriptionAttribute("Property({0}: {1})")>
+    [Property]
+    <Pattern("Avg({0})")>
+    [Avg]
+    <Pattern("Min({0})")>
+    [Min]
+    <Pattern("Max({0})")>
+    [Max]
+    <Pattern("First({0})")>
+    [First]
+    <Pattern("Last({0})")>
+    [Last]
+    <Pattern("ValueOf({0})")>
+    [ValueOf]
+    <Pattern("NameOf({0})")>
+    [NameOf]
+    <Pattern("CatalogOf({0})")>
+    [CatalogOf]
+    <Pattern("DictionaryOf({0})")>
+    [DictionaryOf]
+#End Region
 End Enum
 #End If

@@ -11,4 +11,10 @@ Public Enum PanelFilterMode
 
     SpecificPanels 'A una llista especifica de panels
 
+    ''' <summary>
+    ''' Name of NextPanels as the filters of the panels read it: the owner panel and the panels
+    ''' after it.
+    ''' </summary>
+    PreviousAndOwnerPanels = NextPanels
+
 End Enum

@@ -8,7 +8,7 @@ Public MustInherit Class PredicateBase
     Protected Sub New()
     End Sub
 
-    Public Sub BeginUpdate() Implements IActualizador.BeginUpdate
+    Public Sub BeginUpdate()
         _IsBeingUpdated = True
     End Sub
 
@@ -17,7 +17,7 @@ Public MustInherit Class PredicateBase
     ''' BeginUpdate calls came before it. At most one deferred request is raised, with Me as
     ''' sender.
     ''' </summary>
-    Public Sub EndUpdate() Implements IActualizador.EndUpdate
+    Public Sub EndUpdate()
         _IsBeingUpdated = False
         If _RaiseUpdatedOnEndUpdate Then
             ' The flag is cleared before raising, so changes made by handlers are requested
@@ -171,7 +171,7 @@ Public MustInherit Class PredicateBase
         End Get
     End Property
 
-    Public Event RequestUpdateEvent As EventHandler Implements IActualizador.RequestUpdate
+    Public Event RequestUpdateEvent As EventHandler Implements IActualizador.RequestUpdateEvent
 
     Private _IsBeingUpdated As Boolean
     Private _RaiseUpdatedOnEndUpdate As Boolean
@@ -242,6 +242,14 @@ Public MustInherit Class PredicateBase
         Return txt
     End Function
 
+    ''' <summary>
+    ''' The predicate in Sydadex SQL with a guid only where the name of the business item alone
+    ''' does not tell which item it is.
+    ''' </summary>
+    Public Function SydadexSqlWithoutUnnecessaryGuids() As String
+        Return Catalog.RemoveUnnecessaryGuids(CType(Me, IExpression).SydadexSqlWithGuids)
+    End Function
+
     Public Sub OnCatalogLanuageChanged(cat As ICommonCatalog, lang As Languages)
         ' Only reacts when the change belongs to this predicate's own catalog.
         If cat Is Catalog Then
@@ -256,5 +264,19 @@ Public MustInherit Class PredicateBase
     End Sub
 
     Public Padre As PredicateCollection
+
+    ''' <summary>
+    ''' Objects that hand the catalog on to the predicates they hold.
+    ''' </summary>
+    Public Interface IInyectarCatalgo
+        Property Catalog As ICommonCatalog
+    End Interface
+
+    ''' <summary>
+    ''' Objects that hand the owner of the parameters on to the predicates they hold.
+    ''' </summary>
+    Public Interface IInyectarPrametros
+        Property ParameterDependent As IParameterDependent
+    End Interface
 
 End Class

@@ -106,12 +106,12 @@ Public MustInherit Class PredicateCollection
         If p.Padre IsNot Nothing Then p.Padre.DescribirseAEventosPredicado(p)
         p.Padre = Me
         p.ParentExpression = Me.ParentExpression
-        AddHandler p.RequestUpdate, AddressOf LanzarSolicitudActualizar
+        AddHandler p.RequestUpdateEvent, AddressOf LanzarSolicitudActualizar
     End Sub
 
     Private Sub DescribirseAEventosPredicado(ByVal p As PredicateBase)
         p.Padre = Nothing
-        RemoveHandler p.RequestUpdate, AddressOf LanzarSolicitudActualizar
+        RemoveHandler p.RequestUpdateEvent, AddressOf LanzarSolicitudActualizar
     End Sub
 
     Public Event SolicitudActualizarEvent As EventHandler

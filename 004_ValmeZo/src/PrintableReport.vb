@@ -12,7 +12,7 @@ Public Class PrintableReport
 
     Public Event LocationChanged As EventHandler Implements IPrintableReport.LocationChanged
 
-    Public Property SaveLocation As IFileLocation Implements IPrintableReport.SaveLocation
+    Public Property SaveLocation As IFileLocation Implements IPrintableReport.SaveLocation, ISaveableAs.SaveLocation, ISaveable.SaveLocation
         Get
             Return _Location
         End Get
@@ -122,6 +122,15 @@ Public Class PrintableReport
     Public ReadOnly Property DefaultFileName As String Implements ISaveableAs.DefaultFileName
         Get
             Return If(Me.ActualLocation IsNot Nothing, Me.ActualLocation.FileNameWithoutExtension.QuitarNomenclaturaDeOrden, Language.Literals.NewDocument)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The report's name: its file name without extension (the default name while unsaved).
+    ''' </summary>
+    Public ReadOnly Property FileName As String
+        Get
+            Return DefaultFileName
         End Get
     End Property
 

@@ -23,6 +23,7 @@ Public Class Query
 
     Public Property Name As String
 
+    Private _IsSelectAll As Boolean
     Public Property IsSelectAll As Boolean
         Set(value As Boolean)
             ' Setting the current value does nothing and raises no refresh request.
@@ -204,7 +205,7 @@ Public Class Query
         ' Checked after loading, so the parsed columns and predicates are already in place when
         ' this throws.
         If Me.Catalog Is Nothing Then
-            Throw New SydadexException(UndefinedCatalogInQueryExceptionMessage)
+            Throw New SydadexException(Literals.UndefinedCatalogInQueryExceptionMessage)
         End If
     End Sub
     Private Sub GetValuesFromISydadexConsulta(query As ISydadexConsulta)
@@ -266,7 +267,9 @@ Public Class Query
         Dim showBundledColumns As Boolean = (IsBundled AndAlso HasBundledColumnsHidden())
         ' Reads AliasInterno of every column, enabled or not, before any column SQL is written.
         ' The value itself is discarded.
-        columns.ForEach(Sub(col) Dim a = col.AliasInterno)
+        columns.ForEach(Sub(col)
+                            Dim a = col.AliasInterno
+                        End Sub)
 
         Dim col_dec As New List(Of String)
         Dim dict As New StringDictionary(Of String)
@@ -386,7 +389,7 @@ Public Class Query
         Return (From col In Columns Where col.OrderByPosition > 0).Any
     End Function
 
-    Public Event RequestUpdateEvent(sender As Object, e As EventArgs) Implements IActualizador.RequestUpdate
+    Public Event RequestUpdateEvent(sender As Object, e As EventArgs) Implements IActualizador.RequestUpdateEvent
     Private Sub RaiseRequestUpdate(sender As Object, e As EventArgs) Handles _Predicates.RequestUpdateEvent, _Columns.RequestUpdateEvent
         RaiseEvent RequestUpdateEvent(sender, e)
     End Sub

@@ -80,7 +80,7 @@ Public Class QueryColumnCollection
         If op = CustomSqlFunctions.countdistinct Then
             ' countdistinct takes a second argument: the SQL of the first usable measure, or
             ' the item itself when there is none.
-            str = String.Format(op.GetEnumAttribute(Of PatternAttribute).Pattern, CType(o, IBusinessItem).NameWithGuid, IfIsNull(IndicadoresUtiles.FirstOrDefault?.SydadexSql, CType(o, IBusinessItem).NameWithGuid()))
+            str = String.Format(op.GetEnumAttribute(Of PatternAttribute).Pattern, CType(o, IBusinessItem).NameWithGuid, ExtensionesDeObject_Common.IfIsNull(IndicadoresUtiles.FirstOrDefault?.SydadexSql, CType(o, IBusinessItem).NameWithGuid()))
         Else
             str = String.Format(op.GetEnumAttribute(Of PatternAttribute).Pattern, CType(o, IBusinessItem).NameWithGuid)
         End If

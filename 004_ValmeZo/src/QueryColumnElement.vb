@@ -74,16 +74,16 @@ Public Class QueryColumnElement
 
         ' Only missing attributes are added. Values already on the element are kept.
         If Not SourceElement.HasAttribute(valueKey) Then
-            SourceElement.Attributes.Add(valueKey, String.Format("ValueOf({0})", [Alias].EncorchetaSiToca).ToExpression(Nothing))
+            SourceElement.Attributes.Add(valueKey, String.Format("ValueOf({0})", [Alias].EncorchetaSiToca).ToExpression())
         End If
 
         If Not SourceElement.HasAttribute(headerKey) Then
-            SourceElement.Attributes.Add(headerKey, [Alias].CronoSerialize.ToExpression(Nothing))
+            SourceElement.Attributes.Add(headerKey, [Alias].CronoSerialize.ToExpression())
         End If
 
         ' Format is added only when the column SQL resolves to a business item.
         If Not SourceElement.HasAttribute(formatKey) AndAlso BusinessItem IsNot Nothing Then
-            SourceElement.Attributes.Add(formatKey, BusinessItem.Format.CronoSerialize.ToExpression(Nothing))
+            SourceElement.Attributes.Add(formatKey, BusinessItem.Format.CronoSerialize.ToExpression())
         End If
     End Sub
 End Class

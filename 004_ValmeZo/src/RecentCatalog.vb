@@ -83,4 +83,11 @@ Partial Public Class RecentCatalog
 
 #End Region
 
+  ''' <summary>
+  ''' The recent object of a catalog is its definition, read from where it was opened.
+  ''' </summary>
+  Protected Overrides Function ObjetoReciente() As Object
+    Return New CatalogDefinition(CType(Me.Location, IReadableFileLocation))
+  End Function
+
 End Class

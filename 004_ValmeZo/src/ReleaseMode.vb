@@ -1,6 +1,10 @@
 Public Enum ReleaseMode
     <NonTranslatableDescription("Development")>
     None
+    ''' <summary>
+    ''' No release mode chosen yet: the same value as None.
+    ''' </summary>
+    NoRelease = None
 
     <NonTranslatableDescription("Standard Release")>
     Squirrel
@@ -18,5 +22,17 @@ Public Enum ReleaseMode
     ''' Historic is the only member with no NonTranslatableDescription.
     ''' </summary>
     Historic
+
+    ''' <summary>
+    ''' A NuGet package uploaded to the updates location as a Sydadex package.
+    ''' </summary>
+    <NonTranslatableDescription("Sydadex Package")>
+    SydadexPackage
+
+    ''' <summary>
+    ''' A NuGet package of an executable installed as a dotnet tool.
+    ''' </summary>
+    <NonTranslatableDescription("Dotnet Tool")>
+    Tool
 
 End Enum

@@ -32,11 +32,11 @@ Public Class Report
   End Property
 
   Public WithEvents Predicados As MultiPredicate
-  Public Property Predicates As Sql.ICronoConsulta Implements IReport.Predicates
+  Public Property Predicates As Sql.ISydadexConsulta Implements IReport.Predicates
     Get
       Return Nothing
     End Get
-    Set(value As Sql.ICronoConsulta)
+    Set(value As Sql.ISydadexConsulta)
       If value IsNot Nothing Then
         Me.Predicados = New MultiPredicate(value) With {.ParameterDependent = Dashboard, .Catalog = Catalog}
       End If
@@ -159,7 +159,7 @@ Public Class Report
   End Property
   Private _IsInitialized As Boolean
 
-  Friend RememberCronoSqlSeed As Guid
+  Friend RememberSydadexSqlSeed As Guid
   Friend Sub UpdateCatalogOnChildren()
     Predicados.Catalog = Catalog
     Sheets.ForEach(
@@ -168,8 +168,8 @@ Public Class Report
       End Sub)
   End Sub
 
-  Friend Sub ChangeRememberCronoSqlSeed()
-    RememberCronoSqlSeed = System.Guid.NewGuid
+  Friend Sub ChangeRememberSydadexSqlSeed()
+    RememberSydadexSqlSeed = System.Guid.NewGuid
   End Sub
 
   Friend Sub ForgetColumnExpresionsInformation()
@@ -271,7 +271,7 @@ Public Class Report
   ''' </summary>
   Friend Sub ForceExecutePendingPanels()
     If CanExecute() Then
-      ChangeRememberCronoSqlSeed()
+      ChangeRememberSydadexSqlSeed()
       Panels.ExecutePending()
     End If
   End Sub

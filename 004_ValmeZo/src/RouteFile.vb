@@ -77,8 +77,8 @@ Public Class RouteFile
         End Get
         Set(value As IO.FileInfo)
             _Handler = value
-            RouteFileExpression = CreateExpression(value?.FullName)
-            RouteDirectoryExpression = CreateExpression(value?.Directory.FullName)
+            RouteFileExpression = CronoConvert.CreateExpression(value?.FullName)
+            RouteDirectoryExpression = CronoConvert.CreateExpression(value?.Directory.FullName)
             ' Snapshot of the handler text, which FileHasChanged compares against.
             HandlerText = value.TryReadAllText
         End Set
@@ -89,7 +89,7 @@ Public Class RouteFile
     End Function
 
     Public Function MatchDictionary(path As PathString) As StringDictionary(Of String)
-        For Each now In RouteOptions
+        For Each now As RouteString In RouteOptions
             Dim possibleMatch = now.MatchDictionary(path)
             If possibleMatch IsNot Nothing Then
                 Return possibleMatch
@@ -143,7 +143,7 @@ Public Class RouteFile
         ' request variables.
         eng.AddVariables(New SqlVariable("Crono$RouteFile", RouteFileExpression))
         eng.AddVariables(New SqlVariable("Crono$RouteDirectory", RouteDirectoryExpression))
-        eng.AddVariables(New SqlVariable("Crono$Url", CreateExpression(req.RequestedUri.ToString())))
+        eng.AddVariables(New SqlVariable("Crono$Url", CronoConvert.CreateExpression(req.RequestedUri.ToString())))
 
         Return eng
     End Function
@@ -267,7 +267,7 @@ Public Class RouteFile
 
     Public Property IsRoot As Boolean Implements ICmlHeader.IsRoot
 
-    Public Property DataContextVariables As IEnumerable(Of ICronoConsulta) Implements ICmlHeader.DataContextVariables
+    Public Property DataContextVariables As IEnumerable(Of ISydadexConsulta) Implements ICmlHeader.DataContextVariables
 End Class
 
 <StringWidening>

@@ -6,4 +6,6 @@ Public Enum ScalarDataType
     Number
     [Boolean]
     [Date]
+    ''' <summary>Text as it comes, like String.</summary>
+    Text
 End Enum

@@ -41,7 +41,7 @@ Public Class SendMailAction
                     Else
                         ' Any account that is missing or invalid ends up here. Exceptions from
                         ' SES are not wrapped by the catch below.
-                        AwsAmazon.SendSesMail(mensaje)
+                        Statics.AwsAmazon.SendSesMail(mensaje)
                         Logger.WriteLine(Language.Literals.EmailSended)
                     End If
                 End If

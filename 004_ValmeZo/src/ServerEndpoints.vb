@@ -19,6 +19,6 @@ Public Class ServerEndpoints
     Public Property ServerDomainName() As String Implements IServerEndpoint.ServerDomainName
     Public Property IisUserDomainName() As String Implements IServerEndpoint.IisUserDomainName
 
-    Public Property CronoAnalysisMinimumSupportedVersion As String Implements IServerEndpoint.CronoAnalysisMinimumSupportedVersion
+    Public Property SydadexAnalysisMinimumSupportedVersion As String Implements IServerEndpoint.SydadexAnalysisMinimumSupportedVersion
 
 End Class

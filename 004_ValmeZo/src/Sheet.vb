@@ -5,7 +5,7 @@ Imports Crono.Sql
 ''' </summary>
 Partial Public Class Sheet
 	Implements ISheet
-	Public Property Guid As String
+	Public Property Guid As String Implements ISheet.Guid, IArtifactBase.Guid
 	''' <summary>
 	''' Refresca el identificador de la estructura
 	''' </summary>
@@ -44,7 +44,7 @@ Partial Public Class Sheet
 
 	Public Event NameChanged()
 
-	Public Property Nombre As String
+	Public Property Nombre As String Implements IArtifactBase.Name
 		Get
 			Return _Name
 		End Get
@@ -56,14 +56,30 @@ Partial Public Class Sheet
 	End Property
 	Private Property _IsVisible As Boolean Implements ISheet.IsVisible
 
+	''' <summary>
+	''' Only one sheet of a report is shown at a time; changing it raises IsVisibleChanged.
+	''' </summary>
+	<NoSerialize>
+	Public Property EsVisible As Boolean
+		Get
+			Return _IsVisible
+		End Get
+		Set(value As Boolean)
+			If value <> _IsVisible Then
+				_IsVisible = value
+				RaiseEvent IsVisibleChanged()
+			End If
+		End Set
+	End Property
+
 	Public Event IsVisibleChanged()
 
 
-	Public Property Predicates As ICronoConsulta Implements ISheet.Predicates
+	Public Property Predicates As ISydadexConsulta Implements ISheet.Predicates
 		Get
 			Return Nothing
 		End Get
-		Set(value As ICronoConsulta)
+		Set(value As ISydadexConsulta)
 			If value IsNot Nothing Then
 				' A Nothing value is ignored and keeps the current predicates. The dashboard is
 				' read from Report at assignment time, so it is Nothing if Report is not set yet.
@@ -82,6 +98,16 @@ Partial Public Class Sheet
 		End Set
 	End Property
 	Friend Predicados As MultiPredicate
+
+	''' <summary>
+	''' A new sheet gets its own guid, an empty layout and no panels nor predicates.
+	''' </summary>
+	Public Sub New()
+		RefreshGuid()
+		Paneles = New List(Of DataPanel)
+		Predicados = New MultiPredicate
+		_Layout = New Layout
+	End Sub
 
 	Sub New(r As Report)
 		Me.New
@@ -125,10 +151,10 @@ Partial Public Class Sheet
 	''' <summary>
 	''' Consultas que se deberían ejecutar para generar la pestaña
 	''' </summary>
-	Public ReadOnly Property CronoSqlRequests As IEnumerable(Of CronoSqlExecutionRequest)
+	Public ReadOnly Property CronoSqlRequests As IEnumerable(Of SydadexSqlExecutionRequest)
 		Get
 			' This is evaluated lazily, so it reflects the panels present when it is enumerated.
-			Return Paneles.SelectMany(Function(p) p.CronoSqlRequests)
+			Return Paneles.SelectMany(Function(p) p.SydadexSqlRequests)
 		End Get
 	End Property
 

@@ -4,4 +4,8 @@ Public Enum SheetFilterMode
     ''' </summary>
     [Global]
     NotGlobal
+    ''' <summary>
+    ''' Name of Global as the filters of the panels read it: every sheet.
+    ''' </summary>
+    AllSheets = [Global]
 End Enum

@@ -263,7 +263,7 @@ Public Class SiteRouter
     Private Function IsAuthorized(route As RouteFile, user As AuthenticatedUser) As Boolean
         ' Mode Ninguno grants access to every route. Any other mode needs read access on the
         ' route's handler.
-        If user.Mode = Usuario.Protocolos.Ninguno Then Return True
+        If user.Mode = SydadexAuthenticationMode.None Then Return True
         Return user.IsAuthorized(route.Handler, AccessType.Read)
     End Function
 
@@ -315,7 +315,7 @@ Public Class SiteRouter
             For Each ruta In RutaInstalado.ToString.ToRouteString.RouteOptions
                 If ruta.ToString.StringInterpolationVariablesNames.Count <> 0 Then Continue For
                 If ruta.ToString.Contains("*") Then Continue For
-                Yield ruta.ToString.ToPathString
+                Yield ("/" & ruta.ToString).ToPathString
             Next
         Next
     End Function

@@ -46,7 +46,7 @@ Public Class StartAction
             Logger.WriteLine(error1)
 
         End Using
-        Logger.WriteLine(Executed)
+        Logger.WriteLine(Literals.Executed)
     End Sub
 
     ''' <summary>

@@ -8,7 +8,7 @@ Imports Sydadex.Sql.ExtensionesDeString
 ''' Value holds a constant, a business item, SelectAll.Value, DBNull.Value or a nested
 ''' expression. WhereClause optionally filters it, joined by FilterType.
 ''' </summary>
-Public Class SydadexExpression
+Partial Public Class SydadexExpression
     Inherits NotifyPropertyChanged 'implements IExpression
     Implements IExpression
 
@@ -253,13 +253,13 @@ Public Class SydadexExpression
         Protected Set(value As MultiPredicateBase)
             ' The old clause is detached so its RequestUpdate stops raising this expression's
             ' event.
-            If Me._WhereClause IsNot Nothing Then RemoveHandler Me.WhereClause.RequestUpdate, AddressOf Me.RaiseExpressionChanged
+            If Me._WhereClause IsNot Nothing Then RemoveHandler Me.WhereClause.RequestUpdateEvent, AddressOf Me.RaiseExpressionChanged
             Me._WhereClause = value 'lo quitamos para que no se vuelva a monitorizar el listado de predicados'
             If value IsNot Nothing Then
                 ' Setting ParentExpression pushes the catalog into the clause and may set its
                 ' FilterType.
                 Me.WhereClause.ParentExpression = Me
-                AddHandler Me.WhereClause.RequestUpdate, AddressOf Me.RaiseExpressionChanged
+                AddHandler Me.WhereClause.RequestUpdateEvent, AddressOf Me.RaiseExpressionChanged
             Else
                 ' Without a clause, FilterType returns to the enum's default value.
                 Me.FilterType = Nothing

@@ -34,4 +34,6 @@ Public Enum SydadexProducts
     ''' </summary>
     <Description("Calendas")>
     SydadexCalendas
+    <Description("Sydadex Beta")>
+    Beta
 End Enum

@@ -20,6 +20,15 @@ Public Class TableInfo
 
     Public Property TableType As String
 
+    ''' <summary>
+    ''' A table known by its name only (for instance one a script creates), with no data source.
+    ''' </summary>
+    Public Sub New(identifier As IIdentifier)
+        Me.SchemaName = identifier?.Schema
+        Me.TableName = identifier?.Name
+        Me.TableType = "TABLE"
+    End Sub
+
     Public Sub New(row As DataRow, ds As IDataSource)
 
         MyBase.New(row)

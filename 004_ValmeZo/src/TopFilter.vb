@@ -28,7 +28,7 @@ Public Class TopFilter
 	End Sub
 
 
-	Public Function CronoSql() As String
+	Public Function SydadexSql() As String
 		' A disabled filter yields an empty clause, whatever the other properties hold.
 		If IsEnabled = False Then Return String.Empty
 		Dim p As New List(Of String)

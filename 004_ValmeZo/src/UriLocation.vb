@@ -8,13 +8,13 @@ Public Class UriLocation
        ''' </summary>
        <Sql.ObsoleteName("InvariantAddress")>
        Public Property Uri As Uri
-	Public ReadOnly Property FileName As String
+	Public ReadOnly Property FileName As String Implements IReadableFileLocation.FileName
 		Get
 			' A null Uri gives Nothing here, while Localizator and ReadAllBytes fail on it.
 			Return Me.Uri?.GetFilename
 		End Get
 	End Property
-	Public ReadOnly Property Localizator As String
+	Public ReadOnly Property Localizator As String Implements ILocation.Localizator
 		Get
 			Return Me.Uri.AbsoluteUri
 		End Get

@@ -5,9 +5,18 @@ Public MustInherit Class Uris : Implements Sydadex.Sql.IStatic
     ''' <summary>
     ''' Base for every request made by UpdatesWeb.
     ''' </summary>
-    Public Shared ReadOnly Property UpdateBase As New Uri("https://updates.vendor.example/")
-    Public Shared ReadOnly Property AuditService As New Uri("https://audit.vendor.example")
-    Public Shared ReadOnly Property ApiCalendasUri As New Uri("https://calendar-api.vendor.example")
+    Public Shared ReadOnly Property UpdateBase As New Uri(Setting("SYDADEX_UPDATES_URL", "https://updates.vendor.example/"))
+    Public Shared ReadOnly Property AuditService As New Uri(Setting("SYDADEX_AUDIT_URL", "https://audit.vendor.example"))
+    Public Shared ReadOnly Property ApiCalendasUri As New Uri(Setting("SYDADEX_CALENDAS_API_URL", "https://calendar-api.vendor.example"))
+
+    ''' <summary>
+    ''' The address the environment variable gives (to point the program at another server, such
+    ''' as one on this machine), or the usual one.
+    ''' </summary>
+    Private Shared Function Setting(variable As String, defaultAddress As String) As String
+        Dim value = Environment.GetEnvironmentVariable(variable)
+        Return If(String.IsNullOrWhiteSpace(value), defaultAddress, value.Trim())
+    End Function
 
     ''' <summary>
     ''' Read-only properties, each initialized once per process.

@@ -75,8 +75,9 @@ Imports Sydadex.Sql
 	Public Property ObjectNature As ObjectNature Implements ICommonBusinessItem.ObjectNature
 	Public Property LovEnabled As Boolean? Implements ICommonBusinessItem.LovEnabled
 	Public Property FontProperties As IFontProperties Implements ICommonBusinessItem.FontProperties
-	Public Property UrlDocumentation As String Implements IDocumentable.UrlDocumentation
-	Public Property Documentation As String Implements ICommonBusinessItem.Documentation
+	Public Property UrlDocumentation As String Implements ICommonBusinessItem.UrlDocumentation
+	Public Property Documentation As String
+	<NoSerialize> Friend Property Dashboard As Dashboard
 	Public Property IdColumn As IExpression Implements ICommonBusinessItem.IdColumn
 	Public Property IdParentColumn As IExpression Implements ICommonBusinessItem.IdParentColumn
 	Public Property ForbiddenTables As IEnumerable(Of String) Implements ICommonBusinessItem.ForbiddenTables
@@ -106,7 +107,7 @@ Imports Sydadex.Sql
 	''' </summary>
 	Public Function IsDocumented() As Boolean Implements IDocumentableTreeItem.IsDocumented
 		If Not Documentation.IsNotNullOrEmpty() Then
-			Return Me.AllDescendants(Of IBusinessItem)().Any(Function(item As ICommonBusinessItem) item.IsDocumented())
+			Return Me.AllDescendants().Any(Function(item As ICommonBusinessItem) item.IsDocumented())
 		Else
 			Return True
 		End If

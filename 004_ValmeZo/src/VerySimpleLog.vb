@@ -5,7 +5,7 @@ Public Class VerySimpleLog
     End Sub
 
     Private items As New List(Of String)
-    Public Sub WriteLog(text As String)
+    Public Overrides Sub WriteLog(text As String)
         items.Add(text)
     End Sub
 

@@ -350,7 +350,7 @@ Public Class VisualBasicGenerator
 
 			For Each c As ICommonTableColumn In tab.TableColumns
 				' Columns whose type cannot be mapped get no property.
-				Dim tipo As String = c.DataType?.ToSqlDbDatatype()?.ToVbName()
+				Dim tipo As String = c.DataType?.ToSqlDbDatatype().ToVbName()
 
 				If tipo IsNot Nothing Then
 					' String stays as is; other nullable types get "?", e.g. Integer becomes

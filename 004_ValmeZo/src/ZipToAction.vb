@@ -9,14 +9,14 @@ Public Class ZipToAction
     Public Property Target As FileInfo
     Public Overrides Sub Invoke(engine As EngineContext)
 
-        Logger.WriteLine(String.Format(CompressingParameter, Source.Name))
+        Logger.WriteLine(String.Format(Literals.CompressingParameter, Source.Name))
         ExtensionesDeFileInfo.VerifyExistence(Source)
 
         ' These run before the extension check, so the delete and folder creation happen even
         ' when the check throws.
         Me.Target.DeleteIfExists()
         Me.Target.Directory.CreateIfNotExists()
-        If Not ExtensionesDeFileInfo.IsZip(Me.Target) Then Throw New SydadexException(TheFileMustHaveZipExtension)
+        If Not ExtensionesDeFileInfo.IsZip(Me.Target) Then Throw New SydadexException(Literals.TheFileMustHaveZipExtension)
 
         ' The archive holds only the single Source file.
         ExtensionesDeFileInfo.CreateZipArchive(Me.Target, {Source})

@@ -12,7 +12,7 @@ Public Module ExtensionesDeWorkflow
     ''' then file items, and only then the three generic commands.
     ''' </summary>
     <Runtime.CompilerServices.Extension>
-    Public Function Commands(ByVal wf As Workflow, ByVal file As IO.FileInfo, ByVal p As Proyecto, ByVal from As Windows.FrameworkElement) As IEnumerable(Of Wpf.Comando)
+    Public Function Commands(ByVal wf As Workflow, ByVal file As IO.FileInfo, ByVal p As Proyecto, ByVal from As System.Windows.FrameworkElement) As IEnumerable(Of Wpf.Comando)
         ' When the table or procedure resolves to a statement in the project, that statement
         ' supplies its own commands and the generic list below is never built.
         Dim si = wf.GetInstruction(p)
@@ -30,7 +30,7 @@ Public Module ExtensionesDeWorkflow
     End Function
 
     <Runtime.CompilerServices.Extension>
-    Public Function Icon(ByVal wf As Workflow, ByVal p As Proyecto) As Windows.Media.ImageSource
+    Public Function Icon(ByVal wf As Workflow, ByVal p As Proyecto) As System.Windows.Media.ImageSource
         If wf.WorkflowType = WorkflowType.Source Then Return Recursos.BitmapImage("/Resources/img/16x16/elements1.png")
         If wf.WorkflowType = WorkflowType.Archivo Then Return wf.File.Icono
         If wf.WorkflowType = WorkflowType.Release Then Return Recursos.BitmapImage("/Resources/img/16x16/elements2.png")

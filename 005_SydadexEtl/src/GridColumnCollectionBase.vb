@@ -9,7 +9,7 @@ Public MustInherit Class GridColumnCollectionBase
 
     Private IsInicializated As Boolean = False
 
-    Protected Shared ReadOnly Resources As New Windows.ResourceDictionary() With {.Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/ColumnGeneratorResources.xaml")}
+    Protected Shared ReadOnly Resources As New System.Windows.ResourceDictionary() With {.Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/ColumnGeneratorResources.xaml")}
 
     Sub New()
         AddDefaultColumns()

@@ -10,7 +10,7 @@ Public Class GridColumnInfo
     Property Name As String
     Property Field As String
     Property DisplayFormat As String
-    Property CellTemplate As Windows.DataTemplate
+    Property CellTemplate As System.Windows.DataTemplate
     Property SortOrder As ColumnSortOrder = ColumnSortOrder.None Implements IGridColumnInfo.SortOrder
     ''' <summary>
     ''' -1 together with None means the column is not sorted.

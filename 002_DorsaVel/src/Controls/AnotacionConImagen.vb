@@ -11,7 +11,7 @@ Namespace Controls
     ''' Inline content written in XAML goes into the template's TextBlock. This works because the
     ''' constructor applies the template before that content is added.
     ''' </summary>
-    <ContentProperty(NameOf(Inlines))>
+    <ContentProperty("Inlines")>
     Public Class AnotacionConImagen : Inherits Control
 
 #Region " declaraciones "

@@ -55,7 +55,7 @@ Namespace Controls
             ' The folder currently typed in the field wins, and CarpetaInicial is used only when
             ' the text gives no folder.
             opcs.InitialDirectory = {GetCurrentDirectoryInfo(), CarpetaInicial.ToDirectoryInfo}.FirstNotNull
-            opcs.CallingWindow = Windows.Window.GetWindow(Me)
+            opcs.CallingWindow = System.Windows.Window.GetWindow(Me)
             Directorio = SelectFolderDialog.SelectFolder(opcs)
             If Directorio IsNot Nothing Then Me.Value = Directorio
         End Sub

@@ -45,7 +45,7 @@ Namespace Controls
             End Get
         End Property
 
-        Public ReadOnly Property View As Windows.FrameworkElement
+        Public ReadOnly Property View As System.Windows.FrameworkElement
             Get
                 If Me.Property Is Nothing Then
                     Return Me.DisplayView
@@ -122,25 +122,25 @@ Namespace Controls
             End If
         End Function
 
-        Private _View As Windows.FrameworkElement
-        Private _DefaultDisplay As Windows.FrameworkElement
+        Private _View As System.Windows.FrameworkElement
+        Private _DefaultDisplay As System.Windows.FrameworkElement
 
         ''' <summary>
         ''' Loads the views once and caches them. _DefaultDisplay is always built here, which is why
         ''' GetDisplayView calls this first. Without a Property, View and DisplayView are the same
         ''' element.
         ''' </summary>
-        Protected Function GetView() As Windows.FrameworkElement
+        Protected Function GetView() As System.Windows.FrameworkElement
             If _View Is Nothing Then
-                Dim resource = New Windows.ResourceDictionary()
+                Dim resource = New System.Windows.ResourceDictionary()
                 resource.Source = New Uri("pack://application:,,,/DorsaVel;component/Controls/PropertyEditors/IPropertyEditorViews.xaml", UriKind.Absolute)
 
-                _DefaultDisplay = CType(CType(resource("instanceDefaultView"), Windows.DataTemplate).LoadContent, Windows.FrameworkElement)
+                _DefaultDisplay = CType(CType(resource("instanceDefaultView"), System.Windows.DataTemplate).LoadContent, System.Windows.FrameworkElement)
 
                 If Me.Property Is Nothing Then
                     _View = _DefaultDisplay
                 Else
-                    _View = CType(CType(resource("propertyDefaultView"), Windows.DataTemplate).LoadContent, Windows.FrameworkElement)
+                    _View = CType(CType(resource("propertyDefaultView"), System.Windows.DataTemplate).LoadContent, System.Windows.FrameworkElement)
                 End If
                 _View.DataContext = Me
             End If
@@ -148,12 +148,12 @@ Namespace Controls
             Return _View
         End Function
 
-        Protected Overridable Function GetDisplayView() As Windows.FrameworkElement
+        Protected Overridable Function GetDisplayView() As System.Windows.FrameworkElement
             If _DefaultDisplay Is Nothing Then GetView()
             Return _DefaultDisplay
         End Function
 
-        Public ReadOnly Property DisplayView As Windows.FrameworkElement
+        Public ReadOnly Property DisplayView As System.Windows.FrameworkElement
             Get
                 Return Me.GetDisplayView()
             End Get
@@ -187,11 +187,11 @@ Namespace Controls
                 ' looked up.
                 Me.Node.Dispatcher.BeginInvoke(
                     Sub()
-                        Dim txt = Me.DisplayView.VisualTreeDescendants(Of Windows.Controls.TextBox)().FirstOrDefault
+                        Dim txt = Me.DisplayView.VisualTreeDescendants(Of System.Windows.Controls.TextBox)().FirstOrDefault
                         If txt IsNot Nothing Then
                             txt.Focus()
                         End If
-                    End Sub, Windows.Threading.DispatcherPriority.Render)
+                    End Sub, System.Windows.Threading.DispatcherPriority.Render)
             End If
         End Sub
         ''' <summary>
@@ -216,20 +216,20 @@ Namespace Controls
         ''' <summary>
         ''' Losing focus commits, the same as Enter.
         ''' </summary>
-        Protected Sub OnEditorLostFocus(sender As Object, e As Windows.RoutedEventArgs)
+        Protected Sub OnEditorLostFocus(sender As Object, e As System.Windows.RoutedEventArgs)
             Me.EndEditMode(True)
         End Sub
 
-        Protected Sub OnKeyUp(sender As Object, e As Windows.Input.KeyEventArgs) Handles Node.KeyUp
+        Protected Sub OnKeyUp(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles Node.KeyUp
             ' F2 enters edit mode only for editors that allow it. While editing, every key-up is
             ' marked handled. Escape discards and Enter commits.
-            If e.Key = Windows.Input.Key.F2 AndAlso Me.AllowEditMode Then
+            If e.Key = System.Windows.Input.Key.F2 AndAlso Me.AllowEditMode Then
                 Me.StartEditMode()
                 e.Handled = True
             ElseIf IsInEditMode Then
-                If e.Key = Windows.Input.Key.Escape Then
+                If e.Key = System.Windows.Input.Key.Escape Then
                     Me.EndEditMode(False)
-                ElseIf e.Key = Windows.Input.Key.Enter Then
+                ElseIf e.Key = System.Windows.Input.Key.Enter Then
                     Me.EndEditMode(True)
                 End If
                 e.Handled = True

@@ -41,7 +41,7 @@ Namespace Controls
 
         Private Function GetEditor() As ValueEditor
             If _EditView Is Nothing Then
-                Dim resource = New Windows.ResourceDictionary()
+                Dim resource = New System.Windows.ResourceDictionary()
                 resource.Source = New Uri("pack://application:,,,/DorsaVel;component/Controls/PropertyEditors/StringWideningPropertyTypesViews.xaml", UriKind.Absolute)
 
                 ' Built once and reused for every edit session. Losing focus commits.
@@ -57,7 +57,7 @@ Namespace Controls
             Return _EditView
         End Function
 
-        Protected Overrides Function GetDisplayView() As Windows.FrameworkElement
+        Protected Overrides Function GetDisplayView() As System.Windows.FrameworkElement
             ' While editing, the display slot holds the editor. RaiseViewsChanged makes bindings
             ' pick up the swap.
             If Me.IsInEditMode Then

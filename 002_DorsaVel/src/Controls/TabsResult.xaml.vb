@@ -133,12 +133,12 @@ Namespace Controls
 
 
         Public ReadOnly Property ShowChartSydadexSqlCommand As New Comando(New Action(Of Object)(AddressOf ShowChartSydadexSql))
-        Private Sub ShowChartSydadexSql(ByVal action As Common.ChartAction)
+        Private Sub ShowChartSydadexSql(ByVal action As ValmeZo.ChartAction)
             PanelSql.Abrir(action.SydadexSQL)
 
         End Sub
         Public ReadOnly Property CopyChartAsImageCommand As New Comando(New Action(Of Object)(AddressOf CopyChartAsImage))
-        Private Sub CopyChartAsImage(ByVal action As Common.ChartAction)
+        Private Sub CopyChartAsImage(ByVal action As ValmeZo.ChartAction)
             action.Chart.QuickChartUrl.Start()
 
         End Sub

@@ -134,7 +134,7 @@ Namespace Controls
       MyBase.New
       ' Uses the preview event so the menu opens before the text block or its parents can handle
       ' the click.
-      AddHandler PreviewMouseLeftButtonUp, New Windows.Input.MouseButtonEventHandler(AddressOf OnClick)
+      AddHandler PreviewMouseLeftButtonUp, New System.Windows.Input.MouseButtonEventHandler(AddressOf OnClick)
       TextDecorations = System.Windows.TextDecorations.Underline
       Me.HorizontalAlignment = HorizontalAlignment.Center
       Me.VerticalAlignment = VerticalAlignment.Center
@@ -189,7 +189,7 @@ Namespace Controls
       End If
     End Function
 
-    Private Sub OnClick(sender As Object, e As Windows.Input.MouseButtonEventArgs)
+    Private Sub OnClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
       ' Without a menu the click is left unhandled and passes on.
       If PopUpMenu IsNot Nothing Then
         PopUpMenu.IsOpen = True

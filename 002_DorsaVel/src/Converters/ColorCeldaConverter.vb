@@ -16,7 +16,7 @@ Namespace Converters
                 ' there turns the cell gray.
                 Dim prop As String = cell.Column.SortMemberPath
                 If row.IsNull(prop) Then
-                    Return New SolidColorBrush(Windows.Media.Colors.Gray)
+                    Return New SolidColorBrush(System.Windows.Media.Colors.Gray)
                 End If
             End If
             Return SystemColors.AppWorkspaceColor

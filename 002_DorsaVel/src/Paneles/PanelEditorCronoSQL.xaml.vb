@@ -73,7 +73,7 @@ Partial Public Class PanelEditorCronoSQL
         Me.AcceptIconVisible = False
     End Sub
 
-    Private Sub PanelBase_Loaded(sender As Object, e As Windows.RoutedEventArgs)
+    Private Sub PanelBase_Loaded(sender As Object, e As System.Windows.RoutedEventArgs)
         Me.Vista = VistasEditorSql.CronoSql
         ' SQL and Diagram are only computed for their own view, so they need this notification to
         ' be read again after the view changes.
@@ -226,6 +226,10 @@ Partial Public Class PanelEditorCronoSQL
             PanelEditorCronoSQL.CheckCreate(Sentences, InstructionType.CreateProcedure, nameOfCreate)
         ElseIf codeType = PanelEditorCronoSqlCodeTypes.CreateFunction Then
             PanelEditorCronoSQL.CheckCreate(Sentences, InstructionType.CreateFunction, nameOfCreate)
+        ElseIf codeType = PanelEditorCronoSqlCodeTypes.Statement AndAlso Sentences.Count <> 1 Then
+            Throw New CronoException(Literals.ASingleQueryMustBeUsed)
+        ElseIf codeType = PanelEditorCronoSqlCodeTypes.Process AndAlso Not TypeOf Sentences.LastOrDefault Is ICronoConsulta Then
+            Throw New CronoException(Literals.TheExpressionMustBeAQuery)
         End If
         ' All statements are translated and joined, so for creates and queries the result comes
         ' from the single checked statement.

@@ -10,6 +10,10 @@ Namespace Paneles
         CreateTable
         CreateProcedure
         CreateFunction
+        ''' <summary>A script whose last statement is the query that gives its rows.</summary>
+        Process
+        ''' <summary>A single statement of any kind.</summary>
+        Statement
 
     End Enum
 End Namespace

@@ -25,7 +25,7 @@ Public Class PanelSeleccionNodoOptions(Of T As Nodo)
         End Get
     End Property
     Public Property SelectionValidator As Predicate(Of Nodo) Implements IPanelSeleccionNodoOptions(Of T).SelectionValidator
-    Public Property StartSize As Windows.Size Implements IPanelSeleccionNodoOptions(Of T).StartSize
+    Public Property StartSize As System.Windows.Size Implements IPanelSeleccionNodoOptions(Of T).StartSize
 
     Public Property ShowSearch As Boolean Implements IPanelSeleccionNodoOptions(Of T).ShowSearch
 
@@ -100,7 +100,7 @@ Public Class PanelSeleccionNodo
         AcceptIconVisible = False
     End Sub
 
-    Private Sub OnTreeViewMouseDoubleClick(sender As Object, e As Windows.Input.MouseButtonEventArgs) Handles treeView.MouseDoubleClick
+    Private Sub OnTreeViewMouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles treeView.MouseDoubleClick
         ' A double-click with nothing selected is ignored.
         If SelectedNode IsNot Nothing Then Aceptar()
     End Sub

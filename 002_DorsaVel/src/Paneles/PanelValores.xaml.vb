@@ -17,7 +17,7 @@ Partial Public Class PanelValores
     ''' <summary>
     ''' With no limit given, at most one million rows are allowed.
     ''' </summary>
-    Private Sub New(ByVal conn As Sql.IDataSource, ByVal cronoSqlText As String, Optional rowLimit As Integer = 1000000)
+    Private Sub New(ByVal conn As Sydadex.Sql.IDataSource, ByVal cronoSqlText As String, Optional rowLimit As Integer = 1000000)
         MyBase.New(TableValues)
         InitializeComponent()
         StartSize = New System.Windows.Size(900, 650)
@@ -41,13 +41,13 @@ Partial Public Class PanelValores
         Return Nothing
     End Function
 
-    Public Shared Function Mostrar(ByVal conn As Sql.IDataSource, ByVal tabla As TableInfo) As DataRow
+    Public Shared Function Mostrar(ByVal conn As Sydadex.Sql.IDataSource, ByVal tabla As TableInfo) As DataRow
         Return Mostrar(New PanelValores(conn, $"SELECT * FROM {tabla.FullTableName}"))
     End Function
-    Public Shared Function Mostrar(ByVal conn As Sql.IDataSource, ByVal tabla As TableInfo, maxRows As Integer) As DataRow
+    Public Shared Function Mostrar(ByVal conn As Sydadex.Sql.IDataSource, ByVal tabla As TableInfo, maxRows As Integer) As DataRow
         Return Mostrar(New PanelValores(conn, $"SELECT * FROM {tabla.FullTableName}", maxRows))
     End Function
-    Public Shared Function Mostrar(ByVal conn As Sql.IDataSource, ByVal cronoSql As String) As DataRow
+    Public Shared Function Mostrar(ByVal conn As Sydadex.Sql.IDataSource, ByVal cronoSql As String) As DataRow
         Return Mostrar(New PanelValores(conn, cronoSql))
     End Function
     Public Shared Function Mostrar(ByVal cat As ICommonCatalog, ByVal cronoSql As String) As DataRow
@@ -58,11 +58,11 @@ Partial Public Class PanelValores
     ''' <summary>
     ''' Non-modal, so no selected row is returned.
     ''' </summary>
-    Public Shared Sub MostrarNoModal(ByVal conn As Sql.IDataSource, ByVal cronoSql As String)
+    Public Shared Sub MostrarNoModal(ByVal conn As Sydadex.Sql.IDataSource, ByVal cronoSql As String)
         VentanaBase.MostrarVentanaNoModal(New PanelValores(conn, cronoSql))
     End Sub
     Public Property MaxRows As Integer
-    Public Property Connection As Sql.IDataSource
+    Public Property Connection As Sydadex.Sql.IDataSource
     Public Property CronoSql As String
 
     Private Sub PanelBase_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs)

@@ -30,7 +30,7 @@ Public Class CronoGridColumn : Inherits GridColumn : Implements IGridColumnView
   Private EstaCargado As Boolean
 #End Region
 #Region "Comandos"
-  Private Sub CronoGridColumn_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
+  Private Sub CronoGridColumn_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
     ExtensionesDeGridColumn.OnColumnLoaded(Of CronoGridColumn)(Me, EstaCargado)
   End Sub
 

@@ -700,13 +700,13 @@ Public Class DralaZaGridView
     End Function
 
     Private PreviousBorderBackground As System.Windows.Media.Brush
-    Private CurrentHeader As Controls.Border
+    Private CurrentHeader As System.Windows.Controls.Border
 
     ''' <summary>
     ''' At most one header is highlighted at a time. Its original background is kept so it can be
     ''' restored.
     ''' </summary>
-    Private Sub IniciarOverSobreColumHeader(ByVal b As Controls.Border)
+    Private Sub IniciarOverSobreColumHeader(ByVal b As System.Windows.Controls.Border)
         AcabarOverSobreColumHeader()
 
         If b IsNot Nothing Then
@@ -728,9 +728,9 @@ Public Class DralaZaGridView
     End Sub
 
 
-    Protected Overrides Sub OnPreviewKeyDown(e As Windows.Input.KeyEventArgs)
+    Protected Overrides Sub OnPreviewKeyDown(e As System.Windows.Input.KeyEventArgs)
         Dim isEditing = DataGrid.View?.IsEditing
-        Dim isEnterWhileEditing = If(e.Key = Windows.Input.Key.Enter, isEditing, False)
+        Dim isEnterWhileEditing = If(e.Key = System.Windows.Input.Key.Enter, isEditing, False)
 
         ' Enter while editing a table with exactly one row commits the edit and clears the current
         ' item. The event is not marked handled, so it still routes on. A missing view gives

@@ -46,8 +46,8 @@ Public Class PanelColumnStyleDefaultModule
         MyBase.New()
         ' The style comes from a pack URI. The path must match the dictionary's location in the
         ' DorsaVel assembly, or loading fails.
-        Dim mystyle = New Windows.ResourceDictionary() With {.Source = New Uri("pack://application:,,,/DorsaVel;component/EditorConsulta/Paneles/PanelColumn/PanelColumnStyleDefaultModuleStyles.xaml", UriKind.Absolute)}
-        Style = CType(mystyle(GetType(PanelColumnStyleDefaultModule)), Windows.Style)
+        Dim mystyle = New System.Windows.ResourceDictionary() With {.Source = New Uri("pack://application:,,,/DorsaVel;component/EditorConsulta/Paneles/PanelColumn/PanelColumnStyleDefaultModuleStyles.xaml", UriKind.Absolute)}
+        Style = CType(mystyle(GetType(PanelColumnStyleDefaultModule)), System.Windows.Style)
         Column = col
         BackgroundColor = col.BackgroundColor?.ToMediaColor
         ' A column without font settings gets a fresh FontProperties, so SaveChanges can test

@@ -34,7 +34,7 @@ Public Class PanelFinalFilter
             End If
         End If
         UseFinalFilter = SQL.IsNotNullOrEmpty
-        StartSize = New Windows.Size(780, 380)
+        StartSize = New System.Windows.Size(780, 380)
         AcceptIconVisible = False
         MostrarBtnCancelar = True
         DataContext = New Clon(Me)
@@ -168,7 +168,7 @@ Public Class PanelFinalFilter
         ' the current input handling.
         Dispatcher.BeginInvoke(Sub()
                                    txtFormula.Focus()
-                               End Sub, Windows.Threading.DispatcherPriority.Render)
+                               End Sub, System.Windows.Threading.DispatcherPriority.Render)
     End Sub
 End Class
 End Namespace

@@ -46,7 +46,7 @@ Public Class PanelOrderBy
             ToList
         AvailableColumns = c.Columns.Select(Function(col) New NameWithIcon With {.Name = col.AliasInterno, .Icon = col.SydadexExpression.Icon}).ToList
         DataContext = New Clon(Me)
-        StartSize = New Windows.Size(450, 350)
+        StartSize = New System.Windows.Size(450, 350)
         AcceptIconVisible = False
     End Sub
 

@@ -82,7 +82,7 @@ Partial Public Class PanelPropiedadesFiltro
             txtFormula.Source.Position = New Drawing.Point(txtFormula.Text.Length, txtFormula.Text.Lineas.Count)
             ' Focus is deferred to Render priority so it happens after the editor has processed
             ' the new text.
-            Dispatcher.BeginInvoke(Sub() txtFormula.Focus(), Windows.Threading.DispatcherPriority.Render)
+            Dispatcher.BeginInvoke(Sub() txtFormula.Focus(), System.Windows.Threading.DispatcherPriority.Render)
         End If
     End Sub
 

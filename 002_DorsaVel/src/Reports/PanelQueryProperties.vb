@@ -199,7 +199,7 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
     End Sub
 
 #Region "RecibirExplorador"
-    Public Sub RecibirObjeto(o As ICommonBusinessItem) Implements IExpressionReceiver.ReceiveBusinessItem
+    Public Sub RecibirObjeto(o As ICommonBusinessItem) Implements IBusinessItemReceiver.RecibirObjeto
         ' Folders are ignored. Filter items become predicates and everything else becomes a
         ' column.
         If Not o.EsCarpeta Then
@@ -213,7 +213,7 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
     End Sub
 
 
-    Public Sub RecibirExpresion(exp As IExpression) Implements IExpressionReceiver.ReceiveExpression
+    Public Sub RecibirExpresion(exp As IExpression) Implements IExpressionReceiver.RecibirExpresion
         Query.Columns.AddColumna(exp)
     End Sub
 
@@ -256,13 +256,13 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
         Query.ClearPredicates
     End Sub
 
-    Public ReadOnly Property AdornerArea As Visual
+    Public ReadOnly Property AdornerArea As Visual Implements IDataGridViewContenedor.AdornerArea
         Get
             Return Me
         End Get
     End Property
 
-    Public Sub Grid_PreviewDragOverUnHandled(sender As Object, e As DragEventArgs)
+    Public Sub Grid_PreviewDragOverUnHandled(sender As Object, e As DragEventArgs) Implements IDataGridViewContenedor.Grid_PreviewDragOverUnHandled
 
     End Sub
 

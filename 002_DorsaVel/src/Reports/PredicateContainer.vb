@@ -209,7 +209,7 @@ Namespace Reports
             ' The count is deferred to Input priority, which runs after layout and render. This
             ' lets the visual tree hold the boxes generated for the new items, and only boxes with
             ' Visible are counted.
-            Me.Dispatcher.BeginInvoke(Sub() Me.SetValue(VisiblePredicatesCountProperty, Me.PredicateBoxes.Where(Function(rpb) rpb.Visibility = Windows.Visibility.Visible).Count), DispatcherPriority.Input)
+            Me.Dispatcher.BeginInvoke(Sub() Me.SetValue(VisiblePredicatesCountProperty, Me.PredicateBoxes.Where(Function(rpb) rpb.Visibility = System.Windows.Visibility.Visible).Count), DispatcherPriority.Input)
         End Sub
         Private Function PredicateBoxes() As IEnumerable(Of PredicateBoxBase)
             Return VisualTreeChilds(Of PredicateBoxBase)(Me)

@@ -67,7 +67,7 @@ Namespace View
         ''' </summary>
         Public Sub New()
             Dim resource = New ResourceDictionary()
-            resource.Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/BigButtonWithDescriptionTemplate.xaml", UriKind.Absolute)
+            resource.Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/BigButtonWithDescriptionTemplate.xaml", UriKind.Absolute)
             Template = DirectCast(resource(GetType(BigButtonWithDescription)), ControlTemplate)
         End Sub
 

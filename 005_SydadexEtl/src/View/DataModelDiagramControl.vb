@@ -21,7 +21,7 @@ Public Class DataModelDiagramControl : Inherits Control
     Shared Sub New()
         ' The template comes from a resource dictionary in another assembly, keyed by this
         ' control's type.
-        Dim rd As New ResourceDictionary With {.Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/DataModelDiagramControlTemplate.xaml", UriKind.Absolute)}
+        Dim rd As New ResourceDictionary With {.Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/DataModelDiagramControlTemplate.xaml", UriKind.Absolute)}
         TemplateProperty.OverrideMetadata(GetType(DataModelDiagramControl), New FrameworkPropertyMetadata(rd(GetType(DataModelDiagramControl))))
     End Sub
 

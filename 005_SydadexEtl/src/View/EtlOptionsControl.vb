@@ -15,7 +15,7 @@ Namespace View
 		''' </summary>
 		Shared Sub New()
 			Dim res As ResourceDictionary = New ResourceDictionary() With {
-				.Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/EtlOptionsControlTemplate.xaml",
+				.Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/EtlOptionsControlTemplate.xaml",
 					  UriKind.Absolute)
 			}
 			Control.TemplateProperty.OverrideMetadata(GetType(EtlOptionsControl), New FrameworkPropertyMetadata(res(GetType(EtlOptionsControl))))

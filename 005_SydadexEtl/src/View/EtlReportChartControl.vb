@@ -20,7 +20,7 @@ Public Class EtlReportChartControl
     ''' </summary>
     Shared Sub New()
         Dim dic = New ResourceDictionary With {
-            .Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/EtlReportChartControlTemplate.xaml", UriKind.Absolute)
+            .Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/EtlReportChartControlTemplate.xaml", UriKind.Absolute)
         }
 
         TemplateProperty.OverrideMetadata(

@@ -23,7 +23,7 @@ Public Class EtlReportGanttControl
 
     Shared Sub New()
         Dim dic = New ResourceDictionary With {
-            .Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/EtlReportGanttControlTemplate.xaml", UriKind.Absolute)
+            .Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/EtlReportGanttControlTemplate.xaml", UriKind.Absolute)
         }
 
         TemplateProperty.OverrideMetadata(

@@ -20,7 +20,7 @@ Module ExtensionesDeProyecto
         ' The report is shown only when an environment is active; otherwise an error box appears
         ' and nothing runs.
         If CheckAndNotifyActiveEnvironment(project) Then
-            Dim report = New EtlReport With {.Name = procedureName, .SydadexSql = procedureName.LastLogsSql, .VisualizationMode = EtlReportVisualizationMode.Table}
+            Dim report = New EtlReport With {.Name = procedureName, .SydadexSql = procedureName.LastLogsSql, .VisualizationMode = EtlReportVisualizationMode.OnlyTable}
             PanelReport.Show(report, executionOptions)
         End If
     End Sub

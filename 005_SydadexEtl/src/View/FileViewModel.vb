@@ -523,7 +523,7 @@ noa:
 					SaveBackup()
 				End Sub)
 	End Sub
-	Private _BackupTimer As Windows.Threading.DispatcherTimer
+	Private _BackupTimer As System.Windows.Threading.DispatcherTimer
 	Public Shared ReadOnly BackupFileExtension As FileExtensions = FileExtensions.tmp
 	Private ReadOnly Property FileInfoBackup As FileInfo
 		Get

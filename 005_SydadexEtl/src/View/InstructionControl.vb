@@ -16,7 +16,7 @@ Public Class InstructionControl
     ''' </summary>
     Shared Sub New()
         Dim dic = New ResourceDictionary With {
-            .Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/DiagramTemplates.xaml", UriKind.Absolute)
+            .Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/DiagramTemplates.xaml", UriKind.Absolute)
         }
 
         StyleProperty.OverrideMetadata(

@@ -28,7 +28,7 @@ Namespace View
 			' The item template is loaded once per type from SourceTemplate.xaml. A missing
 			' "Source" key there leaves the default template null.
 			Dim sourceDataTemplate = New ResourceDictionary() With {
-				.Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/SourceTemplate.xaml", UriKind.Absolute)
+				.Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/SourceTemplate.xaml", UriKind.Absolute)
 			}
 
 			ItemTemplatePropertyKey.OverrideMetadata(GetType(ListViewSources), New FrameworkPropertyMetadata(sourceDataTemplate(SourceDataTemplateKey)))

@@ -68,23 +68,6 @@ Partial Public Class MainWindow
         Me.MainWindow?.CodeView?.AbrirEnEditor(sydadexFile)
     End Sub
 
-    Friend WithEvents MainWindow As MainWindow
-    Friend WithEvents barManager As DevExpress.Xpf.Bars.BarManager
-    Friend WithEvents btnGuardar As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents btnGuardarTodo As DevExpress.Xpf.Bars.BarButtonItem
-    Friend WithEvents Ribbon As MyRibbonControl
-    Friend WithEvents PanelNuevo As PanelNuevo
-    Friend WithEvents PanelAbrir As PanelAbrir
-    Friend WithEvents botonesAcciones As DevExpress.Xpf.Bars.BarLinkContainerItem
-    Friend WithEvents EditorPreview As EditorSqlTelviZo
-    Friend WithEvents TablePreviewInfo As TablePreviewInfoControl
-    Friend WithEvents pageView As DevExpress.Xpf.WindowsUI.PageView
-    Friend WithEvents TreeViewDatabase As Controls.TreeViewExtendido
-    Friend WithEvents TreeViewArchivo As Controls.TreeViewExtendido
-    Friend WithEvents tbuttonArchivos As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents tbuttonProcedimientos As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents tbuttonDatabase As System.Windows.Controls.Primitives.ToggleButton
-    Friend WithEvents CodeView As CodeView
-    Friend WithEvents ProjectDiagram As ProjectDiagramWithControl
+    ' The named elements (MainWindow, Ribbon, CodeView, trees, panels...) are declared by MainWindow.xaml.
 End Class
 End Namespace

@@ -29,7 +29,7 @@ Public Class PanelAdministradorEntornos
         Me.Proyecto = pyto
         DataContext = New ViewModelClon(Of Proyecto)(pyto, Me)
         listaEntornos.NodoPadre = New NodoEntornos(Me.Proyecto)
-        StartSize = New Windows.Size(475, 500)
+        StartSize = New System.Windows.Size(475, 500)
         AcceptIconVisible = False
         MostrarBtnCancelar = False
     End Sub
@@ -57,7 +57,7 @@ Public Class PanelAdministradorEntornos
     Public Property EliminarEntornoCommand As New Comando(Sub() EntornoSeleccionado.EliminarEntorno(), Function() EntornoSeleccionado IsNot Nothing)
 
 
-    Private Sub listaEntornos_SelectedItemChanged(sender As Object, e As Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles listaEntornos.SelectedItemChanged
+    Private Sub listaEntornos_SelectedItemChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles listaEntornos.SelectedItemChanged
 
         ' The edit and delete commands depend on the selection, so the view model is told its
         ' properties may have changed.

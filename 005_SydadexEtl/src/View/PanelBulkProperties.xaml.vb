@@ -12,7 +12,7 @@ Public Class PanelBulkProperties
         MyBase.New(Literals.ImportationJobBulkBeteenParentheses)
         InitializeComponent()
         ' The panel opens at its minimum size, and its height cannot be changed.
-        StartSize = New Windows.Size(MinWidth, MinHeight)
+        StartSize = New System.Windows.Size(MinWidth, MinHeight)
         IsHeightSizable = False
         AcceptIconVisible = False
         EstablecerViewModel(bulk, False)

@@ -4,23 +4,6 @@ Option Explicit On
 
 Namespace View
 Partial Public Class PanelDataModelDiagram
-    
-    '''<summary>
-    '''Ribbon control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Friend WithEvents Ribbon As Global.DevExpress.Xpf.Ribbon.RibbonControl
-    
-    '''<summary>
-    '''DiagramControl control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Friend WithEvents DiagramControl As Global.Sydadex.Etl.View.DataModelDiagramControl
+    ' Its named elements are declared by the class's XAML.
 End Class
 End Namespace

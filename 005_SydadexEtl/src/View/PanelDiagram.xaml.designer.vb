@@ -4,14 +4,6 @@ Option Explicit On
 
 Namespace View
 Partial Public Class PanelDiagram
-    
-    '''<summary>
-    '''RibbonTabInicio control.
-    '''</summary>
-    '''<remarks>
-    '''Auto-generated field.
-    '''To modify move field declaration from designer file to code-behind file.
-    '''</remarks>
-    Friend WithEvents RibbonTabInicio As Global.DevExpress.Xpf.Ribbon.RibbonPage
+    ' Its named elements are declared by the class's XAML.
 End Class
 End Namespace

@@ -13,7 +13,7 @@ Public Class PanelEtlOptions
         Me.InitializeComponent()
         ' The panel edits whatever SydadexClone returns, never the argument itself.
         _EtlOptions = options.SydadexClone
-        Me.StartSize = New Windows.Size(Me.MinWidth, Me.MinHeight)
+        Me.StartSize = New System.Windows.Size(Me.MinWidth, Me.MinHeight)
         Me.IsHeightSizable = False
         Me.IsWidthSizable = False
         Me.AcceptIconVisible = False
@@ -43,7 +43,7 @@ Public Class PanelEtlOptions
         Return True
     End Function
 
-    Private Sub TextBlock_PreviewMouseLeftButtonUp(sender As Object, e As Windows.Input.MouseButtonEventArgs)
+    Private Sub TextBlock_PreviewMouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
 
     End Sub
 End Class

@@ -71,7 +71,7 @@ Partial Public Class PanelJoinModel
 		Me.Join = joinItem
 		Me._Table1 = firstTable
 		Me._Table2 = secondTable
-		Me.StartSize = New Windows.Size(700, 520)
+		Me.StartSize = New System.Windows.Size(700, 520)
 		Me.AcceptIconVisible = False
 		Me.EstablecerViewModel(joinItem, False)
 	End Sub

@@ -20,7 +20,7 @@ Partial Public Class PanelReportsManagement
         ' GuardarCambios.
         _Reports = New ObservableCollection(Of EtlReport)(project.Reports.EmptyIfNull.SydadexClone())
         DataContext = New Clon(Me)
-        StartSize = New Windows.Size(420, 500)
+        StartSize = New System.Windows.Size(420, 500)
 
         AcceptIconVisible = False
         MostrarBtnCancelar = False

@@ -45,7 +45,7 @@ Partial Public Class PanelSqlTableModel
 		If sqlTable.SydadexSql.IsNotNullOrEmpty Then
 			TableColumnsNode = New NodeTableModelWithColumnsAndJoins(sqlTable, Project)
 		End If
-		StartSize = New Windows.Size(MinWidth, MinHeight)
+		StartSize = New System.Windows.Size(MinWidth, MinHeight)
 		AcceptIconVisible = False
 		EstablecerViewModel(sqlTable, False)
 	End Sub

@@ -15,7 +15,7 @@ Partial Public Class PanelTableDiagram
 
 		InitializeComponent()
 		Me.RootNode = node
-		Me.StartSize = New Windows.Size(935, 580)
+		Me.StartSize = New System.Windows.Size(935, 580)
 		AcceptIconVisible = False
 		MostrarBtnCancelar = False
 		DataContext = New Wpf.Clon(Me)

@@ -15,7 +15,7 @@ Partial Public Class PanelTableReferencesInCatalogs
 		_Table = t
 		InitializeComponent()
 		DataContext = New Wpf.Clon(Me)
-		StartSize = New Windows.Size(900, 620)
+		StartSize = New System.Windows.Size(900, 620)
 		AcceptIconVisible = False
 		MostrarBtnCancelar = False
 	End Sub
@@ -34,7 +34,7 @@ Partial Public Class PanelTableReferencesInCatalogs
 		VentanaBase.MostrarVentana(New PanelTableReferencesInCatalogs(t))
 	End Sub
 
-	Private Sub TreeViewExtendido_SelectedItemChanged(sender As Object, e As Windows.RoutedPropertyChangedEventArgs(Of Object))
+	Private Sub TreeViewExtendido_SelectedItemChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object))
 		If TypeOf e.NewValue Is NodeTableColumn Then
 			SelectedColumn = DirectCast(e.NewValue, NodeTableColumn).Column
 		Else

@@ -24,7 +24,7 @@ Namespace View
 		Shared Sub New()
 
 			Dim rs = New ResourceDictionary() With {
-				.Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/ProjectDiagramControlTemplate.xaml", UriKind.Absolute)
+				.Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/ProjectDiagramControlTemplate.xaml", UriKind.Absolute)
 			}
 
 			' The template is taken from the resource keyed by this type in

@@ -17,7 +17,7 @@ Namespace View
 		Shared Sub New()
 
 			Dim rs = New ResourceDictionary() With {
-				.Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/DiagramTemplates.xaml", UriKind.Absolute)
+				.Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/DiagramTemplates.xaml", UriKind.Absolute)
 			}
 
 			TemplateProperty.OverrideMetadata(GetType(QueryDiagram), New FrameworkPropertyMetadata(rs(GetType(QueryDiagram))))

@@ -34,7 +34,7 @@ Public Class TablePreviewInfoControl
     ''' </summary>
     Shared Sub New()
         Dim res = New ResourceDictionary With {
-                        .Source = New Uri("pack://application:,,,/TelviZo;component/View/Themes/TablePreviewInfoControlTemplate.xaml", UriKind.Absolute)
+                        .Source = New Uri("pack://application:,,,/SydadexEtl;component/View/Themes/TablePreviewInfoControlTemplate.xaml", UriKind.Absolute)
                         }
         TemplateProperty.OverrideMetadata(GetType(TablePreviewInfoControl), New FrameworkPropertyMetadata(res(GetType(TablePreviewInfoControl))))
     End Sub

@@ -1,0 +1,8 @@
+Imports Sydadex.Sql
+
+''' <summary>
+''' Element whose documentation is kept as plain text inside the element itself.
+''' </summary>
+Public Interface IDocumentableBase
+    Property Documentation As String
+End Interface

@@ -1,0 +1,12 @@
+Imports Sydadex.Sql
+
+''' <summary>
+''' Query of a printable report nested under a parent query whose key columns it inherits.
+''' </summary>
+Public Interface ILinkedQuery
+    Inherits IContainer(Of ILinkedQuery)
+    Property Name As String
+    Property Parent As LinkedQuery
+    Function ParentKeys() As IEnumerable(Of QueryColumn)
+    Function AllParents() As IEnumerable(Of LinkedQuery)
+End Interface

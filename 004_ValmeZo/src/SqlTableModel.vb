@@ -1,0 +1,23 @@
+''' <summary>
+''' A bulk table read from a Sydadex SQL query on a data source.
+''' </summary>
+Public Class SqlTableModel
+    Inherits TableModel
+
+    Public Property SydadexSql As String
+
+    Public Overrides ReadOnly Property Identifier As IIdentifier
+        Get
+            Return TargetTableName?.ToIdentifier
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The query with the engine's replacements applied.
+    ''' </summary>
+    Public Overrides Function SourceSql(engine As EngineContext) As String
+        If engine Is Nothing Then Return SydadexSql
+        Return SydadexSql.ApplyReplacements(engine)
+    End Function
+
+End Class

@@ -1,0 +1,14 @@
+Namespace Global.Sydadex.Sql
+    ''' <summary>
+    ''' Access granted by an authorization: D deny, R read, RW read and write. Read and ReadWrite
+    ''' are their long names; All grants everything.
+    ''' </summary>
+    Public Enum AccessType
+        D
+        R
+        RW
+        Read = R
+        ReadWrite = RW
+        All
+    End Enum
+End Namespace

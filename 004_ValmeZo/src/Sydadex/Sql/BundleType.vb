@@ -1,0 +1,22 @@
+Namespace Global.Sydadex.Sql
+    ''' <summary>
+    ''' Role of a column in a bundled (grouped) query.
+    ''' </summary>
+    Public Enum BundleType
+        None
+        NoBundled
+        Value
+        Aggregate
+        AggregateCommand
+        Calculate
+        [Function]
+        Ignore
+        Remove
+        Hide
+        Hidden = Hide
+        Groupper
+        StartGroup
+        EndGroup
+        Extra
+    End Enum
+End Namespace

@@ -1,0 +1,217 @@
+Imports System.Text.RegularExpressions
+Namespace Global.Sydadex.Sql
+    ''' <summary>
+    ''' CREATE TABLE [IF NOT EXISTS] name (columns and constraints). A column may be marked
+    ''' BUSINESS KEY: T-SQL gets a UNIQUE constraint over the marked columns instead.
+    ''' </summary>
+    Public Class CreateTableStatement
+        Inherits ScriptNode
+        Implements ICreateTable
+
+        Public Property IfNotExists As Boolean
+        Public ReadOnly Property ColumnDefinitions As New List(Of ColumnDefinition)
+        Public ReadOnly Property ForeignKeys As New List(Of ForeignConstraint)
+
+        Public ReadOnly Property Columns As IEnumerable(Of IColumn) Implements ICreateTable.Columns
+            Get
+                Return ColumnDefinitions
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' A fact table is named so (Fact..., Fct..., Hecho...) or lives in a fact schema.
+        ''' </summary>
+        Public ReadOnly Property IsFactTable As Boolean Implements ICreateTable.IsFactTable
+            Get
+                Dim n = If(Main?.Name, String.Empty)
+                Dim s = If(Main?.Schema, String.Empty)
+                Return Regex.IsMatch(n, "^(fact|fct|hecho)", RegexOptions.IgnoreCase) OrElse
+                       Regex.IsMatch(s, "^(fact|facts|hechos)$", RegexOptions.IgnoreCase)
+            End Get
+        End Property
+
+        Public Function ForeignTables() As IEnumerable(Of String) Implements ICreateTable.ForeignTables
+            Return ForeignKeys.Where(Function(f) f.Table IsNot Nothing).Select(Function(f) f.Table.FullName).Distinct(StringComparer.OrdinalIgnoreCase).ToList
+        End Function
+
+        Friend Sub ReadDefinitions(parts As List(Of List(Of SqlToken)))
+            For Each part In parts
+                If part.Count = 0 Then Continue For
+                Dim first = part(0)
+                If first.IsWord("CONSTRAINT", "PRIMARY", "FOREIGN", "UNIQUE", "INDEX", "CHECK", "PERIOD") Then
+                    ReadTableConstraint(part)
+                Else
+                    ReadColumn(part)
+                End If
+            Next
+        End Sub
+
+        Private Shared Function ParenNames(part As List(Of SqlToken), ByRef i As Integer) As List(Of String)
+            Dim result As New List(Of String)
+            If i >= part.Count OrElse Not part(i).IsSymbol("(") Then Return result
+            i += 1
+            While i < part.Count AndAlso Not part(i).IsSymbol(")")
+                If part(i).IsName Then result.Add(Identifier.Unbracket(part(i).Text))
+                i += 1
+            End While
+            i += 1
+            Return result
+        End Function
+
+        Private Shared Function ReadReference(part As List(Of SqlToken), ByRef i As Integer) As ForeignConstraint
+            ' i is on REFERENCES
+            i += 1
+            Dim names As New List(Of String)
+            While i < part.Count AndAlso part(i).IsName
+                names.Add(part(i).Text) : i += 1
+                If i < part.Count AndAlso part(i).IsSymbol(".") Then i += 1 Else Exit While
+            End While
+            Dim fk As New ForeignConstraint With {.Table = New Identifier(names)}
+            fk.TableColumns.AddRange(ParenNames(part, i))
+            While i + 1 < part.Count AndAlso part(i).IsWord("ON")
+                Dim isDelete = part(i + 1).IsWord("DELETE")
+                i += 2
+                Dim rule As New List(Of String)
+                While i < part.Count AndAlso part(i).IsWord("CASCADE", "NO", "ACTION", "SET", "NULL", "DEFAULT")
+                    rule.Add(part(i).Upper) : i += 1
+                End While
+                If isDelete Then
+                    Select Case String.Join(" ", rule)
+                        Case "CASCADE" : fk.OnDelete = OnDeleteOptions.Cascada
+                        Case "NO ACTION" : fk.OnDelete = OnDeleteOptions.SinAccion
+                        Case "SET NULL" : fk.OnDelete = OnDeleteOptions.EstablecerNull
+                        Case "SET DEFAULT" : fk.OnDelete = OnDeleteOptions.EstablecerDefault
+                    End Select
+                End If
+            End While
+            Return fk
+        End Function
+
+        Private Sub ReadTableConstraint(part As List(Of SqlToken))
+            Dim i = 0
+            Dim name As String = Nothing
+            If part(0).IsWord("CONSTRAINT") AndAlso part.Count > 1 Then name = Identifier.Unbracket(part(1).Text) : i = 2
+            If i >= part.Count Then Return
+            If part(i).IsWord("PRIMARY") Then
+                i += 2
+                While i < part.Count AndAlso part(i).IsWord("CLUSTERED", "NONCLUSTERED") : i += 1 : End While
+                For Each c In ParenNames(part, i)
+                    Dim col = ColumnDefinitions.FirstOrDefault(Function(x) x.ColumnName.Equals(c, StringComparison.OrdinalIgnoreCase))
+                    If col IsNot Nothing Then col.PrimaryKey = True
+                Next
+            ElseIf part(i).IsWord("FOREIGN") Then
+                i += 2
+                Dim cols = ParenNames(part, i)
+                If i < part.Count AndAlso part(i).IsWord("REFERENCES") Then
+                    Dim fk = ReadReference(part, i)
+                    fk.ConstraintName = name
+                    fk.Columns.AddRange(cols)
+                    ForeignKeys.Add(fk)
+                    If cols.Count = 1 Then
+                        Dim col = ColumnDefinitions.FirstOrDefault(Function(x) x.ColumnName.Equals(cols(0), StringComparison.OrdinalIgnoreCase))
+                        If col IsNot Nothing AndAlso col.Reference Is Nothing Then col.Reference = fk
+                    End If
+                End If
+            ElseIf part(i).IsWord("UNIQUE") Then
+                i += 1
+                While i < part.Count AndAlso part(i).IsWord("CLUSTERED", "NONCLUSTERED") : i += 1 : End While
+                Dim cols = ParenNames(part, i)
+                If cols.Count = 1 Then
+                    Dim col = ColumnDefinitions.FirstOrDefault(Function(x) x.ColumnName.Equals(cols(0), StringComparison.OrdinalIgnoreCase))
+                    If col IsNot Nothing Then col.Unique = True
+                End If
+            End If
+        End Sub
+
+        Private Sub ReadColumn(part As List(Of SqlToken))
+            Dim col As New ColumnDefinition With {.ColumnName = Identifier.Unbracket(part(0).Text)}
+            Dim i = 1
+            If i < part.Count AndAlso part(i).IsWord("AS") Then
+                Dim exprStart = part(i + 1).Start
+                Dim exprEnd = part.Last.End
+                col.Computed = ExtensionesDeIExpression.AsExpression(Source.Substring(exprStart, exprEnd - exprStart).ToExpression)
+                ColumnDefinitions.Add(col)
+                Return
+            End If
+            Dim typeStart = i
+            While i < part.Count AndAlso Not part(i).IsWord("NULL", "NOT", "PRIMARY", "UNIQUE", "IDENTITY", "DEFAULT", "REFERENCES", "CONSTRAINT", "COLLATE", "BUSINESS", "CHECK", "FOREIGN", "ROWGUIDCOL", "SPARSE")
+                If part(i).IsSymbol("(") Then
+                    Dim depth = 0
+                    Do
+                        If part(i).IsSymbol("(") Then depth += 1
+                        If part(i).IsSymbol(")") Then depth -= 1
+                        i += 1
+                    Loop While depth > 0 AndAlso i < part.Count
+                Else
+                    i += 1
+                End If
+            End While
+            If i > typeStart Then col.DataType = Source.Substring(part(typeStart).Start, part(i - 1).End - part(typeStart).Start)
+            While i < part.Count
+                Dim tk = part(i)
+                If tk.IsWord("NOT") AndAlso i + 1 < part.Count AndAlso part(i + 1).IsWord("NULL") Then
+                    col.NotNull = True : i += 2
+                ElseIf tk.IsWord("NULL") Then
+                    col.NotNull = False : i += 1
+                ElseIf tk.IsWord("PRIMARY") Then
+                    col.PrimaryKey = True : i += 2
+                    If i < part.Count AndAlso part(i).IsWord("CLUSTERED") Then col.Clustered = True
+                ElseIf tk.IsWord("UNIQUE") Then
+                    col.Unique = True : i += 1
+                ElseIf tk.IsWord("CLUSTERED") Then
+                    col.Clustered = True : i += 1
+                ElseIf tk.IsWord("BUSINESS") AndAlso i + 1 < part.Count AndAlso part(i + 1).IsWord("KEY") Then
+                    col.IsBusinessKey = True : i += 2
+                ElseIf tk.IsWord("DEFAULT") AndAlso i + 1 < part.Count Then
+                    i += 1
+                    Dim s = part(i).Start
+                    If part(i).IsSymbol("(") Then
+                        Dim depth = 0
+                        Do
+                            If part(i).IsSymbol("(") Then depth += 1
+                            If part(i).IsSymbol(")") Then depth -= 1
+                            i += 1
+                        Loop While depth > 0 AndAlso i < part.Count
+                    Else
+                        i += 1
+                        If i < part.Count AndAlso part(i).IsSymbol("(") Then
+                            Dim depth = 0
+                            Do
+                                If part(i).IsSymbol("(") Then depth += 1
+                                If part(i).IsSymbol(")") Then depth -= 1
+                                i += 1
+                            Loop While depth > 0 AndAlso i < part.Count
+                        End If
+                    End If
+                    col.Default = Source.Substring(s, part(i - 1).End - s)
+                ElseIf tk.IsWord("REFERENCES") Then
+                    Dim fk = ReadReference(part, i)
+                    fk.Columns.Add(col.ColumnName)
+                    col.Reference = fk
+                    ForeignKeys.Add(fk)
+                ElseIf tk.IsWord("COLLATE") AndAlso i + 1 < part.Count Then
+                    col.Collation = part(i + 1).Text : i += 2
+                Else
+                    i += 1
+                End If
+            End While
+            ColumnDefinitions.Add(col)
+        End Sub
+
+        Protected Overrides Function TranspileText(text As String, context As Object) As String
+            Dim bk = ColumnDefinitions.Where(Function(c) c.IsBusinessKey).ToList
+            text = Regex.Replace(text, "\s+BUSINESS\s+KEY\b", String.Empty, RegexOptions.IgnoreCase)
+            If bk.Count > 0 Then
+                Dim close = text.LastIndexOf(")"c)
+                If close > 0 Then
+                    text = text.Substring(0, close).TrimEnd & $"," & vbCrLf & $"    CONSTRAINT {Identifier.Bracket("BK_" & Main.Name)} UNIQUE ({String.Join(", ", bk.Select(Function(c) Identifier.Bracket(c.ColumnName)))})" & vbCrLf & text.Substring(close)
+                End If
+            End If
+            If IfNotExists Then
+                text = Regex.Replace(text, "^(CREATE\s+TABLE\s+)IF\s+NOT\s+EXISTS\s+", "$1", RegexOptions.IgnoreCase)
+                text = $"IF OBJECT_ID(N'{Main.FullName.Replace("'", "''")}', N'U') IS NULL" & vbCrLf & text
+            End If
+            Return text
+        End Function
+    End Class
+End Namespace

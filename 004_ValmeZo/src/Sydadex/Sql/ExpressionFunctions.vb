@@ -1,0 +1,194 @@
+Imports System.Globalization
+Imports ValmeZo
+Namespace Global.Sydadex.Sql
+    ''' <summary>
+    ''' The functions expressions may call: the usual SQL ones (IIF, ISNULL, COALESCE, CONCAT,
+    ''' UPPER, LEN, LEFT, SUBSTRING, REPLACE, DATEADD, DATEDIFF, YEAR, GETDATE, CAST, ROUND ...),
+    ''' NAMEOF(x) (the name written), FILE(path), DIRECTORY(path) and LIST(...).
+    ''' </summary>
+    Friend Module ExpressionFunctions
+
+        Private Function Num(v As Object) As Double
+            If ExpressionNode.IsNull(v) Then Return 0
+            If TypeOf v Is String Then Return Double.Parse(CStr(v), NumberStyles.Float, CultureInfo.InvariantCulture)
+            Return Convert.ToDouble(v, CultureInfo.InvariantCulture)
+        End Function
+
+        Private Function DateOf(v As Object) As Date
+            Dim d As Date
+            If Not ExpressionNode.TryDate(v, d) Then Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {ExpressionNode.ToText(v)}")
+            Return d
+        End Function
+
+        Private Function DatePart(part As String, d As Date) As Integer
+            Select Case part.ToUpperInvariant
+                Case "YEAR", "YY", "YYYY" : Return d.Year
+                Case "QUARTER", "QQ", "Q" : Return (d.Month - 1) \ 3 + 1
+                Case "MONTH", "MM", "M" : Return d.Month
+                Case "DAYOFYEAR", "DY", "Y" : Return d.DayOfYear
+                Case "DAY", "DD", "D" : Return d.Day
+                Case "WEEKDAY", "DW" : Return CInt(d.DayOfWeek) + 1
+                Case "WEEK", "WK", "WW" : Return CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(d, CalendarWeekRule.FirstDay, DayOfWeek.Sunday)
+                Case "HOUR", "HH" : Return d.Hour
+                Case "MINUTE", "MI", "N" : Return d.Minute
+                Case "SECOND", "SS", "S" : Return d.Second
+                Case Else : Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {part}")
+            End Select
+        End Function
+
+        Private Function DateAdd(part As String, n As Double, d As Date) As Date
+            Select Case part.ToUpperInvariant
+                Case "YEAR", "YY", "YYYY" : Return d.AddYears(CInt(n))
+                Case "QUARTER", "QQ", "Q" : Return d.AddMonths(CInt(n) * 3)
+                Case "MONTH", "MM", "M" : Return d.AddMonths(CInt(n))
+                Case "DAY", "DD", "D", "DAYOFYEAR", "DY", "Y", "WEEKDAY", "DW" : Return d.AddDays(n)
+                Case "WEEK", "WK", "WW" : Return d.AddDays(7 * n)
+                Case "HOUR", "HH" : Return d.AddHours(n)
+                Case "MINUTE", "MI", "N" : Return d.AddMinutes(n)
+                Case "SECOND", "SS", "S" : Return d.AddSeconds(n)
+                Case Else : Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {part}")
+            End Select
+        End Function
+
+        Private Function DateDiff(part As String, a As Date, b As Date) As Long
+            Select Case part.ToUpperInvariant
+                Case "YEAR", "YY", "YYYY" : Return b.Year - a.Year
+                Case "QUARTER", "QQ", "Q" : Return (b.Year - a.Year) * 4 + ((b.Month - 1) \ 3 - (a.Month - 1) \ 3)
+                Case "MONTH", "MM", "M" : Return (b.Year - a.Year) * 12 + b.Month - a.Month
+                Case "DAY", "DD", "D", "DAYOFYEAR", "DY", "Y" : Return CLng((b.Date - a.Date).TotalDays)
+                Case "WEEK", "WK", "WW" : Return CLng(Math.Floor((b.Date.AddDays(-CInt(b.DayOfWeek)) - a.Date.AddDays(-CInt(a.DayOfWeek))).TotalDays / 7))
+                Case "HOUR", "HH" : Return CLng(Math.Floor((b - a).TotalHours))
+                Case "MINUTE", "MI", "N" : Return CLng(Math.Floor((b - a).TotalMinutes))
+                Case "SECOND", "SS", "S" : Return CLng(Math.Floor((b - a).TotalSeconds))
+                Case Else : Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {part}")
+            End Select
+        End Function
+
+        ''' <summary>A date part written as a name (DATEADD(day, ...)) or as text.</summary>
+        Private Function PartName(n As ExpressionNode) As String
+            If n.Kind = ExpressionNode.NodeKind.Name Then Return n.Parts.Last
+            Return ExpressionNode.ToText(n.Constant)
+        End Function
+
+        Private Function CastTo(v As Object, typeName As String) As Object
+            If ExpressionNode.IsNull(v) Then Return Nothing
+            Dim t = typeName.ToLowerInvariant
+            Dim p = t.IndexOf("("c)
+            If p > 0 Then t = t.Substring(0, p).Trim
+            Select Case t
+                Case "int", "smallint", "tinyint" : Return CInt(Math.Truncate(Num(v)))
+                Case "bigint" : Return CLng(Math.Truncate(Num(v)))
+                Case "decimal", "numeric", "money", "smallmoney" : Return CDec(Num(v))
+                Case "float", "real" : Return Num(v)
+                Case "bit" : Return ExpressionNode.ToBool(v)
+                Case "date" : Return DateOf(v).Date
+                Case "datetime", "datetime2", "smalldatetime", "datetimeoffset" : Return DateOf(v)
+                Case Else : Return ExpressionNode.ToText(v)
+            End Select
+        End Function
+
+        Public Function Invoke(node As ExpressionNode, dic As ExpressionDictionary, q As Func(Of ISydadexConsulta, DataTable), row As DataRow, depth As Integer) As Object
+            Dim name = node.Op.ToUpperInvariant
+            Dim a = node.Args
+            Dim ev As Func(Of Integer, Object) = Function(i) If(i < a.Count, a(i).Evaluate(dic, q, row, depth + 1), Nothing)
+            Select Case name
+                Case "NAMEOF"
+                    Dim x = a.FirstOrDefault
+                    If x Is Nothing Then Return String.Empty
+                    If x.Kind = ExpressionNode.NodeKind.Name Then Return x.Parts.Last
+                    If x.Kind = ExpressionNode.NodeKind.Variable Then Return x.Name.TrimStart("@"c)
+                    If x.Kind = ExpressionNode.NodeKind.Function AndAlso x.Args.Count > 0 Then Return $"{x.Op}({String.Join(": ", x.Args.Select(Function(y) Invoke(New ExpressionNode With {.Kind = ExpressionNode.NodeKind.Function, .Op = "NAMEOF", .Args = New List(Of ExpressionNode) From {y}}, dic, q, row, depth + 1)))})"
+                    Return x.SydadexSql
+                Case "IIF", "IF"
+                    Return If(ExpressionNode.ToBool(ev(0)), ev(1), ev(2))
+                Case "ISNULL", "IFNULL", "NVL", "COALESCE"
+                    For i = 0 To a.Count - 1
+                        Dim v = ev(i)
+                        If Not ExpressionNode.IsNull(v) Then Return v
+                    Next
+                    Return Nothing
+                Case "NULLIF"
+                    Dim v = ev(0)
+                    Return If(ExpressionNode.ValuesEqual(v, ev(1)), Nothing, v)
+                Case "CONCAT"
+                    Return String.Concat(Enumerable.Range(0, a.Count).Select(Function(i) ExpressionNode.ToText(ev(i))))
+                Case "CONCAT_WS"
+                    Return String.Join(ExpressionNode.ToText(ev(0)), Enumerable.Range(1, Math.Max(0, a.Count - 1)).Select(Function(i) ev(i)).Where(Function(v) Not ExpressionNode.IsNull(v)).Select(Function(v) ExpressionNode.ToText(v)))
+                Case "UPPER", "UCASE" : Return ExpressionNode.ToText(ev(0)).ToUpperInvariant
+                Case "LOWER", "LCASE" : Return ExpressionNode.ToText(ev(0)).ToLowerInvariant
+                Case "LEN", "LENGTH" : Return ExpressionNode.ToText(ev(0)).TrimEnd.Length
+                Case "LTRIM" : Return ExpressionNode.ToText(ev(0)).TrimStart
+                Case "RTRIM" : Return ExpressionNode.ToText(ev(0)).TrimEnd
+                Case "TRIM" : Return ExpressionNode.ToText(ev(0)).Trim
+                Case "LEFT"
+                    Dim s = ExpressionNode.ToText(ev(0))
+                    Return s.Substring(0, Math.Max(0, Math.Min(s.Length, CInt(Num(ev(1))))))
+                Case "RIGHT"
+                    Dim s = ExpressionNode.ToText(ev(0))
+                    Dim n = Math.Max(0, Math.Min(s.Length, CInt(Num(ev(1)))))
+                    Return s.Substring(s.Length - n)
+                Case "SUBSTRING", "SUBSTR", "MID"
+                    Dim s = ExpressionNode.ToText(ev(0))
+                    Dim start = Math.Max(1, CInt(Num(ev(1))))
+                    Dim len = If(a.Count > 2, CInt(Num(ev(2))), s.Length)
+                    If start > s.Length Then Return String.Empty
+                    Return s.Substring(start - 1, Math.Max(0, Math.Min(len, s.Length - start + 1)))
+                Case "REPLACE"
+                    Return ExpressionNode.ToText(ev(0)).Replace(ExpressionNode.ToText(ev(1)), ExpressionNode.ToText(ev(2)), StringComparison.OrdinalIgnoreCase)
+                Case "CHARINDEX"
+                    Dim start = If(a.Count > 2, Math.Max(1, CInt(Num(ev(2)))), 1)
+                    Dim s = ExpressionNode.ToText(ev(1))
+                    If start > s.Length + 1 Then Return 0
+                    Return s.IndexOf(ExpressionNode.ToText(ev(0)), start - 1, StringComparison.OrdinalIgnoreCase) + 1
+                Case "REPLICATE" : Return String.Concat(Enumerable.Repeat(ExpressionNode.ToText(ev(0)), Math.Max(0, CInt(Num(ev(1))))))
+                Case "REVERSE" : Return New String(ExpressionNode.ToText(ev(0)).Reverse.ToArray)
+                Case "STR", "TOSTRING" : Return ExpressionNode.ToText(ev(0))
+                Case "FORMAT"
+                    Dim v = ev(0)
+                    Dim culture = If(a.Count > 2, CultureInfo.GetCultureInfo(ExpressionNode.ToText(ev(2))), CultureInfo.CurrentCulture)
+                    If TypeOf v Is IFormattable Then Return DirectCast(v, IFormattable).ToString(ExpressionNode.ToText(ev(1)), culture)
+                    Return ExpressionNode.ToText(v)
+                Case "GETDATE", "NOW", "CURRENT_TIMESTAMP", "SYSDATETIME" : Return Date.Now
+                Case "GETUTCDATE", "SYSUTCDATETIME" : Return Date.UtcNow
+                Case "TODAY" : Return Date.Today
+                Case "YEAR" : Return DateOf(ev(0)).Year
+                Case "MONTH" : Return DateOf(ev(0)).Month
+                Case "DAY" : Return DateOf(ev(0)).Day
+                Case "DATEPART" : Return DatePart(PartName(a(0)), DateOf(ev(1)))
+                Case "DATEADD" : Return DateAdd(PartName(a(0)), Num(ev(1)), DateOf(ev(2)))
+                Case "DATEDIFF" : Return DateDiff(PartName(a(0)), DateOf(ev(1)), DateOf(ev(2)))
+                Case "DATEFROMPARTS" : Return New Date(CInt(Num(ev(0))), CInt(Num(ev(1))), CInt(Num(ev(2))))
+                Case "EOMONTH"
+                    Dim d = DateOf(ev(0))
+                    Return New Date(d.Year, d.Month, 1).AddMonths(1 + If(a.Count > 1, CInt(Num(ev(1))), 0)).AddDays(-1)
+                Case "CAST" : Return CastTo(ev(0), ExpressionNode.ToText(ev(1)))
+                Case "CONVERT" : Return CastTo(ev(1), If(a(0).Kind = ExpressionNode.NodeKind.Name, a(0).Parts.Last, ExpressionNode.ToText(ev(0))))
+                Case "ABS" : Return Math.Abs(Num(ev(0)))
+                Case "ROUND" : Return Math.Round(Num(ev(0)), If(a.Count > 1, CInt(Num(ev(1))), 0), MidpointRounding.AwayFromZero)
+                Case "FLOOR" : Return Math.Floor(Num(ev(0)))
+                Case "CEILING", "CEIL" : Return Math.Ceiling(Num(ev(0)))
+                Case "POWER" : Return Math.Pow(Num(ev(0)), Num(ev(1)))
+                Case "SQRT" : Return Math.Sqrt(Num(ev(0)))
+                Case "SIGN" : Return Math.Sign(Num(ev(0)))
+                Case "NEWID" : Return Guid.NewGuid.ToString
+                Case "FILE" : Return New IO.FileInfo(ExpressionNode.ToText(ev(0)))
+                Case "DIRECTORY" : Return New IO.DirectoryInfo(ExpressionNode.ToText(ev(0)))
+                Case "LIST" : Return Enumerable.Range(0, a.Count).Select(Function(i) ev(i)).ToList
+                Case "MIN", "MAX", "SUM", "AVG", "COUNT"
+                    ' Over a list value; in a query these are the database's own.
+                    Dim values = Enumerable.Range(0, a.Count).Select(Function(i) ev(i)).
+                        SelectMany(Function(v) If(TypeOf v Is IEnumerable AndAlso Not TypeOf v Is String, DirectCast(v, IEnumerable).Cast(Of Object), {v})).
+                        Where(Function(v) Not ExpressionNode.IsNull(v)).ToList
+                    Select Case name
+                        Case "COUNT" : Return values.Count
+                        Case "SUM" : Return values.Sum(Function(v) Num(v))
+                        Case "AVG" : Return If(values.Count = 0, Nothing, CObj(values.Average(Function(v) Num(v))))
+                        Case "MIN" : Return values.OrderBy(Function(v) v, Comparer(Of Object).Create(AddressOf ExpressionNode.Compare)).FirstOrDefault
+                        Case Else : Return values.OrderBy(Function(v) v, Comparer(Of Object).Create(AddressOf ExpressionNode.Compare)).LastOrDefault
+                    End Select
+                Case Else
+                    Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {node.Op}()")
+            End Select
+        End Function
+    End Module
+End Namespace

@@ -1,0 +1,321 @@
+Imports System.Runtime.CompilerServices
+Imports ValmeZo
+
+Namespace Global.Sydadex.Sql
+    ''' <summary>
+    ''' How a query over a catalog stands on the tables of the catalog: the tables it reads, the
+    ''' tree of joins from its central table and its split into atomic queries.
+    ''' </summary>
+    Public Module ExtensionesDeConsultas
+
+        ''' <summary>
+        ''' Tables of the catalog the query reads, through its columns and its condition.
+        ''' </summary>
+        <Extension>
+        Public Function TablesUsed(query As ISydadexConsulta) As IEnumerable(Of ITable)
+            Dim expressions = query.Columns.EmptyIfNull.Select(Function(c) c.Expression).Concat({query.Predicates})
+            Return expressions.Where(Function(e) e IsNot Nothing).
+                               SelectMany(Function(e) e.TablesUsed.EmptyIfNull).
+                               Where(Function(t) t IsNot Nothing).Distinct.ToList
+        End Function
+
+        ''' <summary>
+        ''' Tree of the tables of the catalog from the table the query starts from; Nothing for a query
+        ''' that reads no catalog.
+        ''' </summary>
+        <Extension>
+        Public Function Diagram(query As ISydadexConsulta) As IDiagram
+            Dim cat = query?.Catalog
+            If cat Is Nothing Then Return Nothing
+            Return CatalogDiagram.Create(cat, CentralTableFor(cat, query.TablesUsed))
+        End Function
+
+        ''' <summary>
+        ''' One tree of tables for each atomic query (each central table the query needs).
+        ''' </summary>
+        <Extension>
+        Public Function AtomicDiagrams(query As ISydadexConsulta) As IEnumerable(Of IDiagram)
+            Dim cat = query?.Catalog
+            If cat Is Nothing Then Return Enumerable.Empty(Of IDiagram)
+            Return query.AtomicQueries.OfType(Of AtomicQuery).
+                         Select(Function(aq) CType(CatalogDiagram.Create(cat, aq.CentralTable), IDiagram)).
+                         Where(Function(d) d IsNot Nothing).ToList
+        End Function
+
+        ''' <summary>
+        ''' Splits a query over a catalog into queries that one central table serves each: every one
+        ''' takes all the dimensions and the condition of the query, and the measures its central table
+        ''' reaches. A query with no measures, or with all of them on one table, stays whole. They are
+        ''' named Q1, Q2... in order.
+        ''' </summary>
+        <Extension>
+        Public Function AtomicQueries(query As ISydadexConsulta) As IEnumerable(Of IAtomicQuery)
+            Dim cat = query.Catalog
+            If cat Is Nothing Then Return {New AtomicQuery("Q1", query.SydadexSql, Nothing)}
+            Dim columns = query.Columns.EmptyIfNull.ToList
+            Dim measures = columns.Where(Function(c) c.Expression IsNot Nothing AndAlso c.Expression.IsMeasure(Nothing)).ToList
+            Dim dimensions = columns.Except(measures).ToList
+            Dim commonExpressions = dimensions.Select(Function(c) c.Expression).Concat({query.Predicates}).Where(Function(e) e IsNot Nothing).ToList
+            Dim commonTables = commonExpressions.SelectMany(Function(e) e.TablesUsed.EmptyIfNull).Where(Function(t) t IsNot Nothing).Distinct.ToList
+
+            ' Measures are grouped by the first central table that reaches them and every common
+            ' table, in the order the measures come.
+            Dim centers As New List(Of ITable)
+            Dim groups As New List(Of List(Of ISydadexColumn))
+            For Each measure In measures
+                Dim tables = commonTables.Concat(measure.Expression.TablesUsed.EmptyIfNull).Where(Function(t) t IsNot Nothing).Distinct.ToList
+                Dim center = CentralTableFor(cat, tables)
+                If center Is Nothing Then Throw New SydadexException($"{Language.Literals.JoinBetweenTablesNotFound} ({measure.Alias})")
+                Dim index = centers.IndexOf(center)
+                If index < 0 Then
+                    centers.Add(center)
+                    groups.Add(New List(Of ISydadexColumn))
+                    index = centers.Count - 1
+                End If
+                groups(index).Add(measure)
+            Next
+            If centers.Count <= 1 Then
+                Return {New AtomicQuery("Q1", query.SydadexSql, If(centers.Count = 1, centers.Single, CentralTableFor(cat, commonTables)))}
+            End If
+
+            Dim catalogName = If(query.CatalogName, cat.Name)
+            Return centers.Select(Function(center, i) CType(New AtomicQuery($"Q{i + 1}", SelectOf(dimensions.Concat(groups(i)), catalogName, query.Predicates), center), IAtomicQuery)).ToList
+        End Function
+
+        ''' <summary>
+        ''' The first central table of the catalog from which every given table is reached; with no
+        ''' tables, the first central table.
+        ''' </summary>
+        Private Function CentralTableFor(cat As ICatalog, tables As IEnumerable(Of ITable)) As ITable
+            Dim needed = tables.EmptyIfNull.ToList
+            Return cat.CentralTables.FirstOrDefault(Function(center) needed.All(Function(t) center.ExistsPathTo(t)))
+        End Function
+
+        Private Function SelectOf(columns As IEnumerable(Of ISydadexColumn), catalogName As String, condition As IExpression) As String
+            Dim sb As New Text.StringBuilder
+            sb.AppendLine("SELECT")
+            Dim items = columns.Select(Function(c) If(String.IsNullOrEmpty(c.Alias), c.Expression.SydadexSql, $"{c.Expression.SydadexSql} AS [{c.Alias.Replace("]", "]]")}]"))
+            sb.AppendLine(vbTab & String.Join("," & vbCrLf & vbTab, items))
+            sb.AppendLine($"FROM DATABASE [{catalogName.Trim("["c, "]"c).Replace("]", "]]")}]")
+            If condition IsNot Nothing Then sb.AppendLine($"WHERE {condition.SydadexSql}")
+            Return sb.ToString
+        End Function
+
+#Region "Target SQL of a catalog query"
+
+        Private ReadOnly AggregateFunctions As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+            "SUM", "COUNT", "COUNT_BIG", "AVG", "MIN", "MAX", "STDEV", "STDEVP", "VAR", "VARP", "STRING_AGG", "CHECKSUM_AGG", "GROUPING"}
+
+        ''' <summary>
+        ''' The catalog a query reads: its own, or the one of that name among the catalogs of the
+        ''' context (an engine context or a list of catalogs).
+        ''' </summary>
+        <Extension>
+        Public Function ResolveCatalog(query As ISydadexConsulta, context As Object) As ICommonCatalog
+            If query.Catalog IsNot Nothing Then Return query.Catalog
+            Dim catalogs As IEnumerable(Of ICatalog) = Nothing
+            If TypeOf context Is ISharedContext Then
+                catalogs = CType(context, ISharedContext).Catalogs
+            ElseIf TypeOf context Is IEnumerable(Of ICatalog) Then
+                catalogs = CType(context, IEnumerable(Of ICatalog))
+            End If
+            If catalogs Is Nothing Then Return Nothing
+            Return TryCast(catalogs.GetCatalogByName(query.CatalogName), ICommonCatalog)
+        End Function
+
+        ''' <summary>
+        ''' The target SQL of a query over a catalog (SELECT ... FROM DATABASE catalog): each
+        ''' business item is replaced by its definition, the tables the definitions read are joined
+        ''' from the central table along the joins of the catalog, the conditions of those tables
+        ''' join the WHERE, and when some column aggregates, the other columns become the GROUP BY.
+        ''' </summary>
+        <Extension>
+        Public Function TranspileCatalogQuery(query As ISydadexConsulta, cat As ICommonCatalog) As String
+            If cat Is Nothing Then Throw New SydadexException(String.Format(Language.Literals.CatalogNotFoundParameterBetweenParentheses, query.CatalogName))
+            Dim items = cat.AllBusinessItems.Where(Function(bi) bi.Definition IsNot Nothing).ToList
+
+            Dim columns As New List(Of String)
+            Dim groupBy As New List(Of String)
+            Dim anyAggregate = False
+            Dim texts As New List(Of String)
+            For Each col In query.Columns.EmptyIfNull
+                Dim sql = ExpandBusinessItems(items, col.Expression?.SydadexSql, New HashSet(Of ICommonBusinessItem))
+                If String.IsNullOrWhiteSpace(sql) Then Continue For
+                texts.Add(sql)
+                Dim aggregated = IsAggregated(sql)
+                anyAggregate = anyAggregate OrElse aggregated
+                If Not aggregated AndAlso AliasesIn(sql).Any Then groupBy.Add(sql)
+                columns.Add(If(String.IsNullOrEmpty(col.Alias), sql, $"{sql} AS [{col.Alias.Replace("]", "]]")}]"))
+            Next
+            If columns.Count = 0 Then columns.Add("*")
+
+            Dim conditions As New List(Of String)
+            Dim where = ExpandBusinessItems(items, query.Predicates?.SydadexSql, New HashSet(Of ICommonBusinessItem))
+            If Not String.IsNullOrWhiteSpace(where) Then conditions.Add(where) : texts.Add(where)
+            Dim orderBy = ExpandBusinessItems(items, OrderByOf(query.SydadexSql), New HashSet(Of ICommonBusinessItem))
+            If Not String.IsNullOrWhiteSpace(orderBy) Then texts.Add(orderBy)
+
+            ' Tables are found by the aliases the expanded texts qualify their columns with.
+            Dim aliases = texts.SelectMany(Function(t) AliasesIn(t)).Distinct(StringComparer.OrdinalIgnoreCase).ToList
+            Dim tables = cat.Tables.EmptyIfNull.Where(Function(t) aliases.Contains(t.TableAlias, StringComparer.OrdinalIgnoreCase)).ToList
+            For Each t In tables.Where(Function(tb) tb.WhereClause IsNot Nothing)
+                conditions.Add(t.WhereClause.SydadexSql)
+            Next
+
+            Dim sb As New Text.StringBuilder
+            sb.Append("SELECT")
+            If query.IsSelectDistinct Then sb.Append(" DISTINCT")
+            If query.IsTop Then sb.Append($" TOP ({query.TopLimit}){If(query.IsPercent, " PERCENT", "")}")
+            sb.AppendLine()
+            sb.AppendLine(vbTab & String.Join("," & vbCrLf & vbTab, columns))
+            If tables.Count > 0 Then sb.Append(FromClause(cat, tables))
+            If conditions.Count > 0 Then sb.AppendLine("WHERE " & String.Join(" AND ", conditions.Select(Function(c) $"({c})")))
+            If anyAggregate AndAlso groupBy.Count > 0 Then sb.AppendLine("GROUP BY " & String.Join(", ", groupBy.Distinct))
+            If Not String.IsNullOrWhiteSpace(orderBy) Then sb.AppendLine(orderBy)
+            Return sb.ToString
+        End Function
+
+        ''' <summary>
+        ''' FROM the central table, then each table it needs joined along the shortest path of
+        ''' joins of the catalog.
+        ''' </summary>
+        Private Function FromClause(cat As ICatalog, tables As List(Of ITable)) As String
+            Dim center = CentralTableFor(cat, tables)
+            If center Is Nothing Then Throw New SydadexException($"{Language.Literals.JoinBetweenTablesNotFound} ({String.Join(", ", tables.Select(Function(t) t.TableAlias))})")
+            ' The join that first reaches each table, walking out from the centre.
+            Dim reachedBy As New Dictionary(Of ITable, IJoin)
+            Dim order As New List(Of ITable) From {center}
+            Dim pending As New Queue(Of ITable)
+            pending.Enqueue(center)
+            While pending.Count > 0
+                Dim current = pending.Dequeue
+                For Each jn In cat.JoinsFrom(current)
+                    Dim target = jn.Table2
+                    If target Is Nothing OrElse target Is center OrElse reachedBy.ContainsKey(target) Then Continue For
+                    reachedBy(target) = jn
+                    order.Add(target)
+                    pending.Enqueue(target)
+                Next
+            End While
+            Dim needed As New HashSet(Of ITable)
+            For Each t In tables
+                Dim current = t
+                While current IsNot center AndAlso reachedBy.ContainsKey(current) AndAlso needed.Add(current)
+                    current = reachedBy(current).Table1
+                End While
+            Next
+            Dim sb As New Text.StringBuilder
+            sb.AppendLine($"FROM {center.TableSource(center.TableAlias)} AS [{center.TableAlias.Replace("]", "]]")}]")
+            For Each t In order.Where(Function(tb) needed.Contains(tb))
+                sb.AppendLine(vbTab & reachedBy(t).JoinClause)
+            Next
+            Return sb.ToString
+        End Function
+
+        ''' <summary>
+        ''' Replaces each reference to a business item ([Name], [Name]|[guid]) by its definition
+        ''' between parentheses, down to the columns of the tables. Qualified names, function names
+        ''' and aliases are left alone; an item met again inside itself is not expanded again.
+        ''' </summary>
+        Private Function ExpandBusinessItems(items As List(Of ICommonBusinessItem), sql As String, expanding As HashSet(Of ICommonBusinessItem)) As String
+            If String.IsNullOrEmpty(sql) Then Return sql
+            Dim tokens As List(Of SqlToken)
+            Try
+                tokens = SqlToken.Tokenize(sql)
+            Catch ex As Exception
+                Return sql
+            End Try
+            Dim sb As New Text.StringBuilder
+            Dim copied = 0
+            For i = 0 To tokens.Count - 1
+                Dim tk = tokens(i)
+                If Not tk.IsName Then Continue For
+                If i > 0 AndAlso (tokens(i - 1).IsSymbol(".") OrElse tokens(i - 1).IsSymbol("|") OrElse tokens(i - 1).IsWord("AS")) Then Continue For
+                If i + 1 < tokens.Count AndAlso (tokens(i + 1).IsSymbol(".") OrElse tokens(i + 1).IsSymbol("(")) Then Continue For
+                Dim [end] = tk.End
+                Dim item As ICommonBusinessItem = Nothing
+                If i + 2 < tokens.Count AndAlso tokens(i + 1).IsSymbol("|") AndAlso tokens(i + 2).Kind = SqlTokenKind.QuotedIdentifier Then
+                    Dim guid = Identifier.Unbracket(tokens(i + 2).Text)
+                    item = items.FirstOrDefault(Function(bi) bi.Guid = guid OrElse bi.AlternativeGuids.EmptyIfNull.Contains(guid))
+                    [end] = tokens(i + 2).End
+                End If
+                If item Is Nothing Then
+                    Dim name = Identifier.Unbracket(tk.Text)
+                    Dim named = items.Where(Function(bi) String.Equals(bi.Name, name, StringComparison.OrdinalIgnoreCase)).Take(2).ToList
+                    If named.Count = 1 Then item = named.Single
+                End If
+                If item Is Nothing OrElse expanding.Contains(item) Then Continue For
+                expanding.Add(item)
+                Dim definition = ExpandBusinessItems(items, item.Definition.SydadexSql, expanding)
+                expanding.Remove(item)
+                sb.Append(sql, copied, tk.Start - copied).Append("(").Append(definition).Append(")")
+                copied = [end]
+            Next
+            sb.Append(sql, copied, sql.Length - copied)
+            Return sb.ToString
+        End Function
+
+        ''' <summary>
+        ''' True when the text calls an aggregate function (SUM, COUNT, AVG...).
+        ''' </summary>
+        Private Function IsAggregated(sql As String) As Boolean
+            Dim tokens As List(Of SqlToken)
+            Try
+                tokens = SqlToken.Tokenize(sql)
+            Catch ex As Exception
+                Return False
+            End Try
+            For i = 0 To tokens.Count - 2
+                If tokens(i).Kind = SqlTokenKind.Word AndAlso AggregateFunctions.Contains(tokens(i).Text) AndAlso tokens(i + 1).IsSymbol("(") Then Return True
+            Next
+            Return False
+        End Function
+
+        ''' <summary>
+        ''' The table aliases a text qualifies its columns with (alias.column).
+        ''' </summary>
+        Private Function AliasesIn(sql As String) As IEnumerable(Of String)
+            Dim result As New List(Of String)
+            Dim tokens As List(Of SqlToken)
+            Try
+                tokens = SqlToken.Tokenize(sql)
+            Catch ex As Exception
+                Return result
+            End Try
+            For i = 0 To tokens.Count - 3
+                If tokens(i).IsName AndAlso tokens(i + 1).IsSymbol(".") AndAlso tokens(i + 2).IsName AndAlso
+                   Not (i > 0 AndAlso tokens(i - 1).IsSymbol(".")) Then
+                    result.Add(Identifier.Unbracket(tokens(i).Text))
+                End If
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The ORDER BY clause of the main SELECT of a text, or Nothing.
+        ''' </summary>
+        Private Function OrderByOf(sql As String) As String
+            If String.IsNullOrEmpty(sql) Then Return Nothing
+            Dim tokens As List(Of SqlToken)
+            Try
+                tokens = SqlToken.Tokenize(sql)
+            Catch ex As Exception
+                Return Nothing
+            End Try
+            Dim depth = 0
+            For i = 0 To tokens.Count - 2
+                If tokens(i).IsSymbol("(") Then depth += 1
+                If tokens(i).IsSymbol(")") Then depth -= 1
+                If depth = 0 AndAlso tokens(i).IsWord("ORDER") AndAlso tokens(i + 1).IsWord("BY") Then
+                    Dim last = tokens.Count - 1
+                    While last > i AndAlso tokens(last).Kind = SqlTokenKind.Semicolon : last -= 1 : End While
+                    Return sql.Substring(tokens(i).Start, tokens(last).End - tokens(i).Start)
+                End If
+            Next
+            Return Nothing
+        End Function
+
+#End Region
+
+    End Module
+End Namespace

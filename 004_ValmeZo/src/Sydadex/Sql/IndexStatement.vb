@@ -1,0 +1,21 @@
+Imports System.Text.RegularExpressions
+Namespace Global.Sydadex.Sql
+    ''' <summary>CREATE [UNIQUE] [CLUSTERED] INDEX [IF NOT EXISTS] name ON table (columns).</summary>
+    Public Class IndexStatement
+        Inherits ScriptNode
+        Implements IIndex
+
+        Public Property IfNotExists As Boolean
+        Public Property TableName As IIdentifier Implements IIndex.TableName
+        Public ReadOnly Property IndexColumns As New List(Of String)
+        Public Property IsUniqueIndex As Boolean
+        Public Property IsClusteredIndex As Boolean
+
+
+        Protected Overrides Function TranspileText(text As String, context As Object) As String
+            If Not IfNotExists Then Return text
+            text = Regex.Replace(text, "\bINDEX\s+IF\s+NOT\s+EXISTS\s+", "INDEX ", RegexOptions.IgnoreCase)
+            Return $"IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'{Main.Name.Replace("'", "''")}' AND object_id = OBJECT_ID(N'{TableName.FullName.Replace("'", "''")}'))" & vbCrLf & text
+        End Function
+    End Class
+End Namespace

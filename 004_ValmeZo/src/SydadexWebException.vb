@@ -1,0 +1,24 @@
+Imports System.Net.Http
+Imports Sydadex.Sql
+
+''' <summary>
+''' A request answered with an error status: Response holds the answer (its status code and
+''' content).
+''' </summary>
+Public Class SydadexWebException
+    Inherits SydadexException
+
+    Public Sub New(response As HttpResponseMessage, content As String)
+        MyBase.New($"{CInt(response.StatusCode)} {response.ReasonPhrase}: {response.RequestMessage?.RequestUri}{If(String.IsNullOrWhiteSpace(content), String.Empty, vbCrLf & content)}")
+        Me.Response = response
+        Me.Content = content
+    End Sub
+
+    Public ReadOnly Property Response As HttpResponseMessage
+
+    ''' <summary>
+    ''' The text of the answer.
+    ''' </summary>
+    Public ReadOnly Property Content As String
+
+End Class

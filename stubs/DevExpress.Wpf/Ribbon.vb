@@ -1,0 +1,238 @@
+' Stand-in for DevExpress.Xpf.Ribbon (DevExpress WPF Ribbon): ribbon, categories, pages, groups and backstage items as plain WPF items controls.
+Imports System.Windows.Markup
+Imports DevExpress.Xpf.Bars
+Imports DevExpress.Xpf.Core.Native
+
+Namespace DevExpress.Xpf.Ribbon
+
+  Public Enum RibbonStyle
+    Office2007
+    Office2010
+    TabletOffice
+    OfficeSlim
+    Office2019
+  End Enum
+
+  ''' <summary>The ribbon: holds page categories (or pages directly), the application menu and the quick access items.</summary>
+  Public Class RibbonControl
+    Inherits ItemsControl
+    Public Property RibbonStyle As RibbonStyle
+    Public Property AllowCustomization As Boolean = True
+    Public Property ShowApplicationButton As Boolean = True
+    Public Property ToolbarShowCustomizationButton As Boolean = True
+    Public Property ApplicationMenu As Object
+    Public ReadOnly Property ToolbarItems As New BarItemCollection
+    Public ReadOnly Property PageHeaderItems As New BarItemCollection
+
+    Public Event RibbonPopupMenuShowing As EventHandler(Of RibbonPopupMenuShowingEventArgs)
+
+    ''' <summary>Page categories of the ribbon.</summary>
+    Public ReadOnly Property Categories As IEnumerable(Of RibbonPageCategoryBase)
+      Get
+        Return Items.OfType(Of RibbonPageCategoryBase)()
+      End Get
+    End Property
+
+    ''' <summary>Every page, from categories and from items placed directly.</summary>
+    Public ReadOnly Property ActualPages As IEnumerable(Of RibbonPage)
+      Get
+        Return Categories.SelectMany(Function(c) c.Pages).Concat(Items.OfType(Of RibbonPage)()).ToList()
+      End Get
+    End Property
+
+    Public Shared ReadOnly SelectedPageProperty As DependencyProperty = Reg("SelectedPage", GetType(RibbonPage), GetType(RibbonControl))
+    Public Property SelectedPage As RibbonPage
+      Get
+        Return GetValue(SelectedPageProperty)
+      End Get
+      Set(value As RibbonPage)
+        SetValue(SelectedPageProperty, value)
+      End Set
+    End Property
+
+    Protected Overridable Sub OnRibbonPopupMenuShowing(e As RibbonPopupMenuShowingEventArgs)
+      RaiseEvent RibbonPopupMenuShowing(Me, e)
+    End Sub
+  End Class
+
+  Public Class RibbonPopupMenuShowingEventArgs
+    Inherits EventArgs
+    Public Sub New(menu As PopupMenu)
+      Me.Menu = menu
+    End Sub
+    Public ReadOnly Property Menu As PopupMenu
+    Public Property Cancel As Boolean
+  End Class
+
+  Public Class RibbonPageCategoryBase
+    Inherits ItemsControl
+    Public Property Caption As Object
+    Public ReadOnly Property Pages As IEnumerable(Of RibbonPage)
+      Get
+        Return Items.OfType(Of RibbonPage)()
+      End Get
+    End Property
+  End Class
+
+  Public Class RibbonDefaultPageCategory
+    Inherits RibbonPageCategoryBase
+  End Class
+
+  Public Class RibbonPageCategory
+    Inherits RibbonPageCategoryBase
+    Public Property Color As Color
+  End Class
+
+  ''' <summary>A ribbon tab: holds page groups.</summary>
+  Public Class RibbonPage
+    Inherits ItemsControl
+    Public Shared ReadOnly CaptionProperty As DependencyProperty = Reg("Caption", GetType(Object), GetType(RibbonPage))
+    Public Property Caption As Object
+      Get
+        Return GetValue(CaptionProperty)
+      End Get
+      Set(value As Object)
+        SetValue(CaptionProperty, value)
+      End Set
+    End Property
+    Public Property Text As String
+    Public Property IsSelected As Boolean
+    Public ReadOnly Property Groups As IEnumerable(Of RibbonPageGroup)
+      Get
+        Return Items.OfType(Of RibbonPageGroup)()
+      End Get
+    End Property
+  End Class
+
+  ''' <summary>The element of a page group on the ribbon (the group itself here).</summary>
+  Public Class RibbonPageGroupControl
+    Inherits BarItemsHost
+    ''' <summary>The ribbon that shows this group.</summary>
+    Public ReadOnly Property Ribbon As RibbonControl
+      Get
+        Return DevExpress.Xpf.Core.Native.LayoutHelper.FindParentObject(Of RibbonControl)(Me)
+      End Get
+    End Property
+    ''' <summary>The element holding this group and its sibling groups (the page).</summary>
+    Public ReadOnly Property PageGroupsControl As FrameworkElement
+      Get
+        Return If(DevExpress.Xpf.Core.Native.LayoutHelper.FindParentObject(Of RibbonPage)(Me), TryCast(VisualTreeHelper.GetParent(Me), FrameworkElement))
+      End Get
+    End Property
+    ''' <summary>Groups are never collapsed by the stand-in.</summary>
+    Public ReadOnly Property IsCollapsed As Boolean
+      Get
+        Return False
+      End Get
+    End Property
+  End Class
+  ''' <summary>A copy of a group shown in a popup; Owner is the group on the ribbon.</summary>
+  Public Class RibbonPageGroupInPopupControl
+    Inherits RibbonPageGroupControl
+    Public Property Owner As RibbonPageGroupControl
+  End Class
+
+  ''' <summary>A group of bar items on a ribbon page.</summary>
+  Public Class RibbonPageGroup
+    Inherits RibbonPageGroupControl
+    Public Shared ReadOnly CaptionProperty As DependencyProperty = Reg("Caption", GetType(Object), GetType(RibbonPageGroup))
+    Public Property Caption As Object
+      Get
+        Return GetValue(CaptionProperty)
+      End Get
+      Set(value As Object)
+        SetValue(CaptionProperty, value)
+      End Set
+    End Property
+    Public Property CaptionButtonVisibility As Visibility = Visibility.Visible
+    Public Property ShowCaptionButton As Boolean
+    Public ReadOnly Property ItemLinks As ItemCollection
+      Get
+        Return Items
+      End Get
+    End Property
+  End Class
+
+  ''' <summary>A tab of the ribbon's backstage view.</summary>
+  Public Class BackstageTabItem
+    Inherits ContentControl
+    Public Property Glyph As ImageSource
+    Public Property IsSelected As Boolean
+    ''' <summary>The backstage view that holds this tab.</summary>
+    Public ReadOnly Property Backstage As BackstageViewControl
+      Get
+        Return DevExpress.Xpf.Core.Native.LayoutHelper.FindParentObject(Of BackstageViewControl)(Me)
+      End Get
+    End Property
+  End Class
+
+  ''' <summary>A button of the ribbon's backstage view.</summary>
+  Public Class BackstageButtonItem
+    Inherits ContentControl
+    Implements ICommandSource
+    Public Shared ReadOnly CommandProperty As DependencyProperty = Reg("Command", GetType(ICommand), GetType(BackstageButtonItem))
+    Public Property Command As ICommand Implements ICommandSource.Command
+      Get
+        Return GetValue(CommandProperty)
+      End Get
+      Set(value As ICommand)
+        SetValue(CommandProperty, value)
+      End Set
+    End Property
+    Public Property CommandParameter As Object Implements ICommandSource.CommandParameter
+    Public Property CommandTarget As IInputElement Implements ICommandSource.CommandTarget
+    Public Property Glyph As ImageSource
+    Public Event Click As EventHandler
+    Public Sub PerformClick()
+      RaiseEvent Click(Me, EventArgs.Empty)
+      OnClick()
+    End Sub
+    ''' <summary>What a click does: runs Command when it can run.</summary>
+    Protected Overridable Sub OnClick()
+      If Command IsNot Nothing AndAlso Command.CanExecute(CommandParameter) Then Command.Execute(CommandParameter)
+    End Sub
+    Protected Overrides Sub OnMouseLeftButtonUp(e As System.Windows.Input.MouseButtonEventArgs)
+      MyBase.OnMouseLeftButtonUp(e)
+      PerformClick()
+    End Sub
+  End Class
+
+  ''' <summary>The ribbon's backstage (application menu) view; shown while IsOpen.</summary>
+  Public Class BackstageViewControl
+    Inherits ItemsControl
+    Public Shared ReadOnly IsOpenProperty As DependencyProperty = DependencyProperty.Register("IsOpen", GetType(Boolean), GetType(BackstageViewControl), New FrameworkPropertyMetadata(False, Sub(d, e) DirectCast(d, BackstageViewControl).Visibility = If(CBool(e.NewValue), Visibility.Visible, Visibility.Collapsed)))
+    Public Sub New()
+      Visibility = Visibility.Collapsed
+    End Sub
+    Public Property IsOpen As Boolean
+      Get
+        Return GetValue(IsOpenProperty)
+      End Get
+      Set(value As Boolean)
+        SetValue(IsOpenProperty, value)
+      End Set
+    End Property
+    Public Sub Close()
+      IsOpen = False
+    End Sub
+  End Class
+
+  ''' <summary>Status bar under a ribbon window.</summary>
+  Public Class RibbonStatusBarControl
+    Inherits Control
+    Public ReadOnly Property LeftItems As New BarItemCollection
+    Public ReadOnly Property RightItems As New BarItemCollection
+  End Class
+
+End Namespace
+
+Namespace DevExpress.Xpf.Ribbon.Themes
+  Public Enum RibbonThemeKeys
+    ReduceLevelTemplate
+    PageGroupTemplate
+  End Enum
+  ''' <summary>Resource key of a ribbon theme resource.</summary>
+  Public Class RibbonThemeKeyExtension
+    Inherits DevExpress.Xpf.Core.ThemeKeyExtensionBase(Of RibbonThemeKeys)
+  End Class
+End Namespace

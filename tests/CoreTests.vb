@@ -1,0 +1,29 @@
+Imports System.IO
+Imports ValmeZo
+Imports ValmeZo.Language
+
+Public Class CoreTests
+
+    <Fact>
+    Public Sub LiteralsComeFromTheNeutralResource()
+        Assert.Equal("Table: dwh.DimDates", String.Format(Literals.TableColonParameterDotParameter, "dwh", "DimDates"))
+    End Sub
+
+    <Fact>
+    Public Sub ServiceLocatorFindsTheImplementationInTheLoadedParts()
+        Dim timeZones = Sydadex.Sql.CurrentDomain.CreateConcreteType(Of IIanaTimeZone)()
+        Assert.IsType(Of DralaZa.IanaTimeZone)(timeZones)
+    End Sub
+
+    <Fact>
+    Public Sub SignedFilesNoticeAChangeByHand()
+        Dim file = New FileInfo(Path.GetTempFileName())
+        IO.File.WriteAllText(file.FullName, "DEVICE GUID 'abc'")
+        file.Sign()
+        Assert.True(file.IsSqlSigned)
+        IO.File.WriteAllText(file.FullName, IO.File.ReadAllText(file.FullName).Replace("abc", "xyz"))
+        Assert.False(file.IsSqlSigned)
+        file.Delete()
+    End Sub
+
+End Class

@@ -1,0 +1,24 @@
+Imports ValmeZo
+Imports Sydadex.Sql
+
+Public Class SerializationTests
+
+    <Fact>
+    Public Sub BulkDatasetActionIsReadFromItsSdlTextAndWrittenBack()
+        Dim action = "BULK DATASET 'D:\datos_origen.ds' INTO BDORIGEN[staging] CLEAN DROP PREFIX 'Q'".SydadexDeserialize(Of BulkDatasetAction)()
+        Assert.Equal("staging", action.TargetSchema)
+        Assert.Equal("Q", action.TablePrefix)
+        Assert.Equal(CleanTableMode.Drop, action.CleanMode)
+
+        Dim text = action.SydadexSerialize()
+        Assert.StartsWith("BULK DATASET", text)
+        Dim again = text.SydadexDeserialize(Of BulkDatasetAction)()
+        Assert.Equal(text, again.SydadexSerialize())
+    End Sub
+
+    <Fact>
+    Public Sub UnknownKeywordIsASyntaxError()
+        Assert.ThrowsAny(Of SydadexException)(Function() "NO SUCH ACTION 'x'".SydadexDeserialize(Of EngineAction)())
+    End Sub
+
+End Class
