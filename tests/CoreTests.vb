@@ -16,6 +16,13 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub TheShippedUpdateInformationSetsNoExpiryDate()
+        Assert.Equal("Sydadex ETL 1.0.0.0", CommonResources.UpdateInfo.Name)
+        ' Without a signed update file giving a date, the build counts as expired.
+        Assert.True(AutomaticUpdates.CurrentVersionIsExpired)
+    End Sub
+
+    <Fact>
     Public Sub SignedFilesNoticeAChangeByHand()
         Dim file = New FileInfo(Path.GetTempFileName())
         IO.File.WriteAllText(file.FullName, "DEVICE GUID 'abc'")

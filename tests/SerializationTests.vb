@@ -17,6 +17,22 @@ Public Class SerializationTests
     End Sub
 
     <Fact>
+    Public Sub AJobKeepsItsNestedActionsThroughARoundTrip()
+        Dim job As New JobAction With {
+            .Name = "Nightly",
+            .Actions = {New ExecuteActionsAction With {
+                .Name = "inner",
+                .Actions = {New ShellCommandAction With {.Arguments = {"one"}}, New ShellCommandAction With {.Arguments = {"two"}}}}}}
+
+        Dim text = job.SydadexSerialize()
+        Dim read = text.SydadexDeserialize(Of JobAction)()
+        Assert.Equal("Nightly", read.Name)
+        Dim inner = Assert.IsType(Of ExecuteActionsAction)(read.Actions.Single())
+        Assert.Equal({"two"}, inner.Actions.OfType(Of ShellCommandAction)().Last().Arguments)
+        Assert.Equal(text, read.SydadexSerialize())
+    End Sub
+
+    <Fact>
     Public Sub UnknownKeywordIsASyntaxError()
         Assert.ThrowsAny(Of SydadexException)(Function() "NO SUCH ACTION 'x'".SydadexDeserialize(Of EngineAction)())
     End Sub

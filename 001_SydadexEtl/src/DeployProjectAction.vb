@@ -10,8 +10,19 @@ Public Class DeployProjectAction
     Public Sub New(pyto As Proyecto)
         Me.Project = pyto
         ' All deploy files are parsed once here. Every step filters this one list by type.
-        Me.Instructions = Me.Project.DeployFiles.SelectMany(Function(f) pyto.GetInstructions(f.ReadAllText, True)).ToList
+        Me.Instructions = Me.Project.DeployFiles.SelectMany(Function(f) InstructionsOf(f)).ToList
     End Sub
+
+    ''' <summary>
+    ''' The instructions of one deploy file; a syntax error names the file it is in.
+    ''' </summary>
+    Private Function InstructionsOf(f As IO.FileInfo) As List(Of Sql.IInstruccion)
+        Try
+            Return Project.GetInstructions(f.ReadAllText, True).ToList
+        Catch ex As Sql.SyntaxErrorException
+            Throw New Sql.SyntaxErrorException($"{Project.Carpeta.RutaRelativa(f)}: {ex.Message}")
+        End Try
+    End Function
 
     Public Overrides Sub Invoke(engine As Common.EngineContext)
         MyBase.SubActions.Execute(engine)

@@ -9,7 +9,7 @@ Partial Public Class EtlEnvironment
     ''' The environment the program makes active when the project is opened. Only one environment
     ''' of a project is the default: setting it clears the flag on the others.
     ''' </summary>
-    Public Property IsDefault As Boolean
+    Public Property IsDefault As Boolean Implements IEnvironment.IsDefault
         Get
             Return _IsDefault
         End Get

@@ -13,4 +13,5 @@ Public Interface IEnvironment
     Property Datasource As IDataSource
     Property BackgroundColor As NamedColor
     Property Dialect As SqlDialect
+    Property IsDefault As Boolean
 End Interface

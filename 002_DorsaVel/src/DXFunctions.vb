@@ -59,6 +59,7 @@ Public Module DXFunctions
     ''' Nothing gives a separator. Subitems are built with bindEnabledToVisible False, so the flag
     ''' does not reach them; only their own BindVisibility does.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Public Function CrearBarItem(item As Comando, bindEnabledToVisible As Boolean) As BarItem
         If item Is Nothing Then Return New BarItemSeparator
         Dim bi As BarItem
@@ -99,6 +100,7 @@ Public Module DXFunctions
             bi.SetBinding(BarCheckItem.IsCheckedProperty, New Binding($"Command.IsChecked") With {.Mode = BindingMode.OneWay, .RelativeSource = RelativeSource.Self})
         End If
     End Sub
+    <Runtime.CompilerServices.Extension>
     Public Function CrearBarItem(item As Comando) As BarItem
         Return CrearBarItem(item, False)
     End Function
@@ -122,6 +124,7 @@ Public Module DXFunctions
     ''' With name "Save As" the result is "xSaveAs" plus 16 random letters, because \W drops spaces
     ''' and punctuation. A Nothing name leaves Name unset.
     ''' </summary>
+    <Runtime.CompilerServices.Extension>
     Public Sub AssignUniqueName(bi As BarItem, name As String)
         'Explicación: Los itemLink tienen un nombre que debe de ser único. Como los estilos son IMPLICIT los nombres de estilo y los item link
         '  se les asignan siguiendo un convenio propio.

@@ -10,8 +10,8 @@ Public Class DiagramNodeTableModel
     Inherits TemplatedNode
     Implements IMindFusionDiagramNode
 
-    Private Shared ReadOnly RootBrush As New SolidColorBrush(Color.FromRgb(255, 100, 74))
-    Private Shared ReadOnly ChildBrush As New SolidColorBrush(Color.FromRgb(172, 205, 255))
+    Private Shared ReadOnly RootBrush As New SolidColorBrush(System.Windows.Media.Color.FromRgb(255, 100, 74))
+    Private Shared ReadOnly ChildBrush As New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 205, 255))
 
     Public Sub New(entity As EntityDiagram)
         Me.EntityDiagram = entity
@@ -20,7 +20,7 @@ Public Class DiagramNodeTableModel
         Bounds = New Rect(0, 0, 150, 60)
         Text = entity.TableIdentifier?.FullName
         Brush = If(entity.ParentNode Is Nothing, RootBrush, ChildBrush)
-        TextBrush = Brushes.Black
+        TextBrush = System.Windows.Media.Brushes.Black
         AddHandler entity.DiagramChanged, Sub() DiagramView?.UpdateDiagramView()
     End Sub
 
@@ -45,7 +45,7 @@ Public Class DiagramNodeTableModel
     Private Shared Function Plantilla() As DataTemplate
         Dim borde As New FrameworkElementFactory(GetType(Border))
         borde.SetBinding(Border.BackgroundProperty, New Binding(NameOf(Brush)))
-        borde.SetValue(Border.BorderBrushProperty, Brushes.Black)
+        borde.SetValue(Border.BorderBrushProperty, System.Windows.Media.Brushes.Black)
         borde.SetValue(Border.BorderThicknessProperty, New Thickness(1))
         borde.SetValue(Border.CornerRadiusProperty, New CornerRadius(3))
         Dim texto As New FrameworkElementFactory(GetType(TextBlock))

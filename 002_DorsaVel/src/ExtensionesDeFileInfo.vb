@@ -56,6 +56,7 @@ Public Module ExtensionesDeFileInfo
         Return Nothing
     End Function
 
+    <Runtime.CompilerServices.Extension>
     Public Function ToImageSource(fileinfo As FileInfo) As ImageSource
         If ExtensionsIcons.ContainsKey(fileinfo.Extension) Then
             Return ExtensionsIcons(fileinfo.Extension)

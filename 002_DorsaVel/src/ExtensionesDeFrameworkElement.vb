@@ -9,7 +9,7 @@ Public Module ExtensionesDeFrameworkElement
     Public Sub NotifySomePropertiesMightHaveChanged(obj As FrameworkElement)
         ' Skipped under tests. Runs synchronously on the element's dispatcher, and DataContext
         ' must be a Sql.Clon.
-        If Not CurrentDomain.IsTesting Then obj.Dispatcher.Invoke(Sub() CType(obj.DataContext, Sql.Clon).NotifySomePropertiesMightHaveChanged())
+        If Not CurrentDomain.IsTesting Then obj.Dispatcher.Invoke(Sub() CType(obj.DataContext, Clon).NotifySomePropertiesMightHaveChanged())
     End Sub
 
     <Runtime.CompilerServices.Extension()>

@@ -42,7 +42,7 @@ Public Module ExtensionesDeGridViewBase
                     Using fs = New FileStream(file.FullName, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
                     End Using
                 Catch ex As Exception
-                    UserInteraction.Box(String.Format(TheFileParameterBetweenQuotesIsOpenCloseItBeforeOverwriteIt, file.FullName))
+                    UserInteraction.Box(String.Format(ValmeZo.Language.Literals.TheFileParameterBetweenQuotesIsOpenCloseItBeforeOverwriteIt, file.FullName))
                     Exit Sub
                 End Try
             End If
@@ -57,7 +57,7 @@ Public Module ExtensionesDeGridViewBase
                                                             link.GetType.GetMethod(methodName, {GetType(String)}).Invoke(link, file.FullName)
                                                             file.Start()
                                                         Catch ex As Exception
-                                                            UserInteraction.Box(String.Format(CouldNotGenerateFileParameterBetweenQuotes, file.FullName))
+                                                            UserInteraction.Box(String.Format(ValmeZo.Language.Literals.CouldNotGenerateFileParameterBetweenQuotes, file.FullName))
                                                         End Try
                                                         ' OnFinish runs whether or not the export succeeded,
                                                         ' so it can undo whatever OnStart did.

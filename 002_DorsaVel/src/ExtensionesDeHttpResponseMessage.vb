@@ -18,12 +18,12 @@ Public Module ExtensionesDeHttpResponseMessage
                 Case MimeType.Text
                     Box(response.StringContent)
                 Case Else
-                    Box(String.Format(TheRequestToParameterBetweenParenthesesWasResolvedWithTheCodeColonParameterParameter, response.RequestMessage.RequestUri, CType(response.StatusCode, Integer), response.StatusCode))
+                    Box(String.Format(ValmeZo.Language.Literals.TheRequestToParameterBetweenParenthesesWasResolvedWithTheCodeColonParameterParameter, response.RequestMessage.RequestUri, CType(response.StatusCode, Integer), response.StatusCode))
             End Select
         Catch ex As Exception
             ' Errors while reading the content are shown together with the exception instead of
             ' being raised.
-            Box(String.Format(ErrorDisplayingRequestResultParameterBetweenQuotes, response.RequestMessage.RequestUri), ex)
+            Box(String.Format(ValmeZo.Language.Literals.ErrorDisplayingRequestResultParameterBetweenQuotes, response.RequestMessage.RequestUri), ex)
         End Try
     End Sub
 End Module

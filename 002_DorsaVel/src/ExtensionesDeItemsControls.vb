@@ -7,7 +7,7 @@ Imports DorsaVel.Behaviors
 Public Module ExtensionesDeItemsControls
 
     <Runtime.CompilerServices.Extension()>
-    Public Function TodosLosSubNodos(Of T As Nodo)(itemsControl As ItemsControl, autoCargar As Boolean) As IEnumerable(Of T)
+    Public Function TodosLosSubNodos(Of T As Nodo)(itemsControl As ItemsControl, Optional autoCargar As Boolean = False) As IEnumerable(Of T)
         Dim lista As New List(Of T)
         For Each subNodo In itemsControl.SubNodos 'Itera cada hijo
             ' Children are loaded before recursing, so lazily loaded levels are included. With

@@ -162,23 +162,23 @@ Public Module ExtensionesDePredicate
 
     <Runtime.CompilerServices.Extension()>
     Function NewLocaliceBussinesItemOnCatalog(pred As Predicate, view As DependencyObject) As Comando
-        Return New Comando(LocateInCatalog, Sub() pred.LocalizeBusinessItemOnCatalog(view), Function() view IsNot Nothing AndAlso pred.BusinessItem IsNot Nothing)
+        Return New Comando(ValmeZo.Language.Literals.LocateInCatalog, Sub() pred.LocalizeBusinessItemOnCatalog(view), Function() view IsNot Nothing AndAlso pred.BusinessItem IsNot Nothing)
     End Function
 
     <Runtime.CompilerServices.Extension>
     Function NewAppliesToCommands(pred As PredicateBase, panel As IPanel) As IEnumerable(Of Comando)
         Dim commands As IEnumerable(Of Comando) =
             {
-            New Comando(FilterOnAllPanels, Function() pred.PanelFilterMode = PanelFilterMode.Global,
+            New Comando(ValmeZo.Language.Literals.FilterOnAllPanels, Function() pred.PanelFilterMode = PanelFilterMode.Global,
                         Sub() pred.PanelFilterMode = PanelFilterMode.Global),
-            New Comando(FilterOnTheFollowingPanels, Function() pred.PanelFilterMode = PanelFilterMode.GlobalBelow,
+            New Comando(ValmeZo.Language.Literals.FilterOnTheFollowingPanels, Function() pred.PanelFilterMode = PanelFilterMode.GlobalBelow,
             Sub() pred.PanelFilterMode = PanelFilterMode.GlobalBelow),
-            New Comando(FilterOnlyInThisPanel, Function() pred.PanelFilterMode = PanelFilterMode.Panel,
+            New Comando(ValmeZo.Language.Literals.FilterOnlyInThisPanel, Function() pred.PanelFilterMode = PanelFilterMode.Panel,
             Sub() pred.PanelFilterMode = PanelFilterMode.Panel)
             }
 
         If Not panel.Sheet?.Panels.IsNullOrEmpty Then
-            Dim c = New Comando(FilterOn, NewPanelsAppliesToCommands(pred, panel))
+            Dim c = New Comando(ValmeZo.Language.Literals.FilterOn, NewPanelsAppliesToCommands(pred, panel))
             If pred.PanelFilterMode = PanelFilterMode.PanelExcluded Then
                 c.Icono = Recursos.BitmapImage("/Resources/img/16x16/check_grayscale.png")
             End If
@@ -202,7 +202,7 @@ Public Module ExtensionesDePredicate
 
     <System.Runtime.CompilerServices.Extension>
     Function NewFilterAllSheetsCommand(pred As PredicateBase)
-        Return New Comando(FilterOnAllSheets, Function() pred.SheetFilterMode = SheetFilterMode.Global, Sub() pred.SetGlobal)
+        Return New Comando(ValmeZo.Language.Literals.FilterOnAllSheets, Function() pred.SheetFilterMode = SheetFilterMode.Global, Sub() pred.SetGlobal)
     End Function
 
 
@@ -218,27 +218,27 @@ Public Module ExtensionesDePredicate
 
     <Runtime.CompilerServices.Extension>
     Function NewEnableCommand(pred As PredicateBase) As Comando
-        Return New Comando(EnableFilter, Sub() pred.IsEnabled = True, Function() Not pred.IsEnabled)
+        Return New Comando(ValmeZo.Language.Literals.EnableFilter, Sub() pred.IsEnabled = True, Function() Not pred.IsEnabled)
     End Function
 
     <Runtime.CompilerServices.Extension>
     Function NewDisableCommand(pred As PredicateBase) As Comando
-        Return New Comando(DisableFilter, Sub() pred.IsEnabled = False, Function() pred.IsEnabled)
+        Return New Comando(ValmeZo.Language.Literals.DisableFilter, Sub() pred.IsEnabled = False, Function() pred.IsEnabled)
     End Function
 
     <Runtime.CompilerServices.Extension>
     Function NewToggleInvertCommand(pred As PredicateBase) As Comando
-        Return New Comando(InvertFilter, Sub() pred.IsInverted = Not pred.IsInverted)
+        Return New Comando(ValmeZo.Language.Literals.InvertFilter, Sub() pred.IsInverted = Not pred.IsInverted)
     End Function
 
     <Runtime.CompilerServices.Extension()>
     Function NewDeleteCommand(pred As PredicateBase) As Comando
-        Return New Comando(Delete, Sub() pred.Delete()) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/delete2.png")}
+        Return New Comando(ValmeZo.Language.Literals.Delete, Sub() pred.Delete()) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/delete2.png")}
     End Function
 
     <Runtime.CompilerServices.Extension>
     Function NewPredicateCommand(multipred As MultiPredicate, sheet As ISheet) As Comando
-        Return New Comando(NewFilter, Sub() NewPredicate(multipred, sheet))
+        Return New Comando(ValmeZo.Language.Literals.NewFilter, Sub() NewPredicate(multipred, sheet))
     End Function
 
     <System.Runtime.CompilerServices.Extension()>
@@ -251,12 +251,12 @@ Public Module ExtensionesDePredicate
 
     <System.Runtime.CompilerServices.Extension>
     Function NewManagePredicatesCommand(multipred As MultiPredicate, sheet As ISheet) As Comando
-        Return New Comando(ManageFilters, Sub() PanelPredicatesManagement.ShowDialog(multipred, sheet))
+        Return New Comando(ValmeZo.Language.Literals.ManageFilters, Sub() PanelPredicatesManagement.ShowDialog(multipred, sheet))
     End Function
 
     <System.Runtime.CompilerServices.Extension>
     Function NewClearPredicatesCommand(multipred As MultiPredicate) As Comando
-        Return New Comando(ClearFilters, Sub() multipred.Predicados.Clear())
+        Return New Comando(ValmeZo.Language.Literals.ClearFilters, Sub() multipred.Predicados.Clear())
     End Function
 
     <Runtime.CompilerServices.Extension()>
@@ -273,7 +273,7 @@ Public Module ExtensionesDePredicate
             End If
         Next
 
-        Return New Comando(AdvancedFilters, children)
+        Return New Comando(ValmeZo.Language.Literals.AdvancedFilters, children)
     End Function
 
     <System.Runtime.CompilerServices.Extension()>
@@ -440,11 +440,11 @@ Public Module ExtensionesDePredicate
     Iterator Function NewAppliesToCommands(pred As PredicateBase, sheet As ISheet) As IEnumerable(Of Comando)
         Yield pred.NewFilterAllSheetsCommand
         ' Checked only when the filter lists exactly this one sheet.
-        Yield New Comando(FilterOnlyOnThisSheet, Function() pred.SheetFilterMode = SheetFilterMode.Panel AndAlso
+        Yield New Comando(ValmeZo.Language.Literals.FilterOnlyOnThisSheet, Function() pred.SheetFilterMode = SheetFilterMode.Panel AndAlso
                                                       pred.SheetsFiltered.Contains(sheet.Guid) AndAlso pred.SheetsFiltered.Count = 1,
                                                          Sub() pred.FilterInSingleSheet(sheet))
         If Not sheet?.Report?.Sheets.IsNullOrEmpty Then
-            Dim comm = New Comando(FilterOn, pred.NewSheetsAppliesToCommands(sheet.Report.Sheets))
+            Dim comm = New Comando(ValmeZo.Language.Literals.FilterOn, pred.NewSheetsAppliesToCommands(sheet.Report.Sheets))
             ' The grayscale check on FilterOn marks a filter limited to more than one sheet, which
             ' the single-sheet entry above cannot show.
             If pred.SheetFilterMode = SheetFilterMode.Panel AndAlso pred.SheetsFiltered.Count > 1 Then
@@ -454,7 +454,7 @@ Public Module ExtensionesDePredicate
         End If
 
         ' Offered whatever the current mode is; from global it leaves every other sheet selected.
-        Yield New Comando(DoNotFilterOnThisSheet, Sub() pred.ExcludeSheet(sheet))
+        Yield New Comando(ValmeZo.Language.Literals.DoNotFilterOnThisSheet, Sub() pred.ExcludeSheet(sheet))
     End Function
 
     <Runtime.CompilerServices.Extension>

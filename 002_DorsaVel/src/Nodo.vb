@@ -108,7 +108,7 @@ Public MustInherit Class Nodo
         Get
             ' The Select is lazy, so each enumeration casts again, going through the dispatcher so
             ' that worker-thread callers can read it.
-            Return PopupItems?.Select(Function(bi) Dispatcher.Invoke(Function() Cast(Of Comando)(bi.Command)))
+            Return PopupItems?.Select(Function(bi) Dispatcher.Invoke(Function() ExtensionesDeObject_Sql.Cast(Of Comando)(bi.Command)))
         End Get
         Set(value As IEnumerable(Of Comando))
             PopupItems = DXFunctions.CreateBarItems(value.EmptyIfNull)

@@ -20,9 +20,9 @@ Public Class PropertyGrid
 
     Public Sub New()
         SetValue(CommandsProperty, New FreezableCollection(Of Comando))
-        ColumnDefinitions.Add(New ColumnDefinition With {.Width = GridLength.Auto, .SharedSizeGroup = "PropertyGridCaption"})
-        ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star)})
-        ColumnDefinitions.Add(New ColumnDefinition With {.Width = GridLength.Auto})
+        ColumnDefinitions.Add(New System.Windows.Controls.ColumnDefinition With {.Width = GridLength.Auto, .SharedSizeGroup = "PropertyGridCaption"})
+        ColumnDefinitions.Add(New System.Windows.Controls.ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star)})
+        ColumnDefinitions.Add(New System.Windows.Controls.ColumnDefinition With {.Width = GridLength.Auto})
         Children.Add(Rotulo)
         AddHandler Loaded, Sub() Construir()
     End Sub
@@ -102,7 +102,7 @@ Public Class PropertyGrid
             Dim botones As New StackPanel With {.Orientation = Orientation.Horizontal}
             For Each cmd In Commands
                 Dim boton As New Button With {.Command = cmd, .ToolTip = cmd.Caption, .Margin = New Thickness(1), .Padding = New Thickness(2)}
-                boton.Content = If(cmd.Icono IsNot Nothing, CObj(New Image With {.Source = cmd.Icono, .Width = 16, .Height = 16}), cmd.Caption)
+                boton.Content = If(cmd.Icono IsNot Nothing, CObj(New System.Windows.Controls.Image With {.Source = cmd.Icono, .Width = 16, .Height = 16}), cmd.Caption)
                 botones.Children.Add(boton)
             Next
             SetColumn(botones, 2)

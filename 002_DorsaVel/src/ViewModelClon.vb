@@ -78,7 +78,7 @@ Partial Public Class ViewModelClon(Of T)
         Dim propertyNames = Original.GetType.GetProperties.Select(Function(p) New With {p, .att = DirectCast(p.GetCustomAttribute(GetType(ModelProperty)), ModelProperty)}).
                                                            Where(Function(a) a.att IsNot Nothing).
                                                            OrderBy(Function(a) a.att.Posicion).ThenBy(Function(a) a.p.Name).Select(Function(a) a.p.Name).ToList
-        For Each name In propertyNames
+        For Each name As String In propertyNames
             Dim prop = Model.GetType.GetProperty(name)
             If prop Is Nothing Then Throw New ApplicationException(String.Format(Language.Literals.ThePropertyParameterBetweenQuotesNotExistsInModelParameterBetweenParentheses, name, Original.GetType.ToString))
 

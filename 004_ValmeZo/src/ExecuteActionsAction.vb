@@ -11,9 +11,9 @@ Public Class ExecuteActionsAction : Inherits EngineAction
     Property ParallelExecution As Boolean = False
 
     Protected Overrides Function CreateActions() As IEnumerable(Of EngineAction)
-        ' ToList takes a snapshot of Actions when the sub-actions are built, and a null Actions
-        ' throws here.
-        Return Actions.ToList
+        ' ToList takes a snapshot of Actions when the sub-actions are built; no Actions (an empty
+        ' JOB) gives no sub-actions.
+        Return Actions.EmptyIfNull.ToList
     End Function
 
     Public Overrides Function ToString() As String

@@ -64,7 +64,7 @@ Public Class ExpressionStack
 
                 ' Falls back to the Windows user name when there is no request user or its
                 ' Username is Nothing.
-                _SecurityDictionary.Add(CurrentUserKey, ExtensionesDeObject_Common.IfIsNull(user?.Username, CurrentDomain.WindowsUserName).ToExpression)
+                _SecurityDictionary.Add(CurrentUserKey, CronoConvert.CreateExpression(ExtensionesDeObject_Common.IfIsNull(user?.Username, CurrentDomain.WindowsUserName)))
             End If
 
             Return _SecurityDictionary

@@ -136,6 +136,7 @@ Public Module ExtensionesDeExpression
         ' Last resort: a string result is tried as query text.
         If query Is Nothing Then
             Dim temp = source.Evaluate(engine)
+            If TypeOf temp Is DataTable Then Return DirectCast(temp, T)
             If TypeOf temp Is String Then query = CType([Try](Of Object)(Function() GetType(ISydadexConsulta).CreateFrom(temp, Nothing), Nothing), ISydadexConsulta)
         End If
 

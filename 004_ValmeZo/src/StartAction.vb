@@ -34,8 +34,10 @@ Public Class StartAction
             ' Must be False for the stream redirects above to take effect.
             p.StartInfo.UseShellExecute = False
             p.Start()
+            ' Standard error is drained meanwhile: a full error pipe would stall the program.
+            Dim stdErr = p.StandardError.ReadToEndAsync()
             Dim error1 = p.StandardOutput.ReadToEnd()
-            Dim error2 = p.StandardError.ReadToEnd()
+            Dim error2 = stdErr.Result
 
             p.WaitForExit()
             ' The exit code is never checked; only standard error text decides failure.

@@ -130,7 +130,7 @@ Namespace Controls
         End Sub
 
         Private ReadOnly AbrirCommand As New Comando(
-            Language.Literals.Open,
+            ValmeZo.Language.Literals.Open,
             Sub() Me.Abrir,
             Nothing)
 
@@ -139,7 +139,7 @@ Namespace Controls
         ''' flag on the current item.
         ''' </summary>
         Private ReadOnly DeleteCommand As New Comando(
-            Language.Literals.Delete,
+            ValmeZo.Language.Literals.Delete,
             Sub() Me.Delete,
             Function() ReportDefinition.AllowDelete) With {.BindVisibility = True}
 
@@ -168,7 +168,7 @@ Namespace Controls
             ' The read-only format is used only when marking is requested and the item itself is
             ' read-only. Otherwise the plain name is shown.
             If showReadOnlyMark AndAlso serverItem.IsReadOnly Then
-                Me.Texto = String.Format(Language.Literals.ParameterReadonlyBetweenSquareBrackets, serverItem.NameWithoutOrderString)
+                Me.Texto = String.Format(ValmeZo.Language.Literals.ParameterReadonlyBetweenSquareBrackets, serverItem.NameWithoutOrderString)
             Else
                 Me.Texto = serverItem.NameWithoutOrderString
             End If

@@ -38,7 +38,7 @@ Namespace Controls
             Get
                 ' A null or empty title falls back to the localized default.
                 If String.IsNullOrEmpty(_titulo) Then
-                    Return Language.Literals.SelectADirectory
+                    Return ValmeZo.Language.Literals.SelectADirectory
                 Else
                     Return _titulo
                 End If

@@ -10,6 +10,9 @@ Namespace Controls
     Public MustInherit Class CommonPropertyTypesEditor(Of T)
         Inherits PropertyEditor(Of T)
 
+        ''' <summary>The edit view, built on first use by GetEditor.</summary>
+        Private _EditView As ValueEditor
+
         Public Sub New(obj As Object)
             MyBase.New(obj)
         End Sub

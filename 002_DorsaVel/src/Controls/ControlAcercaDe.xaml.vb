@@ -107,13 +107,13 @@ Namespace Controls
         Public Overrides Sub OnApplyTemplate()
             MyBase.OnApplyTemplate()
             ActualizarInfoLicencia()
-            Me.FindTemplateElement(Of Label)("Version").Content = String.Format(Language.Literals.VersionColonParameter, EntryAssembly.LongDescription)
-            Me.FindTemplateElement(Of Label)("deployInfo").Content = String.Format(Language.Literals.InstallationTypeColonParameter, EntryAssembly.ReleaseMode.DescriptionAttribute)
-            Me.FindTemplateElement(Of Label)("SO").Content = String.Format(Language.Literals.OperatingSystemColonParameter, Statics.OperatingSystem.FullName)
-            Me.FindTemplateElement(Of Label)("Framework").Content = String.Format(Language.Literals.FrameworkDotNetColonParameter, Device.FrameworkDescription)
+            Me.FindTemplateElement(Of Label)("Version").Content = String.Format(ValmeZo.Language.Literals.VersionColonParameter, EntryAssembly.LongDescription)
+            Me.FindTemplateElement(Of Label)("deployInfo").Content = String.Format(ValmeZo.Language.Literals.InstallationTypeColonParameter, EntryAssembly.ReleaseMode.DescriptionAttribute)
+            Me.FindTemplateElement(Of Label)("SO").Content = String.Format(ValmeZo.Language.Literals.OperatingSystemColonParameter, Statics.OperatingSystem.FullName)
+            Me.FindTemplateElement(Of Label)("Framework").Content = String.Format(ValmeZo.Language.Literals.FrameworkDotNetColonParameter, Device.FrameworkDescription)
             ' Inserts a line break before the placeholder so the identifier goes on its own line:
             ' "Id: {0}" becomes "Id: " + newline + "{0}".
-            Me.FindTemplateElement(Of Label)("deviceGuid").Content = String.Format(Language.Literals.DeviceIdentifierColonParameter.Replace("{0}", vbNewLine & "{0}"), Device.DeviceGuid)
+            Me.FindTemplateElement(Of Label)("deviceGuid").Content = String.Format(ValmeZo.Language.Literals.DeviceIdentifierColonParameter.Replace("{0}", vbNewLine & "{0}"), Device.DeviceGuid)
         End Sub
 
         ''' <summary>
@@ -126,17 +126,17 @@ Namespace Controls
             Dim licEstado As Label = Me.FindTemplateElement(Of Label)("licEstado")
 
             If Me.licence Is Nothing Then
-                licEstado.Content = Language.Literals.UnregisteredProduct
+                licEstado.Content = ValmeZo.Language.Literals.UnregisteredProduct
             Else
                 If licence.EstaCaducada Then
-                    licEstado.Content = Language.Literals.ExpiredLicense
+                    licEstado.Content = ValmeZo.Language.Literals.ExpiredLicense
                 Else
-                    licEstado.Content = Language.Literals.ProductActivated
+                    licEstado.Content = ValmeZo.Language.Literals.ProductActivated
                 End If
-                Me.FindTemplateElement(Of Label)("licNum").Content = String.Format(Language.Literals.LicenseNumberColonParameter, licence.LicenceKey.CodifyLicNumber)
-                Me.FindTemplateElement(Of Label)("licOrg").Content = String.Format(Language.Literals.OrganizationColonParameter, licence.Company)
-                Me.FindTemplateElement(Of Label)("licContacto").Content = String.Format(Language.Literals.ContactColonParameter, licence.Name)
-                Me.FindTemplateElement(Of Label)("licEmail").Content = String.Format(Language.Literals.EmailColonParameter, licence.Mail)
+                Me.FindTemplateElement(Of Label)("licNum").Content = String.Format(ValmeZo.Language.Literals.LicenseNumberColonParameter, licence.LicenceKey.CodifyLicNumber)
+                Me.FindTemplateElement(Of Label)("licOrg").Content = String.Format(ValmeZo.Language.Literals.OrganizationColonParameter, licence.Company)
+                Me.FindTemplateElement(Of Label)("licContacto").Content = String.Format(ValmeZo.Language.Literals.ContactColonParameter, licence.Name)
+                Me.FindTemplateElement(Of Label)("licEmail").Content = String.Format(ValmeZo.Language.Literals.EmailColonParameter, licence.Mail)
                 If licence.ServerName.IsNotNullOrEmpty Then
                 End If
             End If
@@ -169,10 +169,10 @@ Namespace Controls
         ''' </summary>
         Private Sub CambiarLicencia()
             If Device.IsControlKeyDown Then
-                If UserInteraction.Question(Language.Literals.AskWantDeleteTheLicenseCurrentlyUsing) Then
+                If UserInteraction.Question(ValmeZo.Language.Literals.AskWantDeleteTheLicenseCurrentlyUsing) Then
                     LicenceConfiguration.DeleteLicence()
                     ActualizarInfoLicencia()
-                    UserInteraction.Box(Language.Literals.LicenceDeleted)
+                    UserInteraction.Box(ValmeZo.Language.Literals.LicenceDeleted)
                     Register()
                 End If
             ElseIf PanelLicencia.Abrir IsNot Nothing Then
@@ -208,7 +208,7 @@ Namespace Controls
         End Sub
 
         Private Sub Eula()
-            PanelTexto.Show(CommonResources.EULA, New PanelTextOptions With {.Title = Language.Literals.Eula, .UseTextWrap = True, .ShowHorizontalScrollBar = False})
+            PanelTexto.Show(CommonResources.EULA, New PanelTextOptions With {.Title = ValmeZo.Language.Literals.Eula, .UseTextWrap = True, .ShowHorizontalScrollBar = False})
         End Sub
 
     End Class

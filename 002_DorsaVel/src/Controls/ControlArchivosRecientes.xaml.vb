@@ -114,7 +114,7 @@ Public Class ControlArchivosRecientes
     ''' </summary>
     Private Sub RemoveRecentFile(rf As RecentFile)
         rf.Remove()
-        UserInteraction.Box(Language.Literals.FileRemovedFromRecentList)
+        UserInteraction.Box(ValmeZo.Language.Literals.FileRemovedFromRecentList)
     End Sub
 
     Public Property ItemsSource() As IRecentFileCollection

@@ -58,12 +58,12 @@ Public Class ControlProxy
     Public Overrides Sub OnApplyTemplate()
         MyBase.OnApplyTemplate()
 
-        _ProxyType = FindTemplateElement(Of ComboBox)(Me, "PART_Combobox_Type")
-        _Address = FindTemplateElement(Of TextBox)(Me, "PART_TextBox_Address")
-        _Port = FindTemplateElement(Of TextEdit)(Me, "PART_TextBox_Port")
-        _Domain = FindTemplateElement(Of TextBox)(Me, "PART_TextBox_Domain")
-        _User = FindTemplateElement(Of TextBox)(Me, "PART_TextBox_User")
-        _Password = FindTemplateElement(Of TextBox)(Me, "PART_TextBox_Password")
+        _ProxyType = ExtensionesDeControl.FindTemplateElement(Of ComboBox)(Me, "PART_Combobox_Type")
+        _Address = ExtensionesDeControl.FindTemplateElement(Of TextBox)(Me, "PART_TextBox_Address")
+        _Port = ExtensionesDeControl.FindTemplateElement(Of TextEdit)(Me, "PART_TextBox_Port")
+        _Domain = ExtensionesDeControl.FindTemplateElement(Of TextBox)(Me, "PART_TextBox_Domain")
+        _User = ExtensionesDeControl.FindTemplateElement(Of TextBox)(Me, "PART_TextBox_User")
+        _Password = ExtensionesDeControl.FindTemplateElement(Of TextBox)(Me, "PART_TextBox_Password")
 
         ' Must be set before the call below so the new parts get filled from the current Proxy.
         _IsTemplateLoaded = True

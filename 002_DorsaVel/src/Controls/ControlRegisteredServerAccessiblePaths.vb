@@ -104,7 +104,7 @@ Public Class ControlRegisteredServerAccessiblePaths
             Return GetValue(SelectedAccessiblePathProperty)
         End Get
         Set(value As AccessiblePath)
-            Throw New CronoException(String.Format(Language.Literals.ThePropertyParameterIsReadOnly, "SelectedAccessiblePath"))
+            Throw New CronoException(String.Format(ValmeZo.Language.Literals.ThePropertyParameterIsReadOnly, "SelectedAccessiblePath"))
         End Set
     End Property
 
@@ -137,7 +137,7 @@ Public Class ControlRegisteredServerAccessiblePaths
     Public Overrides Sub OnApplyTemplate()
         MyBase.OnApplyTemplate()
 
-        _TreeView = FindTemplateElement(Of TreeViewExtendido)(Me, "PART_TreeView")
+        _TreeView = ExtensionesDeControl.FindTemplateElement(Of TreeViewExtendido)(Me, "PART_TreeView")
         ' Keeps SelectedAccessiblePath following the user's selection in the tree.
         AddHandler _TreeView.SelectedItemChanged, AddressOf OnTreeViewSelectedItemChanged
 

@@ -95,7 +95,7 @@ Public Class ControlRegisteredServerItems
     ''' </summary>
     Public Sub DeleteItem(item As ServerFileDefinition)
         If item Is Nothing OrElse Not item.AllowDelete Then Return
-        If Not UserInteraction.Question(String.Format(Language.Literals.AskWantDeleteTheReportParameterBetweenQuotes, item.NameWithoutOrderString)) Then Return
+        If Not UserInteraction.Question(String.Format(ValmeZo.Language.Literals.AskWantDeleteTheReportParameterBetweenQuotes, item.NameWithoutOrderString)) Then Return
         Try
             item.Delete()
             If SelectedItem Is item Then SelectedItem = Nothing

@@ -49,7 +49,7 @@ Public Class ControlUpdates
 
         ' Enlazar controles importantes
         ' ========================================================================================================================================
-        _TextBlockUpdate = FindTemplateElement(Of TextBlock)(Me, "PART_TextBlockUpdate")
+        _TextBlockUpdate = ExtensionesDeControl.FindTemplateElement(Of TextBlock)(Me, "PART_TextBlockUpdate")
         ' ========================================================================================================================================
 
     End Sub
@@ -68,7 +68,7 @@ Public Class ControlUpdates
         End If
 
         ' P0 turns the fraction into a whole percent. For example, 0.375 shows as about 38%.
-        Dim text As String = String.Format(Language.Literals.DownloadingUpdateParameterParenthesesParameter, e.LastVersionAvailable.DisplayString, e.Percentage.ToString("P0"))
+        Dim text As String = String.Format(ValmeZo.Language.Literals.DownloadingUpdateParameterParenthesesParameter, e.LastVersionAvailable.DisplayString, e.Percentage.ToString("P0"))
         WriteUpdateText(text)
     End Sub
 

@@ -105,8 +105,8 @@ Public Class ControlVerValoresTabla
             nFilas = dt.Rows.Count
             nColums = dt.Columns.Count
         End If
-        numColumnas.Content = String.Format(Language.Literals.ParameterColumns, nColums)
-        numFilas.Content = String.Format(Language.Literals.ParameterRows, nFilas)
+        numColumnas.Content = String.Format(ValmeZo.Language.Literals.ParameterColumns, nColums)
+        numFilas.Content = String.Format(ValmeZo.Language.Literals.ParameterRows, nFilas)
         Actualizando = False
     End Sub
 

@@ -8,7 +8,7 @@ Namespace Controls
 Public Class DataTableStatisticsControl
     Inherits UserControl
 
-    Private ReadOnly Codigo As New TextBlock With {.Margin = New Thickness(3), .TextWrapping = TextWrapping.Wrap, .FontFamily = New FontFamily("Consolas")}
+    Private ReadOnly Codigo As New TextBlock With {.Margin = New Thickness(3), .TextWrapping = TextWrapping.Wrap, .FontFamily = New System.Windows.Media.FontFamily("Consolas")}
     Private ReadOnly Tabla As New DataGrid With {.IsReadOnly = True, .AutoGenerateColumns = True, .Margin = New Thickness(3)}
     Private _Statistics As DataTable
     Private _SourceDataTable As DataTable

@@ -24,7 +24,7 @@ Partial Public Class GenericDatasourceControl
     Public ReadOnly Property CurrentArchitectureString As String
         Get
             ' Leading "x" characters are stripped, so an architecture shown as x64 reads as 64.
-            Return String.Format(Language.Literals.CurrentlyRunningAParameterBitArchitecture, Device.RunningProcessorArchitecture.ToString.TrimStart("x"c))
+            Return String.Format(ValmeZo.Language.Literals.CurrentlyRunningAParameterBitArchitecture, Device.RunningProcessorArchitecture.ToString.TrimStart("x"c))
         End Get
     End Property
 

@@ -15,6 +15,9 @@ Namespace Controls
     ''' </summary>
     Public Class IEnumerableBasePropertyEditor(Of T As System.Collections.IEnumerable)
         Inherits PropertyEditor(Of T)
+
+        ''' <summary>The New command of the list (Nothing when no item type can be created).</summary>
+        Protected AddCommand As Comando
         Public ReadOnly Property TypeOfValues As Type
             Get
                 ' Falls back to Object when neither the editor type nor the property type gives an

@@ -5,6 +5,7 @@ Namespace Controls
     ''' Text and Actions describe the editor, and GetValue returns its current value.
     ''' </summary>
     Public Interface IPropertyEditor
+        Inherits System.ComponentModel.INotifyPropertyChanged
 
         ReadOnly Property Text As String
 

@@ -309,7 +309,7 @@ Namespace Controls
 		Protected Overrides Sub OnMouseDoubleClick(e As MouseButtonEventArgs)
 			' Double-clicks on the expander toggle, or ones bubbling up from child nodes, do not
 			' reach the editor.
-			Dim ai = VisualTreeAncestor(Of ToggleButton)(e.OriginalSource)
+			Dim ai = ExtensionesDeDependencyObject.VisualTreeAncestor(Of ToggleButton)(e.OriginalSource)
 			If (e.Source Is Me AndAlso ai Is Nothing) Then Editor?.OnDoubleClick()
 		End Sub
 
@@ -343,7 +343,7 @@ Namespace Controls
 		End Function
 
 		Private Function ImDescendantOf(node As InstanceNode) As Boolean
-			Return VisualTreeDescendants(Of InstanceNode)(node).Contains(Me)
+			Return ExtensionesDeDependencyObject.VisualTreeDescendants(Of InstanceNode)(node).Contains(Me)
 		End Function
 
 		Public Function MyContentPropertyAllowDrop(node As InstanceNode) As Boolean

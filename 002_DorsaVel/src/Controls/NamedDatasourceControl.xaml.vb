@@ -58,7 +58,7 @@ Partial Public Class NamedDatasourceControl
 
     Public Sub EliminarDataSource(ds As IDataSource)
         ' Nothing is removed or saved unless the user confirms.
-        If UserInteraction.Question(String.Format(Language.Literals.AskWantDeleteConnectionParameterBetweenQuotes, ds.Name)) Then
+        If UserInteraction.Question(String.Format(ValmeZo.Language.Literals.AskWantDeleteConnectionParameterBetweenQuotes, ds.Name)) Then
             DataSources.Remove(ds)
             SaveConnections()
         End If

@@ -254,7 +254,7 @@ Namespace Controls
         ''' Both brushes use the same colour; the disabled one differs only by 0.5 opacity.
         ''' </summary>
         Private Shared ReadOnly DefaultForeground As Media.Brush = New Media.SolidColorBrush(CType(Sql.ExtensionesDeType.CreateFrom(GetType(Media.Color), "#FF3C3C3C", Nothing), Media.Color))
-        Private Shared ReadOnly DisabledForeground As Media.Brush = New Media.SolidColorBrush(CType(Sql.ExtensionesDeType.CreateFrom(GetType(Media.Color), "#FF3C3C3C", Nothing), Media.Color)) With {.Opacity = 0.5}
+        Protected Shared ReadOnly DisabledForeground As Media.Brush = New Media.SolidColorBrush(CType(Sql.ExtensionesDeType.CreateFrom(GetType(Media.Color), "#FF3C3C3C", Nothing), Media.Color)) With {.Opacity = 0.5}
 
         Shared Sub New()
             ' Frozen brushes are immutable, so one shared instance can serve every editor.

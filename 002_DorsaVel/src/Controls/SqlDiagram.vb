@@ -27,13 +27,13 @@ Namespace Controls
         ''' <summary>
         ''' There is no change callback, so changing the dialect does not parse the Sql again.
         ''' </summary>
-        Public Shared SqlDialectProperty As DependencyProperty = DependencyProperty.Register(NameOf(SqlDialect), GetType(Crono.Sql.SqlDialect), GetType(SqlDiagram))
+        Public Shared SqlDialectProperty As DependencyProperty = DependencyProperty.Register(NameOf(SqlDialect), GetType(Sydadex.Sql.SqlDialect), GetType(SqlDiagram))
 
-        Public Property SqlDialect As Crono.Sql.SqlDialect
+        Public Property SqlDialect As Sydadex.Sql.SqlDialect
             Get
                 Return GetValue(SqlDialectProperty)
             End Get
-            Set(value As Crono.Sql.SqlDialect)
+            Set(value As Sydadex.Sql.SqlDialect)
                 SetValue(SqlDialectProperty, value)
             End Set
         End Property

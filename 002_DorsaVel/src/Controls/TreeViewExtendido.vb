@@ -116,7 +116,7 @@ Public Class TreeViewExtendido
                        End Function
             End If
 
-            foundNodo = TodosLosSubNodos(Of Nodo)(Me, True).FirstOrDefault(cond)
+            foundNodo = ExtensionesDeItemsControls.TodosLosSubNodos(Of Nodo)(Me, True).FirstOrDefault(cond)
             ' If no node matches, the current selection is left as it is.
             If foundNodo IsNot Nothing Then
                 ' The old node is deselected first so only one node stays selected.

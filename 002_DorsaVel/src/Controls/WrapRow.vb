@@ -20,8 +20,8 @@ Public Class WrapRow
     Private Editor As FrameworkElement
 
     Public Sub New()
-        ColumnDefinitions.Add(New ColumnDefinition With {.Width = GridLength.Auto, .SharedSizeGroup = "WrapRowLabel"})
-        ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star), .MinWidth = 150})
+        ColumnDefinitions.Add(New System.Windows.Controls.ColumnDefinition With {.Width = GridLength.Auto, .SharedSizeGroup = "WrapRowLabel"})
+        ColumnDefinitions.Add(New System.Windows.Controls.ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star), .MinWidth = 150})
         Children.Add(Rotulo)
         AddHandler Loaded, Sub() Construir()
     End Sub

@@ -23,7 +23,7 @@ Public Class PanelAcercaDe : Inherits PanelBase
 		' When Device reports Control and Shift held, the fully built about box throws a
 		' CronoException on purpose instead of opening.
 		If Device.IsControlShiftKeyDown Then
-			Throw New CronoException(Language.Literals.IntentionallyCausedError)
+			Throw New CronoException(ValmeZo.Language.Literals.IntentionallyCausedError)
 		End If
 	End Sub
 

@@ -31,7 +31,7 @@ Public Class PanelActiveDirectory : Inherits PanelBase
 		If Not String.IsNullOrEmpty(Me.Name) Then
 			Return MyBase.GuardarCambios()
 		Else
-			UserInteraction.Box(Language.Literals.YouMustSelectAUser)
+			UserInteraction.Box(ValmeZo.Language.Literals.YouMustSelectAUser)
 			Return False
 		End If
 	End Function

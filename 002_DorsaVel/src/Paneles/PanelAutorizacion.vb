@@ -50,10 +50,10 @@ Public Class PanelAutorizacion : Inherits PanelBase
 
 	Public Overrides Function GuardarCambios() As Boolean
 		If String.IsNullOrEmpty(Me.UserName) Then
-			UserInteraction.Box(Language.Literals.YouMustSpecifyUserOrGroup)
+			UserInteraction.Box(ValmeZo.Language.Literals.YouMustSpecifyUserOrGroup)
 			Return False
 		ElseIf Me.Access = 0 Then
-			UserInteraction.Box(Language.Literals.YouMustSelectAnAuthorizationType)
+			UserInteraction.Box(ValmeZo.Language.Literals.YouMustSelectAnAuthorizationType)
 			Return False
 		Else
 			Return MyBase.GuardarCambios()

@@ -15,8 +15,8 @@ Partial Public Class PanelCalendasProjectProperties
     <ModelProperty> Public Property IsPrivate As Boolean
     Public ReadOnly Property AccessString As String
         Get
-            If Not IsPrivate Then Return Language.Literals._Public
-            Return Language.Literals._Private
+            If Not IsPrivate Then Return ValmeZo.Language.Literals._Public
+            Return ValmeZo.Language.Literals._Private
         End Get
     End Property
     <ModelProperty> Public Property Owner As String
@@ -38,11 +38,11 @@ Partial Public Class PanelCalendasProjectProperties
             ' The detailed record replaces the summary for both dates; the two sources are never
             ' mixed.
             If Me.LastEventDetailed Is Nothing Then
-                result.AppendLine($"{Language.Literals.StartDateColon} {Me.LastEvent?.StartDate}")
-                result.AppendLine($"{Language.Literals.EndDateColon} {Me.LastEvent?.EndDate}")
+                result.AppendLine($"{ValmeZo.Language.Literals.StartDateColon} {Me.LastEvent?.StartDate}")
+                result.AppendLine($"{ValmeZo.Language.Literals.EndDateColon} {Me.LastEvent?.EndDate}")
             Else
-                result.AppendLine($"{Language.Literals.StartDateColon} {Me.LastEventDetailed?.StartDate}")
-                result.AppendLine($"{Language.Literals.EndDateColon} {Me.LastEventDetailed?.EndDate}")
+                result.AppendLine($"{ValmeZo.Language.Literals.StartDateColon} {Me.LastEventDetailed?.StartDate}")
+                result.AppendLine($"{ValmeZo.Language.Literals.EndDateColon} {Me.LastEventDetailed?.EndDate}")
             End If
 
             ' AppendLine leaves a trailing line break, so the text is trimmed.
@@ -131,7 +131,7 @@ Partial Public Class PanelCalendasProjectProperties
                 Me.NotifySomePropertiesMightHaveChanged()
             End With
         Catch ex As Exception
-            UserInteraction.Box(Language.Literals.CouldNotGetProjectInformation, ex)
+            UserInteraction.Box(ValmeZo.Language.Literals.CouldNotGetProjectInformation, ex)
         End Try
     End Sub
 

@@ -37,7 +37,7 @@ Public Class PanelDataSource
         Dim panel As New DockPanel
         If options.IsNamedDataSource Then
             Dim nameRow As New DockPanel
-            Dim lbl As New TextBlock With {.Text = Language.Literals.Name, .MinWidth = 90, .VerticalAlignment = VerticalAlignment.Center, .Margin = New Thickness(2)}
+            Dim lbl As New TextBlock With {.Text = ValmeZo.Language.Literals.Name, .MinWidth = 90, .VerticalAlignment = VerticalAlignment.Center, .Margin = New Thickness(2)}
             nameRow.Children.Add(lbl)
             nameRow.Children.Add(Nombre)
             DockPanel.SetDock(nameRow, Dock.Top)
@@ -47,7 +47,7 @@ Public Class PanelDataSource
         DockPanel.SetDock(Tipos, Dock.Top)
         panel.Children.Add(Tipos)
         If options.ShowAdditionalFunctions Then
-            Dim test As New Button With {.Content = Language.Literals.CheckConnection, .HorizontalAlignment = HorizontalAlignment.Right, .Margin = New Thickness(2)}
+            Dim test As New Button With {.Content = ValmeZo.Language.Literals.CheckConnection, .HorizontalAlignment = HorizontalAlignment.Right, .Margin = New Thickness(2)}
             AddHandler test.Click, Sub() TryCast(Editor.Content, DataSourceBaseControl)?.TestConnection()
             DockPanel.SetDock(test, Dock.Bottom)
             panel.Children.Add(test)
@@ -91,11 +91,11 @@ Public Class PanelDataSource
     Public Overrides Function GuardarCambios() As Boolean
         Dim control = TryCast(Editor.Content, DataSourceBaseControl)
         If control Is Nothing Then
-            UserInteraction.Box(Language.Literals.SelectTheType)
+            UserInteraction.Box(ValmeZo.Language.Literals.SelectTheType)
             Return False
         End If
         If Options.IsNamedDataSource AndAlso String.IsNullOrWhiteSpace(Nombre.Text) Then
-            UserInteraction.Box(Language.Literals.YouMustSpecifyConnectionName)
+            UserInteraction.Box(ValmeZo.Language.Literals.YouMustSpecifyConnectionName)
             Return False
         End If
         TryCast(control.DataContext, IViewModel)?.SaveModel()

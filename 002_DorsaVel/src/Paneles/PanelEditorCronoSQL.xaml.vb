@@ -248,12 +248,12 @@ Partial Public Class PanelEditorCronoSQL
             Else
                 text = "CREATE TABLE"
             End If
-            Throw New CronoException(String.Format(Language.Literals.TheExpressionMustBeAParameter, text))
+            Throw New CronoException(String.Format(ValmeZo.Language.Literals.TheExpressionMustBeAParameter, text))
         End If
         ' The name is checked only when one was given. It is compared with EsEquivalente against
         ' the full name of the main identifier.
         If nameOfCreate.IsNotNullOrEmpty AndAlso Not sentences.Single.MainIdentifier.FullName.EsEquivalente(nameOfCreate) Then
-            Throw New CronoException(String.Format(Language.Literals.TheNameOfTheCreateMustBeParameterBetweenQuotes, nameOfCreate))
+            Throw New CronoException(String.Format(ValmeZo.Language.Literals.TheNameOfTheCreateMustBeParameterBetweenQuotes, nameOfCreate))
         End If
     End Sub
 

@@ -5,6 +5,9 @@ Imports ValmeZo.Language
 Namespace Paneles
 Partial Public Class PanelEnvironmentInformation
 
+    ''' <summary>The view shown (SelectedView).</summary>
+    Private _SelectedView As PanelEnvironmentInformationViews
+
     ''' <summary>
     ''' Opens on <paramref name="view"/>. Each view's text is read the first time the view is shown; the
     ''' document and server views describe <paramref name="documentInfo"/> (the active document when the

@@ -75,7 +75,7 @@ Partial Public Class PanelEnvironmentInformation
         ' Only text retrievers can be copied; the installation view copies nothing.
         If TypeOf info Is InfoRetriever Then
             Dim text = info.Cast(Of InfoRetriever).Info
-            SystemClipboard.Copy(text.EmptyIfNull, Language.Literals.TheTextHasBeenCopiedToClipboard)
+            SystemClipboard.Copy(text.EmptyIfNull, ValmeZo.Language.Literals.TheTextHasBeenCopiedToClipboard)
         End If
     End Sub
 

@@ -56,7 +56,7 @@ Namespace Paneles
         Public Overrides Function GuardarCambios() As Boolean
             ' Saving is refused until the host is a well-formed absolute URI.
             If Not Me.Host.IsWellFormedAbsoluteUri Then
-                UserInteraction.Box(String.Format(UrlIncorrectFormatParameterBetweenQuotes, Me.StringHost))
+                UserInteraction.Box(String.Format(ValmeZo.Language.Literals.UrlIncorrectFormatParameterBetweenQuotes, Me.StringHost))
                 Return False
             Else
                 Return MyBase.GuardarCambios()
@@ -73,7 +73,7 @@ Namespace Paneles
         ''' </summary>
         Public Async Sub VerifyAccount()
             If Not Me.Host.IsWellFormedAbsoluteUri Then
-                UserInteraction.Box(String.Format(UrlIncorrectFormatParameterBetweenQuotes, Me.StringHost))
+                UserInteraction.Box(String.Format(ValmeZo.Language.Literals.UrlIncorrectFormatParameterBetweenQuotes, Me.StringHost))
                 Return
             End If
 
@@ -84,7 +84,7 @@ Namespace Paneles
             Try
                 Me.IsVerifyingAccount = True
                 Me.VerificationImage = Controls.ImagenesAnimadas.LoadingAnimado
-                Me.VerificationText = Verifying
+                Me.VerificationText = ValmeZo.Language.Literals.Verifying
                 ' Only the values currently in the panel are used, whether or not they have been
                 ' saved.
                 Config.Common.Environment = New EngineContext With {

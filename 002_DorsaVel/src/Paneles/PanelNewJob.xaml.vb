@@ -42,7 +42,7 @@ Namespace Paneles
 
 
         Private Sub New()
-            MyBase.New(NewAction)
+            MyBase.New(ValmeZo.Language.Literals.NewAction)
             InitializeComponent()
             StartSize = New Size(730, 395)
             AcceptIconVisible = False
@@ -61,7 +61,7 @@ Namespace Paneles
         ''' </summary>
         Public Overrides Function GuardarCambios() As Boolean
             If Me.SelectedJobType Is Nothing Then
-                UserInteraction.Box(SelectTheActionTypeYouWantCreate)
+                UserInteraction.Box(ValmeZo.Language.Literals.SelectTheActionTypeYouWantCreate)
                 Return False
             Else
                 Return True

@@ -49,15 +49,15 @@ Public Class PanelSeleccionObjeto
         End If
         Dim plantilla As New DataTemplate
         If imagePath IsNot Nothing OrElse selectors IsNot Nothing Then
-            Dim img As New FrameworkElementFactory(GetType(Image)) With {.Name = "Icono"}
-            img.SetValue(Image.SourceProperty, Imagen(imagePath))
+            Dim img As New FrameworkElementFactory(GetType(System.Windows.Controls.Image)) With {.Name = "Icono"}
+            img.SetValue(System.Windows.Controls.Image.SourceProperty, Imagen(imagePath))
             img.SetValue(FrameworkElement.WidthProperty, 16.0)
             img.SetValue(FrameworkElement.HeightProperty, 16.0)
             img.SetValue(FrameworkElement.MarginProperty, New Thickness(3, 0, 3, 0))
             fila.AppendChild(img)
             For Each selector In selectors.EmptyIfNull
                 Dim trigger As New DataTrigger With {.Binding = New Binding(selector.Key), .Value = True}
-                trigger.Setters.Add(New Setter(Image.SourceProperty, Imagen(selector.Value), "Icono"))
+                trigger.Setters.Add(New Setter(System.Windows.Controls.Image.SourceProperty, Imagen(selector.Value), "Icono"))
                 plantilla.Triggers.Add(trigger)
             Next
         End If

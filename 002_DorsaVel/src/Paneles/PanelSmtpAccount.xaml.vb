@@ -36,7 +36,7 @@ Public Class PanelSmtpAccount
   End Property
 
   Public Property VerificationImage As ImageSource = Recursos.BitmapImage("/Resources/img/32x32/server_from_client.png")
-  Public Property VerificationText As String = Language.Literals.TestEmail
+  Public Property VerificationText As String = ValmeZo.Language.Literals.TestEmail
   Public Property IsVerifyingAccount As Boolean
 
   Private Sub New(account As MailConfiguration)
@@ -64,7 +64,7 @@ Public Class PanelSmtpAccount
   Public Async Sub VerifyAccount()
     IsVerifyingAccount = True
     VerificationImage = ImagenesAnimadas.LoadingAnimado
-    VerificationText = Language.Literals.TestingEmail
+    VerificationText = ValmeZo.Language.Literals.TestingEmail
 
     Dim result As ExecutionResult = Nothing
     If UseCustomSmtpServer Then
@@ -73,7 +73,7 @@ Public Class PanelSmtpAccount
       Dim configuration = New MailConfiguration With {.Host = Host, .Port = Port, .IsSsl = IsSsl, .Username = Username, .Password = Password}
       Await ViewModelClon.RunTask(Sub() result = configuration.TestSmtpAccount())
     ElseIf FromAddress.IsNullOrEmpty Then
-      result = New ExecutionResult(Language.Literals.TheEmailMustBeSpecified, ExecutionResultType.Error)
+      result = New ExecutionResult(ValmeZo.Language.Literals.TheEmailMustBeSpecified, ExecutionResultType.Error)
     Else
       Dim message = New MailMessage With {
         .Subject = "Test email",
@@ -101,7 +101,7 @@ Public Class PanelSmtpAccount
     Else
       VerificationImage = Recursos.BitmapImage("/Resources/img/32x32/server_error.png")
     End If
-    VerificationText = Language.Literals.TestEmail
+    VerificationText = ValmeZo.Language.Literals.TestEmail
     IsVerifyingAccount = False
     ' The panel's properties are auto-properties that raise no change notification, so the
     ' bindings are refreshed here.

@@ -21,7 +21,7 @@ Public Class PanelSqlExecutionRequest
     ''' The constructor is private, so callers open this panel through Show.
     ''' </summary>
     Private Sub New(ByVal log As CronoSqlExecutionRequest)
-        MyBase.New(ShowSql)
+        MyBase.New(ValmeZo.Language.Literals.ShowSql)
         InitializeComponent()
         ExecutionRequest = log
         ' Update runs before DataContext is set, so the status, the error and both editors' text

@@ -44,7 +44,7 @@ Partial Public Class PanelTexto
     End Sub
 
     Private Sub Copiar()
-        SystemClipboard.Copy(Texto, TheTextHasBeenCopiedToClipboard)
+        SystemClipboard.Copy(Texto, ValmeZo.Language.Literals.TheTextHasBeenCopiedToClipboard)
     End Sub
     Public Shared Sub Show(ByVal text As String, ByVal options As PanelTextOptions)
         VentanaBase.MostrarVentana(New PanelTexto(text, options))

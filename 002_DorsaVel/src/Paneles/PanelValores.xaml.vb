@@ -18,7 +18,7 @@ Partial Public Class PanelValores
     ''' With no limit given, at most one million rows are allowed.
     ''' </summary>
     Private Sub New(ByVal conn As Sydadex.Sql.IDataSource, ByVal cronoSqlText As String, Optional rowLimit As Integer = 1000000)
-        MyBase.New(TableValues)
+        MyBase.New(ValmeZo.Language.Literals.TableValues)
         InitializeComponent()
         StartSize = New System.Windows.Size(900, 650)
         Connection = conn
@@ -68,7 +68,7 @@ Partial Public Class PanelValores
     Private Sub PanelBase_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs)
         ' Without a connection, only a warning is shown and the grid stays empty.
         If Connection Is Nothing Then
-            UserInteraction.BoxWarning(ThereIsNoEstablishedConnectionAtThisTime)
+            UserInteraction.BoxWarning(ValmeZo.Language.Literals.ThereIsNoEstablishedConnectionAtThisTime)
             Return
         End If
         valores.Actualizar

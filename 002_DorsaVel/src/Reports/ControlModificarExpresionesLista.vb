@@ -45,7 +45,7 @@ Partial Public Class ControlModificarExpresionesLista
     End Sub
 
     Private Sub EditarManualmente(sender As Object, e As RoutedEventArgs)
-        Dim panel As New PanelTexto(String.Join(vbNewLine, Expresiones.Valores), New PanelTextOptions With {.Title = Language.Literals.Values, .Size = New Size(350, 400)})
+        Dim panel As New PanelTexto(String.Join(vbNewLine, Expresiones.Valores), New PanelTextOptions With {.Title = ValmeZo.Language.Literals.Values, .Size = New Size(350, 400)})
         If VentanaBase.MostrarVentana(panel) Then
             ' Each non-blank line is one value.
             Dim valores As IEnumerable(Of Object) = panel.Texto.Lineas.Where(Function(linea) Not linea.IsNullOrEmpty())

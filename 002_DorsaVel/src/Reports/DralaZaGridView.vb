@@ -322,7 +322,7 @@ Public Class DralaZaGridView
     ''' </summary>
     Private ReadOnly Property PadreContenedor As IDataGridViewContenedor
         Get
-            Return VisualTreeAncestor(Of IDataGridViewContenedor)(Me)
+            Return ExtensionesDeDependencyObject.VisualTreeAncestor(Of IDataGridViewContenedor)(Me)
         End Get
     End Property
 
@@ -395,7 +395,7 @@ Public Class DralaZaGridView
     Public Overrides Sub OnApplyTemplate()
         MyBase.OnApplyTemplate()
 
-        DataGrid = FindTemplateElement(Of GridControl)(Me, "DataGrid")
+        DataGrid = ExtensionesDeControl.FindTemplateElement(Of GridControl)(Me, "DataGrid")
         AssignCurrentView()
     End Sub
 
@@ -473,7 +473,7 @@ Public Class DralaZaGridView
         ' Drops and drag feedback apply only when there is no query or the query allows changes.
         If Query Is Nothing OrElse Query.AllowChanges Then
             Dim item = DragDropHelper.DraggingObject
-            Dim ch = VisualTreeAncestor(Of BaseGridColumnHeader)(CType(e.OriginalSource, DependencyObject))
+            Dim ch = ExtensionesDeDependencyObject.VisualTreeAncestor(Of BaseGridColumnHeader)(CType(e.OriginalSource, DependencyObject))
 
             Dim column As QueryColumnViewModel = Nothing
             If ch IsNot Nothing Then
@@ -513,7 +513,7 @@ Public Class DralaZaGridView
     Private Sub DataGrid_PreviewDragOver(ByVal sender As Object, ByVal e As DragEventArgs) Handles DataGrid.PreviewDragOver
         If Query Is Nothing OrElse Query.AllowChanges Then
             Dim item = DragDropHelper.DraggingObject
-            Dim ch = VisualTreeAncestor(Of BaseGridColumnHeader)(CType(e.OriginalSource, DependencyObject))
+            Dim ch = ExtensionesDeDependencyObject.VisualTreeAncestor(Of BaseGridColumnHeader)(CType(e.OriginalSource, DependencyObject))
 
             Dim column As QueryColumnViewModel = Nothing
             If ch IsNot Nothing Then
@@ -562,7 +562,7 @@ Public Class DralaZaGridView
     End Sub
 
     Private Sub Iluminar(e As DragEventArgs, handled As Boolean)
-        Dim header = If(TryCast(e.OriginalSource, BaseGridColumnHeader), VisualTreeAncestor(Of BaseGridColumnHeader)(CType(e.OriginalSource, DependencyObject)))
+        Dim header = If(TryCast(e.OriginalSource, BaseGridColumnHeader), ExtensionesDeDependencyObject.VisualTreeAncestor(Of BaseGridColumnHeader)(CType(e.OriginalSource, DependencyObject)))
         Dim b As Controls.Border = Nothing
         If header IsNot Nothing Then
             b = DirectCast(header.Template.FindName("PART_Border", header), Controls.Border)
@@ -581,10 +581,10 @@ Public Class DralaZaGridView
         Dim adorner As DevExpress.Xpf.Core.PositionedAdornerContainer = Nothing
 
         If adornedElement Is Nothing Then
-            adornedElement = VisualTreeAncestor(Of GridColumnHeader)(CType(e.OriginalSource, DependencyObject))
+            adornedElement = ExtensionesDeDependencyObject.VisualTreeAncestor(Of GridColumnHeader)(CType(e.OriginalSource, DependencyObject))
 
             If adornedElement Is Nothing Then
-                If VisualTreeAncestor(Of GridControl)(CType(e.OriginalSource, DependencyObject)) IsNot Nothing Then
+                If ExtensionesDeDependencyObject.VisualTreeAncestor(Of GridControl)(CType(e.OriginalSource, DependencyObject)) IsNot Nothing Then
                     Dim item = Me.GetBussinessItem
                     Dim viewModelColumns As QueryColumnViewModelCollection = TryCast(DataGrid.ColumnsSource, QueryColumnViewModelCollection)
                     Dim firstIndic = viewModelColumns?.Columns?.Indicadores?.FirstOrDefault
@@ -596,11 +596,11 @@ Public Class DralaZaGridView
                         ' VisibleIndex, and panels whose DataContext is not a GridColumn go to the
                         ' end with 1000. Example: columns A and B followed by indicator M at index
                         ' 2 put the mark on the third header.
-                        adornedElement = VisualTreeDescendants(Of ColumnHeaderDockPanel)(DataGrid).OrderBy(Function(c) If(TypeOf c.DataContext Is GridColumn, DirectCast(c.DataContext, GridColumn).VisibleIndex, 1000)).ToList.ElementAt(index.Value)
+                        adornedElement = ExtensionesDeDependencyObject.VisualTreeDescendants(Of ColumnHeaderDockPanel)(DataGrid).OrderBy(Function(c) If(TypeOf c.DataContext Is GridColumn, DirectCast(c.DataContext, GridColumn).VisibleIndex, 1000)).ToList.ElementAt(index.Value)
                     Else
                         ' With no indicators, or when an indicator is being dragged, the mark goes
                         ' on the last header.
-                        adornedElement = VisualTreeDescendants(Of ColumnHeaderDockPanel)(DataGrid).LastOrDefault
+                        adornedElement = ExtensionesDeDependencyObject.VisualTreeDescendants(Of ColumnHeaderDockPanel)(DataGrid).LastOrDefault
                     End If
                 End If
             End If
@@ -657,7 +657,7 @@ Public Class DralaZaGridView
     ''' </summary>
     Private Sub DataGrid_DragEnter() Handles DataGrid.PreviewDragEnter
         If Query Is Nothing OrElse Query.AllowChanges Then
-            For Each v In VisualTreeDescendants(Of FrameworkElement)(DataGrid)
+            For Each v In ExtensionesDeDependencyObject.VisualTreeDescendants(Of FrameworkElement)(DataGrid)
                 AddHandler v.PreviewDragEnter, AddressOf CancelEvent
                 AddHandler v.PreviewDragOver, AddressOf CancelEvent
             Next
@@ -686,7 +686,7 @@ Public Class DralaZaGridView
     Private Sub DataGrid_DragLeave() Handles DataGrid.DragLeave
         RemplazarCurrentAdorner(Nothing, Nothing)
 
-        For Each v In VisualTreeDescendants(Of FrameworkElement)(DataGrid)
+        For Each v In ExtensionesDeDependencyObject.VisualTreeDescendants(Of FrameworkElement)(DataGrid)
             RemoveHandler v.PreviewDragEnter, AddressOf CancelEvent
             RemoveHandler v.PreviewDragOver, AddressOf CancelEvent
         Next
@@ -921,7 +921,7 @@ Public Class DralaZaGridView
     Public Sub CustomExport(exportType As ExportTypes, file As System.IO.FileInfo) Implements IPrintableWithCustomExport.CustomExport
         ' Card mode shows a warning and writes no file.
         If ViewKind = DralaZaGridViewKinds.Card Then
-            BoxWarning(Language.Literals.ThisPanelCannotBeExportedInCardsMode)
+            BoxWarning(ValmeZo.Language.Literals.ThisPanelCannotBeExportedInCardsMode)
         Else
             If exportType = ExportTypes.CSV Then
                 Me.DataGrid.View.ExportToCsv(file.FullName)
@@ -948,7 +948,7 @@ Public Class DralaZaGridView
                     ' An icon set type of -1 cannot be saved, so saving fails with an exception
                     ' naming the field.
                     If iconFormat = -1 Then
-                        Throw New SydadexException(String.Format(Language.Literals.CurrentlyItIsNotPossibleToModifyDefaultIconsOfConditionalFormatsThisConditionalFormatMustBeDeletedIntColumnParameterBetweenParenthesesInOrderToSaveThisDocument, cd.FieldName))
+                        Throw New SydadexException(String.Format(ValmeZo.Language.Literals.CurrentlyItIsNotPossibleToModifyDefaultIconsOfConditionalFormatsThisConditionalFormatMustBeDeletedIntColumnParameterBetweenParenthesesInOrderToSaveThisDocument, cd.FieldName))
                     End If
                 End If
             Next

@@ -500,7 +500,7 @@ Public Class GridViewHelperForQueries
     Private Sub ChangeDefaultTotalSummaryVisibility(col As ColumnBase)
 
         Dim c = col.ColumnViewModel()
-        Dim Grid = Cast(Of GridControl)(DataControl)
+        Dim Grid = ExtensionesDeObject_Sql.Cast(Of GridControl)(DataControl)
         Dim summary = Grid.GetDefaultTotalSummary(c)
         ' The update is batched so adding or toggling the summary refreshes the totals once.
         Grid.TotalSummary.BeginUpdate()

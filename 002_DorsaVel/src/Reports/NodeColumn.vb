@@ -34,7 +34,7 @@ Namespace Reports
 
         Public Function ColumnasSeleccionadas() As IEnumerable(Of QueryColumn) Implements IColumnView.ColumnasSeleccionadas
             ' Returns the multi-selected column nodes under PadreReal, not just this node.
-            Return SubNodos(Of NodeColumn)(PadreReal).Where(Function(node) node.IsMultipleSelected).Select(Function(node) node.Item)
+            Return ExtensionesDeItemsControls.SubNodos(Of NodeColumn)(PadreReal).Where(Function(node) node.IsMultipleSelected).Select(Function(node) node.Item)
         End Function
 
     End Class

@@ -29,7 +29,7 @@ Namespace Reports
         End Sub
 
         Private Sub Properties()
-            If VentanaBase.MostrarVentana(New PanelCubeItemProperties(Me.CubeItem)) Then
+            If Paneles.VentanaBase.MostrarVentana(New PanelCubeItemProperties(Me.CubeItem)) Then
                 UpdateText()
             End If
         End Sub
@@ -39,12 +39,12 @@ Namespace Reports
             ' only this node is removed, after asking with its name and kind.
             Dim selected = TreeView.SelectedItems(Of NodeCubeItem).ToList
             If selected.Count > 1 Then
-                If UserInteraction.Question(Language.Literals.AskWantDeleteAllSelectedCubeElements) Then
+                If UserInteraction.Question(ValmeZo.Language.Literals.AskWantDeleteAllSelectedCubeElements) Then
                     For Each node In selected
                         node.RemoveFromParent()
                     Next
                 End If
-            ElseIf UserInteraction.Question(String.Format(Language.Literals.AskWantRemoveParameterParameterBetweenQuotes, If(Me.CubeItem.IsFolder, Language.Literals.TheFolderLowerCase, Language.Literals.TheCubeElementLowerCase), Texto)) Then
+            ElseIf UserInteraction.Question(String.Format(ValmeZo.Language.Literals.AskWantRemoveParameterParameterBetweenQuotes, If(Me.CubeItem.IsFolder, ValmeZo.Language.Literals.TheFolderLowerCase, ValmeZo.Language.Literals.TheCubeElementLowerCase), Texto)) Then
                 Me.RemoveFromParent()
             End If
         End Sub

@@ -16,7 +16,7 @@ Namespace Reports
         ''' </summary>
         Protected CubeItems As List(Of ICubeItem)
 
-        Protected ReadOnly NewFolderCommand As New Comando(Language.Literals.NewFolder, Sub() NewFolder(), Nothing) With {
+        Protected ReadOnly NewFolderCommand As New Comando(ValmeZo.Language.Literals.NewFolder, Sub() NewFolder(), Nothing) With {
             .Icono = Recursos.BitmapImage("/Resources/img/16x16/folder.png")}
 
         Public Sub New(items As List(Of ICubeItem))
@@ -32,7 +32,7 @@ Namespace Reports
             Dim ci As New CubeItem
             ' The folder is added only if the properties window is confirmed; cancelling discards
             ' it.
-            If VentanaBase.MostrarVentana(New PanelCubeItemProperties(ci)) Then
+            If Paneles.VentanaBase.MostrarVentana(New PanelCubeItemProperties(ci)) Then
                 Me.AddNewChild(ci)
             End If
         End Sub

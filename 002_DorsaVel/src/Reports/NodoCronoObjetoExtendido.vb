@@ -20,23 +20,23 @@ Namespace Reports
 #Region "Documentación"
 		Protected ReadOnly EditDocumentationCommand As Comando
 		Protected ReadOnly OpenDocumentationCommand As Comando
-		Protected ReadOnly OpenCatalogDocumentationCommand As Comando = New Comando(ShowCatalogDocumentation,
+		Protected ReadOnly OpenCatalogDocumentationCommand As Comando = New Comando(ValmeZo.Language.Literals.ShowCatalogDocumentation,
 			Sub() Objeto.OpenCatalogDocumentation) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/about.png")}
 #End Region
 
 #Region "Los commandos de árboles "
 		Private ReadOnly CloseAllFoldersCommand As Comando = New Comando(Literals.CloseAllFolders, Sub() Me.CloseAllFolders)
-		Private ReadOnly CloseAllFoldersButMeCommand As Comando = New Comando(CloseOtherFolders, Sub() Me.CloseAllFoldersButMe)
-		Private ReadOnly OpenAllSubFoldersCommand As Comando = New Comando(OpenAllSubfolder, Sub() Me.OpenSubFolders)
+		Private ReadOnly CloseAllFoldersButMeCommand As Comando = New Comando(ValmeZo.Language.Literals.CloseOtherFolders, Sub() Me.CloseAllFoldersButMe)
+		Private ReadOnly OpenAllSubFoldersCommand As Comando = New Comando(ValmeZo.Language.Literals.OpenAllSubfolder, Sub() Me.OpenSubFolders)
 #End Region
 
 #Region "Acciones de doble clic y arrastrar"
-		Private ReadOnly PasarAConsultaCommand As Comando = New Comando(PassToQuery, Sub() Me.PasarAConsulta())
-		Private ReadOnly PasarExpresionAConsultaCommand As Comando = New Comando(PassToQueryParenthesesCalculatedColumn,
+		Private ReadOnly PasarAConsultaCommand As Comando = New Comando(ValmeZo.Language.Literals.PassToQuery, Sub() Me.PasarAConsulta())
+		Private ReadOnly PasarExpresionAConsultaCommand As Comando = New Comando(ValmeZo.Language.Literals.PassToQueryParenthesesCalculatedColumn,
 																				 ReplaceWithCalculationCommands()) With {.BindVisibility = True}
-		Private ReadOnly PasarTodosAConsultaCommand As Comando = New Comando(PassAllToQuery, Sub() Me.PasarTodosAConsulta())
-		Private ReadOnly MarcarObjetosCompatiblesCommand As Comando = New Comando(HighlightCompatibleObjects, Sub() Me.MarcarObjetosCompatibles())
-		Private ReadOnly ActualizarListaDeValoresCommand As Comando = New Comando(UpdateListOfValues, Sub() Me.ActualizarListaDeValores())
+		Private ReadOnly PasarTodosAConsultaCommand As Comando = New Comando(ValmeZo.Language.Literals.PassAllToQuery, Sub() Me.PasarTodosAConsulta())
+		Private ReadOnly MarcarObjetosCompatiblesCommand As Comando = New Comando(ValmeZo.Language.Literals.HighlightCompatibleObjects, Sub() Me.MarcarObjetosCompatibles())
+		Private ReadOnly ActualizarListaDeValoresCommand As Comando = New Comando(ValmeZo.Language.Literals.UpdateListOfValues, Sub() Me.ActualizarListaDeValores())
 #End Region
 
 		''' <summary>
@@ -142,7 +142,7 @@ Namespace Reports
 		End Sub
 
 		Private Sub PassExpressionToQuery(ByVal op As CustomSqlFunctions)
-			Cast(Of IExpressionReceiver)(Receptor).ReceiveFunction(Objeto, op)
+			ExtensionesDeObject_Sql.Cast(Of IExpressionReceiver)(Receptor).ReceiveFunction(Objeto, op)
 		End Sub
 
 		Private Sub MarcarObjetosCompatibles()
@@ -207,13 +207,13 @@ Namespace Reports
 		''' current culture, e.g. "1,000" in English.
 		''' </summary>
 		Private Iterator Function ReplaceWithCalculationCommands() As IEnumerable(Of Comando)
-			Yield New Comando(CountFemale,
+			Yield New Comando(ValmeZo.Language.Literals.CountFemale,
 				Sub() PassExpressionToQuery(CustomSqlFunctions.CountFemale), Function() Objeto.EsDimension) With {.BindVisibility = True}
-			Yield New Comando(CountFemaleDistinct,
+			Yield New Comando(ValmeZo.Language.Literals.CountFemaleDistinct,
 				Sub() PassExpressionToQuery(CustomSqlFunctions.CountFemaleDistinct), Function() Objeto.EsDimension) With {.BindVisibility = True}
-			Yield New Comando(String.Format(DivideByParameter, 1000.ToString("N0")),
+			Yield New Comando(String.Format(ValmeZo.Language.Literals.DivideByParameter, 1000.ToString("N0")),
 				Sub() PassExpressionToQuery(CustomSqlFunctions.Divide1000), Function() Objeto.EsIndicador AndAlso Objeto.GetDataType().IsNumericType AndAlso Objeto.GetDataType().IsDateType = False) With {.BindVisibility = True}
-			Yield New Comando(String.Format(DivideByParameter, 1000000.ToString("N0")),
+			Yield New Comando(String.Format(ValmeZo.Language.Literals.DivideByParameter, 1000000.ToString("N0")),
 				Sub() PassExpressionToQuery(CustomSqlFunctions.Divide1000000), Function() Objeto.EsIndicador AndAlso Objeto.GetDataType().IsNumericType AndAlso Objeto.GetDataType().IsDateType = False) With {.BindVisibility = True}
 			Yield New Comando(Year,
 				Sub() PassExpressionToQuery(CustomSqlFunctions.Year), Function() Objeto.GetDataType().IsDateType) With {.BindVisibility = True}

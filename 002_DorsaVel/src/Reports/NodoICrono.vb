@@ -8,7 +8,7 @@ Namespace Reports
 		Inherits Nodo
 
 		Private ReadOnly Panel As IPanelFormula
-		Private ReadOnly PasarAFormulaCommand As Comando = New Comando(PassToFormula, Sub() PasarAFormula)
+		Private ReadOnly PasarAFormulaCommand As Comando = New Comando(ValmeZo.Language.Literals.PassToFormula, Sub() PasarAFormula)
 
 		''' <summary>
 		''' Un nuevo nodo icrono

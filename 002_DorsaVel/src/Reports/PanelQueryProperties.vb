@@ -131,7 +131,7 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
                     Dim sliceUri = Catalogo.GetDataUrl(cronSql, SchemaMode.WithSchema).ToString
                     ' CargarDatos runs and compares cronoSQL.Text, so this appended service URL is
                     ' part of that text.
-                    cronoSQL.Text = cronSql & New String(Chr(13), 5) & String.Format(Language.Literals.HyphenHyphenServiceUrlColonParameter, sliceUri)
+                    cronoSQL.Text = cronSql & New String(Chr(13), 5) & String.Format(ValmeZo.Language.Literals.HyphenHyphenServiceUrlColonParameter, sliceUri)
                 End If
 
             End If
@@ -155,7 +155,7 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
             Catalogo.TranspileSingle(Query.CronoSqlSinGuids(Nothing))
             Return True
         Catch ex As Exception
-            Box(Language.Literals.ThereIsAnErrorWithTheQuery, ex)
+            Box(ValmeZo.Language.Literals.ThereIsAnErrorWithTheQuery, ex)
             Return False
         End Try
     End Function

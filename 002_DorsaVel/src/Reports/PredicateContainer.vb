@@ -212,7 +212,7 @@ Namespace Reports
             Me.Dispatcher.BeginInvoke(Sub() Me.SetValue(VisiblePredicatesCountProperty, Me.PredicateBoxes.Where(Function(rpb) rpb.Visibility = System.Windows.Visibility.Visible).Count), DispatcherPriority.Input)
         End Sub
         Private Function PredicateBoxes() As IEnumerable(Of PredicateBoxBase)
-            Return VisualTreeChilds(Of PredicateBoxBase)(Me)
+            Return ExtensionesDeDependencyObject.VisualTreeChilds(Of PredicateBoxBase)(Me)
         End Function
         Protected Overrides Sub OnDrop(e As DragEventArgs)
             ' Marked handled before any check, so a rejected drop still does not bubble to
@@ -222,7 +222,7 @@ Namespace Reports
                 Dim rpb As RibbonPredicateBox = Nothing
                 ' rpb stays Nothing when the drop lands outside any predicate box, and DropItem
                 ' then receives Nothing as the target.
-                If TypeOf e.OriginalSource Is DependencyObject Then rpb = VisualTreeAncestor(Of RibbonPredicateBox)(CType(e.OriginalSource, DependencyObject))
+                If TypeOf e.OriginalSource Is DependencyObject Then rpb = ExtensionesDeDependencyObject.VisualTreeAncestor(Of RibbonPredicateBox)(CType(e.OriginalSource, DependencyObject))
                 MultiPredicate.DropItem(rpb?.PredicateBase, e, Sheet)
             End If
         End Sub

@@ -4,6 +4,14 @@ Option Explicit On
 
 Namespace View
 Partial Public Class PanelDiagram
-    ' Its named elements are declared by the class's XAML.
+    
+    '''<summary>
+    '''RibbonTabInicio control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Friend WithEvents RibbonTabInicio As Global.DevExpress.Xpf.Ribbon.RibbonPage
 End Class
 End Namespace

@@ -24,7 +24,8 @@ Namespace Global.Sydadex.Sql
         End Function
 
         Protected Overrides Function TranspileText(text As String, context As Object) As String
-            If Not IfNotExists Then Return text
+            ' Ansi sources (PostgreSQL, MariaDB, SQLite) read IF NOT EXISTS as written.
+            If Not IfNotExists OrElse SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi Then Return text
             Select Case ObjectKind
                 Case "SCHEMA"
                     ' CREATE SCHEMA must be alone in its batch, hence EXEC.

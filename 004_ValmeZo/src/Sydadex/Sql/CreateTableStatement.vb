@@ -207,7 +207,7 @@ Namespace Global.Sydadex.Sql
                     text = text.Substring(0, close).TrimEnd & $"," & vbCrLf & $"    CONSTRAINT {Identifier.Bracket("BK_" & Main.Name)} UNIQUE ({String.Join(", ", bk.Select(Function(c) Identifier.Bracket(c.ColumnName)))})" & vbCrLf & text.Substring(close)
                 End If
             End If
-            If IfNotExists Then
+            If IfNotExists AndAlso SqlTextAdapter.DialectOf(context) <> SqlDialect.Ansi Then
                 text = Regex.Replace(text, "^(CREATE\s+TABLE\s+)IF\s+NOT\s+EXISTS\s+", "$1", RegexOptions.IgnoreCase)
                 text = $"IF OBJECT_ID(N'{Main.FullName.Replace("'", "''")}', N'U') IS NULL" & vbCrLf & text
             End If

@@ -153,11 +153,12 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' The classes that can be instantiated as the given type: not abstract, not marked
-        ''' IStatic, not open generic, and the type itself or derived from it or implementing it.
+        ''' IStatic (unless the type is an interface they serve: Github, MarkdownConverter...), not
+        ''' open generic, and the type itself or derived from it or implementing it.
         ''' </summary>
         Public Shared Function ConcreteTypes(type As Type) As IEnumerable(Of Type)
             If type Is Nothing Then Return Enumerable.Empty(Of Type)
-            Dim candidates = AllClasses.Where(Function(t) Not t.IsAbstract AndAlso Not GetType(IStatic).IsAssignableFrom(t))
+            Dim candidates = AllClasses.Where(Function(t) Not t.IsAbstract AndAlso (type.IsInterface OrElse Not GetType(IStatic).IsAssignableFrom(t)))
             Dim result = candidates.Where(Function(t) Not t.ContainsGenericParameters AndAlso type.IsAssignableFrom(t)).ToList()
             ' A generic class (ExpressionOf(Of T)) serves a constructed type (IExpression(Of String))
             ' once it is built with the same type arguments.

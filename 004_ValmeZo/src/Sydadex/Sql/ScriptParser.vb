@@ -608,7 +608,7 @@ Namespace Global.Sydadex.Sql
             End While
             Expect("INDEX")
             If IsWordAt(0, "IF") AndAlso IsWordAt(1, "NOT") AndAlso IsWordAt(2, "EXISTS") Then node.IfNotExists = True : P += 3
-            node.Main = ReadIdentifier()
+            If Not IsWordAt(0, "ON") Then node.Main = ReadIdentifier()
             Expect("ON")
             node.TableName = ReadIdentifier()
             If node.TableName IsNot Nothing Then node.References.Add(node.TableName)

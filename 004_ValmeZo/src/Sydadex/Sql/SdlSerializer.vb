@@ -793,7 +793,7 @@ Public NotInheritable Class SdlSerializer
     ''' </summary>
     Private Shared Function IsLanguageType(t As Type) As Boolean
         If t Is Nothing OrElse t Is GetType(Object) Then Return False
-        If GetType(IExpression).IsAssignableFrom(t) OrElse GetType(IStatement).IsAssignableFrom(t) Then Return True
+        If GetType(IExpression).IsAssignableFrom(t) OrElse GetType(IStatement).IsAssignableFrom(t) OrElse GetType(ISydadexConsulta).IsAssignableFrom(t) Then Return True
         Dim item = ItemTypeOf(t)
         Return item IsNot Nothing AndAlso item IsNot GetType(Object) AndAlso GetType(IStatement).IsAssignableFrom(item)
     End Function

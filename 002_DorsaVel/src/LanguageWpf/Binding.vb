@@ -1,10 +1,10 @@
 Imports System.Globalization
 Imports System.Windows.Markup
 
-Namespace Global.ValmeZo.Language.Wpf
+Namespace LanguageWpf
 ''' <summary>
 ''' {wpf:Binding Descripciones!Alias}: a localized text. The key is the part after '!' (the part
-''' before it names the old resource set), looked up in <see cref="Literals"/>; Esp is the Spanish
+''' before it names the old resource set), looked up in <see cref="ValmeZo.Language.Literals"/>; Esp is the Spanish
 ''' text, used when the language is Spanish or when the resources have no such key. Language names
 ''' the culture to use; any other value (or none) means the current UI language.
 ''' </summary>
@@ -38,14 +38,14 @@ Public Class Binding
             Catch ex As CultureNotFoundException
             End Try
         End If
-        Return If(Literals.Culture, CultureInfo.CurrentUICulture)
+        Return If(ValmeZo.Language.Literals.Culture, CultureInfo.CurrentUICulture)
     End Function
 
     Public Overrides Function ProvideValue(serviceProvider As IServiceProvider) As Object
         Dim culture = Cultura()
         If Esp IsNot Nothing AndAlso culture.TwoLetterISOLanguageName = "es" Then Return Esp
         If Key = String.Empty Then Return If(Esp, String.Empty)
-        Dim text = Literals.ResourceManager.GetString(Key, culture)
+        Dim text = ValmeZo.Language.Literals.ResourceManager.GetString(Key, culture)
         Return If(text, If(Esp, Key))
     End Function
 End Class

@@ -1,7 +1,7 @@
 Imports DevExpress.Xpf.Bars
 Imports ValmeZo.Language
 
-Namespace Controls.Grid
+Namespace Controls
 ''' <summary>
 ''' A ribbon button that clears the property PropertyName of its DataContext (the panel or model
 ''' being edited): the list, selection or value held there is removed.
