@@ -19,7 +19,28 @@ Public Class DeployStepAction
     Protected Overrides Function CreateActions() As IEnumerable(Of Common.EngineAction)
         ' Takes only instructions of this step's type, in file order. ToList fixes the set
         ' when the actions are created.
-        Return Me.DeployProject.Instructions.Where(Function(i) i.Type = Me.InstructionType).Select(Function(i) New ExecuteInstructionAction(i)).ToList
+        Dim instructions = Me.DeployProject.Instructions.Where(Function(i) i.Type = Me.InstructionType).ToList
+        If Me.InstructionType = Global.Sydadex.Sql.InstructionType.Tables Then instructions = ReferencedTablesFirst(instructions)
+        Return instructions.Select(Function(i) New ExecuteInstructionAction(i)).ToList
+    End Function
+
+    ''' <summary>
+    ''' The tables in file order, but each after the tables of the deploy its foreign keys reference
+    ''' (a CREATE TABLE fails when a table it references does not exist yet).
+    ''' </summary>
+    Private Shared Function ReferencedTablesFirst(tables As List(Of Sql.IInstruccion)) As List(Of Sql.IInstruccion)
+        Dim ordered As New List(Of Sql.IInstruccion)
+        Dim visited As New HashSet(Of Sql.IInstruccion)
+        Dim add As Action(Of Sql.IInstruccion) = Nothing
+        add = Sub(t)
+                  If Not visited.Add(t) Then Return
+                  For Each referenced As String In If(TryCast(t, Sql.ICreateTable)?.ForeignTables, Enumerable.Empty(Of String))
+                      tables.Where(Function(r) r.MainIdentifier.EsIgualA(referenced)).ToList.ForEach(add)
+                  Next
+                  ordered.Add(t)
+              End Sub
+        tables.ForEach(add)
+        Return ordered
     End Function
 
     Public Overrides Function ToString() As String

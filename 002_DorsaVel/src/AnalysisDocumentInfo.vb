@@ -19,7 +19,7 @@ Public Class AnalysisDocumentInfo : Inherits DocumentInfo
         PanelsCount = dashboard.AllPanels.Count
 
         ' A panel without a query or without columns adds 0 instead of making the sum Nothing.
-        ColumnsCount = dashboard.AllPanels.Sum(Function(p) (p.Query?.Columns?.Count).IfIsNull(0))
+        ColumnsCount = dashboard.AllPanels.Sum(Function(p) (p.Consulta?.Columns?.Count).IfIsNull(0))
 
         DocumentLocation = dashboard.ReportDefinition?.Localizator
         Guid = dashboard.Guid

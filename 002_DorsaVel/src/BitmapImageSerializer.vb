@@ -20,7 +20,7 @@ Public Class BitmapImageSerializer : Inherits Serializer(Of BitmapImage)
     Public Property Bytes As Byte()
         Get
             ' No file extension is passed, so ToByteArray chooses the encoding itself.
-            Return Item.ToByteArray(FileExtensions.None)
+            Return Item.ToByteArray(FileExtensions.Empty)
         End Get
         Set(value As Byte())
             ' A BitmapImage takes its source only once, between BeginInit and EndInit, and it is

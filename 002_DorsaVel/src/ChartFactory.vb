@@ -99,43 +99,43 @@ Public Module ChartFactory
     Public Function TipoGraficoDevExpress(tipo As PanelType) As Type
 
         Select Case tipo
-            Case PanelType.BarraLateralDoble, PanelType.BarraHorizontalDoble
+            Case PanelType.Bars, PanelType.BarsHorizontal
                 Return GetType(BarSideBySideSeries2D)
-            Case PanelType.BarraLateralApilada, PanelType.BarraHorizontalApilado
+            Case PanelType.BarsStacked, PanelType.BarsHorizontalStacked
                 Return GetType(BarStackedSeries2D)
-            Case PanelType.BarraLateralPercent, PanelType.BarraHorizontalPercent
+            Case PanelType.BarsFullStacked, PanelType.BarsHorizontalFullStacked
                 Return GetType(BarFullStackedSeries2D)
-            Case PanelType.Aerea
+            Case PanelType.Areas
                 Return GetType(AreaSeries2D)
-            Case PanelType.AereaApilado
+            Case PanelType.AreasStacked
                 Return GetType(AreaStackedSeries2D)
-            Case PanelType.AereaPercent
+            Case PanelType.AreasFullStacked
                 Return GetType(AreaFullStackedSeries2D)
-            Case PanelType.AnillosArea
+            Case PanelType.AreasCorved
                 Return GetType(SplineAreaSeries2D)
-            Case PanelType.AnillosAreaApilada
+            Case PanelType.AreasCorvedStacked
                 Return GetType(SplineAreaStackedSeries2D)
-            Case PanelType.AnillosAreaPercent
+            Case PanelType.AreasCorvedFullStacked
                 Return GetType(SplineAreaFullStackedSeries2D)
-            Case PanelType.AereaEscalera
+            Case PanelType.AreasStep
                 Return GetType(AreaStepSeries2D)
-            Case PanelType.Lineal
+            Case PanelType.Line
                 Return GetType(LineSeries2D)
-            Case PanelType.Anillos
+            Case PanelType.LineCorved
                 Return GetType(SplineSeries2D)
-            Case PanelType.Escalera
+            Case PanelType.LineStep
                 Return GetType(LineStepSeries2D)
-            Case PanelType.Tarta, PanelType.TartaSemicircular
+            Case PanelType.Pie
                 Return GetType(PieSeries2D)
             Case PanelType.Donut
                 Return GetType(NestedDonutSeries2D)
-            Case PanelType.Burbuja, PanelType.DispersionBurbuja
+            Case PanelType.Bubble, PanelType.PointsXY
                 Return GetType(BubbleSeries2D)
-            Case PanelType.Embudo
+            Case PanelType.Funnel
                 Return GetType(FunnelSeries2D)
             Case PanelType.Stock
                 Return GetType(StockSeries2D)
-            Case PanelType.Velas
+            Case PanelType.CandleStick
                 Return GetType(CandleStickSeries2D)
             Case Else
                 Return GetType(BarSideBySideSeries2D)
@@ -148,31 +148,31 @@ Public Module ChartFactory
     ''' </summary>
     Public Function DxSerieTypeFromChartSerieSubtype(type As ChartSerieSubtype) As Type
         Select Case type
-            Case ChartSerieSubtype.Barras, ChartSerieSubtype.BarrasH
+            Case ChartSerieSubtype.Bar, ChartSerieSubtype.HorizontalBar
                 Return GetType(BarSideBySideSeries2D)
-            Case ChartSerieSubtype.BarrasApilado, ChartSerieSubtype.BarrasHApilado
+            Case ChartSerieSubtype.StackedBar, ChartSerieSubtype.StackedHorizontalBar
                 Return GetType(BarSideBySideStackedSeries2D)
-            Case ChartSerieSubtype.BarrasPercent, ChartSerieSubtype.BarrasHPercent
+            Case ChartSerieSubtype.FullStackedBar, ChartSerieSubtype.FullStackedHorizontalBar
                 Return GetType(BarSideBySideFullStackedSeries2D)
             Case ChartSerieSubtype.Area
                 Return GetType(AreaSeries2D)
-            Case ChartSerieSubtype.AreaApilado
+            Case ChartSerieSubtype.StackedArea
                 Return GetType(AreaStackedSeries2D)
-            Case ChartSerieSubtype.AreaPercent
+            Case ChartSerieSubtype.FullStackedArea
                 Return GetType(AreaFullStackedSeries2D)
-            Case ChartSerieSubtype.AreaAnillo
+            Case ChartSerieSubtype.SplineArea
                 Return GetType(SplineAreaSeries2D)
-            Case ChartSerieSubtype.AreaAnilloApilado
+            Case ChartSerieSubtype.StackedSplineArea
                 Return GetType(SplineAreaStackedSeries2D)
-            Case ChartSerieSubtype.AreaAnilloPercent
+            Case ChartSerieSubtype.FullStackedSplineArea
                 Return GetType(SplineAreaFullStackedSeries2D)
-            Case ChartSerieSubtype.Lineas
+            Case ChartSerieSubtype.Line
                 Return GetType(LineSeries2D)
-            Case ChartSerieSubtype.Anillos
+            Case ChartSerieSubtype.Spline
                 Return GetType(SplineSeries2D)
-            Case ChartSerieSubtype.TartaSemicircular, ChartSerieSubtype.Tarta
+            Case ChartSerieSubtype.Donut, ChartSerieSubtype.Pie
                 Return GetType(PieSeries2D)
-            Case ChartSerieSubtype.Dispersion, ChartSerieSubtype.DispersionDobleCursor
+            Case ChartSerieSubtype.PointsXY, ChartSerieSubtype.Bubble
                 Return GetType(BubbleSeries2D)
                 'No soporta velas pq no dejan poner y tampoco hay forma 
                 'de metel el valor de apertura
@@ -205,6 +205,14 @@ Public Module ChartFactory
     End Function
 
     Public ReadOnly DefaultSeriesType As Type = GetType(BarSideBySideSeries2D)
+
+    ''' <summary>
+    ''' A new DevExpress series of the type that draws the subtype; throws for a subtype that has
+    ''' none, as DxSerieTypeFromChartSerieSubtype does.
+    ''' </summary>
+    Public Function CreateSeriesInstanceByChartSerieSubtype(subtype As ChartSerieSubtype) As Series
+        Return CType(Activator.CreateInstance(DxSerieTypeFromChartSerieSubtype(subtype)), Series)
+    End Function
 
 #End Region
 

@@ -30,6 +30,13 @@ Public Class ClipboardHtmlTable
         Me.Rows = filas
     End Sub
 
+    ''' <summary>
+    ''' Tabla con todas las columnas y filas de un DataTable
+    ''' </summary>
+    Public Sub New(ByVal table As DataTable)
+        Me.New(table.Columns.Cast(Of DataColumn).Select(Function(c) New ClipboardHtmlColumn(c)).ToList, table.Rows.Cast(Of DataRow).ToList)
+    End Sub
+
     Private _TableElement As XElement
     ''' <summary>
     ''' Retorna el código HTML

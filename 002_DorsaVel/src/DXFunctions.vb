@@ -107,7 +107,7 @@ Public Module DXFunctions
 
     Private Function GenerateItemTemplate(itemTemplate As Func(Of Object, Comando)) As DataTemplate
         Dim dt = New DataTemplate()
-        Dim itemFactory = New FrameworkElementFactory(GetType(Controls.ContentControl))
+        Dim itemFactory = New FrameworkElementFactory(GetType(System.Windows.Controls.ContentControl))
         itemFactory.AddHandler(FrameworkElement.LoadedEvent, New RoutedEventHandler(AddressOf OnItemTemplateLoaded))
         dt.VisualTree = itemFactory
         dt.Seal()

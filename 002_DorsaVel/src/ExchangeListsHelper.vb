@@ -34,13 +34,13 @@ Public Class ExchangeListsHelper(Of T)
     Public Sub AddSelectedItemsToTarget() Handles ListViewSource.MouseDoubleClick
         ' A snapshot is taken first because removing items from DataSource changes
         ' SelectedItems during the loop.
-        For Each item In ListViewSource.SelectedItems.ToList
+        For Each item In ListViewSource.SelectedItems.ToList(Of Object)
             Control.DataTarget.Add(item)
             Control.DataSource.Remove(item)
         Next
     End Sub
     Public Sub RemoveSelectedItemsFromTarget() Handles ListViewTarget.MouseDoubleClick
-        For Each item In ListViewTarget.SelectedItems.ToList
+        For Each item In ListViewTarget.SelectedItems.ToList(Of Object)
             Control.DataTarget.Remove(item)
             Control.DataSource.Add(item)
         Next
@@ -102,9 +102,9 @@ Public Class ExchangeListsHelper(Of T)
         ' to be a T.
         If DragSource Is ListViewTarget AndAlso
            TypeOf dragObject Is IList AndAlso
-           TypeOf DirectCast(dragObject, IList).FirstNotNull Is T Then
+           TypeOf DirectCast(dragObject, IList).FirstNotNull(Of Object) Is T Then
             Dim list As IList = dragObject
-            For Each item In list.ToList
+            For Each item In list.ToList(Of Object)
                 RemoveFromTarget(item)
             Next
         End If

@@ -37,7 +37,7 @@ Public Module Exportacion
             Else
                 print = CrearImagePrintableLink(controlToExport)
             End If
-            print.PaperKind = Drawing.Printing.PaperKind.A4
+            print.PaperKind = System.Drawing.Printing.PaperKind.A4
             print.DocumentName = documentName
             Return print
         Catch ex As Exception

@@ -12,7 +12,7 @@ Public Module ExtensionesDeAlternetEditor
    ''' </summary>
    <Runtime.CompilerServices.Extension()>
    Public Sub GoToLine(editor As TextEditor, num As Integer)
-      editor.Position = New Drawing.Point(0, num - 1)
+      editor.Position = New System.Drawing.Point(0, num - 1)
       editor.Selection.SelectLine()
       editor.MoveToLine(num - 1, 2)
    End Sub

@@ -33,7 +33,7 @@ Public Module ExtensionesDeBaseLayoutItem
          group.Items.Clear()
          For Each lay In layout.Items
             Dim child As BaseLayoutItem
-            If lay.Orientation = LayoutOrientation.Panel Then
+            If lay.Orientation = LayoutOrientation.Terminal Then
                child = panelConstructor(lay.DataPanel)
             ElseIf lay.Orientation = LayoutOrientation.Tabbed Then
                child = New TabbedGroup
@@ -50,7 +50,7 @@ Public Module ExtensionesDeBaseLayoutItem
    <Runtime.CompilerServices.Extension()>
    Public Function WindowsOrientation(layout As ILayout) As System.Windows.Controls.Orientation
       ' Any orientation other than Horizontal, including Panel and Tabbed, maps to Vertical.
-      If layout.Orientation = LayoutOrientation.Horizontal Then
+      If layout.Orientation = LayoutOrientation.Horitzontal Then
          Return System.Windows.Controls.Orientation.Horizontal
       Else
          Return System.Windows.Controls.Orientation.Vertical

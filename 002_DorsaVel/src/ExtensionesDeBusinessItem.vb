@@ -27,15 +27,15 @@ Public Module ExtensionesDeBusinessItem
       End If
       If obj.EsIndicador Then
          Select Case nature
-            Case ObjectNature.Indicador_numérico
+            Case ObjectNature.NumericItem
                Return Recursos.BitmapImage("/Resources/img/16x16/indicator_number.png")
-            Case ObjectNature.Indicador_de_fechas
+            Case ObjectNature.DateItem
                Return Recursos.BitmapImage("/Resources/img/16x16/indicator_date.png")
-            Case ObjectNature.Indicador_informativo
+            Case ObjectNature.InfoItem
                Return Recursos.BitmapImage("/Resources/img/16x16/indicator_information.png")
-            Case ObjectNature.Indicador_solo_muestra_el_valor
+            Case ObjectNature.SecondaryItem
                Return Recursos.BitmapImage("/Resources/img/16x16/bullet_ball_red_opacity.png")
-            Case ObjectNature.Indicador_restringido
+            Case ObjectNature.ObsoleteItem
                Return Recursos.BitmapImage("/Resources/img/16x16/forbidden.png")
             Case Else
                ' Indicator natures without a dedicated icon fall back to the red bullet.

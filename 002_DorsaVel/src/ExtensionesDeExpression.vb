@@ -21,7 +21,7 @@ Public Module ExtensionesDeExpression
             ' some or all of the definition windows.
             If UserInteraction.PreguntaCancelable(msj, False) Then
                 For Each Variable In vars
-                    Dim parameter As New Parameter With {.Key = Variable, .Description = Variable.NormalizarLiteral()}
+                    Dim parameter As New Parameter With {.Key = Variable, .Description = Variable.NormalizarLiteral(Globalization.CultureInfo.CurrentCulture)}
                     ' When the catalog already holds a parameter with this key, its settings
                     ' are copied in, so the panel opens pre-filled.
                     Dim taken = cat.Parameters.FirstOrDefault(Function(p) p.Key.EsEquivalente(Variable))
@@ -43,7 +43,7 @@ Public Module ExtensionesDeExpression
     Public Sub LocalizeBusinessItemOnCatalog(exp As CronoExpression, view As DependencyObject)
         Dim control = view.VisualTreeAncestor(Of IControlWithCatalogView)()
         If Not control Is Nothing Then
-            control.FindBusinessItem(exp.BusinessItem)
+            ExtensionesDeIControlWithCatalogView.FindBusinessItem(control, exp.BusinessItem)
         End If
     End Sub
 

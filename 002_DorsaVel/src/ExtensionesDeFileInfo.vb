@@ -47,7 +47,7 @@ Public Module ExtensionesDeFileInfo
                 Try
                     Return origen.Renombrar(dialogSK.FileName)
                 Catch ex As Exception
-                    ex.Box
+                    Box(ex)
                 End Try
             End If
         End If

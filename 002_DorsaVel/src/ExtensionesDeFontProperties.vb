@@ -67,7 +67,7 @@ Public Module ExtensionesDeFontProperties
         fontProperties.Subscript = cp.Subscript
         fontProperties.Superscript = cp.Superscript
         ' A missing or empty editor colour leaves the existing ForegroundColor untouched.
-        If cp.ForeColor.HasValue AndAlso cp.ForeColor.Value <> Drawing.Color.Empty Then fontProperties.ForegroundColor = cp.ForeColor.Value.ToNamedColor
+        If cp.ForeColor.HasValue AndAlso cp.ForeColor.Value <> System.Drawing.Color.Empty Then fontProperties.ForegroundColor = cp.ForeColor.Value.ToNamedColor
         ' An empty font name is stored as null so it later falls back to the system font.
         fontProperties.FontName = cp.FontName.NullIfEmpty
         ' A null Bold or Italic (mixed formatting) is stored as False.
@@ -85,7 +85,7 @@ Public Module ExtensionesDeFontProperties
         ' Value 0 means no strikeout. Doble draws two strikethrough lines at offsets +0.5 and
         ' -0.5.
         If fontProperties.StrikeoutType <> 0 Then
-            If fontProperties.StrikeoutType = Common.StrikeoutTypes.Doble Then
+            If fontProperties.StrikeoutType = Common.StrikeoutTypes.[Double] Then
                 list.Add(New TextDecoration() With {.Location = TextDecorationLocation.Strikethrough, .PenOffset = 0.5})
                 list.Add(New TextDecoration() With {.Location = TextDecorationLocation.Strikethrough, .PenOffset = -0.5})
             Else
@@ -107,7 +107,7 @@ Public Module ExtensionesDeFontProperties
             If pn.Brush IsNot Nothing OrElse (pn.DashStyle IsNot Nothing AndAlso pn.DashStyle.Dashes.Count > 0) Then
                 und.Pen = pn
             End If
-            If fontProperties.UnderlineType = Common.UnderlineTypes.Doble Then
+            If fontProperties.UnderlineType = Common.UnderlineTypes.[Double] Then
                 ' The clone is taken before the offsets change, so both lines share the same
                 ' pen. They sit at -0.3 and 1.7, two units apart.
                 Dim und2 = und.Clone
@@ -127,17 +127,17 @@ Public Module ExtensionesDeFontProperties
         Select Case underlineType
             ' Normal and Thick variants share a pattern; thickness is set by the caller. Any
             ' type not listed returns Nothing, and its pen is used only if it has a colour.
-            Case Common.UnderlineTypes.DesvanecidoDobleGuion, Common.UnderlineTypes.ThickDesvanecidoDobleGuion
+            Case Common.UnderlineTypes.DashDotDotted, Common.UnderlineTypes.ThickDashDotDotted
                 Return DashStyles.DashDotDot
-            Case Common.UnderlineTypes.DesvanecidoGuionPunto, Common.UnderlineTypes.ThickDesvanecidoGuionPunto
+            Case Common.UnderlineTypes.DashDotted, Common.UnderlineTypes.ThickDashDotted
                 Return DashStyles.DashDot
-            Case Common.UnderlineTypes.Guion, Common.UnderlineTypes.ThickGuion
+            Case Common.UnderlineTypes.Dashed, Common.UnderlineTypes.ThickDashed
                 Return DashStyles.Dash
-            Case Common.UnderlineTypes.Punto, Common.UnderlineTypes.ThickPunto
+            Case Common.UnderlineTypes.Dotted, Common.UnderlineTypes.ThickDotted
                 Return DashStyles.Dot
-            Case Common.UnderlineTypes.LongDash, Common.UnderlineTypes.ThickLongDash
+            Case Common.UnderlineTypes.LongDashed, Common.UnderlineTypes.ThickLongDashed
                 Return New DashStyle(FontProperties.LongDashDashes, 1)
-            Case Common.UnderlineTypes.Dash, Common.UnderlineTypes.Doble, Common.UnderlineTypes.Ninguno
+            Case Common.UnderlineTypes.[Single], Common.UnderlineTypes.[Double], Common.UnderlineTypes.None
                 Return DashStyles.Solid
             Case Else
                 Return Nothing

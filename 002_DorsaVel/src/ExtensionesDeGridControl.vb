@@ -51,7 +51,7 @@ Public Module ExtensionesDeGridControl
     ''' <returns>Array con las filas enteras.</returns>
     <Extension>
     Public Function GetSelectedRows(grid As DataControlBase) As IEnumerable(Of DataRow)
-        Dim selectedItems = grid.SelectedItems
+        Dim selectedItems As IEnumerable(Of Object) = grid.SelectedItems
         If TypeOf grid Is GridControl Then
             Dim grid_ = DirectCast(grid, GridControl)
             'Necesito obtener todos los elementos de todas las filas que esten expandidas.

@@ -16,9 +16,10 @@ Public Module ExtensionesDeImageSource
         Select Case ext
             Case Common.FileExtensions.bmp
                 Return New BmpBitmapEncoder
-            Case Common.FileExtensions.jpg
+            Case Common.FileExtensions.jpeg
                 Return New JpegBitmapEncoder
-            Case Common.FileExtensions.png
+            Case Common.FileExtensions.png, Common.FileExtensions.Empty
+                ' Without an extension the image is encoded as PNG, which loses nothing.
                 Return New PngBitmapEncoder
             Case Common.FileExtensions.tiff
                 Return New TiffBitmapEncoder

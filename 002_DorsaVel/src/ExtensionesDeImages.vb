@@ -70,7 +70,7 @@ Public Module ExtensionesDeImages
             ' loading_red.gif from /Resources/img itself, outside any size folder, and Images24
             ' reuses that same file.
             Case Images16.LoadingAnimado : Return Controls.ImagenesAnimadas.LoadingAnimado
-            Case Images16.Loading : Return BitmapImage("/Resources/img/loading_red.gif")
+            Case Images16.RedLoading : Return BitmapImage("/Resources/img/loading_red.gif")
             Case Images16.Delete : Return BitmapImage("/Resources/img/16x16/delete.png")
             Case Else : Return Nothing
         End Select
@@ -84,7 +84,7 @@ Public Module ExtensionesDeImages
             Case Images24.Clock : Return BitmapImage("/Resources/img/24x24/clock.png")
             Case Images24.Check : Return BitmapImage("/Resources/img/24x24/check.png")
             Case Images24.LoadingAnimado : Return Controls.ImagenesAnimadas.LoadingAnimado
-            Case Images24.Loading : Return BitmapImage("/Resources/img/loading_red.gif")
+            Case Images24.RedLoading : Return BitmapImage("/Resources/img/loading_red.gif")
             ' Forbidden at 24 pixels is shown with delete.png, while the 16 pixel map uses
             ' forbidden.png.
             Case Images24.Forbidden : Return BitmapImage("/Resources/img/24x24/delete.png")

@@ -43,7 +43,7 @@ Public Module ExtensionesDePredicate
                     DropItem(multipred, item, dropTo, sheetToApply)
                 Next
             Else
-                DropItem(multipred, DraggingObject, dropTo, sheetToApply)
+                DropItem(multipred, DragDropHelper.DraggingObject, dropTo, sheetToApply)
             End If
         End If
     End Sub
@@ -157,7 +157,7 @@ Public Module ExtensionesDePredicate
   
     <Runtime.CompilerServices.Extension()>
     Function NewPropertiesCommand(pred As PredicateBase, report As IReport) As Comando
-        Return New Comando(Properties, Sub() PanelPropiedadesFiltro.AbrirModificarFiltro(pred, report))
+        Return New Comando(Literals.Properties, Sub() PanelPropiedadesFiltro.AbrirModificarFiltro(pred, report))
     End Function
 
     <Runtime.CompilerServices.Extension()>

@@ -25,7 +25,7 @@ Public Module ExtensionesDeSaveable
     If guardo = True AndAlso props IsNot Nothing Then
       ' ActualLocation is read after the save, and the recent list is updated only when the save
       ' succeeded.
-      props.ArchivosRecientes.FindRecentFile(saveable.ActualLocation, True)
+      props.RecentFiles.FindRecentFile(saveable.ActualLocation, True)
     End If
 
     Return guardo
@@ -64,7 +64,7 @@ Public Module ExtensionesDeSaveable
   <System.Runtime.CompilerServices.Extension()>
   Public Function SaveAsWpf(saveable As ISaveableAs, mode As SaveAsMode) As Boolean
     If mode = SaveAsMode.Local Then
-      Return saveable.SaveAsLocaly
+      Return SaveAsLocaly(saveable)
     ElseIf mode = SaveAsMode.RegisteredServer Then
       Return SaveAsInRegisteredServer(saveable)
     Else

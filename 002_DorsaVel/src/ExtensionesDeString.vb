@@ -23,8 +23,8 @@ Public Module ExtensionesDeString
         Next
 
         Dim color As Color = ColorConverter.ConvertFromString(hex)
-        Dim maxValue As Object = Max(color.R, Max(color.G, color.B))
-        Dim minValue As Object = Min(color.R, Min(color.G, color.B))
+        Dim maxValue As Object = Math.Max(color.R, Math.Max(color.G, color.B))
+        Dim minValue As Object = Math.Min(color.R, Math.Min(color.G, color.B))
         ' Lightness is (max + min) / 2 / 255. For #563412 that is (86 + 18) / 2 / 255 ≈ 0.20,
         ' below 0.4, so the hash's decimal text is hashed again. Blue-dominant colors need
         ' 0.6.

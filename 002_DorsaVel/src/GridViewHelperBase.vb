@@ -469,7 +469,7 @@ Public Class GridViewHelperBase
         ' selected rows, nothing is copied.
         Dim commandAction As System.Action(Of GridColumnBase) =
             Sub(col) SystemClipboard.Copy(
-              ExtensionesDeString.JoinLines(
+              Sydadex.Sql.ExtensionesDeEnumerable.JoinLines(
                  ExtensionesDeGridControl.GetSelectedRows(DataControl).
                  EmptyIfNull.
                  Select(Function(row) row(col.FieldName)?.ToString)

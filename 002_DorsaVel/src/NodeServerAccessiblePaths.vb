@@ -6,6 +6,16 @@ Public Class NodeServerAccessiblePaths
 
   Private ReadOnly HideEmptyDirectories As Boolean
 
+  ''' <summary>
+  ''' The root of the paths of a server folder; its folders and files are server paths too, so
+  ''' the empty-directory filter applies at every depth.
+  ''' </summary>
+  Public Sub New(carpeta As Common.IDirectoryLocation, allowedExtensions As IEnumerable(Of FileExtensions), hideEmptyDirectories As Boolean)
+    MyBase.New(carpeta, allowedExtensions)
+    Me.HideEmptyDirectories = hideEmptyDirectories
+    MyBase.ConstructorNodos = Function(o) New NodeServerAccessiblePath(o, carpeta, allowedExtensions, hideEmptyDirectories)
+  End Sub
+
   Public Overrides Function ShowPath(ap As AccessiblePath) As Boolean
 
     ' Files are judged by the base class. Only directories are filtered here.
@@ -24,6 +34,12 @@ Friend Class NodeServerAccessiblePath
   Inherits NodeAccessiblePath
 
   Private ReadOnly HideEmptyDirectories As Boolean
+
+  Public Sub New(part As AccessiblePath, rootDirectory As Common.IDirectoryLocation, allowedExtensions As IEnumerable(Of FileExtensions), hideEmptyDirectories As Boolean)
+    MyBase.New(part, rootDirectory, allowedExtensions)
+    Me.HideEmptyDirectories = hideEmptyDirectories
+    Me.ConstructorNodos = Function(subPart) New NodeServerAccessiblePath(subPart, rootDirectory, allowedExtensions, hideEmptyDirectories)
+  End Sub
 
   Public Overrides Function ShowPath(ap As AccessiblePath) As Boolean
 

@@ -12,11 +12,11 @@ Public Class NodoGrupoActiveDirectory
         ConstructorNodos = Function(g) New NodoGrupoActiveDirectory(g)
         ObtenedorHijos = Function() group.Groups
         ' Any other GroupType keeps the default icon.
-        If group.GroupType = ActiveDirectoryGroupType.Servers Then
+        If group.GroupType = ActiveDirectoryGroupType.Computer Then
             Icono = Recursos.BitmapImage("/Resources/img/16x16/workstation1.png")
-        ElseIf group.GroupType = ActiveDirectoryGroupType.Users Then
+        ElseIf group.GroupType = ActiveDirectoryGroupType.Group Then
             Icono = Recursos.BitmapImage("/Resources/img/16x16/users4.png")
-        ElseIf group.GroupType = ActiveDirectoryGroupType.Others Then
+        ElseIf group.GroupType = ActiveDirectoryGroupType.OrganizationalUnit Then
             Icono = Recursos.BitmapImage("/Resources/img/16x16/folder.png")
         End If
     End Sub

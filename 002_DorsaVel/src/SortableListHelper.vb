@@ -60,10 +60,10 @@ Public Class SortableListHelper(Of T)
         Dim data As Object = DragDropHelper.DraggingObject
         ' Drops are handled only when the dragged object is an IList whose FirstNotNull() is a T;
         ' other payloads are ignored.
-        If TypeOf data Is IList AndAlso TypeOf CType(data, IList).FirstNotNull() Is T Then
+        If TypeOf data Is IList AndAlso TypeOf CType(data, IList).FirstNotNull(Of Object)() Is T Then
             Dim objects = CType(data, IList)
             Dim dropPosition = GetNewPosition(e)
-            Dim dropObjects = objects.ToList()
+            Dim dropObjects = objects.ToList(Of Object)()
             ' Moving the items last to first to the same index makes each later move land ahead of
             ' the earlier ones, keeping the selection's order.
             dropObjects.Reverse()

@@ -42,7 +42,7 @@ Public MustInherit Class Start
     Shared Sub New()
 
         Dim tempDirectory As DirectoryInfo = Sydadex.Sql.Directories.TempDirectory
-        Dim assemblyName As String = Assembly.GetEntryAssembly().AssemblyName
+        Dim assemblyName As String = System.Reflection.Assembly.GetEntryAssembly().AssemblyName
 
         ProfileOptimization.SetProfileRoot(tempDirectory.FullName)
         ProfileOptimization.StartProfile($"Startup{assemblyName}.Profile")
@@ -368,7 +368,7 @@ Public MustInherit Class Start
     ''' </summary>
     Public Shared ReadOnly Property AlreadyRunningProcess As Process
         Get
-            Dim allProcess() As Process = Process.GetProcessesByName(Assembly.GetEntryAssembly.GetName.Name)
+            Dim allProcess() As Process = Process.GetProcessesByName(System.Reflection.Assembly.GetEntryAssembly.GetName.Name)
             Return allProcess.FirstOrDefault(Function(p) Not p.IsCurrent AndAlso p.IsSameFileAsCurrent)
         End Get
     End Property

@@ -56,7 +56,10 @@ Public Class AmazonSimpleMailAction
         strBody.AppendLine(Me.Message.Body)
         If Me.AttachmentWarning IsNot Nothing Then strBody.AppendLine(Me.AttachmentWarning)
         ' The client always targets the EU West 1 region.
-        Using client As New AmazonSimpleEmailServiceClient(Me.Key.AccessKey, Me.Key.SecretKey, RegionEndpoint.EUWest1)
+        ' The same service URL as the S3 client when one is set (a region's endpoint and a ServiceURL exclude each other).
+        Dim config As New AmazonSimpleEmailServiceConfig With {.RegionEndpoint = RegionEndpoint.EUWest1}
+        If RemoteServicesSettings.AmazonServiceUrl IsNot Nothing Then config.ServiceURL = RemoteServicesSettings.AmazonServiceUrl
+        Using client As New AmazonSimpleEmailServiceClient(Me.Key.AccessKey, Me.Key.SecretKey, config)
             Dim request As New SendEmailRequest With {
                 .Source = $"{from.DisplayName} <{Me.FromMail}>",
                 .Destination = New Destination With {

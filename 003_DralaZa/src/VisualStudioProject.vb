@@ -27,7 +27,7 @@ Public Class VisualStudioProject
             VisualStudioAssembly = New VisualStudioAssembly(File.Directory)
         End If
         ' Stays Nothing when the file cannot be read or the root has no sdk attribute.
-        _Sdk = File.TryReadXmlDocument()?.Root.GetAttribute("sdk")
+        _Sdk = File.TryReadXmlDocument()?.Root.GetAttributeValue("sdk")
     End Sub
 
     Public ReadOnly Property IsSdkFormat As Boolean

@@ -28,6 +28,19 @@ Public Class AccessiblePath
     End Property
     Private _SubParts As IEnumerable(Of AccessiblePath)
 
+    ''' <summary>
+    ''' Old name of Items, the folders and files under this one.
+    ''' </summary>
+    <NoSerialize>
+    Public Property SubParts As IEnumerable(Of AccessiblePath)
+        Get
+            Return Items
+        End Get
+        Set(value As IEnumerable(Of AccessiblePath))
+            Items = value
+        End Set
+    End Property
+
     Public ReadOnly Property IsAnySubPartAllowed As Boolean
         Get
             Return _IsAnySubPartAllowed

@@ -21,4 +21,8 @@ Public Enum ChartSerieSubtype
     Donut
     PointsXY
     Bubble
+    ''' <summary>
+    ''' Open, high, low and close values drawn as stock bars: value 18, after the members above.
+    ''' </summary>
+    Stock
 End Enum

@@ -21,7 +21,8 @@ Public Class CmdAction
     End Sub
     Public Overrides Sub Invoke(engine As EngineContext)
 
-        Me.File.Start(arguments, engine)
+        ' An argument with spaces stays one argument of the program.
+        Me.File.Start(Arguments.EmptyIfNull.Select(Function(a) If(a.Contains(" "), a.EntrecomillaDoble, a)), engine)
 
     End Sub
 

@@ -171,7 +171,7 @@ Public MustInherit Class ConsoleProgram
         End If
 
         Dim onlineRelease = Audit.GetLastReleaseItemFromDatabase(u.ReleaseName)
-        Dim latestVersion As Version = onlineRelease.SystemVersion
+        Dim latestVersion As Version = onlineRelease?.SystemVersion
 
         ' Only immediate updates in Nuget release mode are installed.
         If u.ImmediateUpdate And u.ReleaseMode = ReleaseMode.Nuget Then

@@ -18,7 +18,7 @@ Partial Public Class Dashboard
         EjecutarAlInicializar = True
     End Sub
 
-    Public ReadOnly Property FileExtension As FileExtensions
+    Public ReadOnly Property FileExtension As FileExtensions Implements ISaveableAs.FileExtension
         Get
             Return Extension
         End Get
@@ -105,7 +105,7 @@ Partial Public Class Dashboard
         End Set
     End Property
 
-    Public Event LocationChanged As EventHandler
+    Public Event LocationChanged As EventHandler Implements ISaveableAs.LocationChanged
 
     Private Property SaveLocation As IFileLocation Implements ISaveableAs.SaveLocation, ISaveable.SaveLocation
         Get

@@ -8,7 +8,7 @@ Public Class DeployContext
     Public Shared ReadOnly Property Enviroment As DeployEnvironment
         Get
             ' {TelviZo}\deploy\{ComputerName}.enviroment.txt
-            Dim enviromentFile = "{git:TelviZo}\deploy".ToDirectoryInfo.Combine(Device.ComputerName & ".enviroment", FileExtensions.txt)
+            Dim enviromentFile = "{git:TelviZo}/deploy".ToDirectoryInfo.Combine(Device.ComputerName & ".enviroment", FileExtensions.txt)
 
             If Not enviromentFile.Exists Then Throw New SydadexException(String.Format(Language.Literals.TheEnvironmentFileDoesNotExists, enviromentFile.FullName))
 

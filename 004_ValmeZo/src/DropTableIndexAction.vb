@@ -16,7 +16,7 @@ Public Class DropTableIndexAction
     End Sub
 
     Public Function DropSentence() As String
-        Return $"ALTER TABLE {TargetTable.FullName} DROP INDEX {TargetIndex.Name.EncorchetaSiToca}"
+        Return $"DROP INDEX {TargetIndex.Name.EncorchetaSiToca} ON {TargetTable.FullName}"
     End Function
 
     Public Overrides Sub Invoke(engine As EngineContext)

@@ -13,6 +13,15 @@ Public MustInherit Class EngineAction
             _StartExecutionDate = value
         End Set
     End Property
+    ''' <summary>
+    ''' When the action started (the same as Date).
+    ''' </summary>
+    <NoSerialize>
+    Public ReadOnly Property StartExecutionDate As Date
+        Get
+            Return _StartExecutionDate
+        End Get
+    End Property
     <NoSerialize>
     Public Property EndExecutionDate As Date?
         Get

@@ -105,11 +105,11 @@ Public Class EngineContext
 
     Public Property CalledActions As New List(Of EngineAction)
 
-    Property GitHubToken As IGitHubToken
+    Property GitHubToken As IGitHubToken Implements IEngineContext.GitHubToken
 
-    Property AmazonKey As IAmazonKey
+    Property AmazonKey As IAmazonKey Implements IEngineContext.AmazonKey
 
-    Property CalendasToken As ICalendasToken
+    Property CalendasToken As ICalendasToken Implements IEngineContext.CalendasToken
 
     Public ReadOnly Property AllCalledActions() As IEnumerable(Of EngineAction)
         Get

@@ -46,4 +46,8 @@ Public Enum ExecutionResultType
     ''' Nothing was run: the result is known without running (a join guaranteed by a foreign key).
     ''' </summary>
     [Nothing]
+    ''' <summary>
+    ''' The same as Correct.
+    ''' </summary>
+    Success = Correct
 End Enum

@@ -38,12 +38,15 @@ Public Class ExecuteActionsAction : Inherits EngineAction
             ' Parallel.ForEach blocks until every branch finishes, so the end message follows all
             ' of them. A failing branch surfaces as an AggregateException, and then the end
             ' message is not written.
+            ' The branches join this action's call tree (and so its log) before they run.
+            CalledActions.AddRange(SubActions())
             Parallel.ForEach(SubActions(),
                     Sub(a)
-                        ' Each branch runs on a context built from EngineContext.Default and
-                        ' filled from the caller's, not on engine itself.
-                        Dim engineParallel = EngineContext.Default
+                        ' Each branch runs on a context of its own with the caller's settings,
+                        ' and the default ones where the caller has none, not on engine itself.
+                        Dim engineParallel As New EngineContext
                         engineParallel.FillWith(engine)
+                        engineParallel.FillWith(Config.Common.Environment)
                         a.Execute(engineParallel)
                     End Sub
             )

@@ -23,6 +23,14 @@ Public Class ExpressionFilterable
         End If
     End Sub
 
+    ''' <summary>
+    ''' The expression in Sydadex SQL with a guid only where the name of the business item alone
+    ''' does not tell which item it is (as PredicateBase gives it for a predicate).
+    ''' </summary>
+    Public Function SydadexSqlWithoutUnnecessaryGuids() As String
+        Return Catalog.RemoveUnnecessaryGuids(CType(Me, IExpression).SydadexSqlWithGuids)
+    End Function
+
     Public Overrides Property Catalog() As ICommonCatalog
         Get
             ' Hidden for a query's final filter or a calculated column's expression. The setter

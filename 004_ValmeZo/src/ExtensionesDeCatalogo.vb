@@ -83,6 +83,14 @@ Public Module ExtensionesDeCatalogo
     End Function
 
     ''' <summary>
+    ''' The diagrams of the catalog: the tree of tables reached from each central table.
+    ''' </summary>
+    <Extension>
+    Public Function Diagrams(cat As ICatalog) As IEnumerable(Of IDiagram)
+        Return cat.CentralTables.Select(Function(t) CType(CatalogDiagram.Create(cat, t), IDiagram)).Where(Function(d) d IsNot Nothing).ToList
+    End Function
+
+    ''' <summary>
     ''' True when one query can use both expressions: some central table reaches every table
     ''' they use. An expression that uses no table goes with anything.
     ''' </summary>

@@ -223,7 +223,7 @@ Public Module ExtensionesDeDirectoryInfo
       ' Example: "C:\" is trimmed to "C:", and "C:\x".Substring(3) gives "x".
       Dim rutacarpeta = carpeta.FullName.TrimEnd("\"c)
       Dim rutasub = subcarpeta.FullName.Substring(rutacarpeta.Length + 1)
-      Return bases + rutasub + "\"
+      Return bases + rutasub.Replace(Path.DirectorySeparatorChar, "\"c) + "\"
     End If
   End Function
 

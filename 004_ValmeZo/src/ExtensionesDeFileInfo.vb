@@ -106,6 +106,41 @@ Public Module ExtensionesDeFileInfo
         End Using
     End Function
 
+    ''' <summary>
+    ''' The image kinds an image can be saved as (the encoders of the desktop export).
+    ''' </summary>
+    Public ReadOnly Property ImageFileExtensions As IEnumerable(Of FileExtensions) = {FileExtensions.png, FileExtensions.jpeg, FileExtensions.bmp, FileExtensions.tiff}
+
+    ''' <summary>
+    ''' Opens the file explorer on the folder of the file, with the file selected. An error
+    ''' starting the explorer is shown through Box.
+    ''' </summary>
+    <Extension>
+    Public Sub AbrirUbicacion(file As FileInfo)
+        Try
+            Process.Start("explorer.exe", $"/select,""{file.FullName}""")
+        Catch ex As Exception
+            UserInteraction.Box(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Deletes the file after the user confirms it; a missing file shows no prompt, and an error
+    ''' deleting it is shown through Box.
+    ''' </summary>
+    <Extension>
+    Public Sub EliminarArchivoPidiendoConfirmacion(file As FileInfo)
+        file.Refresh()
+        If Not file.Exists Then Return
+        If UserInteraction.BoxCancelable(file.FullName & Environment.NewLine & Language.Literals.DeleteFileConfirmation) Then
+            Try
+                file.Delete()
+            Catch ex As Exception
+                UserInteraction.Box(ex)
+            End Try
+        End If
+    End Sub
+
     Private ReadOnly ExecutableExtensions As String() = {".exe", ".cmd", ".bat", ".com", ".ps1", ".sh", ""}
 
     ''' <summary>
@@ -413,6 +448,16 @@ Public Module ExtensionesDeFileInfo
     <Extension>
     Public Sub Start(uri As Uri)
         Process.Start(New ProcessStartInfo(uri.ToString()) With {.UseShellExecute = True})?.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Starts the program with the arguments from a command window (cmd), so that the user sees
+    ''' what it writes; the window stays open when it ends (does not wait).
+    ''' </summary>
+    <Extension>
+    Public Sub CmdStart(file As FileInfo, arguments As String)
+        Dim line As String = $"/k """"{file.FullName}"" {If(arguments, String.Empty)}"""
+        Process.Start(New ProcessStartInfo("cmd.exe", line) With {.UseShellExecute = True})?.Dispose()
     End Sub
 
     ''' <summary>

@@ -75,4 +75,13 @@ Public Module ExtensionesDeStream
         End Using
     End Function
 
+    ''' <summary>
+    ''' The whole content of the stream, read as UTF-8 text, zipped as String.Zip does (UnZip and
+    ''' UnZipToStream read it back).
+    ''' </summary>
+    <Runtime.CompilerServices.Extension>
+    Public Function Zip(stream As MemoryStream) As String
+        Return Text.Encoding.UTF8.GetString(stream.ToArray()).Zip()
+    End Function
+
 End Module

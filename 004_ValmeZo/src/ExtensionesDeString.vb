@@ -643,6 +643,7 @@ Public Module ExtensionesDeString
            RemoveDoubleSpaces()
     End Function
 
+    <Extension>
     Public Function CodifyLicNumber(licNumber As String) As String
         If licNumber Is Nothing Then
             Return String.Empty

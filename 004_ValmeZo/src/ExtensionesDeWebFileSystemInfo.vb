@@ -26,6 +26,16 @@ Public Module ExtensionesDeWebFileSystemInfo
     End Function
 
     ''' <summary>
+    ''' Writes the item's properties to the header of the folder's "directory.config", where
+    ''' OwnEngineContextHeader and EngineContextHeader read them back.
+    ''' </summary>
+    <Extension>
+    Public Sub SaveObject(Of T)(dir As DirectoryInfo, item As T)
+        Dim config As IFileLocation = New FileLocation(dir.ConfigFile)
+        config.SaveObject(item)
+    End Sub
+
+    ''' <summary>
     ''' The header property name of fi converted to T; the default of T when there is no header,
     ''' no such property or it cannot be read.
     ''' </summary>

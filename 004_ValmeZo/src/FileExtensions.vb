@@ -161,4 +161,16 @@ Public Enum FileExtensions
     ''' No extension: a file dialog without a default extension.
     ''' </summary>
     Empty
+    <ExtensionDescription(GetType(Language.Literals), "LocalCube", "*.cube")>
+    Cubo = cube
+    <ExtensionDescription(GetType(Language.Literals), "LocalCube", "*.cube")>
+    Cubes_XML = cube
+    <ExtensionDescription(GetType(Language.Literals), "All", "*.*")>
+    AllFiles = all
+    <ExtensionDescription(GetType(Language.Literals), "Job", "*.job")>
+    SydadexJob = job
+    <ExtensionDescription("BACO", "*.baco")>
+    BACO
+    <ExtensionDescription("CCO", "*.cco")>
+    CCO
 End Enum

@@ -11,5 +11,10 @@ Public Enum HyperlinkMode
     [GET]
     <Description(GetType(Language.Literals), "PostCall")>
     POST
+    ''' <summary>
+    ''' No hyperlink: a column without a business item has none.
+    ''' </summary>
+    <Description(GetType(Language.Literals), "None")>
+    None
 
 End Enum

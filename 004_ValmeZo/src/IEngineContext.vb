@@ -21,6 +21,12 @@ Public Interface IEngineContext
 
     Property MailAccount As MailConfiguration
 
+    Property GitHubToken As IGitHubToken
+
+    Property AmazonKey As IAmazonKey
+
+    Property CalendasToken As ICalendasToken
+
     ReadOnly Property AssemblyShortDescription As String
 
 End Interface

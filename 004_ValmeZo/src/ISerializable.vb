@@ -11,6 +11,14 @@ End Interface
 Public Interface ISaveableAs
     Inherits ISaveable
     ReadOnly Property DefaultFileName As String
+    ''' <summary>
+    ''' The kind of file the object is saved as, offered by the save dialogs.
+    ''' </summary>
+    ReadOnly Property FileExtension As FileExtensions
+    ''' <summary>
+    ''' Raised when the object gets another save location.
+    ''' </summary>
+    Event LocationChanged As EventHandler
     Sub OnBeforeSaveAs()
     ''' <summary>
     ''' Where the object is saved, set when it is saved under another name.

@@ -21,6 +21,13 @@ Public Enum Languages
     <Image(Images32.FlagGeneric)>
     <UITranslationAvailable>
     None = SystemLanguage
+    ''' <summary>
+    ''' Any language: the same as SystemLanguage.
+    ''' </summary>
+    <DescriptionAttribute(GetType(Literals), "SystemLanguage")>
+    <Image(Images32.FlagGeneric)>
+    <UITranslationAvailable>
+    Any = SystemLanguage
 
     <DescriptionAttribute("es", GetType(Literals), "Spanish")>
     <Image(Images16.FlagSpain, Images32.FlagSpain)>

@@ -15,6 +15,19 @@ Public MustInherit Class MultiPredicateBase
         End Set
     End Property
 
+    ''' <summary>
+    ''' Old name of UnionType (the name its change is notified under).
+    ''' </summary>
+    <NoSerialize>
+    Public Property TipoFiltro As TiposUnionFiltros
+        Get
+            Return UnionType
+        End Get
+        Set(value As TiposUnionFiltros)
+            UnionType = value
+        End Set
+    End Property
+
     Public Property SubPredicates As IEnumerable(Of IQueryPredicateBase) Implements IQueryMultiPredicate.SubPredicates
         Get
             Return Predicados

@@ -17,4 +17,14 @@ Public Enum PanelFilterMode
     ''' </summary>
     PreviousAndOwnerPanels = NextPanels
 
+    ''' <summary>
+    ''' The names the desktop filter commands use: Global is every panel, GlobalBelow the owner
+    ''' panel and the ones after it, Panel only the owner panel, PanelExcluded the panels listed
+    ''' in PanelsFiltered.
+    ''' </summary>
+    [Global] = AllPanels
+    GlobalBelow = NextPanels
+    Panel = OwnerPanel
+    PanelExcluded = SpecificPanels
+
 End Enum

@@ -20,5 +20,20 @@ Public Enum ParametersDataType
     Expression
     <DescriptionAttribute(GetType(Literals), "BusinessItem")>
     BusinessItem
+    ''' <summary>
+    ''' A picture: no value a user types, so the parameter windows leave it out.
+    ''' </summary>
+    <DescriptionAttribute(GetType(Literals), "Image")>
+    Picture
+    ''' <summary>
+    ''' The same as BusinessItem.
+    ''' </summary>
+    <DescriptionAttribute(GetType(Literals), "BusinessItem")>
+    CatalogItem = BusinessItem
+    ''' <summary>
+    ''' The same as String.
+    ''' </summary>
+    <DescriptionAttribute(GetType(Literals), "_String")>
+    PlainText = [String]
 End Enum
 #End If

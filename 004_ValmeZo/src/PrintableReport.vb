@@ -10,7 +10,7 @@ Public Class PrintableReport
     Implements ISaveableAs
 
 
-    Public Event LocationChanged As EventHandler Implements IPrintableReport.LocationChanged
+    Public Event LocationChanged As EventHandler Implements IPrintableReport.LocationChanged, ISaveableAs.LocationChanged
 
     Public Property SaveLocation As IFileLocation Implements IPrintableReport.SaveLocation, ISaveableAs.SaveLocation, ISaveable.SaveLocation
         Get
@@ -113,7 +113,7 @@ Public Class PrintableReport
 
     End Sub
 
-    Public ReadOnly Property FileExtension As FileExtensions Implements IReportDocument.FileExtension
+    Public ReadOnly Property FileExtension As FileExtensions Implements IReportDocument.FileExtension, ISaveableAs.FileExtension
         Get
             Return FileExtensions.prn
         End Get

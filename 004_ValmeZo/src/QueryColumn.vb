@@ -1179,4 +1179,97 @@ Public Class QueryColumn
     End Sub
 
 
+#Region "Nombres anteriores"
+
+    ''' <summary>
+    ''' Old names of the column settings, still read and set by the report designer; never
+    ''' serialized (the settings are written under their own names).
+    ''' </summary>
+    <NoSerialize>
+    Public Property EsIndicador As Boolean
+        Get
+            Return IsMeasure
+        End Get
+        Set(value As Boolean)
+            IsMeasure = value
+        End Set
+    End Property
+
+    <NoSerialize>
+    Public Property EsCalculoFinal As Boolean
+        Get
+            Return IsCalculated
+        End Get
+        Set(value As Boolean)
+            IsCalculated = value
+        End Set
+    End Property
+
+    <NoSerialize>
+    Public Property AutomaticAlias As Boolean
+        Get
+            Return IsAutomaticAlias
+        End Get
+        Set(value As Boolean)
+            IsAutomaticAlias = value
+        End Set
+    End Property
+
+    Public ReadOnly Property CronoExpression As ExpressionFilterable
+        Get
+            Return SydadexExpression
+        End Get
+    End Property
+
+    <NoSerialize>
+    Public Property Orden As Integer
+        Get
+            Return Order
+        End Get
+        Set(value As Integer)
+            Order = value
+        End Set
+    End Property
+
+    <NoSerialize>
+    Public Property ModoOrden As OrderMode
+        Get
+            Return OrderMode
+        End Get
+        Set(value As OrderMode)
+            OrderMode = value
+        End Set
+    End Property
+
+    <NoSerialize>
+    Public Property Visible As Boolean
+        Get
+            Return IsVisible
+        End Get
+        Set(value As Boolean)
+            IsVisible = value
+        End Set
+    End Property
+
+    <NoSerialize>
+    Public Property FontProperties As IFontProperties
+        Get
+            Return FontPropertiess
+        End Get
+        Set(value As IFontProperties)
+            FontPropertiess = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The query of the column's values list (DataInputValuesSql) under its old name, which gives its T-SQL.
+    ''' </summary>
+    Public ReadOnly Property ValuesSql As ICronoConsulta
+        Get
+            Return TryCast(DataInputValuesSql, ICronoConsulta)
+        End Get
+    End Property
+
+#End Region
+
 End Class

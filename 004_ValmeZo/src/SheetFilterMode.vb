@@ -8,4 +8,9 @@ Public Enum SheetFilterMode
     ''' Name of Global as the filters of the panels read it: every sheet.
     ''' </summary>
     AllSheets = [Global]
+    ''' <summary>
+    ''' Name of NotGlobal as the desktop filter commands read it: only the sheets listed in
+    ''' SheetsFiltered.
+    ''' </summary>
+    Panel = NotGlobal
 End Enum

@@ -121,6 +121,14 @@ Namespace Alternet.Editor.Wpf
       RaiseEvent StateChanged(Me, EventArgs.Empty)
     End Sub
 
+    ''' <summary>
+    ''' Moves the caret to the start of the line (0-based, kept inside the text; the view follows
+    ''' the caret). The vendor's offset, the lines kept in view around it, has no use here.
+    ''' </summary>
+    Public Sub MoveToLine(line As Integer, offset As Integer)
+      Position = New DPoint(0, Math.Max(0, Math.Min(line, Lines.Count - 1)))
+    End Sub
+
     ''' <summary>Inserts text at the caret (selecting it when select is True).</summary>
     Public Sub Insert(text As String, [select] As Boolean)
       If ActiveEdit IsNot Nothing Then

@@ -104,6 +104,8 @@ Namespace DevExpress.Xpf.Core
   Public Class DXTabControl
     Inherits TabControl
     Public Shared ReadOnly ViewProperty As DependencyProperty = Reg("View", GetType(TabControlViewBase), GetType(DXTabControl))
+    ''' <summary>The template drawn behind the tab headers (kept as set; the stand-in draws the WPF tab control).</summary>
+    Public Property BackgroundTemplate As DataTemplate
 
     Public Event TabHiding As EventHandler(Of TabControlTabHidingEventArgs)
     Public Event TabHidden As EventHandler
@@ -191,12 +193,15 @@ Namespace DevExpress.Xpf.Core
     End Property
     Public Property Glyph As ImageSource
     Public Property AllowHide As Boolean = True
+    ''' <summary>The vendor's header backgrounds, normal and selected (kept as set).</summary>
+    Public Property NormalBackgroundTemplate As DataTemplate
+    Public Property SelectedBackgroundTemplate As DataTemplate
     Public Property CloseCommand As ICommand
   End Class
 
-  ''' <summary>An item shown in a themed window header.</summary>
+  ''' <summary>An item shown in a themed window header: a button, whose Command runs on a click.</summary>
   Public Class HeaderItemControl
-    Inherits ContentControl
+    Inherits Button
   End Class
 
   ''' <summary>Shows a loading indicator over its content while IsSplashScreenShown (here: a plain decorator).</summary>

@@ -390,6 +390,18 @@ Namespace DevExpress.Xpf.Editors.DateNavigator
         SelectionMode = If(value, CalendarSelectionMode.MultipleRange, CalendarSelectionMode.SingleDate)
       End Set
     End Property
+    ''' <summary>The selected dates; setting it replaces the selection.</summary>
+    Public Shadows Property SelectedDates As IList(Of Date)
+      Get
+        Return MyBase.SelectedDates
+      End Get
+      Set(value As IList(Of Date))
+        MyBase.SelectedDates.Clear()
+        For Each d In If(value, New List(Of Date))
+          MyBase.SelectedDates.Add(d)
+        Next
+      End Set
+    End Property
     Private Shared Sub OnEditValueChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
       Dim n = DirectCast(d, DateNavigator)
       If TypeOf e.NewValue Is Date AndAlso Not Object.Equals(n.SelectedDate, e.NewValue) Then n.SelectedDate = CDate(e.NewValue)

@@ -150,7 +150,7 @@ Namespace Controls
         Public Shared Function GenerarListadoLibrerias() As IO.FileInfo
             Dim Listado As IO.FileInfo = Common.TempDirectory.GetTempFile(FileExtensions.html)
             Dim texto As New StringBuilder
-            texto.AppendLine($"{Language.Literals.Name}|{Language.Literals.Version}|{Language.Literals.Language}|{Language.Literals.Location}")
+            texto.AppendLine($"{ValmeZo.Language.Literals.Name}|{ValmeZo.Language.Literals.Version}|{ValmeZo.Language.Literals.Language}|{ValmeZo.Language.Literals.Location}")
             texto.AppendLine("|:----|:----:|:----:|:-----|")
             For Each libreria In Ensamblado.Todos
                 texto.AppendLine($"| {libreria.Name} | {libreria.Version} | {libreria.Culture?.ToCultureInfo?.DisplayName} | {libreria.Location}")

@@ -191,7 +191,7 @@ Namespace Controls
         ''' </summary>
         Public ReadOnly Property ConfigurationDirectory As System.IO.DirectoryInfo
             Get
-                Return Common.SydadexDirectories.ConfigurationDirectory
+                Return ValmeZo.SydadexDirectories.ConfigurationDirectory
             End Get
         End Property
         Public ReadOnly Property UseMachineConfiguration As Boolean

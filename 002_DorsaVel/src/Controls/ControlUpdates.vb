@@ -163,34 +163,34 @@ Public Class ControlUpdates
                 ' compared.
                 If Not IsSquirrelRelease Then
                     'No hay actualizaciones automáticas
-                    Return String.Format(Language.Literals.ParameterWillNotUpdateAutomatically, Product)
+                    Return String.Format(ValmeZo.Language.Literals.ParameterWillNotUpdateAutomatically, Product)
 
                 ElseIf Files.UpdateExe Is Nothing Or EntryAssembly.CurrentVersion Is Nothing Then
-                    Return $"{Language.Literals.ThereIsAProblemInYourInstallation} {String.Format(Language.Literals.ParameterWillNotUpdateAutomatically, Product)}"
+                    Return $"{ValmeZo.Language.Literals.ThereIsAProblemInYourInstallation} {String.Format(ValmeZo.Language.Literals.ParameterWillNotUpdateAutomatically, Product)}"
 
                 ElseIf LastVersion Is Nothing Then
                     'No se ha podido detectar si está actualizado
-                    Return String.Format(Language.Literals.CouldNotCheckIfAnUpdateOfParameterIsAvailableAtThisTime, Product)
+                    Return String.Format(ValmeZo.Language.Literals.CouldNotCheckIfAnUpdateOfParameterIsAvailableAtThisTime, Product)
 
                 ElseIf LastVersion.IsEqualVersion(EntryAssembly.CurrentVersion) Then
                     'Está actualizado
-                    Return String.Format(Language.Literals.ParameterIsUpdated, Product)
+                    Return String.Format(ValmeZo.Language.Literals.ParameterIsUpdated, Product)
 
                 ElseIf EntryAssembly.CurrentVersion.IsGreaterThan(LastVersion) Then
                     'Está usando una version superior a la actual
-                    Return Language.Literals.YouAreUsingAVersionHigherThanTheRecommendedVersion
+                    Return ValmeZo.Language.Literals.YouAreUsingAVersionHigherThanTheRecommendedVersion
 
                 ElseIf CronoDirectories.SquirrelRoot?.LastVersion().IsEqualVersion(LastVersion) Then
                     'Ya se ha descargado y los archivos están en la carpeta squirrel
-                    Return String.Format(Language.Literals.UpdateAlreadyDownloadedCloseAndReopenParameterToApplyChanges, Product)
+                    Return String.Format(ValmeZo.Language.Literals.UpdateAlreadyDownloadedCloseAndReopenParameterToApplyChanges, Product)
 
                 ElseIf Config.Common.AutoUpdate Then
                     'La actualización puede tardar. El programa debe quedar abierto    
-                    Return String.Format(Language.Literals.TheUpdateWillBeInstalledThenextTimeYouStartParameter, Product)
+                    Return String.Format(ValmeZo.Language.Literals.TheUpdateWillBeInstalledThenextTimeYouStartParameter, Product)
 
                 Else
                     'Está desactualizado
-                    Return Language.Literals.ThereIsAnUpdateAvailable
+                    Return ValmeZo.Language.Literals.ThereIsAnUpdateAvailable
 
                 End If
             End Get
@@ -258,20 +258,20 @@ Public Class ControlUpdates
                         downloadProgress.LogFile = CronoDirectories.SquirrelRoot.Combine("update-log.txt")
                         downloadProgress.LastVersionAvailable = LastRelease.SystemVersion
 
-                        downloadProgress.WriteLog(String.Format(Language.Literals.UpdateDetectedColonParameter, downloadProgress.LastVersionAvailable.DisplayString))
-                        downloadProgress.WriteLog(String.Format(Language.Literals.CurrentVersionColonParameter, EntryAssembly.LongDescription))
+                        downloadProgress.WriteLog(String.Format(ValmeZo.Language.Literals.UpdateDetectedColonParameter, downloadProgress.LastVersionAvailable.DisplayString))
+                        downloadProgress.WriteLog(String.Format(ValmeZo.Language.Literals.CurrentVersionColonParameter, EntryAssembly.LongDescription))
 
                         Dim ZipFile As FileInfo = AutomaticUpdates.DownloadNugetToTempDirectory(LastRelease, downloadProgress)
-                        Control.WriteUpdateText(Language.Literals.UnzippingFilesElipsis)
+                        Control.WriteUpdateText(ValmeZo.Language.Literals.UnzippingFilesElipsis)
                         ' Unzipping needs the file returned by the download, so these two steps
                         ' cannot swap.
                         AutomaticUpdates.UnzipNuget(ZipFile, LastRelease, downloadProgress)
-                        Control.WriteUpdateText(Language.Literals.ItIsAlmostDone)
+                        Control.WriteUpdateText(ValmeZo.Language.Literals.ItIsAlmostDone)
                         ' Keeps the "almost done" text on screen for half a second before the
                         ' final message.
-                        Threading.Thread.Sleep(500)
+                        System.Threading.Thread.Sleep(500)
 
-                        Control.WriteUpdateText(Language.Literals.TheApplicationIsUpdated)
+                        Control.WriteUpdateText(ValmeZo.Language.Literals.TheApplicationIsUpdated)
 
                     Catch ex As Exception
                         Control.Dispatcher.Invoke(Sub()
@@ -285,7 +285,7 @@ Public Class ControlUpdates
                     IsUpdating = False
 
                 End Sub
-            Threading.Tasks.Task.Run(StartAction)
+            System.Threading.Tasks.Task.Run(StartAction)
         End Sub
 
         Private _ManualUpdateCommand As New Comando(Sub() ManualUpdate)
@@ -297,30 +297,30 @@ Public Class ControlUpdates
 
         Private Sub ManualUpdate()
 
-            Dim Params As String = ExtensionesDeString.NoTranslate($"--update={ExtensionesDeUri.CombineUrl(Uris.UpdateBase, EntryAssembly.ReleaseName)}")
+            Dim Params As String = ValmeZo.ExtensionesDeString.NoTranslate($"--update={ExtensionesDeUri.CombineUrl(Uris.UpdateBase, EntryAssembly.ReleaseName)}")
             ' The path is quoted so spaces in the install path survive on the command line.
-            Dim CMD As String = ExtensionesDeString.NoTranslate($"""{Files.UpdateExe?.FullName}"" {Params}")
+            Dim CMD As String = ValmeZo.ExtensionesDeString.NoTranslate($"""{Files.UpdateExe?.FullName}"" {Params}")
 
             Dim msg As New StringBuilder
 
-            msg.AppendLine(Language.Literals.YouCanAlsoUpdateCronoAtAnyTimeByRunningThisApplicationFromTheCommandLineCmdColon)
+            msg.AppendLine(ValmeZo.Language.Literals.YouCanAlsoUpdateCronoAtAnyTimeByRunningThisApplicationFromTheCommandLineCmdColon)
             msg.AppendLine()
             msg.AppendLine(CMD)
             msg.AppendLine()
-            msg.AppendLine(Language.Literals.AskWantToRunItNow)
+            msg.AppendLine(ValmeZo.Language.Literals.AskWantToRunItNow)
 
             Dim AskMessage As New Common.Message(msg.ToString, Common.MessageType.Question)
 
             ' An extra button in the question copies the same command line that the message shows.
-            Dim CopiarACL As New Comando(Language.Literals.CopyCommand, Sub()
+            Dim CopiarACL As New Comando(ValmeZo.Language.Literals.CopyCommand, Sub()
                                                                             SystemClipboard.Copy(CMD)
-                                                                            UserInteraction.Box(Language.Literals.TheTextHasBeenCopiedToClipboard)
+                                                                            UserInteraction.Box(ValmeZo.Language.Literals.TheTextHasBeenCopiedToClipboard)
                                                                         End Sub, Nothing) With {.Icono = CargarImagenDevExpress("edit", "Copy_16x16.png")}
             ' Only Yes runs the updater. Copying alone starts nothing.
             If MessageBoxResult.Yes = DorsaVelMessajeBox.AskQuestion(AskMessage, New DorsaVelMessageBoxComandInfo() {CopiarACL.ToDorsaVelMessageBoxComandInfo(False)}) Then
 
                 Files.UpdateExe.CmdStart(Params)
-                UserInteraction.Box(Language.Literals.TheUpdateSearchHasStartedIfANewerVersionIsFoundItWillBeDownloadedAndInstalled & " " & Language.Literals.TheProcessIsSilentAndMayTakeAFewMinutesDependingOnYourConnectionSpeed)
+                UserInteraction.Box(ValmeZo.Language.Literals.TheUpdateSearchHasStartedIfANewerVersionIsFoundItWillBeDownloadedAndInstalled & " " & ValmeZo.Language.Literals.TheProcessIsSilentAndMayTakeAFewMinutesDependingOnYourConnectionSpeed)
 
             End If
 

@@ -114,18 +114,18 @@ Public Class CronoChartControl
     Private Sub SetLegendAlignment(legend As Legend, alignment As ItemPositionAlignment, isVerticalPosition As Boolean)
         If isVerticalPosition Then
             Select Case alignment
-                Case ItemPositionAlignment.Left
+                Case ItemPositionAlignment.Start
                     legend.HorizontalPosition = HorizontalPosition.Left
-                Case ItemPositionAlignment.Right
+                Case ItemPositionAlignment.[End]
                     legend.HorizontalPosition = HorizontalPosition.Right
                 Case ItemPositionAlignment.Center
                     legend.HorizontalPosition = HorizontalPosition.Center
             End Select
         Else
             Select Case alignment
-                Case ItemPositionAlignment.Top
+                Case ItemPositionAlignment.Start
                     legend.VerticalPosition = VerticalPosition.Top
-                Case ItemPositionAlignment.Bottom
+                Case ItemPositionAlignment.[End]
                     legend.VerticalPosition = VerticalPosition.Bottom
                 Case ItemPositionAlignment.Center
                     legend.VerticalPosition = VerticalPosition.Center
@@ -187,7 +187,7 @@ Public Class CronoChartControl
             ' SecondaryAxesY(n-1). There must be at least as many secondary axes, created in
             ' series order, as entries after the first.
             Dim index As Integer = 0
-            For Each data In Chart.MeasureAxis
+            For Each data As ChartAxis In Chart.MeasureAxis
                 If index = 0 Then
                     SetYAxisData(diagram.ActualAxisY, data)
                 Else

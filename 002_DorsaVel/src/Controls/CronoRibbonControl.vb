@@ -96,13 +96,13 @@ Public Class CronoRibbonControl
 
     Private Sub CalculateChildAvailableSpace(ByVal child As DependencyObject)
         ' Render priority defers the work until layout has produced the ActualWidth values.
-        Dispatcher.BeginInvoke(Sub()
+        Dispatcher.BeginInvoke(New Action(Sub()
 
                                    Dim page As RibbonPageGroupControl
                                    If TypeOf (child) Is RibbonPageGroup Then
                                        page = child
                                    Else
-                                       page = VisualTreeAncestor(Of RibbonPageGroupControl)(child)
+                                       page = ExtensionesDeDependencyObject.VisualTreeAncestor(Of RibbonPageGroupControl)(child)
                                    End If
 
                                    If page IsNot Nothing Then
@@ -136,7 +136,7 @@ Public Class CronoRibbonControl
 
                                    End If
 
-                               End Sub, DispatcherPriority.Render)
+                               End Sub), DispatcherPriority.Render)
 
     End Sub
 

@@ -56,7 +56,7 @@ Public MustInherit Class DataSourceBaseControl
     ''' Tests a copy built from the control's current values, not the DataSource object.
     ''' </summary>
     Public Sub TestConnection()
-        UserInteraction.Box(ExtensionesDeDataSource.TestConnection(CopiaDataSource))
+        UserInteraction.Box(ValmeZo.ExtensionesDeDataSource.TestConnection(CopiaDataSource))
     End Sub
 #End Region
 End Class

@@ -113,13 +113,28 @@ Namespace Controls
     End Sub
 
     ''' <summary>
+    ''' Names of the functions the help describes: its pages in the functions directory.
+    ''' </summary>
+    Private Shared ReadOnly Property KnownFunctions As HashSet(Of String)
+      Get
+        Dim functionsUri = Help.CronoSqlFunctionsUri()
+        Dim names As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        If functionsUri Is Nothing Then Return names
+        For Each u In Help.HelpUris
+          If Not u.IsDirectoryUri AndAlso u.AbsoluteUri.StartsWith(functionsUri.AbsoluteUri, StringComparison.OrdinalIgnoreCase) Then names.Add(u.GetFileNameWithoutExtension)
+        Next
+        Return names
+      End Get
+    End Property
+
+    ''' <summary>
     ''' This overridable hook builds the menu. A view or known function under the cursor gets its
     ''' own help entry; empty text gets the general functions help. Anything else adds no item.
     ''' </summary>
     Protected Overridable Sub OnPreparePopupMenu(menuInfo As EditorPopupMenuInfo)
       If menuInfo.Text.IsNotNullOrEmpty Then
         Dim identifier = menuInfo.Text.Desencorcheta
-        Dim helpUri = GetHelpUri(identifier)
+        Dim helpUri = Help.GetHelpUri(identifier)
         If helpUri IsNot Nothing Then
           Dim cmd As Comando = Nothing
           If CronoViews.Contains(identifier) Then
@@ -133,7 +148,7 @@ Namespace Controls
           End If
         End If
       Else
-        Dim helpUri = CronoSqlFunctionsUri()
+        Dim helpUri = Help.CronoSqlFunctionsUri()
         Dim cmd = New Comando(Literals.HelpAboutCronoFunctions, Sub() helpUri.Start(), Nothing) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/lifebelt.png")}
         menuInfo.Menu.Items.Add(CrearBarItem(cmd))
       End If

@@ -83,8 +83,8 @@ Public Class FormatosConocidosViewModel
 
     Friend Sub New()
         ' Basic formats have no sample value, so each entry is built with its own label.
-        Grupos.Add(New FormatTypeViewModel(GetType(BasicFormat), {New Formato(_Default, New BasicFormat With {.FormatType = BasicFormatTypes._Default}),
-                 New Formato(TextWithoutFormat, New BasicFormat With {.FormatType = BasicFormatTypes.Text}),
+        Grupos.Add(New FormatTypeViewModel(GetType(BasicFormat), {New Formato(_Default, New BasicFormat With {.FormatType = BasicFormatTypes.[Default]}),
+                 New Formato(TextWithoutFormat, New BasicFormat With {.FormatType = BasicFormatTypes.TextWithoutFormat}),
                  New Formato(Hyperlink, New BasicFormat With {.FormatType = BasicFormatTypes.Hyperlink})}))
         Grupos.Add(New FormatTypeViewModel(GetType(NumberFormat), 1234.12345678, FormatosNumericos))
         Grupos.Add(New FormatTypeViewModel(GetType(CurrencyFormat), 1234.12345678, FormatosMoneda))
@@ -161,7 +161,7 @@ Public Class FormatosConocidosViewModel
             Return If(GrupoSeleccionado?.FormatType Is GetType(CustomFormat), CustomFormat, GrupoSeleccionado?.FormatoSeleccionado?.Format)
         End Get
         Set(ByVal value As IFormat)
-            If value Is Nothing Then value = New BasicFormat With {.FormatType = BasicFormatTypes._Default}
+            If value Is Nothing Then value = New BasicFormat With {.FormatType = BasicFormatTypes.[Default]}
             If TypeOf (value) Is CustomFormat Then
                 GrupoSeleccionado = Me.Grupos.FirstOrDefault(Function(g) g.FormatType = GetType(CustomFormat))
                 ' Only the pattern is copied into the shared instance. The passed object is not

@@ -28,7 +28,7 @@ Namespace Controls
                 ' Seeds the first non-null value of the property's enum type. This needs Property
                 ' to be set, which the single-argument constructor does not do.
                 Dim firs = Sql.ExtensionesDeEnumerable.FirstNotNull(Of Object)(Me.Property.PropertyType.GetEnumValues)
-                Me.SetValue(Sql.CronoConvert.ToExpression(Of System.Enum)(firs))
+                Me.SetValue(New Sydadex.Sql.ExpressionOf(Of System.Enum)(Sql.CronoConvert.CreateExpression(firs)))
             Else
                 If Me.ArgumentTypeEditor IsNot Nothing Then
                     Me.ArgumentTypeEditor.OnDoubleClick()

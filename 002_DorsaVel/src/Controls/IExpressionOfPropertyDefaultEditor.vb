@@ -136,7 +136,7 @@ Namespace Controls
                     ' an Integer setting becomes ObjectValue 5 with no Expression.
                     ' IsAssignableFrom(Nothing) is False, so constants that evaluate to Nothing
                     ' stay expressions.
-                    If TypeOf result Is Crono.Sql.IExpression AndAlso CType(result, IExpression).IsConstant Then
+                    If TypeOf result Is IExpression AndAlso CType(result, IExpression).IsConstant Then
                         ' Evaluated against an empty EngineContext, so only constants are
                         ' evaluated here.
                         Dim v = CType(result, IExpression).Evaluate(New EngineContext())
@@ -258,7 +258,7 @@ Namespace Controls
             ' the click goes to the nested editor.
             If Value Is Nothing Then
                 Dim tru As Boolean = True
-                SetValue(ExtensionesDeObject_Sql.ToExpression(Of Boolean)(tru))
+                SetValue(New ExpressionOf(Of Boolean)(CronoConvert.CreateExpression(tru)))
             Else
                 ArgumentTypeEditor?.OnDoubleClick()
             End If

@@ -10,7 +10,7 @@ Public Class LabeledGridSplitter
 
     Shared Sub New()
         Dim border As New FrameworkElementFactory(GetType(Border))
-        border.SetValue(Border.BackgroundProperty, New TemplateBindingExtension(BackgroundProperty))
+        border.SetValue(System.Windows.Controls.Border.BackgroundProperty, New TemplateBindingExtension(BackgroundProperty))
         Dim text As New FrameworkElementFactory(GetType(TextBlock))
         text.SetValue(TextBlock.TextProperty, New TemplateBindingExtension(TextProperty))
         text.SetValue(TextBlock.HorizontalAlignmentProperty, HorizontalAlignment.Center)

@@ -7,7 +7,7 @@ Namespace Controls
     ''' Base for file panels. It holds a cancellation source for panel work and a CerrarArchivo
     ''' event that derived panels raise through the protected helpers.
     ''' </summary>
-    Public MustInherit Class PanelArchivo
+    Public Class PanelArchivo
         Inherits UserControl
 
         Public Event CerrarArchivo As EventHandler

@@ -10,7 +10,7 @@ Namespace Controls
         Public Property [Object] As ICommonBusinessItem
 
         Public Sub New(obj As ICommonBusinessItem, selectedValues As IEnumerable(Of Object))
-            MyBase.New(Language.Literals.SelectValues)
+            MyBase.New(ValmeZo.Language.Literals.SelectValues)
 
             InitializeComponent()
 

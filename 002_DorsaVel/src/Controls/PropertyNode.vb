@@ -99,7 +99,7 @@ Namespace Controls
                 If [Property].IsGenericEnumerable AndAlso Not [Property].PropertyType.HasSdl Then
                     Items.Clear()
                     If Instance IsNot Nothing Then
-                        For Each val In DirectCast(Instance, IEnumerable)
+                        For Each val As Object In DirectCast(Instance, IEnumerable)
                             Dim n = New InstanceNode() With {
                                 .DisplayMode = DisplayMode,
                                 .ParentNode = Me,

@@ -134,7 +134,7 @@ Namespace Controls
 
         Public ReadOnly Property ShowChartSydadexSqlCommand As New Comando(New Action(Of Object)(AddressOf ShowChartSydadexSql))
         Private Sub ShowChartSydadexSql(ByVal action As ValmeZo.ChartAction)
-            PanelSql.Abrir(action.SydadexSQL)
+            PanelSql.Abrir(action.CronoSQL)
 
         End Sub
         Public ReadOnly Property CopyChartAsImageCommand As New Comando(New Action(Of Object)(AddressOf CopyChartAsImage))
@@ -260,7 +260,7 @@ Namespace Controls
             For Each ca In (Me.Action?.ChartActions).EmptyIfNull
 
                 Dim dateItem As New DXTabItem With {
-                            .Header = Common.Language.Literals.Chart,
+                            .Header = ValmeZo.Language.Literals.Chart,
                             .Tag = TabsResultItem.CreateFromData(ca)}
 
                 ' LoadContent builds a new grid on each call, so every chart has its own visual

@@ -49,12 +49,12 @@ Namespace Controls
     Private Shared Sub SelectedValueChanged(obj As DependencyObject, e As DependencyPropertyChangedEventArgs)
       Dim tb = DirectCast(obj, TextBlockSeleccionable)
       tb.UpdateTextFromSelectedValue()
-      If Not Sql.IsEqual(e.NewValue, e.OldValue) AndAlso tb.PopUpMenu IsNot Nothing Then
+      If Not Sql.ExtensionesDeObject_Sql.IsEqual(e.NewValue, e.OldValue) AndAlso tb.PopUpMenu IsNot Nothing Then
         ' Only BarCheckItem entries are synced, each by comparing its DataContext with the new
         ' value.
         For Each i In tb.PopUpMenu.Items.Where(Function(it) TypeOf it Is BarCheckItem)
           Dim btn = DirectCast(i, BarCheckItem)
-          btn.IsChecked = Sql.IsEqual(btn.DataContext, e.NewValue)
+          btn.IsChecked = Sql.ExtensionesDeObject_Sql.IsEqual(btn.DataContext, e.NewValue)
         Next
 
         tb.OnSelectionChanged(e)
@@ -185,7 +185,7 @@ Namespace Controls
       Else
         ' SingleOrDefault gives Nothing when no item matches and throws when two items share the
         ' selected value, so values must be unique within ItemsSource.
-        Return (From ele In ItemsSource Where ele IsNot Nothing AndAlso Sql.IsEqual(SelectedValue, ValorDelElemento(ele)) Select TextoDelElemento(ele)).SingleOrDefault
+        Return (From ele In ItemsSource Where ele IsNot Nothing AndAlso Sql.ExtensionesDeObject_Sql.IsEqual(SelectedValue, ValorDelElemento(ele)) Select TextoDelElemento(ele)).SingleOrDefault
       End If
     End Function
 

@@ -180,7 +180,7 @@ Namespace Controls
                 Me.LoggedUser = Await WebToken.Authenticate(CalendasUserPool.DesktopApplicationClient)
             Catch ex As OperationCanceledException
             Catch ex As Exception
-                ex.Box()
+                UserInteraction.Box(ex)
             End Try
         End Function
 

@@ -14,7 +14,7 @@ Namespace Converters
             ' throw.
             If param.StartsWith(LessThan) Then
                 Dim cmp As Object = param.Replace(LessThan, String.Empty)
-                If IsNumeric(value) Then cmp = Val(cmp)
+                If Information.IsNumeric(value) Then cmp = Val(cmp)
                 Return value < cmp
             End If
 
@@ -25,7 +25,7 @@ Namespace Converters
                 Dim cmp As Object = cmpText
                 ' Numeric values compare against Val of the text, so 12 with ">10" is True. Other
                 ' values compare as text.
-                If IsNumeric(value) Then cmp = Val(cmpText)
+                If Information.IsNumeric(value) Then cmp = Val(cmpText)
 
                 Select Case op
                     Case "="c : Return value = cmp

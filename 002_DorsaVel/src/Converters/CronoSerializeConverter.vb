@@ -24,7 +24,7 @@ Namespace Converters
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
             ' Non-string input yields null. Deserialization runs through [Try], with Nothing as
             ' its fallback.
-            Return If(TypeOf value Is String, [Try](Of Object)(Function() CStr(value).CronoDeserialize, Nothing), Nothing)
+            Return If(TypeOf value Is String, [Try](Of Object)(Function() CStr(value).CronoDeserialize(Of Object), Nothing), Nothing)
         End Function
 
     End Class

@@ -11,7 +11,7 @@ Namespace Converters
         Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
             ' Only a constant expression whose value is the Boolean True gives True. Non-constant
             ' expressions, other value types and null all give False.
-            If TypeOf value Is Crono.Sql.IExpression AndAlso DirectCast(value, IExpression).IsConstant Then
+            If TypeOf value Is IExpression AndAlso DirectCast(value, IExpression).IsConstant Then
                 Dim val = DirectCast(value, IExpression).GetExpressionValue
                 Return TypeOf val Is Boolean AndAlso val = True
             End If

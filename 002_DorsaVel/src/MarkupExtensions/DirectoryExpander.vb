@@ -16,7 +16,7 @@ Public Class DirectoryExpander
         Dim row As New DockPanel
         Dim editar As New Button With {.Content = "...", .Margin = New Thickness(5), .Padding = New Thickness(6, 0, 6, 0)}
         DockPanel.SetDock(editar, Dock.Right)
-        AddHandler editar.Click, Sub() Editar()
+        AddHandler editar.Click, Sub() Me.Editar()
         row.Children.Add(editar)
         row.Children.Add(Ruta)
         Content = row

@@ -8,7 +8,7 @@ Public Class PanelAcercaDe : Inherits PanelBase
 	Public Property OpcionesAvanzadas As Boolean
 
 	Public Sub New(opcionesAvanzadas As Boolean)
-		MyBase.New(Language.Literals.AboutCrono)
+		MyBase.New(ValmeZo.Language.Literals.AboutCrono)
 
 		Me.OpcionesAvanzadas = opcionesAvanzadas
 

@@ -21,7 +21,7 @@ Public Class PanelActionLog : Inherits PanelBase
 	''' Private: callers open the panel through Show.
 	''' </summary>
 	Private Sub New(action As EngineAction)
-		MyBase.New(Language.Literals.Log)
+		MyBase.New(ValmeZo.Language.Literals.Log)
 
 		Me.InitializeComponent()
 		Me.Action = action

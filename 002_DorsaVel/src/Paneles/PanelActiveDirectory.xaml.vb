@@ -9,7 +9,7 @@ Public Class PanelActiveDirectory : Inherits PanelBase
 	Private Readonly User As IUser
 
 	Public Sub New(usu As IUser)
-		MyBase.New(Language.Literals.UserSelection)
+		MyBase.New(ValmeZo.Language.Literals.UserSelection)
 
 		Me.InitializeComponent()
 

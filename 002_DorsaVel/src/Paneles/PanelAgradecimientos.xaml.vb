@@ -6,7 +6,7 @@ Namespace Paneles
 Public Class PanelAgradecimientos : Inherits PanelBase
 
 	Public Sub New()
-		MyBase.New(Language.Literals.Acknowledgment)
+		MyBase.New(ValmeZo.Language.Literals.Acknowledgment)
 
 		Me.InitializeComponent()
 

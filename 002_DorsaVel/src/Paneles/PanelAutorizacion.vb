@@ -27,7 +27,7 @@ Public Class PanelAutorizacion : Inherits PanelBase
 	Private Readonly Authorization As IAuthorization
 
 	Public Sub New(auth As IAuthorization)
-		MyBase.New(Language.Literals.Authorization)
+		MyBase.New(ValmeZo.Language.Literals.Authorization)
 		' Wraps the overridable SeleccionarUsuario, so subclasses supply user selection; in this
 		' class the command does nothing.
 		Me.SelectionCommand = New Comando(Sub() Me.SeleccionarUsuario)

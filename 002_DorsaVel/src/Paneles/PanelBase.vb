@@ -10,7 +10,7 @@ Namespace Paneles
 ''' Base for dialog panels. It holds the title, the accept and cancel button options and an editable
 ''' copy of the model, and derived panels override saving.
 ''' </summary>
-Public MustInherit Class PanelBase
+Public Class PanelBase
     Inherits UserControl
 
     'Exceptiones producidas al validar el modelo:

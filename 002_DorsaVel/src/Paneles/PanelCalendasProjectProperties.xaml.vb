@@ -90,7 +90,7 @@ Partial Public Class PanelCalendasProjectProperties
     ''' Private; callers open the panel through Show.
     ''' </summary>
     Private Sub New(sessionToken As WebToken, selectedProject As HomeData_Projects)
-        MyBase.New(Language.Literals.Project)
+        MyBase.New(ValmeZo.Language.Literals.Project)
         InitializeComponent()
         Me.Token = sessionToken
         Me.HomeProject = selectedProject
@@ -118,7 +118,7 @@ Partial Public Class PanelCalendasProjectProperties
                 ' Only owned projects read the full Project. Project stays Nothing otherwise,
                 ' which keeps AllowEdit false and makes GuardarCambios save nothing.
                 If .IsOwned Then
-                    .Project = clienteCalendas.ReadProject(selectedProject.Id)
+                    Me.Project = clienteCalendas.ReadProject(selectedProject.Id)
                     encryptedServer = .Project.Server
                     .SupportUrl = .Project.SupportUrl
                 Else

@@ -55,7 +55,7 @@ Namespace Paneles
             img.ImageSource = Recursos.BitmapImage("/Resources/img/loading4.gif")
             img.Text = String.Empty
 
-            Dim dts As New Crono.Sql.DatasourceSqlServer With {
+            Dim dts As New Sydadex.Sql.DatasourceSqlServer With {
                 .Server = String.Format("(localdb)\{0}", version)
             }
             ' Task.Run keeps the connection attempt off the UI thread so the panel stays

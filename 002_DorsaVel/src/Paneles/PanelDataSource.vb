@@ -23,7 +23,7 @@ Public Class PanelDataSource
     Private Result As IDataSource
 
     Private Sub New(options As PanelDataSourceOptions)
-        MyBase.New(Language.Literals.Connection)
+        MyBase.New(ValmeZo.Language.Literals.Connection)
         Me.Options = options
 
         Dim types = If(options.AvailableDataSourceTypes, AllDataSourceTypes).ToList

@@ -138,12 +138,12 @@ Public Class PanelDirectoryLocation : Inherits PanelBase
         Private Sub Verificar()
             Try
                 If SelectedLocationExists() Then
-                    UserInteraction.Box(Language.Literals.SydadexServerConnectionHasBeenEstablished & vbCrLf & vbCrLf & Language.Literals.TheSpecifiedDirectoryDoesExists)
+                    UserInteraction.Box(ValmeZo.Language.Literals.SydadexServerConnectionHasBeenEstablished & vbCrLf & vbCrLf & ValmeZo.Language.Literals.TheSpecifiedDirectoryDoesExists)
                 Else
-                    UserInteraction.Box(Language.Literals.SydadexServerConnectionHasBeenEstablished & vbCrLf & vbCrLf & Language.Literals.TheSpecifiedDirectoryDoesNotExists)
+                    UserInteraction.Box(ValmeZo.Language.Literals.SydadexServerConnectionHasBeenEstablished & vbCrLf & vbCrLf & ValmeZo.Language.Literals.TheSpecifiedDirectoryDoesNotExists)
                 End If
             Catch ex As Exception
-                UserInteraction.Box(Language.Literals.TheConnectionToTheServerHasFailed, ex)
+                UserInteraction.Box(ValmeZo.Language.Literals.TheConnectionToTheServerHasFailed, ex)
             End Try
         End Sub
 

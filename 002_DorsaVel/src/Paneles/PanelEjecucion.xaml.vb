@@ -28,7 +28,7 @@ Public Partial Class PanelEjecucion
         Get
             Return Action?.Action?.AllExceptions().EmptyIfNull().
                 Select(Function(ex) ex.Message).JoinLines().
-                Nullify()?.TrimLength(600)
+                NullIfEmpty()?.TrimLength(600)
         End Get
     End Property
 
@@ -144,7 +144,7 @@ Public Partial Class PanelEjecucion
             EngineAction = CType(Etl.Code.ToString.TryCronoDeserialize(Of EngineAction)(), EngineAction)
             If EngineAction?.GetType.SerializationType IsNot Nothing Then
                 If PanelEditValue.Show(EngineAction, EngineContext) Then
-                    Etl.ChangeCronoSql(EngineAction.CronoSerialize)
+                    Etl.ChangeSydadexSql(EngineAction.CronoSerialize)
                     UpdateAction()
                 End If
             Else

@@ -27,7 +27,7 @@ Public Class PanelGlobalOptions
 
 #Region "Constructores"
   Private Sub New(view As PanelGlobalOptionsViews)
-    MyBase.New(Language.Literals.GeneralOptions)
+    MyBase.New(ValmeZo.Language.Literals.GeneralOptions)
     ' These are new collections holding the same items. Adding or removing entries does not touch
     ' Config until GuardarCambios.
     Connections = New ObjectModel.ObservableCollection(Of IDataSource)(Config.Common.Connections.EmptyIfNull)

@@ -36,7 +36,7 @@ Namespace Paneles
         Public Property Password As String
 
         Private Sub New(credentials As HostNetworkCredentials)
-            MyBase.New(Language.Literals.NetworkCredential)
+            MyBase.New(ValmeZo.Language.Literals.NetworkCredential)
             InitializeComponent()
             StartSize = New Size(MinWidth, MinHeight)
             IsHeightSizable = False
@@ -45,7 +45,7 @@ Namespace Paneles
         End Sub
 
         Public Property VerificationImage As ImageSource = CheckImage
-        Public Property VerificationText As String = Verify
+        Public Property VerificationText As String = Literals.Verify
         Public Property IsVerifyingAccount As Boolean
         ''' <summary>
         ''' Disabled while a test runs, so a second test cannot save the temporary environment as
@@ -107,7 +107,7 @@ Namespace Paneles
                         ' are shown like a success message.
                         Try
                             testHost.DownloadString(0)
-                            box = New ExecutionResult(String.Format(ParameterHasBeenAccessedSuccessfully, testHost.ToString), ExecutionResultType.Info)
+                            box = New ExecutionResult(String.Format(Literals.ParameterHasBeenAccessedSuccessfully, testHost.ToString), ExecutionResultType.Info)
                         Catch ex As Exception
                             box = New ExecutionResult(ex.Message, ExecutionResultType.Error)
                         End Try
@@ -115,7 +115,7 @@ Namespace Paneles
                 )
                 ' The idle state is restored before the result is shown.
                 Me.VerificationImage = CheckImage
-                Me.VerificationText = Verify
+                Me.VerificationText = Literals.Verify
                 Me.IsVerifyingAccount = False
                 ' Lets the bindings read the new image, text and flag.
                 Me.ViewModelClon.NotifySomePropertiesMightHaveChanged()
@@ -124,7 +124,7 @@ Namespace Paneles
 
             Catch ex As Exception
                 Me.VerificationImage = CheckImage
-                Me.VerificationText = Verify
+                Me.VerificationText = Literals.Verify
                 Me.IsVerifyingAccount = False
                 Me.ViewModelClon.NotifySomePropertiesMightHaveChanged()
                 UserInteraction.Box(ex)

@@ -69,7 +69,7 @@ Public Class PanelRegisteredServer : Inherits PanelBase
     Private Sub New(servidor As RegisteredServer, environment As IEngineContext)
         MyBase.New(Literals.Server)
         ' With no environment passed, the global Config.Environment is used.
-        ServerEnvironment = FirstNotNull({environment, Config.Environment})
+        ServerEnvironment = ValmeZo.ExtensionesDeEnumerable.FirstNotNull({environment, Config.Environment})
 
         EstablecerViewModel(servidor, False)
         InitializeComponent()

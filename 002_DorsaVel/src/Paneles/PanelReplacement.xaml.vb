@@ -17,7 +17,7 @@ Partial Public Class PanelReplacement
         MyBase.New(ValmeZo.Language.Literals.Variable)
         InitializeComponent()
         Variable = model
-        StartSize = New Size(360, 85)
+        StartSize = New System.Windows.Size(360, 85)
         IsHeightSizable = False
         AcceptIconVisible = False
         ' With no list passed, AllVariables stays empty and the duplicate check can never fail.

@@ -18,7 +18,7 @@ Partial Public Class PanelReplacements
         MyBase.New(Variable)
         Me.Replacements = replacements
         InitializeComponent()
-        StartSize = New Size(360, 200)
+        StartSize = New System.Windows.Size(360, 200)
         IsHeightSizable = False
         AcceptIconVisible = False
         DataContext = New Clon(Me)

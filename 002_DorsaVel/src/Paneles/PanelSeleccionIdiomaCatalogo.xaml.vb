@@ -26,7 +26,7 @@ Public Class PanelSeleccionIdiomaCatalogo
         ' Nothing catalog makes that property throw.
         _Catalog = c
         DataContext = New Clon(Me)
-        StartSize = New Size(400, 250)
+        StartSize = New System.Windows.Size(400, 250)
         IsHeightSizable = False
         IsWidthSizable = False
         AcceptIconVisible = False

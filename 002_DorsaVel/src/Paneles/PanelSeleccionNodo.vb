@@ -32,14 +32,14 @@ Public Class PanelSeleccionNodoOptions(Of T As Nodo)
     Public Property UpdateNodesCommand As Comando Implements IPanelSeleccionNodoOptions(Of T).UpdateNodesCommand
 
     Sub New(rootNode As Nodo)
-        StartSize = New Size(300, 450)
+        StartSize = New System.Windows.Size(300, 450)
         Me.RootNode = rootNode
     End Sub
     ''' <summary>
     ''' Wraps a flat list in a container root so it can be shown as one tree.
     ''' </summary>
     Sub New(nodes As IEnumerable(Of Nodo))
-        StartSize = New Size(300, 450)
+        StartSize = New System.Windows.Size(300, 450)
         RootNode = New NodoContenedor(nodes)
     End Sub
     Private Class NodoContenedor
@@ -96,7 +96,7 @@ Public Class PanelSeleccionNodo
         ShowSearch = options.ShowSearch
         If options.UpdateNodesCommand IsNot Nothing Then UpdateNodesCommand = options.UpdateNodesCommand
         DataContext = New Clon(Me)
-        StartSize = New Size(300, 450)
+        StartSize = New System.Windows.Size(300, 450)
         AcceptIconVisible = False
     End Sub
 

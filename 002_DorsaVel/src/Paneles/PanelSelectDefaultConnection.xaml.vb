@@ -103,7 +103,7 @@ Public Class PanelSelectDefaultConnection
     Public Property DatabaseName As String
 
     Private Sub New()
-        MyBase.New(Common.Language.Literals.ServerForLocalCubes)
+        MyBase.New(ValmeZo.Language.Literals.ServerForLocalCubes)
 
         InitializeComponent()
         ' Falls back to an empty datasource when no connection has been saved yet.
@@ -138,7 +138,7 @@ Public Class PanelSelectDefaultConnection
     End Sub
 
     Public Property CreateDatabaseCommand As New Comando(Sub() CreateDatabase())
-    Dim DatabaseNeededMessage = Common.Language.Literals.YouMustSpecifyDataBaseNameForLocalCubes
+    Dim DatabaseNeededMessage = ValmeZo.Language.Literals.YouMustSpecifyDataBaseNameForLocalCubes
     Public Sub CreateDatabase()
         If DatabaseName.IsNullOrEmpty Then
             UserInteraction.BoxWarning(DatabaseNeededMessage)
@@ -152,7 +152,7 @@ Public Class PanelSelectDefaultConnection
             Dim Action As New CreateDatabaseAction(DatabaseName)
             Try
                 Context.Execute(Action)
-                UserInteraction.Box(Common.Language.Literals.TheDatabaseWasCreatedAndConnectionHasBeenEstablishedCorrectly)
+                UserInteraction.Box(ValmeZo.Language.Literals.TheDatabaseWasCreatedAndConnectionHasBeenEstablishedCorrectly)
             Catch ex As Exception
                 UserInteraction.BoxError(ex)
             End Try
@@ -171,10 +171,10 @@ Public Class PanelSelectDefaultConnection
         If Result.ResultType = ExecutionResultType.Success Then
             ' Dropping deletes the whole database and its content, so it runs only after the user
             ' confirms. A "no" answer does nothing.
-            If UserInteraction.Question(String.Format(Common.Language.Literals.TheDatabaseParameterIsGoingToBeDeletedWithAllItsContentAskAreSureWantContinue, DatabaseName)) Then
+            If UserInteraction.Question(String.Format(ValmeZo.Language.Literals.TheDatabaseParameterIsGoingToBeDeletedWithAllItsContentAskAreSureWantContinue, DatabaseName)) Then
                 Try
                     ConnectionToServer.DropDatabase(DatabaseName)
-                    UserInteraction.Box(Common.Language.Literals.TheDatabaseHasBeenDeletedSuccessfully)
+                    UserInteraction.Box(ValmeZo.Language.Literals.TheDatabaseHasBeenDeletedSuccessfully)
                 Catch ex As Exception
                     UserInteraction.BoxError(ex)
                 End Try

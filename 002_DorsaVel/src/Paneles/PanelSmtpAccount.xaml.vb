@@ -40,7 +40,7 @@ Public Class PanelSmtpAccount
   Public Property IsVerifyingAccount As Boolean
 
   Private Sub New(account As MailConfiguration)
-    MyBase.New(Language.Literals.EmailConfiguration)
+    MyBase.New(ValmeZo.Language.Literals.EmailConfiguration)
     InitializeComponent()
 
     Me.StartSize = New Size(MinWidth, MinHeight)
@@ -89,7 +89,7 @@ Public Class PanelSmtpAccount
           message.From = AmazonSimpleMailAction.DefaultFromAddress(FromAddress, DisplayName)
           action.ExecuteDefault
           ' To was given exactly one address, so Single finds it.
-          result = New ExecutionResult(String.Format(Language.Literals.EmailSentToParameter, message.To.Single.Address), ExecutionResultType.Success)
+          result = New ExecutionResult(String.Format(ValmeZo.Language.Literals.EmailSentToParameter, message.To.Single.Address), ExecutionResultType.Success)
         Catch ex As Exception
           result = New ExecutionResult(ex.RelevantException.Message, ExecutionResultType.Error)
           ex.ExcepcionSilenciosa

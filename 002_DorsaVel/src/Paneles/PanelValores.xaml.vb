@@ -53,7 +53,7 @@ Partial Public Class PanelValores
     Public Shared Function Mostrar(ByVal cat As ICommonCatalog, ByVal cronoSql As String) As DataRow
         ' The catalog must also be a Sql.ICatalog or CType throws. The text is transpiled before
         ' the panel receives it.
-        Return Mostrar(New PanelValores(CType(cat, Sql.ICatalog).DataSource, cat.TranspileSingle(cronoSql)))
+        Return Mostrar(New PanelValores(CType(cat, Sydadex.Sql.ICatalog).DataSource, cat.TranspileSingle(cronoSql)))
     End Function
     ''' <summary>
     ''' Non-modal, so no selected row is returned.

@@ -205,7 +205,7 @@ Partial Public Class ControlOrdenacionConsulta
         ''' <summary>
         ''' New items start as ascending until they are toggled.
         ''' </summary>
-        Private _OrderMode As OrderMode = OrderMode.Ascending
+        Private _OrderMode As OrderMode = OrderMode.Asc
 
         Public ReadOnly Property Name As String
         Public ReadOnly Property Icon As ImageSource
@@ -231,7 +231,7 @@ Partial Public Class ControlOrdenacionConsulta
         Public Sub ToggleOrderMode()
             ' Only Ascending becomes Descending. Any other value, Descending included, becomes
             ' Ascending.
-            OrderMode = If(OrderMode = OrderMode.Ascending, OrderMode.Descending, OrderMode.Ascending)
+            OrderMode = If(OrderMode = OrderMode.Asc, OrderMode.Desc, OrderMode.Asc)
         End Sub
 
         Public Function CreateColumnOrder() As IColumnOrder
@@ -273,6 +273,101 @@ Partial Public Class ControlOrdenacionConsulta
     End Sub
 
     Public ReadOnly Property RemoveGroupCommand As New Comando(AddressOf RemoveGroups)
+
+#End Region
+
+#Region "Cálculo de las listas"
+
+    ''' <summary>
+    ''' Set while the lists are rebuilt from the selected properties, so their CollectionChanged
+    ''' handlers do not write the half-built lists back.
+    ''' </summary>
+    Private _IsCalculatingUsedColumns As Boolean
+
+    ''' <summary>
+    ''' Rebuilds the sorted list from SelectedOrderColumns (the columns among AvailableColumns,
+    ''' each with its order mode) and the available list from the columns left.
+    ''' </summary>
+    Private Sub CalculateUsedOrderColumns()
+        _IsCalculatingUsedColumns = True
+        Try
+            Dim available = AvailableColumns.EmptyIfNull.ToList
+            _UsedOrderColumns.Clear()
+            For Each colOrder In SelectedOrderColumns.EmptyIfNull
+                Dim nameIcon = available.FirstOrDefault(Function(c) c.Name.EsEquivalente(colOrder.ColumnName))
+                If nameIcon IsNot Nothing Then _UsedOrderColumns.Add(New ControlSortItem(nameIcon) With {.OrderMode = colOrder.OrderMode})
+            Next
+            FuenteDatos = New ObservableCollection(Of ControlSortItem)(available.Where(Function(c) Not _UsedOrderColumns.Any(Function(u) u.Name.EsEquivalente(c.Name))).Select(Function(c) New ControlSortItem(c)))
+        Finally
+            _IsCalculatingUsedColumns = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds the group list from SelectedGroupColumns, the names found among AvailableColumns.
+    ''' </summary>
+    Private Sub CalculateUsedGroupColumns()
+        _IsCalculatingUsedColumns = True
+        Try
+            Dim available = AvailableColumns.EmptyIfNull.ToList
+            _UsedGroupColumns.Clear()
+            For Each groupName As String In SelectedGroupColumns.EmptyIfNull
+                Dim nameIcon = available.FirstOrDefault(Function(c) c.Name.EsEquivalente(groupName))
+                If nameIcon IsNot Nothing Then _UsedGroupColumns.Add(nameIcon)
+            Next
+        Finally
+            _IsCalculatingUsedColumns = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A change made in the sorted list by the user is written to SelectedOrderColumns.
+    ''' </summary>
+    Private Sub OnUsedOrderColumnsCollectionChanged(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs)
+        If _IsCalculatingUsedColumns Then Exit Sub
+        _IsChangingSelectedOrderColumns = True
+        Try
+            SelectedOrderColumns = _UsedOrderColumns.Select(Function(item) item.CreateColumnOrder()).ToList
+        Finally
+            _IsChangingSelectedOrderColumns = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A change made in the group list by the user is written to SelectedGroupColumns.
+    ''' </summary>
+    Private Sub OnUsedGroupColumnsCollectionChanged(sender As Object, e As Specialized.NotifyCollectionChangedEventArgs)
+        If _IsCalculatingUsedColumns Then Exit Sub
+        _IsChangingSelectedGroupColumns = True
+        Try
+            SelectedGroupColumns = _UsedGroupColumns.Select(Function(c) c.Name).ToList
+        Finally
+            _IsChangingSelectedGroupColumns = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Columns dragged from the available or the sorted list onto the group list are added to it
+    ''' at the end, once each.
+    ''' </summary>
+    Private Sub OnListGroupDrop(sender As Object, e As DragEventArgs)
+        Dim dragged = TryCast(DorsaVel.DragDropHelper.DraggingObject, IList)
+        If dragged Is Nothing Then Exit Sub
+        For Each item In dragged.OfType(Of ControlSortItem)().ToList
+            If Not _UsedGroupColumns.Any(Function(c) c.Name.EsEquivalente(item.Name)) Then _UsedGroupColumns.Add(item.NameIcon)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Removes the selected columns (the group list's SelectedItems) from the group list.
+    ''' </summary>
+    Private Sub RemoveGroups(selected As Object)
+        Dim items = TryCast(selected, IList)
+        If items Is Nothing Then Exit Sub
+        For Each item In items.OfType(Of NameWithIcon)().ToList
+            _UsedGroupColumns.Remove(item)
+        Next
+    End Sub
 
 #End Region
 

@@ -31,7 +31,7 @@ Public Class CronoGridColumn : Inherits GridColumn : Implements IGridColumnView
 #End Region
 #Region "Comandos"
   Private Sub CronoGridColumn_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
-    ExtensionesDeGridColumn.OnColumnLoaded(Of CronoGridColumn)(Me, EstaCargado)
+    ExtensionesDeGridColumn.OnColumnLoaded(Me, EstaCargado)
   End Sub
 
 #End Region
@@ -67,7 +67,7 @@ Public Class CronoGridColumn : Inherits GridColumn : Implements IGridColumnView
 
   Shared ReadOnly Property OpenHyperlinkCommand As New Comando(Sub(path As Object) OpenHyperlink(CStr(path)))
   Private Shared Sub OpenHyperlink(ByVal path As String)
-    ExtensionesDeFileInfo.ProcessStart(path)
+    path.ProcessStart()
   End Sub
 
   Private Shared Async Function CallHyperlinkAPI(ByVal path As String, ByVal isPost As Boolean) As Task
@@ -92,9 +92,9 @@ End Class
 Public Class OrderModeToColumnSortModeConverter : Implements IValueConverter
   Public Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
     Select Case CType(value, OrderMode)
-      Case OrderMode.Ascending
+      Case OrderMode.Asc
         Return DevExpress.Data.ColumnSortOrder.Ascending
-      Case OrderMode.Descending
+      Case OrderMode.Desc
         Return DevExpress.Data.ColumnSortOrder.Descending
       ' Any other mode, including None, maps to no sorting; ConvertBack maps the same way, so the
       ' three values round-trip.
@@ -106,9 +106,9 @@ Public Class OrderModeToColumnSortModeConverter : Implements IValueConverter
   Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
     Select Case CType(value, DevExpress.Data.ColumnSortOrder)
       Case DevExpress.Data.ColumnSortOrder.Ascending
-        Return OrderMode.Ascending
+        Return OrderMode.Asc
       Case DevExpress.Data.ColumnSortOrder.Descending
-        Return OrderMode.Descending
+        Return OrderMode.Desc
       Case Else
         Return OrderMode.None
     End Select

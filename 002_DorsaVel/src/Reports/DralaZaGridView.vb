@@ -307,13 +307,14 @@ Public Class DralaZaGridView
     End Sub
 
     Protected Sub SetSelectedItems(selectedItems As System.Collections.IList)
-        DataGrid.SelectedItems = selectedItems
+        DataGrid.UnselectAll()
+        For Each item In selectedItems : DataGrid.SelectedItems.Add(item) : Next
         ' CurrentItem is cleared after the selection is set.
         DataGrid.CurrentItem = Nothing
     End Sub
 
     Public Sub ClearSelection() Implements IControlConSeleccion.ClearSelection
-        DataGrid.SelectedItems = New List(Of Object)
+        DataGrid.UnselectAll()
     End Sub
 
     ''' <summary>
@@ -563,9 +564,9 @@ Public Class DralaZaGridView
 
     Private Sub Iluminar(e As DragEventArgs, handled As Boolean)
         Dim header = If(TryCast(e.OriginalSource, BaseGridColumnHeader), ExtensionesDeDependencyObject.VisualTreeAncestor(Of BaseGridColumnHeader)(CType(e.OriginalSource, DependencyObject)))
-        Dim b As Controls.Border = Nothing
+        Dim b As System.Windows.Controls.Border = Nothing
         If header IsNot Nothing Then
-            b = DirectCast(header.Template.FindName("PART_Border", header), Controls.Border)
+            b = DirectCast(header.Template.FindName("PART_Border", header), System.Windows.Controls.Border)
         End If
 
         ' Skips re-highlighting while the pointer stays over the same header border.
@@ -811,7 +812,7 @@ Public Class DralaZaGridView
             End If
 
             ' An undefined result is shown as an empty cell instead of the placeholder object.
-            If e.TotalValue Is Undefined.Value Then
+            If e.TotalValue Is DevExpress.Xpf.Core.Undefined.Value Then
                 e.TotalValue = String.Empty
             End If
         End If

@@ -162,20 +162,20 @@ Public Class GridViewHelperForQueries
 
         ' Any other mode does nothing.
         Select Case showMode
-            Case CellDoubleClickAction.PanelResizable
+            Case CellDoubleClickAction.ShowText
                 PanelTexto.Show(text, New PanelTextOptions() With {.UseTextWrap = True, .ShowHorizontalScrollBar = False})
-            Case CellDoubleClickAction.TextFile
+            Case CellDoubleClickAction.OpenWithTextEditor
                 ' The text goes to a temporary file, which is then opened with the program tied to
                 ' its extension.
-                Dim f = TempDirectory.GetTempFile(FileExtensions.TextFiles)
+                Dim f = TempDirectory.GetTempFile(FileExtensions.txt)
                 f.WriteText(text)
                 f.Start()
-            Case CellDoubleClickAction.XmlFile
-                Dim f = TempDirectory.GetTempFile(FileExtensions.TextFiles)
+            Case CellDoubleClickAction.OpenMarkdown
+                Dim f = TempDirectory.GetTempFile(FileExtensions.txt)
                 f.WriteText(text.MarkDownTransform())
                 f.Start()
-            Case CellDoubleClickAction.HmlEditor
-                Dim f = TempDirectory.GetTempFile(FileExtensions.HtmlFiles)
+            Case CellDoubleClickAction.OpenHtml
+                Dim f = TempDirectory.GetTempFile(FileExtensions.html)
                 f.WriteText(text)
                 f.OpenWithTextEditor()
         End Select
@@ -352,7 +352,7 @@ Public Class GridViewHelperForQueries
             Sub()
                 ' The dialog starts from a text format; only when it is accepted is the chosen
                 ' format set on every column.
-                Dim fs = New PanelSeleccionFormato(New BasicFormat With {.FormatType = BasicFormatTypes.Texto})
+                Dim fs = New PanelSeleccionFormato(New BasicFormat With {.FormatType = BasicFormatTypes.TextWithoutFormat})
                 If VentanaBase.MostrarVentana(fs) Then
                     For Each col In sydadexGridColumns
                         col.ColumnViewModel().Format = fs.Format
@@ -484,7 +484,7 @@ Public Class GridViewHelperForQueries
                 .Command = New Comando(
                     Function()
                         ' Checked only when a default summary exists and is visible.
-                        Dim summary = Cast(Of GridControl)(DataControl).GetDefaultTotalSummary(c)
+                        Dim summary = ExtensionesDeObject_Sql.Cast(Of GridControl)(DataControl).GetDefaultTotalSummary(c)
                         Return summary IsNot Nothing AndAlso summary.Visible
                     End Function,
                     Sub() ChangeDefaultTotalSummaryVisibility(col),

@@ -17,6 +17,7 @@ Public Module MetodosColumnas
     ''' Obtiene el NameWithIcon correspondiente a la columna. El icono se determina según la expresión de la columna.
     ''' </summary>
     ''' <param name="column">Columna de la que obtener los datos.</param>
+    <Extension>
     Public Function ToNameWithIcon(column As QueryColumn) As NameWithIcon
         ' Uses the internal alias, not the display alias; the icon follows the column expression.
         Return New NameWithIcon With {

@@ -19,6 +19,33 @@ Namespace Reports
         Private ReadOnly RemoveCommand As Comando
         Private ReadOnly RemoveSelectedCommand As Comando
 
+        ''' <summary>
+        ''' A folder takes children (its Subitems) and drops; an item does not. The text is the item's
+        ''' name, editable in place; Delete and the menu remove it after asking.
+        ''' </summary>
+        Public Sub New(item As ICubeItem)
+            MyBase.New(item.Subitems)
+            _CubeItem = DirectCast(item, CubeItem)
+            Dim isFolder = item.IsFolder
+            Dropable = isFolder
+            _RejectChildrenByDefault = Not isFolder
+            _RejectChildrenInAnyCase = Not isFolder
+            UpdateText()
+            Icono = If(isFolder, Recursos.BitmapImage("/Resources/img/16x16/folder.png"), TryCast(item.Expression, SydadexExpression)?.Icon)
+            AllowEdit = True
+            UpdateTextSource = AddressOf ChangeCubeName
+            PropertiesCommand = New Comando(ValmeZo.Language.Literals.Properties, Sub() Properties(), Nothing)
+            RemoveCommand = New Comando(ValmeZo.Language.Literals.Delete, Sub() RemoveAsking(), Nothing)
+            RemoveSelectedCommand = New Comando(ValmeZo.Language.Literals.Delete, Sub() RemoveAsking(), Nothing)
+            Comandos = If(isFolder, {NewFolderCommand, PropertiesCommand, RemoveCommand}, {PropertiesCommand, RemoveCommand})
+            ComandosGrupoSeleccionado = {RemoveSelectedCommand}
+            ComandoSup = RemoveSelectedCommand
+            ComandoDobleClick = PropertiesCommand
+            ' The children are read from the item itself, whose Subitems list is replaced when the
+            ' first child is added or the last one removed.
+            ObtenedorHijos = Function() Me.CubeItem.Subitems.EmptyIfNull
+        End Sub
+
         Private Sub ChangeCubeName(newName As String)
             Me.CubeItem.Name = newName
             ' A name set by the user turns off automatic naming.

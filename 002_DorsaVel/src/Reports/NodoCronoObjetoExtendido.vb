@@ -208,16 +208,16 @@ Namespace Reports
 		''' </summary>
 		Private Iterator Function ReplaceWithCalculationCommands() As IEnumerable(Of Comando)
 			Yield New Comando(ValmeZo.Language.Literals.CountFemale,
-				Sub() PassExpressionToQuery(CustomSqlFunctions.CountFemale), Function() Objeto.EsDimension) With {.BindVisibility = True}
+				Sub() PassExpressionToQuery(CustomSqlFunctions.count), Function() Objeto.EsDimension) With {.BindVisibility = True}
 			Yield New Comando(ValmeZo.Language.Literals.CountFemaleDistinct,
-				Sub() PassExpressionToQuery(CustomSqlFunctions.CountFemaleDistinct), Function() Objeto.EsDimension) With {.BindVisibility = True}
+				Sub() PassExpressionToQuery(CustomSqlFunctions.countdistinct), Function() Objeto.EsDimension) With {.BindVisibility = True}
 			Yield New Comando(String.Format(ValmeZo.Language.Literals.DivideByParameter, 1000.ToString("N0")),
 				Sub() PassExpressionToQuery(CustomSqlFunctions.Divide1000), Function() Objeto.EsIndicador AndAlso Objeto.GetDataType().IsNumericType AndAlso Objeto.GetDataType().IsDateType = False) With {.BindVisibility = True}
 			Yield New Comando(String.Format(ValmeZo.Language.Literals.DivideByParameter, 1000000.ToString("N0")),
 				Sub() PassExpressionToQuery(CustomSqlFunctions.Divide1000000), Function() Objeto.EsIndicador AndAlso Objeto.GetDataType().IsNumericType AndAlso Objeto.GetDataType().IsDateType = False) With {.BindVisibility = True}
-			Yield New Comando(Year,
+			Yield New Comando(Literals.Year,
 				Sub() PassExpressionToQuery(CustomSqlFunctions.Year), Function() Objeto.GetDataType().IsDateType) With {.BindVisibility = True}
-			Yield New Comando(Month,
+			Yield New Comando(Literals.Month,
 				Sub() PassExpressionToQuery(CustomSqlFunctions.Month), Function() Objeto.GetDataType().IsDateType) With {.BindVisibility = True}
 		End Function
 #End Region

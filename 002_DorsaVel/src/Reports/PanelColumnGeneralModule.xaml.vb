@@ -247,7 +247,7 @@ Partial Public Class PanelColumnGeneralModule
         If Query?.ParameterDependent IsNot Nothing AndAlso Not CreateExpression().CheckExpressionParameters(Query.ParameterDependent, Query.Catalog) Then
             Return New ExecutionResult(ValmeZo.Language.Literals.YouMustDefinieVariableToUseThem, ExecutionResultType.Error)
         End If
-        Return New ExecutionResult(ValmeZo.Language.Literals.FormulaValidatedCorrectly, ExecutionResultType.Success)
+        Return New ExecutionResult(ValmeZo.Language.Literals.FormulaValidatedCorrectly, ExecutionResultType.Correct)
     End Function
 
     Public Sub AgregarTexto(texto As String) Implements IPanelFormula.AgregarTexto
@@ -284,7 +284,7 @@ Partial Public Class PanelColumnGeneralModule
             Return False
         End If
         Dim r = VerificarFormula()
-        If r.ResultType <> ExecutionResultType.Success Then
+        If r.ResultType <> ExecutionResultType.Correct Then
             UserInteraction.Box(r)
             Return False
         End If

@@ -29,6 +29,27 @@ Partial Public Class PanelColumnProperties
     Public Property VistaSeleccionada As VistasPropiedadesColumna
     Friend ReadOnly Modules As IEnumerable(Of PanelColumnModuleBase)
 
+    ''' <summary>
+    ''' One page per registered module, in registration order, each over the column c of the query
+    ''' con; the page shown and VistaSeleccionada follow each other.
+    ''' </summary>
+    Public Sub New(c As QueryColumn, con As Query)
+        InitializeComponent()
+        Modules = RegisteredModules.Values.Select(Function(fabric) fabric(c, con)).ToList
+        For Each m In Modules
+            PageView.Items.Add(m)
+            If m.RibbonButton IsNot Nothing Then RibbonGroup.Items.Add(m.RibbonButton)
+        Next
+        AddHandler PageView.SelectionChanged, Sub(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
+                                                  Dim page = TryCast(PageView.SelectedItem, PanelColumnModuleBase)
+                                                  If e.OriginalSource Is PageView AndAlso page IsNot Nothing Then VistaSeleccionada = page.LinkedView
+                                              End Sub
+        AddHandler Loaded, Sub(sender As Object, e As RoutedEventArgs)
+                               PanelBase_Loaded(sender, e)
+                               PageView.SelectedItem = Modules.FirstOrDefault(Function(m) m.LinkedView = VistaSeleccionada)
+                           End Sub
+    End Sub
+
     Public Sub New(c As QueryColumn, con As Query, v As VistasPropiedadesColumna)
         Me.New(c, con)
         _StartView = v

@@ -93,7 +93,7 @@ Namespace Reports
                         .SourceCatalog = SourceCatalog,
                         .CubeItems = CubeItems,
                         .Predicates = Predicates
-                    }).CronoSqlSentence
+                    }).SydadexSqlSentence
 
                 _AtomicQueries = SourceCatalog.ParseSingleSelect(sql).AtomicQueries
                 ViewModelClon.NotifyPropertyChanged(NameOf(AtomicQueries))
@@ -161,7 +161,7 @@ Namespace Reports
             ' Received items are dropped when the tree has no parent node. The parent node must be
             ' a NodesCubeItems, or the cast throws.
             If treeCubeItems?.NodoPadre IsNot Nothing Then
-                DirectCast(treeCubeItems.NodoPadre, NodesCubeItems).AddNewChild(Of ICubeItem)(New CubeItem(o))
+                DirectCast(treeCubeItems.NodoPadre, NodesCubeItems).AddNewChild(New CubeItem(o))
             End If
         End Sub
 

@@ -89,7 +89,7 @@ Public Class PanelFinalFilter
                 Try
                     expression = SQL.ToExpression(Nothing)
                 Catch ex As Exception
-                    Return New common.ExecutionResult(ex.Message, ExecutionResultType.Advertencia)
+                    Return New common.ExecutionResult(ex.Message, ExecutionResultType.Warning)
                 End Try
             End If
             ' Checks run on a clone so the edited query stays untouched until it is saved.
@@ -103,20 +103,20 @@ Public Class PanelFinalFilter
             Try
                 Query.Catalog.TranspileSingle(finalFIlterSql)
             Catch ex As Exception
-                Return New common.ExecutionResult(ex.Message, ExecutionResultType.Advertencia)
+                Return New common.ExecutionResult(ex.Message, ExecutionResultType.Warning)
             End Try
 
             If DirectCast(Query, SydadexExpression)?.ParameterDependent IsNot Nothing Then
                 If Not expression.CheckExpressionParameters(DirectCast(Query, SydadexExpression).ParameterDependent, Query.Catalog) Then
-                    Return New common.ExecutionResult(Literals.YouMustDefinieVariableToUseThem, Common.ExecutionResultType.Advertencia)
+                    Return New common.ExecutionResult(Literals.YouMustDefinieVariableToUseThem, Common.ExecutionResultType.Warning)
                 End If
             End If
 
-            Return New common.ExecutionResult(Literals.FormulaValidatedCorrectly, Common.ExecutionResultType.Satisfactorio)
+            Return New common.ExecutionResult(Literals.FormulaValidatedCorrectly, Common.ExecutionResultType.Correct)
         End If
 
         ' An empty formula counts as valid, so saving it clears the filter but keeps the name.
-        Return New common.ExecutionResult(Literals.ThereIsNoFormula, Common.ExecutionResultType.Satisfactorio)
+        Return New common.ExecutionResult(Literals.ThereIsNoFormula, Common.ExecutionResultType.Correct)
     End Function
 
     ''' <summary>
@@ -130,7 +130,7 @@ Public Class PanelFinalFilter
             Return True
         End If
         Dim result = VerificarFormula()
-        If result.ResultType <> Common.ExecutionResultType.Satisfactorio Then
+        If result.ResultType <> Common.ExecutionResultType.Correct Then
             UserInteraction.Box(result)
             Return False
         End If

@@ -36,13 +36,13 @@ Public Class PanelOrderBy
     End Property
 
     Public Sub New(c As Query)
-        MyBase.New(Language.Literals.ConfigureOrderBy)
+        MyBase.New(ValmeZo.Language.Literals.ConfigureOrderBy)
         _Query = c
         InitializeComponent()
         ' Starts with only the sorted columns, in their current position order.
         OrderColumns = c.Columns.Where(Function(col) col.OrderByPosition > 0).
             OrderBy(Function(col) col.OrderByPosition).
-            Select(Function(col) New ColumnOrder With {.ColumnName = col.AliasInterno, .OrderMode = If(col.IsDescending, OrderMode.Descending, OrderMode.Ascending)}).
+            Select(Function(col) New ColumnOrder With {.ColumnName = col.AliasInterno, .OrderMode = If(col.IsDescending, OrderMode.Desc, OrderMode.Asc)}).
             ToList
         AvailableColumns = c.Columns.Select(Function(col) New NameWithIcon With {.Name = col.AliasInterno, .Icon = col.SydadexExpression.Icon}).ToList
         DataContext = New Clon(Me)
@@ -64,7 +64,7 @@ Public Class PanelOrderBy
                 columna.IsDescending = False
             Else
                 columna.OrderByPosition = OrderColumns.IndexOf(columnaOrden) + 1
-                columna.IsDescending = columnaOrden.OrderMode = OrderMode.Descending
+                columna.IsDescending = columnaOrden.OrderMode = OrderMode.Desc
             End If
         Next
         Return True

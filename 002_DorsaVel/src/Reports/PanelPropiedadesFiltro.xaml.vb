@@ -48,23 +48,23 @@ Partial Public Class PanelPropiedadesFiltro
     Private Sub OnLoaded() Handles MyBase.Loaded
         ' The initial view is chosen only on the first open. Simple list wins over multiple list,
         ' then subquery, then advanced, and free text is the last resort.
-        If ViewModel.EditView = PredicateEditView.Default Then
+        If ViewModel.EditView = PredicateEditView.Auto Then
             If ViewModel.Operator = OperatorType.Igual AndAlso ViewModel.IsSimpleSelectionViewEnabled Then
-                ViewModel.EditView = PredicateEditView.SelectionSimple
+                ViewModel.EditView = PredicateEditView.SimpleSelection
             ElseIf ViewModel.Operator = OperatorType.IgualMultiple AndAlso ViewModel.IsMultipleSelectionViewEnabled Then
-                ViewModel.EditView = PredicateEditView.SelectionMultiple
+                ViewModel.EditView = PredicateEditView.MultipleSelection
             ElseIf ViewModel.IsSubqueryOperator Then
                 ViewModel.EditView = PredicateEditView.Subquery
             Else
                 If ViewModel.IsAdvancedOperatorsViewEnabled Then
-                    ViewModel.EditView = PredicateEditView.Advanced
+                    ViewModel.EditView = PredicateEditView.AdvancedOperators
                 Else
-                    ViewModel.EditView = PredicateEditView.Free
+                    ViewModel.EditView = PredicateEditView.AdvancedFormula
                 End If
             End If
         Else
             ' A saved advanced view on a subquery operator opens in the subquery view instead.
-            If ViewModel.IsSubqueryOperator AndAlso ViewModel.EditView = PredicateEditView.Advanced Then
+            If ViewModel.IsSubqueryOperator AndAlso ViewModel.EditView = PredicateEditView.AdvancedOperators Then
                 ViewModel.EditView = PredicateEditView.Subquery
             End If
         End If
@@ -77,9 +77,9 @@ Partial Public Class PanelPropiedadesFiltro
     Public Sub RecibirObjeto(o As ICommonBusinessItem) Implements IBusinessItemReceiver.RecibirObjeto
         ' Picked items are inserted only into the free-text editor. In other views they are
         ' ignored.
-        If ViewModel.EditView = PredicateEditView.Free Then
+        If ViewModel.EditView = PredicateEditView.AdvancedFormula Then
             txtFormula.Text += o.UsableName
-            txtFormula.Source.Position = New Drawing.Point(txtFormula.Text.Length, txtFormula.Text.Lineas.Count)
+            txtFormula.Source.Position = New System.Drawing.Point(txtFormula.Text.Length, txtFormula.Text.Lineas.Count)
             ' Focus is deferred to Render priority so it happens after the editor has processed
             ' the new text.
             Dispatcher.BeginInvoke(Sub() txtFormula.Focus(), System.Windows.Threading.DispatcherPriority.Render)
@@ -89,7 +89,7 @@ Partial Public Class PanelPropiedadesFiltro
     Public Overrides Function GuardarCambios() As Boolean
         ' The minimum-values check is skipped for filter groups and for free text, where values
         ' are not picked from lists.
-        If ViewModel.IsMultiPredicate = False AndAlso ViewModel.EditView <> PredicateEditView.Free AndAlso ViewModel.Operator.MinimoSubInstrucciones > 0 AndAlso ViewModel.Operator.MinimoSubInstrucciones > ViewModel.Expresiones.Count Then
+        If ViewModel.IsMultiPredicate = False AndAlso ViewModel.EditView <> PredicateEditView.AdvancedFormula AndAlso ViewModel.Operator.MinimoSubInstrucciones > 0 AndAlso ViewModel.Operator.MinimoSubInstrucciones > ViewModel.Expresiones.Count Then
             UserInteraction.BoxError(String.Format(ValmeZo.Language.Literals.AtLeastParameterParameterMustBeSelected, ViewModel.Operator.MinimoSubInstrucciones, IIf(ViewModel.Operator.MinimoSubInstrucciones = 1, ValmeZo.Language.Literals.ValueLowercase, ValmeZo.Language.Literals.ValuesLowercase)))
             Return False
         Else
@@ -97,7 +97,7 @@ Partial Public Class PanelPropiedadesFiltro
 
                 Dim sqlTexto As String
 
-                If ViewModel.EditView = PredicateEditView.Free Then
+                If ViewModel.EditView = PredicateEditView.AdvancedFormula Then
                     sqlTexto = ViewModel.SQL
                 Else
                     sqlTexto = DirectCast(ViewModel.CurrentPredicate, CronoExpression).CronoSql
@@ -345,11 +345,11 @@ Partial Public Class PanelPropiedadesFiltro
 
                 ' Value lists not matching the new view are unbound first, so a hidden list cannot
                 ' keep writing into SelectedValues.
-                If BindedValueLists.Contains(Panel.ValueListSimple) AndAlso value <> PredicateEditView.SelectionSimple Then
+                If BindedValueLists.Contains(Panel.ValueListSimple) AndAlso value <> PredicateEditView.SimpleSelection Then
                     UnBindSelectedValues(Panel.ValueListSimple)
                 End If
 
-                If BindedValueLists.Contains(Panel.ValueListMultiple) AndAlso value <> PredicateEditView.SelectionMultiple Then
+                If BindedValueLists.Contains(Panel.ValueListMultiple) AndAlso value <> PredicateEditView.MultipleSelection Then
                     UnBindSelectedValues(Panel.ValueListMultiple)
                 End If
 
@@ -359,13 +359,13 @@ Partial Public Class PanelPropiedadesFiltro
                     If Panel.IsLoaded OrElse CurrentDomain.IsTesting Then
                         ' Leaving the free view needs a parsed predicate. On a syntax error the
                         ' message is shown and the current view is kept.
-                        If value <> PredicateEditView.Free AndAlso CurrentPredicate Is Nothing Then
+                        If value <> PredicateEditView.AdvancedFormula AndAlso CurrentPredicate Is Nothing Then
                             UserInteraction.Box(ValmeZo.Language.Literals.TheDefinitionContainsSyntaxError)
                         Else
                             If CurrentPredicate IsNot Nothing Then
                                 ChangeOperatorAccordingView(value)
 
-                                Dim nuevoSql = CurrentPredicate.CronoSqlWithoutUnnecessaryGuids
+                                Dim nuevoSql = CurrentPredicate.SydadexSqlWithoutUnnecessaryGuids
 
                                 ' _SQL is rewritten only when the new text is not equivalent, so
                                 ' the user's own formatting in the free editor survives a round
@@ -387,11 +387,11 @@ Partial Public Class PanelPropiedadesFiltro
 
                 End If
 
-                If value = PredicateEditView.SelectionSimple Then
+                If value = PredicateEditView.SimpleSelection Then
                     BindSelectedValues(Panel.ValueListSimple)
                 End If
 
-                If value = PredicateEditView.SelectionMultiple Then
+                If value = PredicateEditView.MultipleSelection Then
                     BindSelectedValues(Panel.ValueListMultiple)
                 End If
 
@@ -423,7 +423,7 @@ Partial Public Class PanelPropiedadesFiltro
             ' If the user changed nothing since entering the current view, the last accepted
             ' predicate is restored. This undoes operator coercions made when that view was
             ' entered. Otherwise the current predicate becomes the new accepted baseline.
-            If EditView <> PredicateEditView.Default AndAlso LastAcceptedPredicate.IsNotNullOrEmpty AndAlso Not HasChangedInCurrentView() Then
+            If EditView <> PredicateEditView.Auto AndAlso LastAcceptedPredicate.IsNotNullOrEmpty AndAlso Not HasChangedInCurrentView() Then
 
                 Dim predicado = LastAcceptedPredicate.CronoDeserialize(Of PredicateBase)
                 SetParentsToPredicate(predicado)
@@ -433,13 +433,13 @@ Partial Public Class PanelPropiedadesFiltro
                 LastAcceptedPredicate = CurrentPredicate.CronoSerialize
             End If
 
-            If view = PredicateEditView.SelectionSimple Then
+            If view = PredicateEditView.SimpleSelection Then
                 ' An IgualMultiple with two or more values is kept in simple view rather than
                 ' silently dropping values.
                 If [Operator] <> OperatorType.IgualMultiple OrElse SelectedValues.Count <= 1 Then
                     [Operator] = OperatorType.Igual
                 End If
-            ElseIf view = PredicateEditView.SelectionMultiple Then
+            ElseIf view = PredicateEditView.MultipleSelection Then
                 [Operator] = OperatorType.IgualMultiple
             ElseIf view = PredicateEditView.Subquery Then
                 ' In subquery view NotIn maps to NotExists. Any other operator that is not already
@@ -449,8 +449,8 @@ Partial Public Class PanelPropiedadesFiltro
                 ElseIf Not {OperatorType.Exists, OperatorType.NotExists}.Contains([Operator]) Then
                     [Operator] = OperatorType.Exists
                 End If
-            ElseIf view = PredicateEditView.Advanced Then
-                If Not PredicateOperators.Operators.Values(Of OperatorType).Contains([Operator]) Then
+            ElseIf view = PredicateEditView.AdvancedOperators Then
+                If Not PredicateOperators.Operators.Values.Contains([Operator]) Then
                     [Operator] = OperatorType.Igual
                 End If
             End If
@@ -783,7 +783,7 @@ Partial Public Class PanelPropiedadesFiltro
                 Me.ParentFilterType = parentExpr.FilterType
             End If
 
-            Me._SQL = OriginalPredicate.CronoSqlWithoutUnnecessaryGuids
+            Me._SQL = OriginalPredicate.SydadexSqlWithoutUnnecessaryGuids
 
             ' Falls back to the full CronoSql when the reduced form is empty.
             If SQL.IsNullOrEmpty Then

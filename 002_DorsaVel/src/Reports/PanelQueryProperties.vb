@@ -72,7 +72,7 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
     Private IsValidSQL As Boolean
     Private UltimaQueryEjecutada As String = String.Empty
     Sub New(options As PanelQueryPropertiesOptions)
-        MyBase.New(Language.Literals.QueryEditor, "query-editor")
+        MyBase.New(ValmeZo.Language.Literals.QueryEditor, "query-editor")
         InitializeComponent()
         CronoProducto = EntryAssembly.Product
 
@@ -122,13 +122,13 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
     End Sub
     Private Sub ActualizarSQL(sender As Object, e As System.EventArgs)
         Try
-            Dim cronSql = Query.CronoSqlSinGuids(Nothing)
+            Dim cronSql = Query.SydadexSqlSinGuids(Nothing)
             cronoSQL.Text = cronSql
             Dim transpiledSql As String = String.Empty
             If Not cronSql.IsNullOrEmpty AndAlso Catalogo IsNot Nothing Then
                 transpiledSql = Catalogo.TranspileSelect(cronSql)
                 If Catalogo.HasServerEndpoints Then
-                    Dim sliceUri = Catalogo.GetDataUrl(cronSql, SchemaMode.WithSchema).ToString
+                    Dim sliceUri = Catalogo.GetDataUrl(cronSql, SchemaMode.Both).ToString
                     ' CargarDatos runs and compares cronoSQL.Text, so this appended service URL is
                     ' part of that text.
                     cronoSQL.Text = cronSql & New String(Chr(13), 5) & String.Format(ValmeZo.Language.Literals.HyphenHyphenServiceUrlColonParameter, sliceUri)
@@ -152,7 +152,7 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
     ''' </summary>
     Private Function VerificarCronoSql() As Boolean
         Try
-            Catalogo.TranspileSingle(Query.CronoSqlSinGuids(Nothing))
+            Catalogo.TranspileSingle(Query.SydadexSqlSinGuids(Nothing))
             Return True
         Catch ex As Exception
             Box(ValmeZo.Language.Literals.ThereIsAnErrorWithTheQuery, ex)
@@ -180,7 +180,7 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
     Private Sub CambiarCatalogo()
         ' The query counts as new only when it has no columns, no predicates, no assigned top
         ' filter properties and no final filter.
-        Dim newCatalog As Boolean = Query.Columns.IsEmpty AndAlso Query.Predicates.Predicates.IsEmpty AndAlso (Query.TopFilter Is Nothing OrElse Not Query.TopFilter.IsAnyPropertyAssigned) AndAlso Query.FinalFilter Is Nothing
+        Dim newCatalog As Boolean = Query.Columns.IsEmpty AndAlso Query.Predicates.Predicados.IsEmpty AndAlso (Query.TopFilter Is Nothing OrElse Not Query.TopFilter.IsAnyPropertyAssigned) AndAlso Query.FinalFilter Is Nothing
         ' A non-empty query preselects its current catalog in the picker.
         Dim selectedGuid As String = If(newCatalog, Nothing, CatalogGuid)
         Dim p As New PanelSeleccionCatalogo(CatalogLocation, selectedGuid)

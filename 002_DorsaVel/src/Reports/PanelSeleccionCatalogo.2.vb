@@ -30,8 +30,10 @@ Partial Public Class PanelSeleccionCatalogo
         End If
 
         AddHandler Loaded, Sub() OnPanelLoaded()
-        AddHandler CommonConfiguration.ConfigurationChanged, AddressOf OnCommonConfigurationChanged
-        AddHandler Unloaded, Sub() RemoveHandler CommonConfiguration.ConfigurationChanged, AddressOf OnCommonConfigurationChanged
+        ' One delegate for both, so that RemoveHandler finds the one AddHandler attached.
+        Dim configurationChangedHandler As EventHandler = Sub(sender, e) OnCommonConfigurationChanged()
+        AddHandler CommonConfiguration.ConfigurationChanged, configurationChangedHandler
+        AddHandler Unloaded, Sub() RemoveHandler CommonConfiguration.ConfigurationChanged, configurationChangedHandler
 
         DataContext = New Clon(Me)
         StartSize = New System.Windows.Size(600, 450)

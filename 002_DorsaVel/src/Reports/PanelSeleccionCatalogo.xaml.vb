@@ -291,7 +291,7 @@ Partial Public Class PanelSeleccionCatalogo
 
         Dim visor As New Wpf.OpenFileDialogOptions
 
-        visor.Extensions = {FileExtensions.Catalog}
+        visor.Extensions = {FileExtensions.SydadexCatalog}
         fs = OpenFileDialog.SelectFile(visor)
 
         ' A cancelled file dialog leaves the current selection untouched.

@@ -183,7 +183,7 @@ Public Class QueryColumnViewModel
     ''' List values come from the panel's query, so they are re-read only for list-type data input.
     ''' </summary>
     Private Sub OnPanelQueryUpdated(sender As Object, e As EventArgs)
-        If DataInputType = ColumnDataInputType.List Then RaisePropertyChanged(NameOf(ListaValores))
+        If DataInputType = ColumnDataInputType.LovCombobox Then RaisePropertyChanged(NameOf(ListaValores))
     End Sub
 
     ''' <summary>
@@ -237,7 +237,7 @@ Public Class QueryColumnViewModel
     ''' Without a panel, reordering is always allowed.
     ''' </summary>
     Protected Overridable Function IsReorderAllowed() As Boolean
-        Return Not HayReferenciaAPanel() OrElse Panel.TablaPermitirOrdenar
+        Return Not HayReferenciaAPanel() OrElse Panel.AllowSorting
     End Function
 
     Protected Overridable Function IsEditAllowed() As Boolean
@@ -678,7 +678,7 @@ Public Class QueryColumnViewModel
     Private Shared Sub AbrirDataInputWindow(editor As BaseEditSettings)
         Dim vm = CType(editor.DataContext, QueryColumnViewModel)
         Dim view = CType(editor.Parent, SydadexGridColumn).View
-        If vm.DataInputType = ColumnDataInputType.ListWindow Then
+        If vm.DataInputType = ColumnDataInputType.LovWindow Then
             ' The chosen value is written only if it differs from the current edit value, so
             ' closing the list without a change does not open an editor or mark the cell as
             ' edited.
@@ -689,7 +689,7 @@ Public Class QueryColumnViewModel
                 view.ShowEditor()
                 view.ActiveEditor.EditValue = value
             End If
-        ElseIf vm.DataInputType = ColumnDataInputType.Manually Then
+        ElseIf vm.DataInputType = ColumnDataInputType.SqlWindow Then
             ' Nothing means the value window was closed without a choice. Otherwise the first item
             ' of the selected row is used.
             Dim value = PanelValores.Mostrar(vm.Query.Catalog.ActiveDataSource, vm.Column.ValuesSql.SQL)
@@ -811,7 +811,7 @@ Public Class QueryColumnViewModel
     Private Function OrderByClauseForNewCalculatedColumns() As String
         Dim refColumn = If(Columns.ColumnaOrden(False), Column)
         Dim result = $"ORDER BY {refColumn.AliasInterno.EncorchetaSiToca}"
-        If refColumn.ModoOrden = OrderMode.Descending Then
+        If refColumn.ModoOrden = OrderMode.Desc Then
             result = $"{result} DESC"
         End If
         Return result
@@ -840,10 +840,10 @@ Public Class QueryColumnViewModel
         ' Ascending goes to Descending; None or Descending goes to Ascending. So repeated clicks
         ' alternate, and an unsorted column starts ascending.
         Select Case ModoOrden
-            Case OrderMode.Ascending
-                ModoOrden = OrderMode.Descending
-            Case OrderMode.None, OrderMode.Descending
-                ModoOrden = OrderMode.Ascending
+            Case OrderMode.Asc
+                ModoOrden = OrderMode.Desc
+            Case OrderMode.None, OrderMode.Desc
+                ModoOrden = OrderMode.Asc
         End Select
         Orden = newOrden
         Column.RaiseColumnaOrdenada()
@@ -917,9 +917,9 @@ Public Class QueryColumnViewModel
         Dim result As IEnumerable(Of BarItem)
         If TypeOf view Is IGridColumnView Then
             ' Nothing entries in the yielded sequence become separators.
-            result = PopUpItems(view).ReplaceNullForSeparators.ToList()
+            result = DXFunctions.ReplaceNullForSeparators(PopUpItems(view)).ToList()
         ElseIf TypeOf view Is DependencyObject Then
-            result = PopupItemsForCharts(view).ReplaceNullForSeparators.ToList()
+            result = DXFunctions.ReplaceNullForSeparators(PopupItemsForCharts(view)).ToList()
         Else
             Return New List(Of BarItem)
         End If

@@ -19,6 +19,13 @@ Namespace Reports
             End Get
         End Property
 
+        ''' <summary>
+        ''' Each column gets a QueryColumnViewModel.
+        ''' </summary>
+        Public Sub New(ByVal columnas As QueryColumnCollection)
+            Me.New(columnas, Function(col) New QueryColumnViewModel(col))
+        End Sub
+
         Protected Sub New(ByVal columnas As QueryColumnCollection, ByVal viewModelConstructor As Func(Of QueryColumn, QueryColumnViewModel))
             MyBase.New(columnas, viewModelConstructor)
             ' The query keeps this collection referenced through the handler until Dispose removes

@@ -87,7 +87,7 @@ Namespace Reports
         Protected Overrides Sub OnToolTipOpening(e As ToolTipEventArgs)
             Dim tt = PredicateBase?.GetToolTip
             ' An empty tooltip text cancels the tooltip instead of showing the placeholder.
-            If IsEmptyS(tt) Then
+            If String.IsNullOrWhiteSpace(tt) Then
                 e.Handled = True
             Else
                 ToolTip = tt

@@ -10,7 +10,7 @@ Public Module CronoConvert
 
     <Extension>
     Public Function CronoSerialize(obj As Object) As String
-        Return obj.SydadexSerialize()
+        Return ExtensionesDeObject_Sql.SydadexSerialize(obj)
     End Function
 
     <Extension>

@@ -25,7 +25,41 @@ Namespace Global.Sydadex.Sql
             End Try
         End Sub
 
-        Public ReadOnly Property Expression As IExpression Implements IExpressionOfValue.Expression
+        ''' <summary>
+        ''' The expression; Nothing when the value is a fixed one (ObjectValue). Setting an
+        ''' expression drops the fixed value.
+        ''' </summary>
+        Public Property Expression As IExpression Implements IExpressionOfValue.Expression
+            Get
+                Return _Expression
+            End Get
+            Set(value As IExpression)
+                _Expression = value
+                If value IsNot Nothing Then _ObjectValue = Nothing
+            End Set
+        End Property
+        Private _Expression As IExpression
+
+        ''' <summary>
+        ''' A fixed value held instead of an expression (the property editors keep a constant so,
+        ''' with Expression Nothing); the members below then act on the constant of this value.
+        ''' </summary>
+        Public Property ObjectValue As Object Implements IExpressionOfValue.ObjectValue
+            Get
+                Return _ObjectValue
+            End Get
+            Set(value As Object)
+                _ObjectValue = value
+            End Set
+        End Property
+        Private _ObjectValue As Object
+
+        ''' <summary>The expression, or the constant of ObjectValue when there is none.</summary>
+        Private ReadOnly Property Actual As IExpression
+            Get
+                Return If(_Expression, ExpressionNode.FromValue(_ObjectValue))
+            End Get
+        End Property
 
         Public ReadOnly Property ValueType As Type Implements IExpressionOfValue.ValueType
             Get
@@ -35,47 +69,47 @@ Namespace Global.Sydadex.Sql
 
         Public Property Value As Object Implements IExpression.Value
             Get
-                Return Expression.Value
+                Return Actual.Value
             End Get
             Set(value As Object)
-                Expression.Value = value
+                If _Expression Is Nothing Then _ObjectValue = value Else _Expression.Value = value
             End Set
         End Property
 
         Public Property Catalog As ICatalog Implements IExpression.Catalog
             Get
-                Return Expression.Catalog
+                Return _Expression?.Catalog
             End Get
             Set(value As ICatalog)
-                Expression.Catalog = value
+                If _Expression IsNot Nothing Then _Expression.Catalog = value
             End Set
         End Property
 
         Public Property FilterType As FilterType Implements IExpression.FilterType
             Get
-                Return Expression.FilterType
+                Return Actual.FilterType
             End Get
             Set(value As FilterType)
-                Expression.FilterType = value
+                If _Expression IsNot Nothing Then _Expression.FilterType = value
             End Set
         End Property
 
         Public ReadOnly Property WhereClause As ValmeZo.MultiPredicateBase Implements IExpression.WhereClause
             Get
-                Return Expression.WhereClause
+                Return Actual.WhereClause
             End Get
         End Property
 
         Public Function SydadexSql() As String Implements ISydadexSql.SydadexSql
-            Return Expression.SydadexSql
+            Return Actual.SydadexSql
         End Function
 
         Public Function VariableName() As String Implements IExpression.VariableName
-            Return Expression.VariableName
+            Return Actual.VariableName
         End Function
 
         Public Function ColumnName() As String Implements IExpression.ColumnName
-            Return Expression.ColumnName
+            Return Actual.ColumnName
         End Function
 
         Public Overrides Function ToString() As String

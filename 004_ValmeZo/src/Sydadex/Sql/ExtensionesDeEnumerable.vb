@@ -63,6 +63,14 @@ Namespace Global.Sydadex.Sql
 
 #End Region
 
+        ''' <summary>
+        ''' A sequence of unknown item type, or an empty one for Nothing.
+        ''' </summary>
+        <Extension>
+        Public Function EmptyIfNull(items As IEnumerable) As IEnumerable
+            Return If(items, Array.Empty(Of Object))
+        End Function
+
         <Extension>
         Public Function EmptyIfNull(Of T)(items As IEnumerable(Of T)) As IEnumerable(Of T)
             Return If(items, Enumerable.Empty(Of T))

@@ -33,6 +33,7 @@ Namespace Global.Sydadex.Sql
             If TypeOf exp Is ExpressionNode Then Return DirectCast(exp, ExpressionNode)
             If TypeOf exp Is IExpressionOfValue Then
                 Dim inner = DirectCast(exp, IExpressionOfValue).Expression
+                If inner Is Nothing Then Return ExpressionNode.FromValue(DirectCast(exp, IExpressionOfValue).ObjectValue)
                 If inner IsNot exp Then Return NodeOf(inner)
             End If
             If TypeOf exp Is SydadexExpression Then

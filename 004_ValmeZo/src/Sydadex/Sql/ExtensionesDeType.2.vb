@@ -74,6 +74,34 @@ Namespace Global.Sydadex.Sql
             Return CType(Activator.CreateInstance(GetType(List(Of )).MakeGenericType(If(itemType, GetType(Object)))), IList)
         End Function
 
+        ''' <summary>
+        ''' A new collection of the type holding the items, each converted to the item type as
+        ''' CreateFrom converts it: a List(Of T) when the type is an interface a List(Of T) implements
+        ''' (IEnumerable(Of T), IList(Of T)...), an array for an array type, otherwise a new instance
+        ''' of the type itself (a list or collection class with a constructor without parameters).
+        ''' </summary>
+        <Extension>
+        Public Function CreateEnumerable(t As Type, items As IEnumerable, Optional baseDirectory As GenericPathString = Nothing) As IList
+            Dim itemType = If(GenericArgumentType(t), GetType(Object))
+            Dim list = CreateList(itemType)
+            If items IsNot Nothing Then
+                For Each item In items
+                    list.Add(If(item Is Nothing OrElse itemType.IsInstanceOfType(item), item, CreateFrom(itemType, item, baseDirectory)))
+                Next
+            End If
+            If t Is Nothing OrElse t.IsAssignableFrom(list.GetType()) Then Return list
+            If t.IsArray Then
+                Dim arr = Array.CreateInstance(itemType, list.Count)
+                list.CopyTo(arr, 0)
+                Return arr
+            End If
+            Dim result = CType(Activator.CreateInstance(t), IList)
+            For Each item In list
+                result.Add(item)
+            Next
+            Return result
+        End Function
+
 #End Region
 
 #Region "Conversion"

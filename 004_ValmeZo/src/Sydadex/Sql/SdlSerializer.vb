@@ -1620,6 +1620,15 @@ Public NotInheritable Class SdlSerializer
             Return MakeList(target, itemType, DirectCast(value, IEnumerable).Cast(Of Object).ToList)
         End If
 
+        ' A dictionary of expressions (the header of a file) gives an object of the class with those properties.
+        If TypeOf value Is ExpressionDictionary AndAlso target.IsClass AndAlso Not target.IsAbstract AndAlso target.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
+            Dim header = DirectCast(value, ExpressionDictionary)
+            Dim obj = Activator.CreateInstance(target)
+            For Each p In target.GetProperties.Where(Function(x) x.CanWrite AndAlso x.GetIndexParameters.Length = 0 AndAlso header.ContainsKey(x.Name))
+                p.SetValue(obj, header.GetItem(p.Name, p.PropertyType))
+            Next
+            Return obj
+        End If
         Dim built = BuildFrom(target, value, baseDirectory, 0)
         If built IsNot Nothing Then Return built
         Throw New SydadexException($"SDL: {value} is not a {t.Name}.")
@@ -1649,12 +1658,14 @@ Public NotInheritable Class SdlSerializer
         ' The converters and serializers made for t first, then its own classes, then obsolete
         ' serializers (kept to read old texts); for each, exact parameter types before conversions.
         Dim candidates = helpers.Where(Function(h) Not IsObsolete(h)).Concat(classes).Concat(helpers.Where(AddressOf IsObsolete)).ToList
+        ' An address with a protocol (s3://, github://) is read as a path first: its protocol chooses the location.
+        Dim isAddress = TypeOf value Is String AndAlso New GenericPathString(CStr(value)).Protocol IsNot Nothing
         For Each c In candidates
             For pass As Integer = 0 To 1
                 ' Constructors taking a plain value (text, file...) before those taking objects.
                 For Each ctor In c.GetConstructors.Where(Function(x) x.GetParameters.Length = 1 OrElse
                                                              (x.GetParameters.Length > 1 AndAlso x.GetParameters.Skip(1).All(Function(p) p.IsOptional))).
-                                                   OrderBy(Function(x) If(IsScalar(x.GetParameters(0).ParameterType), 0, 1))
+                                                   OrderBy(Function(x) If(isAddress AndAlso x.GetParameters(0).ParameterType Is GetType(GenericPathString), -1, If(IsScalar(x.GetParameters(0).ParameterType), 0, 1)))
                     Dim pt = ctor.GetParameters(0).ParameterType
                     Dim arg As Object = Nothing
                     If pass = 0 Then

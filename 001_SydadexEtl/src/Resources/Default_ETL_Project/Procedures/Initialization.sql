@@ -1,5 +1,5 @@
 -- Fills the time table with the days from 2000 to 2040 that it does not hold yet.
-CREATE PROCEDURE dbo.Initialization
+CREATE OR ALTER PROCEDURE dbo.Initialization
 AS
 BEGIN
     SET NOCOUNT ON;

@@ -1,5 +1,5 @@
 -- The main load of the data warehouse: the Load job runs it.
-CREATE PROCEDURE dwh.Load
+CREATE OR ALTER PROCEDURE dwh.Load
 AS
 BEGIN
     SET NOCOUNT ON;

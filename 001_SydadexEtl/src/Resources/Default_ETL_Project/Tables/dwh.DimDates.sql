@@ -1,7 +1,7 @@
 -- The time table of the data warehouse: one row a day, filled by the Initialization procedure.
 CREATE SCHEMA IF NOT EXISTS dwh;
 
-CREATE TABLE dwh.DimDates (
+CREATE TABLE IF NOT EXISTS dwh.DimDates (
     DateKey int NOT NULL CONSTRAINT PK_DimDates PRIMARY KEY,
     [Date] date NOT NULL,
     [Year] smallint NOT NULL,

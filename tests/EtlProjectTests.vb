@@ -1,0 +1,301 @@
+Imports System.IO
+Imports ValmeZo
+Imports Sydadex.Sql
+Imports Sydadex.Etl
+
+''' <summary>
+''' The jobs of the ETL program, run through the project model the way its screens call it: a
+''' project made from the default template in a new folder, opened again from disk.
+''' </summary>
+Public Class EtlProjectTests
+    Implements IDisposable
+
+    Private ReadOnly Folders As New List(Of DirectoryInfo)
+    Private ReadOnly Opened As New List(Of Proyecto)
+
+    Private Function NewFolder() As DirectoryInfo
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "etl-" & Guid.NewGuid().ToString("N")))
+        Folders.Add(dir)
+        Return dir
+    End Function
+
+    ''' <summary>The project of the folder, opened as the program opens it.</summary>
+    Private Function Open(dir As DirectoryInfo) As Proyecto
+        Dim p = Proyecto.Read(dir)
+        Opened.Add(p)
+        Return p
+    End Function
+
+    ''' <summary>The default project, created in a new folder (with some files more) and opened from it.</summary>
+    Private Function DefaultProject(Optional extraFiles As Dictionary(Of String, String) = Nothing) As Proyecto
+        Dim dir = NewFolder()
+        Proyecto.CreateProject(dir, Nothing, copyDemoProject:=True)
+        For Each f In If(extraFiles, New Dictionary(Of String, String))
+            Dim target = Path.Combine(dir.FullName, f.Key)
+            Directory.CreateDirectory(Path.GetDirectoryName(target))
+            File.WriteAllText(target, f.Value)
+        Next
+        Return Open(dir)
+    End Function
+
+    ''' <summary>Each open project watches its file: the watchers go with the folders.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p In Opened
+            p.ClearResources()
+            p.FileWatcher.Dispose()
+        Next
+        For Each folder As DirectoryInfo In Folders
+            Try
+                folder.Delete(True)
+            Catch ex As IOException
+            End Try
+        Next
+    End Sub
+
+
+    ''' <summary>
+    ''' The T-SQL the leaves of an action tree send, in the order the tree runs them: each leaf
+    ''' executes one statement through a SydadexSqlExecutionRequest.
+    ''' </summary>
+    Private Shared Iterator Function SentSql(action As EngineAction, context As EngineContext) As IEnumerable(Of String)
+        Dim children = action.SubActions.ToList
+        If children.Count = 0 Then
+            Dim statement As IStatement = CObj(action).Instruction
+            Yield New SydadexSqlExecutionRequest(statement, context).SQL
+        End If
+        For Each child In children
+            For Each statementSql As String In SentSql(child, context)
+                Yield statementSql
+            Next
+        Next
+    End Function
+
+    Private Const CustomersFile As String =
+        "CREATE VIEW staging.ActiveCustomers AS SELECT Id, Name FROM staging.Customers WHERE Active = 1;" & vbLf &
+        "GO" & vbLf &
+        "CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf &
+        "LOAD INTO dwh.Customers KEY (Id) SELECT Id, Name FROM staging.ActiveCustomers;"
+
+    <Fact>
+    Public Sub CreateProjectWritesTheTemplateAndOpensAgain()
+        Dim dir = NewFolder()
+        Proyecto.CreateProject(dir, Nothing, copyDemoProject:=False)
+        Assert.True(Proyecto.ExisteProyectoEn(dir))
+        Assert.True(File.Exists(Path.Combine(dir.FullName, "Tables", "audit.Logs.sql")))
+        Assert.True(File.Exists(Path.Combine(dir.FullName, "Jobs", "Load.job")))
+
+        Dim opened = Open(dir)
+        Assert.Equal("Procedures\Strategies.sql", opened.StrategiesFileName)
+        Assert.True(opened.StrategiesFile.Exists)
+        Assert.Equal("InsertDate", opened.EtlOptions.InsertedDateColumnName)
+    End Sub
+
+    <Fact>
+    Public Sub OpenedProjectListsTablesViewsProceduresLoadsAndFiles()
+        Dim p = DefaultProject(New Dictionary(Of String, String) From {{"Procedures/dwh.LoadCustomers.sql", CustomersFile}})
+
+        Assert.Equal({"[audit].[LogStatements]", "[audit].[Logs]", "[dwh].[DimDates]"},
+                     p.Tablas.Select(Function(t) t.Name).OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase))
+        Assert.Equal({"[dbo].[Initialization]", "[dwh].[LoadCustomers]", "[dwh].[Load]"},
+                     p.Procedimientos.Select(Function(x) x.Name).OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase))
+        Assert.Equal("[staging].[ActiveCustomers]", Assert.Single(p.Vistas).Name)
+        Assert.Equal({"[dwh].[Customers]", "[dwh].[DimDates]"}, p.Loads.Select(Function(l) l.Name).OrderBy(Function(n) n))
+        Assert.IsType(Of Tabla)(p.Buscar("[dwh].[DimDates]"))
+        Assert.IsType(Of Procedimiento)(p.Buscar("[dwh].[Load]"))
+
+        Dim files = p.SydadexFiles.Select(Function(f) f.FilePath.Replace("\"c, "/"c)).ToList
+        Assert.Equal(9, files.Count)
+        Assert.Contains("Procedures/Strategies.sql", files)
+        Assert.Contains("Jobs/Load.job", files)
+        Assert.DoesNotContain(p.StrategiesFile, p.DeployFiles, New FileComparer)
+        Assert.Equal(6, p.DeployFiles.Count)
+    End Sub
+
+    Private Class FileComparer
+        Implements IEqualityComparer(Of FileInfo)
+        Public Overloads Function Equals(x As FileInfo, y As FileInfo) As Boolean Implements IEqualityComparer(Of FileInfo).Equals
+            Return x.FullName = y.FullName
+        End Function
+        Public Overloads Function GetHashCode(obj As FileInfo) As Integer Implements IEqualityComparer(Of FileInfo).GetHashCode
+            Return obj.FullName.GetHashCode
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub TranspileAppliesTheLoadKindOfTheSchemaRule()
+        Dim p = DefaultProject()
+        Dim sql = String.Join(vbLf, p.Transpile(
+            "CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf &
+            "LOAD INTO dwh.Customers KEY (Id) SELECT Id, Name FROM staging.Customers;", True, Nothing))
+        Assert.Contains("MERGE [dwh].[Customers]", sql)
+        Assert.Contains("FROM staging.Customers", sql)
+        ' The project's ETL options: rows gone from the source are marked, not deleted.
+        Assert.Contains("THEN UPDATE SET t.[DeleteDate] = getdate()", sql)
+        Assert.DoesNotContain("OBJECT_ID", sql)
+    End Sub
+
+    <Fact>
+    Public Sub DeployProjectSendsSchemasThenTablesThenProceduresAndCanBeRunAgain()
+        Dim p = DefaultProject()
+        Dim sent = SentSql(New DeployProjectAction(p), p.EngineContext).ToList
+
+        Dim tables = sent.FindAll(Function(s) s.Contains("CREATE TABLE"))
+        Dim procedures = sent.FindAll(Function(s) s.Contains("PROCEDURE"))
+        Assert.Equal(3, tables.Count)
+        Assert.Equal(2, procedures.Count)
+        Assert.InRange(sent.IndexOf("IF SCHEMA_ID(N'dwh') IS NULL EXEC(N'CREATE SCHEMA dwh')"), 0, sent.IndexOf(tables(0)) - 1)
+        Assert.True(sent.IndexOf(tables.Last) < sent.IndexOf(procedures(0)))
+        ' A project is deployed again and again: nothing sent fails on objects already there.
+        Assert.All(tables, Sub(s) Assert.StartsWith("IF OBJECT_ID(N'", s))
+        Assert.All(procedures, Sub(s) Assert.StartsWith("CREATE OR ALTER PROCEDURE", s))
+    End Sub
+
+    <Fact>
+    Public Sub DeployFlowSendsTheProcedureAndTheOnesItCallsFirst()
+        Dim p = DefaultProject()
+        Dim load = p.BuscarProcedimiento("[dwh].[Load]")
+        Dim sent = SentSql(New DeployProceduresAction(load), p.EngineContext).ToList
+
+        Assert.Equal(2, sent.Count)
+        Assert.StartsWith("CREATE OR ALTER PROCEDURE dbo.Initialization", sent(0))
+        Assert.StartsWith("CREATE OR ALTER PROCEDURE dwh.Load", sent(1))
+        Assert.Equal("EXECUTE [dwh].[Load]", New Sydadex.Etl.ExecuteProcedureAction(load).Code)
+    End Sub
+
+    <Fact>
+    Public Sub WorkflowFileNamingATableIsReadAndItsFlowDeployed()
+        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+            {"Jobs/Dates.fw", "WORKFLOW ((WORKFLOW TYPE ExecuteTable TABLE 'dwh.DimDates')) NAME 'Dates'"}})
+        Dim wf = Assert.Single(p.JobsDirectory.Combine("Dates.fw").TryGetWorkflows)
+        Assert.Equal("[dwh].[DimDates]", Assert.Single(wf.WorkflowItems).Table.FullName)
+        Assert.Equal(wf.SydadexSerialize, wf.SydadexSerialize.SydadexDeserialize(Of Workflow).SydadexSerialize)
+
+        Dim sent = SentSql(New DeployProceduresAction(p, wf), p.EngineContext).ToList
+        Assert.StartsWith("CREATE OR ALTER PROCEDURE dbo.Initialization", Assert.Single(sent))
+    End Sub
+
+    <Fact>
+    Public Sub TableCommandsBuildTheirSql()
+        Dim p = DefaultProject()
+        Dim table = p.BuscarTabla("[dwh].[DimDates]").MainIdentifier
+        Assert.Equal("SELECT * FROM [dwh].[DimDates]", table.SelectAllSql)
+        Assert.Equal(table.SelectAllSql, ExtensionesDeIForeignKey.SelectAllSql(table, Nothing))
+        Assert.Equal("SELECT TOP (1000) * FROM [dwh].[DimDates]", table.SelectTopSql(1000))
+        Assert.Equal("SELECT COUNT(*) AS [Count] FROM [dwh].[DimDates]", table.SelectCountSql)
+        Assert.Contains("DELETE FROM [dwh].[DimDates]", table.DeleteTableSql)
+        Assert.Contains("TRUNCATE TABLE [dwh].[DimDates]", table.TruncateTableSql)
+        Assert.Equal("EXECUTE " & table.DefaultLoadProcedureName, New Sydadex.Etl.ExecuteProcedureAction(table.DefaultLoadProcedureName).Code)
+
+        Dim logs = table.LastLogsSql
+        Assert.Contains($"DECLARE @Name nvarchar(4000) = N'{table.DefaultLoadProcedureName.Replace("'", "''")}';", logs)
+        Assert.Contains("EXEC sp_executesql @Sql, N'@Name nvarchar(4000)', @Name = @Name;", logs)
+        Assert.Contains("N'O''Brien'", "O'Brien".LastLogsSql)
+    End Sub
+
+    <Fact>
+    Public Sub EnvironmentsAreSavedWithTheProjectAndReadBack()
+        Dim p = DefaultProject()
+        Dim test = p.Entornos.NuevoEntorno(New Entorno With {
+            .Name = "Test",
+            .Datasource = New DatasourceSqlServer With {.Server = "testserver", .DatabaseName = "SydadexTest"},
+            .Variables = New List(Of Replacement) From {New Replacement With {.Key = "Stage", .Value = "stg"}}})
+        p.Entornos.First().IsDefault = True
+        test.IsDefault = True
+        Assert.False(p.Entornos.First().IsDefault)
+        p.EntornoActivo = test
+        Assert.Contains(p.ActiveReplacements, Function(r) r.Key = "ConnectionDatabaseName" AndAlso r.Value = "SydadexTest")
+        p.TrySave()
+
+        Dim again = Open(p.Carpeta)
+        Assert.Equal(2, again.Entornos.Count)
+        Dim read = again.Entornos.Single(Function(e) e.IsDefault)
+        Assert.Equal("Test", read.Name)
+        Assert.Equal("SydadexTest", CType(read.Datasource, DatasourceSqlServer).DatabaseName)
+        Assert.Equal("stg", read.Variables.Single(Function(v) v.Key = "Stage").Value)
+        Assert.Same(again.Entornos, read.Entornos)
+
+        again.Entornos.Duplicar(read)
+        Dim copy = again.Entornos.Last
+        Assert.NotEqual(read.Name, copy.Name)
+        Assert.Equal("SydadexTest", CType(copy.Datasource, DatasourceSqlServer).DatabaseName)
+        copy.Variables.Single.Value = "other"
+        Assert.Equal("stg", read.Variables.Single.Value)
+        again.EntornoActivo = copy
+        copy.EliminarEntorno()
+        Assert.Null(again.EntornoActivo)
+        Assert.Equal(2, again.Entornos.Count)
+    End Sub
+
+    <Fact>
+    Public Sub FilesAreExcludedIncludedAndDeleted()
+        Dim p = DefaultProject()
+        Dim dimDates = p.SydadexFiles.Single(Function(f) f.FileInfo.Name = "dwh.DimDates.sql")
+        dimDates.Exclude()
+        Assert.Null(p.BuscarTabla("[dwh].[DimDates]"))
+        Assert.Null(Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
+
+        Dim included = p.IncludeFile(dimDates.FileInfo)
+        Assert.False(included.IsExcluded)
+        Assert.NotNull(Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
+
+        included.Delete()
+        Assert.False(File.Exists(included.FileInfo.FullName))
+        Assert.Null(p.BuscarTabla("[dwh].[DimDates]"))
+        Assert.Null(Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
+    End Sub
+
+    <Fact>
+    Public Sub JobFileIsReadAndListsItsActions()
+        Dim p = DefaultProject()
+        Dim jobFile = Assert.Single(p.JobFiles)
+        Dim job = Assert.IsType(Of JobAction)(jobFile.TrySydadexDeserialize(Of EngineAction))
+        Assert.Equal("Load", job.Name)
+        Dim execute = Assert.IsType(Of ValmeZo.ExecuteProcedureAction)(Assert.Single(job.Actions))
+        Assert.Equal("EXECUTE dwh.Load", execute.Code)
+    End Sub
+
+    <Fact>
+    Public Sub SyntaxErrorIsReportedWithItsFile()
+        Dim p = DefaultProject(New Dictionary(Of String, String) From {{"Tables/dwh.Broken.sql", "CREATE TABLE dwh.Broken (Id int,"}})
+        Dim broken = p.SydadexFiles.Single(Function(f) f.FileInfo.Name = "dwh.Broken.sql")
+        Assert.Empty(broken.Instrucciones)
+        Assert.True(broken.HasErrors)
+        Assert.False(String.IsNullOrEmpty(broken.Error))
+
+        Dim ex = Assert.ThrowsAny(Of Exception)(Function() New DeployProjectAction(p))
+        Assert.Contains("dwh.Broken.sql", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub IfNotExistsStrategyMakesTheLoadCreateItsTable()
+        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+            {"Procedures/Strategies.sql", "IF SCHEMA dwh LOAD MERGE;" & vbLf & "IF NOT EXISTS dwh CREATE TABLE;"}})
+        Dim sql = String.Join(vbLf, p.Transpile(
+            "CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf &
+            "LOAD INTO dwh.Customers KEY (Id) SELECT Id, Name FROM staging.Customers;"))
+        Dim create = sql.IndexOf("IF OBJECT_ID(N'[dwh].[Customers]', N'U') IS NULL SELECT TOP (0) s.* INTO [dwh].[Customers]")
+        Assert.InRange(create, 0, sql.IndexOf("MERGE [dwh].[Customers]"))
+    End Sub
+
+    <Fact>
+    Public Sub ReferencedTableIsDeployedBeforeTheTableReferencingIt()
+        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+            {"Tables/dwh.Customers.sql", "CREATE TABLE dwh.Customers (Id int PRIMARY KEY, RegionId int REFERENCES dwh.Regions (Id));"},
+            {"Tables/dwh.Regions.sql", "CREATE TABLE dwh.Regions (Id int PRIMARY KEY);"}})
+        Dim sent = SentSql(New DeployProjectAction(p), p.EngineContext).ToList
+        Dim customers = sent.FindIndex(Function(s) s.Contains("CREATE TABLE dwh.Customers ("))
+        Assert.InRange(sent.FindIndex(Function(s) s.Contains("CREATE TABLE dwh.Regions (")), 0, customers - 1)
+        Assert.InRange(sent.FindIndex(Function(s) s.Contains("CREATE TABLE audit.Logs (")), 0, sent.FindIndex(Function(s) s.Contains("CREATE TABLE audit.LogStatements (")) - 1)
+    End Sub
+
+    <Fact>
+    Public Sub ExcludedFileIsNotDeployed()
+        Dim p = DefaultProject()
+        p.SydadexFiles.Single(Function(f) f.FileInfo.Name = "dwh.DimDates.sql").Exclude()
+        Dim again = Open(p.Carpeta)
+        Dim sent = SentSql(New DeployProjectAction(again), again.EngineContext).ToList
+        Assert.DoesNotContain(sent, Function(s) s.Contains("CREATE TABLE dwh.DimDates ("))
+        Assert.Contains(sent, Function(s) s.Contains("CREATE TABLE audit.Logs ("))
+    End Sub
+
+End Class
