@@ -9,6 +9,7 @@ Public Module SaveFileDialog
         Return dialog
     End Function
 
+    <System.Runtime.CompilerServices.Extension>
     Public Function SelectFile(options As SaveFileDialogOptions) As FileInfo
         Return FileDialog.Select(CreateNew(options))
     End Function

@@ -19,8 +19,8 @@ End Interface
 ''' <summary>
 ''' T is constrained to the RecentFile class, not to IRecentFile.
 ''' </summary>
-Public Interface IUserProperties(Of T As RecentFile)
-    <Sql.ObsoleteName("ArchivosRecientes")> Property RecentFiles As RecentFileCollection(Of T)
+Public Interface IUserProperties(Of Out T As RecentFile)
+    <Sql.ObsoleteName("ArchivosRecientes")> ReadOnly Property RecentFiles As IEnumerable(Of T)
 End Interface
 
 Public Interface IRecentFileCollection

@@ -41,4 +41,10 @@ Public Enum SydadexProducts
     SydadexCalendas
     <Description("Sydadex Beta")>
     Beta
+    ''' <summary>
+    ''' Products of the older list (CronoProducts) that the code still names.
+    ''' </summary>
+    CronoDashboard
+    CronoQuery
+    Limitador
 End Enum

@@ -9,13 +9,20 @@ Public MustInherit Class UserProperties(Of T As RecentFile)
 
 	Private _ArchivosRecientes As RecentFileCollection(Of T)
 
-	Public Property RecentFiles As RecentFileCollection(Of T) Implements IUserProperties(Of T).RecentFiles
+	Public Property RecentFiles As RecentFileCollection(Of T)
 		Get
 			Return Me._ArchivosRecientes
 		End Get
 		Set(ByVal value As RecentFileCollection(Of T))
 			Me._ArchivosRecientes = value
 		End Set
+	End Property
+
+	<Sql.NoSerialize>
+	Private ReadOnly Property IUserProperties_RecentFiles As IEnumerable(Of T) Implements IUserProperties(Of T).RecentFiles
+		Get
+			Return Me._ArchivosRecientes
+		End Get
 	End Property
 
 	''' <summary>

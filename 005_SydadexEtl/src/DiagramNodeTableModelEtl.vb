@@ -46,20 +46,20 @@ Public Class DiagramNodeTableModelEtl
     ''' VB runs field initializers right after MyBase.New, so these commands already exist when the
     ''' constructor body puts them in the menu.
     ''' </summary>
-    Private ReadOnly EditCommand As New Comando(Language.Literals.Edit, AddressOf Me.Edit) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/pencil.png")}
-    Private ReadOnly ShowValuesCommand As New Comando(Language.Literals.ShowValues, AddressOf Me.ShowValues) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/view.png")}
-    Private ReadOnly ShowValuesLimitCommand As New Comando(Language.Literals.ShowValuesParenthesesOnlyThousandRows, AddressOf Me.ShowValuesLimit) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/view.png")}
-    Private ReadOnly CountValuesCommand As New Comando(Language.Literals.CountValues, AddressOf Me.CountValues)
+    Private ReadOnly EditCommand As New Comando(ValmeZo.Language.Literals.Edit, AddressOf Me.Edit) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/pencil.png")}
+    Private ReadOnly ShowValuesCommand As New Comando(ValmeZo.Language.Literals.ShowValues, AddressOf Me.ShowValues) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/view.png")}
+    Private ReadOnly ShowValuesLimitCommand As New Comando(ValmeZo.Language.Literals.ShowValuesParenthesesOnlyThousandRows, AddressOf Me.ShowValuesLimit) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/view.png")}
+    Private ReadOnly CountValuesCommand As New Comando(ValmeZo.Language.Literals.CountValues, AddressOf Me.CountValues)
     ''' <summary>
     ''' This reads Table, so the node must have been built with a TableStatementInfo.
     ''' </summary>
-    Private ReadOnly ShowStatisticsCommand As New Comando(Language.Literals.ShowStatistics, Sub() Me.ExecutionOptions.CreateExecutionHandler.ShowStatistics(New PanelDataTableStatisticsOptions With {.TableName = Table.Identifier.FullName})) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/document_pulse.png")}
+    Private ReadOnly ShowStatisticsCommand As New Comando(ValmeZo.Language.Literals.ShowStatistics, Sub() Me.ExecutionOptions.CreateExecutionHandler.ShowStatistics(New PanelDataTableStatisticsOptions With {.TableName = Table.Identifier.FullName})) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/document_pulse.png")}
     ''' <summary>
     ''' Available only on a TableModel node that has a parent, because the join it edits is stored
     ''' in the parent's Joins.
     ''' </summary>
-    Private ReadOnly JoinPropertiesCommand As New Comando(Language.Literals.JoinProperties, AddressOf Me.JoinProperties, Function() TypeOf EntityDiagram.Table Is TableModel AndAlso EntityDiagram.ParentNode IsNot Nothing) With {.BindVisibility = True}
-    Private ReadOnly DeleteJoinCommand As New Comando(Language.Literals.DeleteJoin, AddressOf Me.DeleteJoin, Function() TypeOf EntityDiagram.Table Is TableModel AndAlso EntityDiagram.ParentNode IsNot Nothing) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/delete2.png"), .BindVisibility = True}
+    Private ReadOnly JoinPropertiesCommand As New Comando(ValmeZo.Language.Literals.JoinProperties, AddressOf Me.JoinProperties, Function() TypeOf EntityDiagram.Table Is TableModel AndAlso EntityDiagram.ParentNode IsNot Nothing) With {.BindVisibility = True}
+    Private ReadOnly DeleteJoinCommand As New Comando(ValmeZo.Language.Literals.DeleteJoin, AddressOf Me.DeleteJoin, Function() TypeOf EntityDiagram.Table Is TableModel AndAlso EntityDiagram.ParentNode IsNot Nothing) With {.Icono = DorsaVel.Recursos.BitmapImage("/Resources/img/16x16/delete2.png"), .BindVisibility = True}
 
     Sub New(table As TableStatementInfo, model As IDataModel, tableInfo As TableInfo, executionOptions As ProjectExecutionOptions)
         Me.New(New EntityDiagram(tableInfo, model), table, executionOptions)

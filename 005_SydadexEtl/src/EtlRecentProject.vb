@@ -24,7 +24,7 @@ Public Class EtlRecentProject
 		Return DirectoryInfo()
 	End Function
 	
-	Public Sub Initialize(opt As InitializationOptions) Implements IInitialize.Initialize
+	Public Sub Initialize() Implements IInitialize.Initialize
 		If TypeOf Location Is FileLocation Then
 			' Example: a stored file location of C:\jobs\a.yrj becomes the folder C:\jobs.
 			Location = CType(Location.Localizator.ToFileInfo.Directory, IO.DirectoryInfo).ToDirectoryLocation

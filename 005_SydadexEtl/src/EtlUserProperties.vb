@@ -19,12 +19,12 @@ Public Class EtlUserProperties
 	
 	Protected Overrides ReadOnly Property FicheroSettings() As IO.FileInfo
 		Get
-			Return Files.CurrentAppConfiguration
+			Return ValmeZo.Files.CurrentAppConfiguration
 		End Get
 	End Property
 	
 	Public Shared Shadows Function Read() As EtlUserProperties
 		' Reads from the same file that FicheroSettings names, typed as EtlUserProperties.
-		Return UserProperties(Of EtlRecentProject).Read(Of EtlUserProperties)(Files.CurrentAppConfiguration)
+		Return UserProperties(Of EtlRecentProject).Read(Of EtlUserProperties)(ValmeZo.Files.CurrentAppConfiguration)
 	End Function		
 End Class

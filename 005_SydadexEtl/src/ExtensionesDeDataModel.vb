@@ -54,7 +54,7 @@ Public Module ExtensionesDeDataModel
     <Runtime.CompilerServices.Extension>
     Public Function ImportDatabaseTable(ByVal bulk As BulkAction, ByVal ds As IDataSource) As Boolean
         Dim r = PanelSeleccionObjeto.SelectMultiple(
-            New PanelSeleccionObjetoOptions(Of TableInfo)(ExtensionesDeDataSource.GetTablesInfo(ds)) With {
+            New PanelSeleccionObjetoOptions(Of TableInfo)(ValmeZo.ExtensionesDeDataSource.GetTablesInfo(ds)) With {
             .ImagePath = "/Resources/img/16x16/table_sql.png", .DisplayTextPath = NameOf(TableInfo.FullTableName)})
         ' A cancelled dialog or an empty selection returns False, so the view is not refreshed.
         If r.IsAccepted AndAlso r.Value.IsNotNullOrEmpty Then

@@ -88,8 +88,8 @@ Friend Module ExtensionesDeFileInfo
 
         ' Console entries appear only on a 64-bit OS and only when the crono executable is found.
         ' The 32-bit entry passes run32, the 64-bit entry passes run.
-        If Environment.Is64BitOperatingSystem Then
-            Dim crono = Files.FindExecutable("crono")
+        If System.Environment.Is64BitOperatingSystem Then
+            Dim crono = ValmeZo.Files.FindExecutable("crono")
             If crono.IsNotNullAndExists Then
                 Yield New Comando(ExecuteOnCommandLine, {
                     New Comando("Crono Console x86 (32 bits)", Sub() crono.Start($"run32 {File.FullName.EntrecomillaDoble}".NoTranslate, Nothing), Nothing),

@@ -16,11 +16,11 @@ Public Class FileColumns
     End Sub
 
     Protected Overrides Sub AddDefaultColumns()
-        Add(New GridColumnInfo(Common.Language.Literals.File, NameOf(Proyecto.AStatementInfo.FilePath)) With {
+        Add(New GridColumnInfo(Common.Language.Literals.File, NameOf(SydadexFile.FilePath)) With {
             .CellTemplate = Resources("SydadexFileNameCellTemplate")})
-        Add(New GridColumnInfo(Common.Language.Literals.FileSizeBytesBetweenParentheses, NameOf(Proyecto.AStatementInfo.FileSize)) With {.DisplayFormat = "N0", .Width = 35})
-        Add(New GridColumnInfo(Common.Language.Literals.CreationDate, NameOf(Proyecto.AStatementInfo.FileCreationTime)))
-        Add(New GridColumnInfo(Common.Language.Literals.LastModification, NameOf(Proyecto.AStatementInfo.FileLastWriteTime)))
+        Add(New GridColumnInfo(Common.Language.Literals.FileSizeBytesBetweenParentheses, NameOf(SydadexFile.FileSize)) With {.DisplayFormat = "N0", .Width = 35})
+        Add(New GridColumnInfo(Common.Language.Literals.CreationDate, NameOf(SydadexFile.FileCreationTime)))
+        Add(New GridColumnInfo(Common.Language.Literals.LastModification, NameOf(SydadexFile.FileLastWriteTime)))
         ' A plain string rather than NameOf, so renaming the bound property would not be
         ' caught at compile time.
         Add(New GridColumnInfo(Common.Language.Literals.HasErrors, "HasErrors"))

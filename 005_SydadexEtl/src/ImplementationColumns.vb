@@ -18,13 +18,13 @@ Public Class ImplementationColumns
 
     Protected Overrides Sub AddDefaultColumns()
         ' The field path is also the Id that saved layouts are matched by.
-        Add(New GridColumnInfo(Common.Language.Literals.Name, NameOf(IStatementInfo.Name)) With {
+        Add(New GridColumnInfo(Common.Language.Literals.Name, NameOf(StatementInfo.Name)) With {
             .CellTemplate = Resources("StatementInfoNameCellTemplate")})
         ' Default sort is ascending by file path, as the first sort key.
-        Add(New GridColumnInfo(Common.Language.Literals.File, $"{NameOf(IStatementInfo.SydadexFile)}.{NameOf(ISydadexFile.FilePath)}") With {.SortOrder = ColumnSortOrder.Ascending, .SortIndex = 0})
+        Add(New GridColumnInfo(Common.Language.Literals.File, $"{NameOf(StatementInfo.SydadexFile)}.{NameOf(SydadexFile.FilePath)}") With {.SortOrder = ColumnSortOrder.Ascending, .SortIndex = 0})
         ' Sizes are shown without decimals and with group separators.
-        Add(New GridColumnInfo(Common.Language.Literals.FileSizeBytesBetweenParentheses, $"{NameOf(IStatementInfo.SydadexFile)}.{NameOf(ISydadexFile.FileSize)}") With {.DisplayFormat = "N0", .Width = 35})
-        Add(New GridColumnInfo(Common.Language.Literals.CreationDate, $"{NameOf(IStatementInfo.SydadexFile)}.{NameOf(ISydadexFile.FileCreationTime)}"))
-        Add(New GridColumnInfo(Common.Language.Literals.LastModification, $"{NameOf(IStatementInfo.SydadexFile)}.{NameOf(ISydadexFile.FileLastWriteTime)}"))
+        Add(New GridColumnInfo(Common.Language.Literals.FileSizeBytesBetweenParentheses, $"{NameOf(StatementInfo.SydadexFile)}.{NameOf(SydadexFile.FileSize)}") With {.DisplayFormat = "N0", .Width = 35})
+        Add(New GridColumnInfo(Common.Language.Literals.CreationDate, $"{NameOf(StatementInfo.SydadexFile)}.{NameOf(SydadexFile.FileCreationTime)}"))
+        Add(New GridColumnInfo(Common.Language.Literals.LastModification, $"{NameOf(StatementInfo.SydadexFile)}.{NameOf(SydadexFile.FileLastWriteTime)}"))
     End Sub
 End Class

@@ -1,10 +1,10 @@
 Namespace Controls
 ''' <summary>
-''' Shows its content only while Visible is true (a Boolean, or a Visibility that is Visible); otherwise
+''' Shows its content (one or more elements) only while Visible is true (a Boolean, or a Visibility that is Visible); otherwise
 ''' it collapses.
 ''' </summary>
 Public Class ControlVisibilidadPropiedad
-    Inherits ContentControl
+    Inherits ItemsControl
 
     Public Shared ReadOnly VisibleProperty As DependencyProperty = DependencyProperty.Register("Visible", GetType(Object), GetType(ControlVisibilidadPropiedad), New FrameworkPropertyMetadata(True, AddressOf OnVisibleChanged))
 

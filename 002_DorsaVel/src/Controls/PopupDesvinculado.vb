@@ -16,6 +16,31 @@ Namespace Controls
 
         Public Property ShowUnderCursor As Boolean
 
+        ''' <summary>
+        ''' Space between the popup's edge and its content: a Popup draws no frame, so it is given
+        ''' to the content as its margin, whenever either changes.
+        ''' </summary>
+        Public Shared ReadOnly PaddingProperty As DependencyProperty = System.Windows.Controls.Control.PaddingProperty.AddOwner(GetType(PopupDesvinculado), New FrameworkPropertyMetadata(New Thickness, Sub(d, e) CType(d, PopupDesvinculado).ApplyPadding()))
+
+        Public Property Padding As Thickness
+            Get
+                Return GetValue(PaddingProperty)
+            End Get
+            Set(value As Thickness)
+                SetValue(PaddingProperty, value)
+            End Set
+        End Property
+
+        Protected Overrides Sub OnPropertyChanged(e As DependencyPropertyChangedEventArgs)
+            MyBase.OnPropertyChanged(e)
+            If e.Property Is ChildProperty Then ApplyPadding()
+        End Sub
+
+        Private Sub ApplyPadding()
+            Dim content = TryCast(Child, FrameworkElement)
+            If content IsNot Nothing Then content.Margin = Padding
+        End Sub
+
         Public Shared ReadOnly ParentElementProperty As DependencyProperty = DependencyProperty.Register("ParentElement", GetType(FrameworkElement), GetType(PopupDesvinculado), New PropertyMetadata(Nothing, AddressOf ParentElement_Changed))
 
         Public Property ParentElement As FrameworkElement

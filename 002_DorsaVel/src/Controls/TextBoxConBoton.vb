@@ -29,6 +29,20 @@ Namespace Controls
 
     Public Shared ReadOnly HasErrorProperty As DependencyProperty = DependencyProperty.Register("HasError", GetType(Boolean), GetType(TextBoxConBoton))
 
+    ''' <summary>
+    ''' The caption the template shows before the box; none while Nothing.
+    ''' </summary>
+    Public Shared ReadOnly LabelProperty As DependencyProperty = DependencyProperty.Register("Label", GetType(String), GetType(TextBoxConBoton))
+
+    Public Property Label As String
+      Get
+        Return GetValue(LabelProperty)
+      End Get
+      Set(value As String)
+        SetValue(LabelProperty, value)
+      End Set
+    End Property
+
     Public Sub New()
       MyBase.New
 

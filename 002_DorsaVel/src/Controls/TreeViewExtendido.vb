@@ -292,6 +292,7 @@ Public Class TreeViewExtendido
         If TypeOf e.OldValue Is INodeNotifyChanges Then RemoveHandler CType(e.OldValue, INodeNotifyChanges).NodeChanged, AddressOf Tree.OnNodoPadreNotifyChanges
 
         If e.OldValue IsNot Nothing Then TryCast(e.OldValue, Nodo).TreeViewDeRepresentacion = Nothing
+        Tree.RaiseNodoPadreChanged()
     End Sub
 
     Private Shared Sub NodoPadreDinamico_Cambiado(obj As DependencyObject, e As DependencyPropertyChangedEventArgs)

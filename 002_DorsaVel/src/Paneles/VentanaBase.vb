@@ -80,6 +80,7 @@ Public Class VentanaBase
             DockPanel.SetDock(panel.StatusBar, Dock.Bottom)
             root.Children.Add(panel.StatusBar)
         End If
+        If panel.RibbonPanel IsNot Nothing Then DockPanel.SetDock(panel.RibbonPanel, Dock.Top) : root.Children.Add(panel.RibbonPanel)
         DockPanel.SetDock(buttons, Dock.Bottom)
         root.Children.Add(buttons)
         root.Children.Add(panel)

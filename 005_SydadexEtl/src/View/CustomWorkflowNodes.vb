@@ -11,12 +11,12 @@ Namespace View
         Public Property WorkFlows As IEnumerable(Of Workflow)
         Public ReadOnly Property ActionName As String
         Private SingleWorkflow As Workflow
-        Private LastExecutionGanttCommand As New Comando(Language.Literals.ShowGanttDiagram, Sub() Project.ShowGantt(ActionName)) With {
+        Private LastExecutionGanttCommand As New Comando(ValmeZo.Language.Literals.ShowGanttDiagram, Sub() Project.ShowGantt(ActionName)) With {
                     .Icono = Recursos.BitmapImage("/Resources/img/16x16/document_chart.png")}
-        Private LastLogsCommand As New Comando(Language.Literals.ShowLoadsHistory, Sub() Project.ExecuteLastLogsQuery(ActionName)) With {
+        Private LastLogsCommand As New Comando(ValmeZo.Language.Literals.ShowLoadsHistory, Sub() Project.ExecuteLastLogsQuery(ActionName)) With {
                     .Id = "LastLogs",
                     .Icono = Recursos.BitmapImage("/Resources/img/16x16/document_chart.png")}
-        Private DeploySingleWorkflowCommand As New Comando(Language.Literals.DeployFlow,
+        Private DeploySingleWorkflowCommand As New Comando(ValmeZo.Language.Literals.DeployFlow,
                                                            Sub() Project.ExecuteInteractive(New DeployProceduresAction(Project, SingleWorkflow)),
                                                            Function() SingleWorkflow IsNot Nothing) With {
                             .BindVisibility = True}
@@ -76,7 +76,7 @@ Namespace View
             Me.Icono = wf.Icon(p)
             Dim cmds = wf.Commands(file, p, Me)
             If wf.Items.IsNotNullOrEmpty Then
-                Me.CollapseAllCommand.Name = Language.Literals.Collapse
+                Me.CollapseAllCommand.Name = ValmeZo.Language.Literals.Collapse
                 cmds = cmds.Concat({Nothing, Me.CollapseAllCommand})
             End If
             MyBase.Comandos = cmds.ToList
@@ -108,8 +108,8 @@ Namespace View
 
         Private Sub AddExecuteFromHereCommand()
             Dim cmds = Me.Comandos.ToList
-            Dim cmdexe = ExtensionesDeComando.FindCommandById(Me.Comandos, "EXECUTE")
-            Dim cmd = New Comando(Language.Literals.ExecuteFromHere,
+            Dim cmdexe = Wpf.ExtensionesDeComando.FindCommandById(Me.Comandos, "EXECUTE")
+            Dim cmd = New Comando(ValmeZo.Language.Literals.ExecuteFromHere,
                                   AddressOf Me.ExecuteFromHere,
                                   Function() Me.NodoPadre IsNot Nothing AndAlso DirectCast(Me.NodoPadre, ItemsControl).Items.Count > 1) With {
                                 .BindVisibility = True,
@@ -121,9 +121,9 @@ Namespace View
         Private Sub AddLastLogsCommand()
             Dim cmds = Me.Comandos.ToList
             ' This is skipped when the workflow's own commands already include a LastLogs entry.
-            If ExtensionesDeComando.FindCommandById(Me.Comandos, "LastLogs") IsNot Nothing Then Exit Sub
-            Dim cmdexe = ExtensionesDeComando.FindCommandById(Me.Comandos, "EXECUTE")
-            Dim cmd = New Comando(Language.Literals.ShowLoadsHistory, Sub() Project.ExecuteLastLogsQuery(Workflow.ShortDescription)) With {
+            If Wpf.ExtensionesDeComando.FindCommandById(Me.Comandos, "LastLogs") IsNot Nothing Then Exit Sub
+            Dim cmdexe = Wpf.ExtensionesDeComando.FindCommandById(Me.Comandos, "EXECUTE")
+            Dim cmd = New Comando(ValmeZo.Language.Literals.ShowLoadsHistory, Sub() Project.ExecuteLastLogsQuery(Workflow.ShortDescription)) With {
                                 .Id = "LastLogs",
                                 .Icono = Recursos.BitmapImage("/Resources/img/16x16/document_chart.png")}
             cmds.Insert(cmds.IndexOf(cmdexe) + 1, cmd)
@@ -150,7 +150,7 @@ Namespace View
     Public Class NodeBulkJobFile
         Inherits NodoArchivo
         Friend ReadOnly Action As BulkAction
-        Private ReadOnly PropertiesCommand As New Comando(Language.Literals.Properties, AddressOf ShowProperties)
+        Private ReadOnly PropertiesCommand As New Comando(ValmeZo.Language.Literals.Properties, AddressOf ShowProperties)
 
         Public Sub New(file As IO.FileInfo, action As BulkAction, p As Proyecto)
             MyBase.New(p, file)

@@ -100,7 +100,7 @@ Public Class DataModelDiagramControl : Inherits Control
 
                 ' The tree node is matched by table instance. After UpdateDataModel the selected
                 ' table must be looked up again by Identifier, which RefreshTables does.
-                TreeViewTables.MarcarNodos(Function(node As Nodo) TypeOf (node) Is NodeTableModelEtl AndAlso Cast(Of NodeTableModelEtl)(node).Table Is value)
+                TreeViewTables.MarcarNodos(Function(node As Nodo) TypeOf (node) Is NodeTableModelEtl AndAlso ExtensionesDeObject_Common.Cast(Of NodeTableModelEtl)(node).Table Is value)
             End If
 
         End Set
@@ -150,7 +150,7 @@ Public Class DataModelDiagramControl : Inherits Control
         Set(value As ITableModel)
             ' The setter always throws. The value changes only through SetValue inside this class,
             ' so bindings may only read it.
-            Throw New SydadexException(String.Format(Language.Literals.ThePropertyParameterIsReadOnlyAndItsValueCannotBeSetExternally, NameOf(SelectedDiagramTable)))
+            Throw New SydadexException(String.Format(ValmeZo.Language.Literals.ThePropertyParameterIsReadOnlyAndItsValueCannotBeSetExternally, NameOf(SelectedDiagramTable)))
         End Set
     End Property
 
@@ -286,7 +286,7 @@ Public Class DataModelDiagramControl : Inherits Control
         Dim be As BindingExpression = GetBindingExpression(SelectedItemProperty)
         ' The comparison is lifted to a nullable Boolean. With no binding at all, the result is
         ' Nothing, the If is false and no exception is thrown.
-        If be?.ParentBinding?.Mode <> BindingMode.OneWayToSource Then Throw New SydadexException(String.Format(Language.Literals.ThePropertyParameterIsReadOnlyAndCannotBeSetByBinding, NameOf(SelectedDiagramTable)))
+        If be?.ParentBinding?.Mode <> BindingMode.OneWayToSource Then Throw New SydadexException(String.Format(ValmeZo.Language.Literals.ThePropertyParameterIsReadOnlyAndCannotBeSetByBinding, NameOf(SelectedDiagramTable)))
     End Sub
 
 End Class

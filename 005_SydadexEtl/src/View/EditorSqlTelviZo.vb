@@ -127,7 +127,7 @@ Namespace View
 		''' Collects lines around the given line until three consecutive empty lines are found in
 		''' each direction, giving a block separated from its neighbours by blank lines.
 		''' </summary>
-		Private Function FindCodeBlockBetweenLineBreaksAt(ByVal point As Drawing.Point) As CodeBlock
+		Private Function FindCodeBlockBetweenLineBreaksAt(ByVal point As System.Drawing.Point) As CodeBlock
 			Dim bloque As New List(Of String)
 			Dim index = point.Y
 			Dim lineBreaks = 0
@@ -160,7 +160,7 @@ Namespace View
 			Return New EtlCodeBlock(String.Join(vbCrLf, bloque), hasta, desde, Project)
 		End Function
 
-		Private Function IdentificadorEnLaPosicion(point As Drawing.Point) As StatementInfo
+		Private Function IdentificadorEnLaPosicion(point As System.Drawing.Point) As StatementInfo
 			Return If(Project Is Nothing, Nothing, Project.Buscar(GetTextAt(point)))
 		End Function
 

@@ -95,7 +95,7 @@ Public Class EtlReportChartControl
 
     Public Overrides Sub OnApplyTemplate()
         MyBase.OnApplyTemplate()
-        Chart = FindTemplateElement(Of ChartControl)(Me, "PART_ChartControl")
+        Chart = ExtensionesDeControl.FindTemplateElement(Of ChartControl)(Me, "PART_ChartControl")
         BuildChart()
     End Sub
 
@@ -128,7 +128,7 @@ Public Class EtlReportChartControl
 
                     ' NullIfEmpty makes an empty options title give way to the report name. If
                     ' both are empty, no title is added.
-                    Dim title = FirstNotNull({EtlReport.VisualizationOptions.Title.NullIfEmpty, EtlReport.Name})
+                    Dim title = ValmeZo.ExtensionesDeEnumerable.FirstNotNull({EtlReport.VisualizationOptions.Title.NullIfEmpty, EtlReport.Name})
                     If Not title.IsNullOrEmpty Then
                         Chart.Titles.Add(New Title With {.Content = title, .HorizontalAlignment = HorizontalAlignment.Center})
                     End If

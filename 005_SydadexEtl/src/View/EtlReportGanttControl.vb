@@ -99,7 +99,7 @@ Public Class EtlReportGanttControl
 
     Public Overrides Sub OnApplyTemplate()
         MyBase.OnApplyTemplate()
-        Gantt = FindTemplateElement(Of GanttControl)(Me, "PART_GanttControl")
+        Gantt = ExtensionesDeControl.FindTemplateElement(Of GanttControl)(Me, "PART_GanttControl")
         ' The view exists only from here on, so any subscription attempted earlier is repeated.
         SubscribeViewEvents()
         BuildChart()

@@ -60,7 +60,7 @@ Partial Public Class FileEditorSQL
     End Function
 
     Public Sub OnExportStarted(sender As Object, e As EventArgs)
-        App.ProcessName = Language.Literals.GeneratingFile
+        App.ProcessName = ValmeZo.Language.Literals.GeneratingFile
         App.ProcessProgress = -1
         ' ProcessName and ProcessProgress are set on App, and the clone is then told its
         ' properties may have changed.

@@ -58,7 +58,7 @@ Public Class MainViewModel
         Get
             Dim f = TextEditorSeleccionado()
             If f?.Editor IsNot Nothing Then
-                Return String.Format(Language.LineParameterColumnParameter, f.Editor.Position.Y + 1, f.Editor.Position.X + 1)
+                Return String.Format(Literals.LineParameterColumnParameter, f.Editor.Position.Y + 1, f.Editor.Position.X + 1)
             Else
                 Return String.Empty
             End If
@@ -310,7 +310,7 @@ Public Class MainViewModel
 
     Public ReadOnly Property Configuration As AppConfiguration
         Get
-            Return UserProperties.Configuration
+            Return Application.UserProperties.Configuration
         End Get
     End Property
 
@@ -435,7 +435,7 @@ Public Class MainViewModel
         Me.App = appInstance
         MainWindow = mw
         ' With recent files, the open-file panel starts at index 1.
-        If UserProperties.RecentFiles.Count > 0 Then IndexPanelArchivoAbierto = 1
+        If Application.UserProperties.RecentFiles.Count > 0 Then IndexPanelArchivoAbierto = 1
         AddHandler Me.App.Clon.PropertyChanged, AddressOf OnAppPropertyChanged
         AddHandler mw.Activated, AddressOf OnWindowActivated
         AddHandler mw.SelectedTabChanged, AddressOf OnSelectedTabChanged
@@ -443,7 +443,7 @@ Public Class MainViewModel
     End Sub
 
     Private Sub HandleStartParameters()
-        Dim args = Environment.GetCommandLineArgs()
+        Dim args = System.Environment.GetCommandLineArgs()
         ' GetCommandLineArgs starts with the program path, so without arguments Last is the
         ' executable and never matches. The check is case-sensitive, and the project is opened by
         ' its folder, not the file.
@@ -452,7 +452,7 @@ Public Class MainViewModel
                 Dim file = args.Last.ToFileInfo
                 App.AbrirProyecto(file.Directory)
             Catch ex As Exception
-                Box(String.Format(Language.CouldNotOpenProjectColonParameterBetweenQuotes, args.Last), ex)
+                Box(String.Format(Literals.CouldNotOpenProjectColonParameterBetweenQuotes, args.Last), ex)
             End Try
         End If
     End Sub
@@ -546,7 +546,7 @@ Public Class MainViewModel
     Private Sub OnWindowActivated(sender As Object, e As EventArgs)
         If IsProjectModifiedExternaly Then
             IsProjectModifiedExternaly = False
-            Box(Language.TheProjectHasBeenModifiedByExternalApplicationAtThisTimeIsRecommendedCloseAndReopenProject)
+            Box(Literals.TheProjectHasBeenModifiedByExternalApplicationAtThisTimeIsRecommendedCloseAndReopenProject)
         End If
     End Sub
 
@@ -644,7 +644,7 @@ Public Class MainViewModel
         ' then by name.
         Dim backups = Project.Carpeta.GetFilesAllDirectories(FileViewModel.BackupFileExtension.Pattern).
             Where(Function(file) file.Hidden).
-            OrderByDescending(Function(file) file.Name.UnFormat(Language.TemporaryParameter, True).IsNullOrEmpty).
+            OrderByDescending(Function(file) file.Name.UnFormat(Literals.TemporaryParameter, True).IsNullOrEmpty).
                              ThenBy(Function(file) file.Name.Length).
                              ThenBy(Function(file) file.Name).ToList
         If Not backups.IsNullOrEmpty Then
@@ -659,7 +659,7 @@ Public Class MainViewModel
                         Select Project.Carpeta.TraversalRelativePath(actual)
             ' Count converts to Boolean, so any non-zero count shows the message.
             If names.Count Then
-                Box(String.Format(Language.TheFollowingFilesHaveBeenRestoredColonParameter, String.Join(vbCrLf, names)))
+                Box(String.Format(Literals.TheFollowingFilesHaveBeenRestoredColonParameter, String.Join(vbCrLf, names)))
             End If
         End If
     End Sub
@@ -689,7 +689,7 @@ Public Class MainViewModel
         If fi Is Nothing Then Return False
 
         If Not fi.ExistsNow Then
-            Box(Language.TheFileNoLongerExists)
+            Box(Literals.TheFileNoLongerExists)
             Return False
         End If
 
@@ -699,7 +699,7 @@ Public Class MainViewModel
         ' NotNormalCharsCount is treated as editable text.
         If fi.ReadAllText.NotNormalCharsCount < 30 Then Return True
 
-        Box(Language.ThisFileTypeCannotBeEditedWithTelviZo)
+        Box(Literals.ThisFileTypeCannotBeEditedWithTelviZo)
         Return False
     End Function
 
@@ -718,7 +718,7 @@ Public Class MainViewModel
     ''' this always returns True.
     ''' </summary>
     Friend Function CanCloseProject() As Boolean
-        UserProperties.Save()
+        Application.UserProperties.Save()
         If Project IsNot Nothing Then
             ' During a crash nothing is asked and closing is never refused. Every file view model
             ' writes a backup so OpenBackupFiles can restore it on the next open.
@@ -728,7 +728,7 @@ Public Class MainViewModel
                     vm.SaveBackup()
                     hayCopia = True
                 Next
-                If hayCopia Then Box(Language.ATemporaryCopyOfTheModifiedFilesHasBeenSavedCanRecoverFilesNextTimeOpenThisProject)
+                If hayCopia Then Box(Literals.ATemporaryCopyOfTheModifiedFilesHasBeenSavedCanRecoverFilesNextTimeOpenThisProject)
             Else
                 ' Otherwise any editor that refuses to close cancels the whole change. Untitled
                 ' files, which have no FileInfo, keep a pending backup instead of being lost.
@@ -756,7 +756,7 @@ Public Class MainViewModel
         Dim options As New SaveFileDialogOptions With {
             .DefaultExtension = FileExtensions.Csv,
             .Extensions = {FileExtensions.Csv},
-            .DefaultFileName = Language.Sources
+            .DefaultFileName = Literals.Sources
         }
         Dim file = SaveFileDialog.SelectFile(options)
         If file IsNot Nothing Then

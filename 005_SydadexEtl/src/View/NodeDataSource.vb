@@ -23,8 +23,8 @@ Friend Class NodeDataSource
 
 #Region "Commands"
 
-    Private ReadOnly PropertiesCommand As New Comando(Language.Literals.Properties, Sub() PanelDatabaseProperties.ShowDialog(DataSource))
-    Private ReadOnly ShowErrorCommand As New Comando(Language.Literals._Error, Sub() ShowError(), Function() LoadError IsNot Nothing) With {.BindVisibility = True}
+    Private ReadOnly PropertiesCommand As New Comando(ValmeZo.Language.Literals.Properties, Sub() PanelDatabaseProperties.ShowDialog(DataSource))
+    Private ReadOnly ShowErrorCommand As New Comando(ValmeZo.Language.Literals._Error, Sub() ShowError(), Function() LoadError IsNot Nothing) With {.BindVisibility = True}
 
 #End Region 'Commands
 

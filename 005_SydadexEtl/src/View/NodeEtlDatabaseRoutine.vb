@@ -13,7 +13,7 @@ Class NodeEtlDatabaseRoutines
         MyBase.New(db)
         Project = p
         DataSource = ds
-        DropRoutinesCommand = New Comando(Language.Literals.DeleteAllMalePlural, Sub() Project.ExecutionHandler(DataSource).DropRoutines())
+        DropRoutinesCommand = New Comando(ValmeZo.Language.Literals.DeleteAllMalePlural, Sub() Project.ExecutionHandler(DataSource).DropRoutines())
         ' Adds the drop command after whatever the base folder defined. EmptyIfNull lets the base
         ' leave Comandos unset.
         Comandos = Comandos.EmptyIfNull.ConcatOne(DropRoutinesCommand)
@@ -50,11 +50,11 @@ Class NodeEtlDatabaseRoutine
         Project = p
         DataSource = ds
         ' Open is disabled when the project holds no matching statement.
-        OpenFileCommand = New Comando(Language.Literals.Open, Sub() Me.AbrirEnEditor(Instruction), Function() Instruction IsNot Nothing)
+        OpenFileCommand = New Comando(ValmeZo.Language.Literals.Open, Sub() Me.AbrirEnEditor(Instruction), Function() Instruction IsNot Nothing)
         ' Runs the procedure with no arguments. The predicate keeps it off for functions, which
         ' also never get it in their command list.
-        ExecuteCommand = New Comando(Language.Literals.Execute, Sub() Project.ExecutionHandler(DataSource).ExecuteNonQuery($"EXEC {Routine.FullName}"), Function() Not Routine.IsFunction)
-        DropCommand = New Comando(Language.Literals.Delete, AddressOf DropRoutine) With {.Icono = Recursos.BitmapImage("/Resources/img/32x32/delete2.png")}
+        ExecuteCommand = New Comando(ValmeZo.Language.Literals.Execute, Sub() Project.ExecutionHandler(DataSource).ExecuteNonQuery($"EXEC {Routine.FullName}"), Function() Not Routine.IsFunction)
+        DropCommand = New Comando(ValmeZo.Language.Literals.Delete, AddressOf DropRoutine) With {.Icono = Recursos.BitmapImage("/Resources/img/32x32/delete2.png")}
         ComandoDobleClick = OpenFileCommand
         If routine.IsFunction Then
             MyBase.Comandos = {OpenFileCommand, DropCommand}

@@ -8,15 +8,15 @@ Namespace View
         Inherits NodoCarpeta
 
         Private ReadOnly Project As Proyecto
-        Private ReadOnly NewJobCommand As New Comando(Language.Literals._New, Function() True, {
-                                        New Comando(Language.Literals.NewExportJob, AddressOf NewExportJob),
-                                        New Comando(Language.Literals.NewImportationJobBulkBetweenParentheses, AddressOf NewImportationJob),
-                                        New Comando(Language.Literals.NewMarkdownMail, AddressOf NewMarkdownMail),
-                                        New Comando($"{Language.Literals.NewJob}...", Sub() Me.MainViewModel.NewJobFile())})
-        Private ReadOnly OpenLocationCommand As New Comando(Language.Literals.OpenLocation, Sub() Project.JobsDirectory.OpenInExplorer)
+        Private ReadOnly NewJobCommand As New Comando(ValmeZo.Language.Literals._New, Function() True, {
+                                        New Comando(ValmeZo.Language.Literals.NewExportJob, AddressOf NewExportJob),
+                                        New Comando(ValmeZo.Language.Literals.NewImportationJobBulkBetweenParentheses, AddressOf NewImportationJob),
+                                        New Comando(ValmeZo.Language.Literals.NewMarkdownMail, AddressOf NewMarkdownMail),
+                                        New Comando($"{ValmeZo.Language.Literals.NewJob}...", Sub() Me.MainViewModel.NewJobFile())})
+        Private ReadOnly OpenLocationCommand As New Comando(ValmeZo.Language.Literals.OpenLocation, Sub() Project.JobsDirectory.OpenInExplorer)
         Public Sub New(p As Proyecto)
             Project = p
-            Me.Texto = Language.Literals.Jobs
+            Me.Texto = ValmeZo.Language.Literals.Jobs
             Me.ConstructorNodos = AddressOf NodeGenerator
             ' Children are re-read from the project's job files on every refresh.
             Me.ObtenedorHijos = Function() p.JobFiles
@@ -31,7 +31,7 @@ Namespace View
             Dim fn = New SaveFileDialogOptions With {
                     .Extensions = {FileExtensions.Job},
                     .InitialDirectory = Project.JobsDirectory,
-                    .Title = Language.Literals.NewJob
+                    .Title = ValmeZo.Language.Literals.NewJob
                 }.SelectFile
             ' A cancelled save dialog creates nothing.
             If fn Is Nothing Then Exit Sub
@@ -45,7 +45,7 @@ Namespace View
             Dim fn = New SaveFileDialogOptions With {
                     .Extensions = {FileExtensions.Job},
                     .InitialDirectory = Project.JobsDirectory,
-                    .Title = Language.Literals.NewJob
+                    .Title = ValmeZo.Language.Literals.NewJob
                 }.SelectFile
             If fn Is Nothing Then Exit Sub
             Dim baction As New BulkAction With {.Name = fn.NameWithoutExtension}
@@ -60,7 +60,7 @@ Namespace View
             Dim fn = New SaveFileDialogOptions With {
                     .Extensions = {FileExtensions.MarkdownFile},
                     .InitialDirectory = Project.JobsDirectory,
-                    .Title = Language.Literals.NewMarkdownMail
+                    .Title = ValmeZo.Language.Literals.NewMarkdownMail
                 }.SelectFile
             If fn Is Nothing Then Exit Sub
             Dim sb As New Text.StringBuilder
@@ -68,14 +68,14 @@ Namespace View
             sb.AppendLine("---")
             ' The literal's trailing colon is trimmed because the "Subject:" key already supplies
             ' one.
-            sb.AppendLine($"Subject: {Language.Literals.SubjectColon.TrimEnd(":"c)}")
-            sb.AppendLine($"From: ""{Language.Literals.YourName}"" your@mail.com".NoTranslate)
+            sb.AppendLine($"Subject: {ValmeZo.Language.Literals.SubjectColon.TrimEnd(":"c)}")
+            sb.AppendLine($"From: ""{ValmeZo.Language.Literals.YourName}"" your@mail.com".NoTranslate)
             sb.AppendLine($"To: mail@address.com".NoTranslate)
             sb.AppendLine("---")
             sb.AppendLine()
-            sb.AppendLine($"{Language.Literals.Hello},")
+            sb.AppendLine($"{ValmeZo.Language.Literals.Hello},")
             sb.AppendLine()
-            sb.AppendLine($"{Language.Literals.ThisIsASampleTextYouCanAddTablesToTheMailContentUsingTheButtonTablesBetweenQuotes}")
+            sb.AppendLine($"{ValmeZo.Language.Literals.ThisIsASampleTextYouCanAddTablesToTheMailContentUsingTheButtonTablesBetweenQuotes}")
             fn.WriteText(sb.ToString)
             Me.AddNodo(New NodoArchivo(Project, fn))
             ' The node is added before the editor opens, so the new template shows in the tree

@@ -7,10 +7,10 @@ Namespace View
 Public Class NodeSources
 	Inherits NodoCarpeta
 	Private ReadOnly Project As Proyecto
-	Private ReadOnly CopyAllNamesCommand As Comando = New Comando(Language.Literals.CopyAllTablesNames, Sub(ByVal o) Copy())
+	Private ReadOnly CopyAllNamesCommand As Comando = New Comando(ValmeZo.Language.Literals.CopyAllTablesNames, Sub(ByVal o) Copy())
 
 	Private Sub New()
-		Texto = Language.Literals.Sources
+		Texto = ValmeZo.Language.Literals.Sources
 		Comandos = {CopyAllNamesCommand, ActualizarCommand}
 		' Children are already Nodo instances, so the factory only casts them.
 		ConstructorNodos = Function(nodo) CType(nodo, Nodo)

@@ -17,8 +17,8 @@ Friend Class NodoBaseDatos
 
 #Region "Comands"
 
-    Private ReadOnly PropertiesCommand As New Comando(Language.Literals.Properties, Sub() PanelDatabaseProperties.ShowDialog(DataSource))
-    Protected ReadOnly ShowDataModelDiagramCommand As New Comando(Language.Literals.ShowDataModel, Sub() ShowDataModelDiagram()) With {.Icono = Wpf.Recursos.BitmapImage("/Resources/img/16x16/branch.png")}
+    Private ReadOnly PropertiesCommand As New Comando(ValmeZo.Language.Literals.Properties, Sub() PanelDatabaseProperties.ShowDialog(DataSource))
+    Protected ReadOnly ShowDataModelDiagramCommand As New Comando(ValmeZo.Language.Literals.ShowDataModel, Sub() ShowDataModelDiagram()) With {.Icono = Wpf.Recursos.BitmapImage("/Resources/img/16x16/branch.png")}
 
 #End Region 'Comands
 

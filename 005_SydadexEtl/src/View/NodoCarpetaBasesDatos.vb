@@ -22,7 +22,7 @@ Public Class NodoCarpetaBasesDatos
         Me.Dropable = False
 #Disable Warning BC42016 ' conversión implícita de 'Object' a 'String'.
         Me.Icono = ImagenesArbol.IcoDatabase
-        Me.Texto = Language.Literals.Database
+        Me.Texto = ValmeZo.Language.Literals.Database
 #Enable Warning BC42016 ' conversión implícita de 'Object' a 'String'.
 #Enable Warning BC42016 ' conversión implícita de 'Object' a 'Boolean'.
         Me.Comandos = {ActualizarCommand}
@@ -118,7 +118,7 @@ Public Class NodoCarpetaBasesDatos
             For Each ds In Me.Proyecto.DataSources
                 ' The display name is the data source name, then the connection string, then the
                 ' generic data-sources label, as IfIsNull picks.
-                Yield New NodeDataSource(Me.Proyecto, ds, ds.Name.IfIsNull(ds.ConnectionString).IfIsNull(Language.Literals.DataSources), False)
+                Yield New NodeDataSource(Me.Proyecto, ds, ds.Name.IfIsNull(ds.ConnectionString).IfIsNull(ValmeZo.Language.Literals.DataSources), False)
             Next
         End If
     End Function

@@ -15,8 +15,8 @@ Class NodeEtlDatabaseTables
         MyBase.New(info)
         Project = p
         DataSource = ds
-        GenerateStriptOfTableCreationCommand = New Comando(Language.Literals.GenerateTableCreationScript, Sub() Me.GenerateStriptOfTableCreation())
-        DropTablesCommand = New Comando(Language.Literals.DropTables, Sub() GetExecutionHandler().DropTables())
+        GenerateStriptOfTableCreationCommand = New Comando(ValmeZo.Language.Literals.GenerateTableCreationScript, Sub() Me.GenerateStriptOfTableCreation())
+        DropTablesCommand = New Comando(ValmeZo.Language.Literals.DropTables, Sub() GetExecutionHandler().DropTables())
         Comandos = Comandos.EmptyIfNull.Concat({GenerateStriptOfTableCreationCommand, DropTablesCommand})
         ' Children of the tables folder are schema nodes, each sharing this node's project,
         ' database info and data source.
@@ -55,9 +55,9 @@ Class NodoDbEsquema
         Project = pyto
         Me.DbInfo = dbInfo
         DataSource = ds
-        GenerateStriptOfTableCreationCommand = New Comando(Language.Literals.GenerateTableCreationScript, Sub() Project.ExecutionHandler(DataSource).GenerateCreateTablesScript(Schema.TryGetTables()))
-        DropTablesCommand = New Comando(Language.Literals.DropTables, Sub() Schema.DropTables(Project, DataSource))
-        ShowDataModelDiagramCommand = New Comando(Language.Literals.ShowDataModel, AddressOf ShowDataModelDiagram) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/branch.png")}
+        GenerateStriptOfTableCreationCommand = New Comando(ValmeZo.Language.Literals.GenerateTableCreationScript, Sub() Project.ExecutionHandler(DataSource).GenerateCreateTablesScript(Schema.TryGetTables()))
+        DropTablesCommand = New Comando(ValmeZo.Language.Literals.DropTables, Sub() Schema.DropTables(Project, DataSource))
+        ShowDataModelDiagramCommand = New Comando(ValmeZo.Language.Literals.ShowDataModel, AddressOf ShowDataModelDiagram) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/branch.png")}
         Comandos = Comandos.EmptyIfNull.Concat({ShowDataModelDiagramCommand, GenerateStriptOfTableCreationCommand, DropTablesCommand})
         ConstructorNodos = Function(o) CType(New NodoDbTabla(Project, dbInfo, ds, CType(o, TableInfo)), Nodo)
         ' Only tables whose full name matches the project's wildcard filter become children. The
@@ -103,17 +103,17 @@ Class NodoDbTabla
         Proyecto = pyto
         Me.DbInfo = dbinfo
         DataSource = ds
-        OpenFileCommand = New Comando(Language.Literals.Open, Sub() Me.AbrirEnEditor(Instruccion), Function() Instruccion IsNot Nothing)
+        OpenFileCommand = New Comando(ValmeZo.Language.Literals.Open, Sub() Me.AbrirEnEditor(Instruccion), Function() Instruccion IsNot Nothing)
         ' Capped at the project's MaxRows and disabled without a data source.
-        ShowValuesCommand = New Comando(Language.Literals.ShowValues, Sub() Paneles.PanelValores.Mostrar(DataSource, Table, Proyecto.MaxRows), Function() DataSource IsNot Nothing) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
+        ShowValuesCommand = New Comando(ValmeZo.Language.Literals.ShowValues, Sub() Paneles.PanelValores.Mostrar(DataSource, Table, Proyecto.MaxRows), Function() DataSource IsNot Nothing) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
         ' Fixed cap of 1000 rows, independent of MaxRows.
-        ShowValuesLimitCommand = New Comando(Language.Literals.ShowValuesParenthesesOnlyThousandRows, Sub() Paneles.PanelValores.Mostrar(DataSource, Table.Identifier.SelectTopSql(1000)), Function() DataSource IsNot Nothing) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
-        CountValuesCommand = New Comando(Language.Literals.CountValues, Sub() Paneles.PanelValores.Mostrar(DataSource, Table.Identifier.SelectCountSql))
-        ShowStatisticsCommand = New Comando(Language.Literals.ShowStatistics, Sub() Proyecto.ExecutionHandler(DataSource).ShowStatistics(New Wpf.Paneles.PanelDataTableStatisticsOptions() With {.TableName = Table.Identifier.FullName})) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/document_pulse.png")}
-        DropCommand = New Comando(Language.Literals.Delete, Sub() DropTable()) With {.Icono = Recursos.BitmapImage("/Resources/img/32x32/delete2.png")}
+        ShowValuesLimitCommand = New Comando(ValmeZo.Language.Literals.ShowValuesParenthesesOnlyThousandRows, Sub() Paneles.PanelValores.Mostrar(DataSource, Table.Identifier.SelectTopSql(1000)), Function() DataSource IsNot Nothing) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
+        CountValuesCommand = New Comando(ValmeZo.Language.Literals.CountValues, Sub() Paneles.PanelValores.Mostrar(DataSource, Table.Identifier.SelectCountSql))
+        ShowStatisticsCommand = New Comando(ValmeZo.Language.Literals.ShowStatistics, Sub() Proyecto.ExecutionHandler(DataSource).ShowStatistics(New Wpf.Paneles.PanelDataTableStatisticsOptions() With {.TableName = Table.Identifier.FullName})) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/document_pulse.png")}
+        DropCommand = New Comando(ValmeZo.Language.Literals.Delete, Sub() DropTable()) With {.Icono = Recursos.BitmapImage("/Resources/img/32x32/delete2.png")}
         ' Needs a matching project statement, like Open.
-        UsesInCatalogsCommand = New Comando(Language.Literals.UsesInCatalogs, Sub() PanelTableReferencesInCatalogs.Show(Instruccion), Function() Instruccion IsNot Nothing) With {.BindVisibility = True}
-        ShowDiagramCommand = New Comando(Language.Literals.ShowDiagram, Sub() Paneles.PanelTableDiagram.Show(Instruccion, DbInfo, Table, New ProjectExecutionOptions(Proyecto, False) With {.DataSource = DataSource})) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/branch.png")}
+        UsesInCatalogsCommand = New Comando(ValmeZo.Language.Literals.UsesInCatalogs, Sub() PanelTableReferencesInCatalogs.Show(Instruccion), Function() Instruccion IsNot Nothing) With {.BindVisibility = True}
+        ShowDiagramCommand = New Comando(ValmeZo.Language.Literals.ShowDiagram, Sub() Paneles.PanelTableDiagram.Show(Instruccion, DbInfo, Table, New ProjectExecutionOptions(Proyecto, False) With {.DataSource = DataSource})) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/branch.png")}
         ComandoDobleClick = OpenFileCommand
         ' The list order is the menu order. The diagram entry is added only for tables, and Drop
         ' always stays last.
@@ -169,7 +169,7 @@ Class NodeForeignKeyFolder
         Project = pyto
         DataSource = ds
         ConstructorNodos = Function(fk) New NodeEtlForeignKey(CType(fk, ForeignKey), table, Project, DataSource)
-        DeleteAllCommand = New Comando(Language.Literals.DeleteAllFemalePlural, Sub() DeleteAll())
+        DeleteAllCommand = New Comando(ValmeZo.Language.Literals.DeleteAllFemalePlural, Sub() DeleteAll())
         Comandos = Comandos.Concat({DeleteAllCommand})
     End Sub
 
@@ -196,7 +196,7 @@ Class NodeEtlForeignKey
         Me.Table = table
         Project = pyto
         DataSource = ds
-        DropCommand = New Comando(Language.Literals.Delete, AddressOf DropForeignKey) With {.Icono = Recursos.BitmapImage("/Resources/img/32x32/delete2.png")}
+        DropCommand = New Comando(ValmeZo.Language.Literals.Delete, AddressOf DropForeignKey) With {.Icono = Recursos.BitmapImage("/Resources/img/32x32/delete2.png")}
         MyBase.Comandos = MyBase.Comandos.Concat({DropCommand})
     End Sub
 

@@ -10,14 +10,14 @@ Public Class PanelBulkSourcesManager
     Public ReadOnly Property Sources As ObservableCollection(Of Sql.ISource)
     ReadOnly Proyecto As Proyecto
     Public Sub New(sources As IEnumerable(Of Sql.ISource), pyto As Proyecto)
-        MyBase.New(Language.Literals.ManageSources)
+        MyBase.New(ValmeZo.Language.Literals.ManageSources)
         Me.InitializeComponent()
         Me.Proyecto = pyto
         ' ObservableCollection copies the elements, so adding or removing sources here leaves the
         ' caller's sequence unchanged until Show returns.
         Me._Sources = New ObservableCollection(Of Sql.ISource)(sources.EmptyIfNull)
         DataContext = New Clon(Me)
-        Me.StartSize = New Size(475, 500)
+        Me.StartSize = New System.Windows.Size(475, 500)
         Me.AcceptIconVisible = False
         Me.MostrarBtnCancelar = False
     End Sub

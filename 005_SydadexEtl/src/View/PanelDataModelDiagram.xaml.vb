@@ -19,7 +19,7 @@ Public Class PanelDataModelDiagram
 
 
     Sub New(model As IDataModel, file As FileInfo, p As Proyecto)
-        MyBase.New(Language.Literals.Diagram)
+        MyBase.New(ValmeZo.Language.Literals.Diagram)
         Me.InitializeComponent()
         Me._Project = p
         ' For a bulk, the diagram edits the CronoClone results. OriginalBulk is kept as the object
@@ -38,7 +38,7 @@ Public Class PanelDataModelDiagram
         Else
             Me._DataModel = model
         End If
-        Me.StartSize = New Size(935, 580)
+        Me.StartSize = New System.Windows.Size(935, 580)
         MostrarBtnAceptar = False
         MostrarBtnCancelar = False
 

@@ -24,7 +24,7 @@ Public Class PanelDiagram
             Try
                 Return String.Join(vbNewLine, Project.Transpile(CronoSql))
             Catch ex As Exception
-                Return String.Format(Language.Literals.DoubleHyphenParameter, ex.Message)
+                Return String.Format(ValmeZo.Language.Literals.DoubleHyphenParameter, ex.Message)
             End Try
         End Get
     End Property
@@ -38,11 +38,11 @@ Public Class PanelDiagram
     End Sub
 
     Public Sub New(ins As IStatement, p As Proyecto)
-        MyBase.New(Language.Literals.Diagram)
+        MyBase.New(ValmeZo.Language.Literals.Diagram)
         Me.InitializeComponent()
         Me.Instruction = ins
         Me.Project = p
-        Me.StartSize = New Size(935, 580)
+        Me.StartSize = New System.Windows.Size(935, 580)
         AcceptIconVisible = False
         DataContext = New Clon(Me)
 

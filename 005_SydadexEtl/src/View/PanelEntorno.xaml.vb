@@ -10,11 +10,11 @@ Public Class PanelEntorno
     Inherits PanelBase
     Private ReadOnly Entorno As EtlEnvironment
     Public Sub New(e As EtlEnvironment, project As Proyecto)
-        MyBase.New(Language.Literals.EnvironmentProperties)
+        MyBase.New(ValmeZo.Language.Literals.EnvironmentProperties)
         InitializeComponent()
         Me.Project = project
         Me.Entorno = e
-        Me.StartSize = New Size(550, 500)
+        Me.StartSize = New System.Windows.Size(550, 500)
         EstablecerViewModel(e, False)
         ' Star width makes the last column fill the grid's remaining width.
         Me.DataGridVariables.Columns.Last.Width = New DataGridLength(1, DataGridLengthUnitType.Star)
@@ -70,7 +70,7 @@ Public Class PanelEntorno
                 Return False
             End If
         Else
-            UserInteraction.BoxWarning(Language.Literals.ANameForThisEnvironmentMustBeEstablished)
+            UserInteraction.BoxWarning(ValmeZo.Language.Literals.ANameForThisEnvironmentMustBeEstablished)
             Return False
         End If
     End Function

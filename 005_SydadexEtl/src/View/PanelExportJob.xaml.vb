@@ -24,7 +24,7 @@ Partial Public Class PanelExportJob
         Connection = job.Source.Connection
         Catalogs = New ObservableCollection(Of FileInfo)(job.Source.Catalogs.EmptyIfNull)
         Queries = New ObservableCollection(Of IExportQueryBase)(job.Source.Items.EmptyIfNull)
-        StartSize = New Size(550, 500)
+        StartSize = New System.Windows.Size(550, 500)
         EstablecerViewModel(job, False)
     End Sub
 

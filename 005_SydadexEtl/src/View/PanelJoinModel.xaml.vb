@@ -17,10 +17,10 @@ Partial Public Class PanelJoinModel
 
 	<ModelProperty> Public Property UsingColumnsTable As IEnumerable(Of String)
 		Get
-			Return DirectCast(ListaTabla1.SelectedItems, List(Of Object)).Cast(Of ICommonTableColumn).Select(Function(col) col.Name).ToList
+			Return DirectCast(ListaTabla1.SelectedItems, IList(Of Object)).Cast(Of ICommonTableColumn).Select(Function(col) col.Name).ToList
 		End Get
 		Set(value As IEnumerable(Of String))
-			Me.SetSelectedColumns(value, Me.Table1.Columns, DirectCast(ListaTabla1.SelectedItems, List(Of Object)))
+			Me.SetSelectedColumns(value, Me.Table1.Columns, DirectCast(ListaTabla1.SelectedItems, IList(Of Object)))
 		End Set
 	End Property
 
@@ -29,17 +29,17 @@ Partial Public Class PanelJoinModel
 	''' </summary>
 	Public Property Table2Pk As IEnumerable(Of String)
 		Get
-			Return DirectCast(ListaTabla2.SelectedItems, List(Of Object)).Cast(Of ICommonTableColumn).Select(Function(col) col.Name).ToList
+			Return DirectCast(ListaTabla2.SelectedItems, IList(Of Object)).Cast(Of ICommonTableColumn).Select(Function(col) col.Name).ToList
 		End Get
 		Set(value As IEnumerable(Of String))
-			Me.SetSelectedColumns(value, Me.Table2.Columns, DirectCast(ListaTabla2.SelectedItems, List(Of Object)))
+			Me.SetSelectedColumns(value, Me.Table2.Columns, DirectCast(ListaTabla2.SelectedItems, IList(Of Object)))
 		End Set
 	End Property
 	''' <summary>
 	''' Each name adds the first column EsEquivalente matches, or Nothing when none does; a repeated
 	''' name adds it twice. Nothing as values just clears the selection.
 	''' </summary>
-	Private Sub SetSelectedColumns(values As IEnumerable(Of String), allColumns As IEnumerable(Of ICommonTableColumn), list As List(Of Object))
+	Private Sub SetSelectedColumns(values As IEnumerable(Of String), allColumns As IEnumerable(Of ICommonTableColumn), list As IList(Of Object))
 		list.Clear()
 		If values IsNot Nothing Then
 			For Each colName In values

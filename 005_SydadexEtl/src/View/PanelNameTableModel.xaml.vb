@@ -42,7 +42,7 @@ Namespace View
         ''' replaced later when columns are reloaded.
         ''' </summary>
         Public Sub New(table As NameTableModel, ds As IDataSource, p As Proyecto)
-            MyBase.New(Language.Literals.DataModelTable)
+            MyBase.New(ValmeZo.Language.Literals.DataModelTable)
             Me.InitializeComponent()
             Me._Project = p
             Me._DataSource = ds
@@ -105,12 +105,12 @@ Namespace View
         ''' </summary>
         Public Overrides Function GuardarCambios() As Boolean
 
-            If ExtensionesDeString.IsNullOrEmpty(TableName) Then
-                UserInteraction.Box(Language.Literals.TheTableNameMustBeSpecified)
+            If String.IsNullOrEmpty(TableName) Then
+                UserInteraction.Box(ValmeZo.Language.Literals.TheTableNameMustBeSpecified)
                 Return False
             End If
-            If ExtensionesDeString.IsNullOrEmpty(TargetTableName) Then
-                UserInteraction.Box(Language.Literals.TheTargetTableNameMustBeSpecified)
+            If String.IsNullOrEmpty(TargetTableName) Then
+                UserInteraction.Box(ValmeZo.Language.Literals.TheTargetTableNameMustBeSpecified)
                 Return False
             End If
 

@@ -24,7 +24,7 @@ Namespace View
         ''' panel itself.
         ''' </summary>
         Public Sub New()
-            MyBase.New(Language.Literals.NewProject)
+            MyBase.New(ValmeZo.Language.Literals.NewProject)
             Me.InitializeComponent()
 
             Me.EtlOptions = EtlResources.DefaultEtlOptions
@@ -62,7 +62,7 @@ Namespace View
         Public Overrides Function GuardarCambios() As Boolean
             If Not IsNothing(Directory) Then
                 If Directory.IsEtlProjectDirectory Then
-                    ValmeZo.UserInteraction.BoxError(Language.Literals.CannotCreateNewProjectInSelectedPathBecauseAlreadyContainsProjectOrItIsInsideAnotherProject)
+                    ValmeZo.UserInteraction.BoxError(ValmeZo.Language.Literals.CannotCreateNewProjectInSelectedPathBecauseAlreadyContainsProjectOrItIsInsideAnotherProject)
                     Return False
                 End If
 
@@ -72,7 +72,7 @@ Namespace View
                 p.TrySave
                 Return True
             Else
-                ValmeZo.UserInteraction.Box(Language.Literals.SelectTheProjectDirectory)
+                ValmeZo.UserInteraction.Box(ValmeZo.Language.Literals.SelectTheProjectDirectory)
                 Return False
             End If
 

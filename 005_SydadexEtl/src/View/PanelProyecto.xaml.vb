@@ -79,7 +79,7 @@ Public Class PanelProyecto
     End Property
 
     Public Sub New(pro As Proyecto)
-        MyBase.New(Language.Literals.ProjectProperties)
+        MyBase.New(ValmeZo.Language.Literals.ProjectProperties)
         Proyecto = pro
         InitializeComponent()
         _InheritedEngineContext = Proyecto.Carpeta.Parent.EngineContext(Nothing)

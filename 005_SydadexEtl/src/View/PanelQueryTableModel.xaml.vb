@@ -29,7 +29,7 @@ Public Class PanelQueryTableModel
             If Query Is Nothing Then Return Nothing
             ' For a catalog named Sales and 12 columns, this joins the two formatted literals,
             ' with the column count in parentheses.
-            Return $"{String.Format(Language.Literals.QueryOfCatalogParameterBetweenBrakets, Me.EngineContext.FirstCatalog.Name)} ({String.Format(Language.Literals.ParameterColumns, Query.Columns.Count)})"
+            Return $"{String.Format(ValmeZo.Language.Literals.QueryOfCatalogParameterBetweenBrakets, Me.EngineContext.FirstCatalog.Name)} ({String.Format(ValmeZo.Language.Literals.ParameterColumns, Query.Columns.Count)})"
         End Get
     End Property
 
@@ -81,7 +81,7 @@ Public Class PanelQueryTableModel
     End Property
 
     Public Sub New(table As QueryTableModel, bulk As BulkAction, p As Proyecto)
-        MyBase.New(Language.Literals.DataModelTable)
+        MyBase.New(ValmeZo.Language.Literals.DataModelTable)
         InitializeComponent()
         _Project = p
         Me.BulkAction = bulk
@@ -163,10 +163,10 @@ Public Class PanelQueryTableModel
         ' A missing query is reported before a missing target table name, and either one stops the
         ' save.
         If Query Is Nothing Then
-            UserInteraction.Box(Language.Literals.NullQueryParameterExceptionMessage)
+            UserInteraction.Box(ValmeZo.Language.Literals.NullQueryParameterExceptionMessage)
             Return False
         ElseIf TargetTableName.IsNullOrEmpty Then
-            UserInteraction.Box(Language.Literals.TheTargetTableNameMustBeSpecified)
+            UserInteraction.Box(ValmeZo.Language.Literals.TheTargetTableNameMustBeSpecified)
             Return False
         End If
         QueryTableModel.Query = Query

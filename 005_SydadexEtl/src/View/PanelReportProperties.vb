@@ -82,7 +82,7 @@ Partial Public Class PanelReportProperties
     Public Property GanttOptions As New GanttEtlOptions
     Public Property GraphOptions As New GraphEtlOptions
     Public Sub New(report As EtlReport, project As Proyecto)
-        MyBase.New(Language.Literals.Report)
+        MyBase.New(ValmeZo.Language.Literals.Report)
         InitializeComponent()
         Me.Project = project
         Me.Report = report
@@ -131,14 +131,14 @@ Partial Public Class PanelReportProperties
 
     Private Function CheckExistColumn(columnName As String, description As String)
         If columnName.IsNullOrEmpty Then
-            UserInteraction.Box(Language.Literals.YouMustSpecifyTheParameterColumnForTheChart, description.ToLowerInvariant)
+            UserInteraction.Box(ValmeZo.Language.Literals.YouMustSpecifyTheParameterColumnForTheChart, description.ToLowerInvariant)
             Return False
         End If
 
         ' A column is only checked for existence when a column list is known. With no parsed
         ' columns, any non-empty name is accepted. Matching is case-insensitive.
         If CurrentColumns.EmptyIfNull.IsNotEmpty AndAlso Not CurrentColumns.ContainsInsensitive(columnName) Then
-            UserInteraction.Box(String.Format(Language.Literals.TheColumnParameterIsNotFoundTheQuery, columnName))
+            UserInteraction.Box(String.Format(ValmeZo.Language.Literals.TheColumnParameterIsNotFoundTheQuery, columnName))
             Return False
         End If
 
@@ -150,7 +150,7 @@ Partial Public Class PanelReportProperties
     ''' </summary>
     Public Overrides Function GuardarCambios() As Boolean
         If Name.IsNullOrEmpty Then
-            UserInteraction.Box(Language.Literals.TheNameMustBeSpecified)
+            UserInteraction.Box(ValmeZo.Language.Literals.TheNameMustBeSpecified)
             Return False
         End If
         Dim sydadexSqlChecked = SydadexSql.CheckIsValidSydadexSql(New SydadexSqlValidationOptions With {.SentenceType = SydadexSqlValidationType.Statement, .EngineContext = Project.CreateEngineContext})
@@ -167,14 +167,14 @@ Partial Public Class PanelReportProperties
         End If
 
         If IsGraphVisualization Then
-            If Not CheckExistColumn(GraphOptions.Dimension, Language.Literals.Dimension) Then Return False
-            If Not CheckExistColumn(GraphOptions.Indicator, Language.Literals.Indicator) Then Return False
+            If Not CheckExistColumn(GraphOptions.Dimension, ValmeZo.Language.Literals.Dimension) Then Return False
+            If Not CheckExistColumn(GraphOptions.Indicator, ValmeZo.Language.Literals.Indicator) Then Return False
         End If
 
         If VisualizationMode = EtlReportVisualizationMode.Gantt Then
-            If Not CheckExistColumn(GanttOptions.NameColumn, Language.Literals.Name) Then Return False
-            If Not CheckExistColumn(GanttOptions.StartDateColumn, Language.Literals.StartDate) Then Return False
-            If Not CheckExistColumn(GanttOptions.EndDateColumn, Language.Literals.EndDate) Then Return False
+            If Not CheckExistColumn(GanttOptions.NameColumn, ValmeZo.Language.Literals.Name) Then Return False
+            If Not CheckExistColumn(GanttOptions.StartDateColumn, ValmeZo.Language.Literals.StartDate) Then Return False
+            If Not CheckExistColumn(GanttOptions.EndDateColumn, ValmeZo.Language.Literals.EndDate) Then Return False
         End If
 
         ' Graph, Map and Gauge share GraphOptions. Modes not listed leave VisualizationOptions as

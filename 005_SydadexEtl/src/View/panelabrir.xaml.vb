@@ -29,10 +29,10 @@ Partial Public Class PanelAbrir
     End Sub
 
     Public Property AbrirCommand As New Comando(AddressOf AbrirProyecto)
-    Public Property AbrirRecienteCommand As New Comando(AddressOf AbrirReciente)
+    Public Property AbrirRecienteCommand As New Comando(AddressOf AbrirReciente) Implements Controls.IPanelAbrir.AbrirRecienteCommand
 
     Public Function AbrirProyecto() As Boolean
-        Dim dir = SelectFolderDialog.SelectFolder(New SelectFolderDialogOptions With {.Title = Language.Literals.OpenProject})
+        Dim dir = SelectFolderDialog.SelectFolder(New SelectFolderDialogOptions With {.Title = ValmeZo.Language.Literals.OpenProject})
         If dir IsNot Nothing Then
             ' The current file is closed only once a folder is chosen; a cancelled dialog leaves
             ' it open and returns False.
