@@ -70,4 +70,10 @@ Public Enum EtlReportVisualizationMode
     <Description(GetType(Language.Literals), NameOf(Language.Literals.Areas))> Areas
     <Description(GetType(Language.Literals), NameOf(Language.Literals.Lines))> Lines
     <Description(GetType(Language.Literals), NameOf(Language.Literals.Gantt))> Gantt
+    <Description(GetType(Language.Literals), NameOf(Language.Literals.Map))> Map
+    Gauge
+    Sql = OnlyTable
+    Graph = Bars
+    Area = Areas
+    Line = Lines
 End Enum

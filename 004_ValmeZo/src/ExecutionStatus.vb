@@ -25,4 +25,8 @@ Public Enum ExecutionStatus
     ''' </summary>
     <Image(Images16.Check, Images24.Check)>
     Completed = Correct
+    ''' <summary>
+    ''' Nothing run yet.
+    ''' </summary>
+    None = -1
 End Enum

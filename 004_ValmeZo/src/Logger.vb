@@ -51,6 +51,7 @@ Public Class Logger
         End If
 
         Messages.Add(message)
+        RaiseEvent NewMessage(message)
     End Sub
 
     Private Sub WriteConsole(message As LogMessage)

@@ -8,7 +8,7 @@ Imports Crono.Sql
 Public Class TableInfo
     Inherits ItemInfo(Of CronoViews.Tables)
 
-    Private ReadOnly DataSource As IDataSource
+    Public ReadOnly Property DataSource As IDataSource
 
     Public Property DatabaseName As String
 

@@ -11,23 +11,23 @@ Public Module ExtensionesDeEtlOptions
         ' Checks run in this order and stop at the first invalid name, so only one error is
         ' reported. Null or empty names pass.
         If options.InsertedDateColumnName.IsNotNullOrEmpty AndAlso options.InsertedDateColumnName.ContainsAny({"[", "]"}) Then
-            Return New ExecutionResult(Language.Literals.TheNameOfTheInsertDateColumnIsNotValid, MessageStyle.Error)
+            Return New ExecutionResult(Language.Literals.TheNameOfTheInsertDateColumnIsNotValid, ExecutionResultType.Error)
         End If
         If options.UpdatedDateColumnName.IsNotNullOrEmpty AndAlso options.UpdatedDateColumnName.ContainsAny({"[", "]"}) Then
             Box(Language.Literals.TheNameOfTheUpdateDateColumnIsNotValid)
-            Return New ExecutionResult(Language.Literals.TheNameOfTheUpdateDateColumnIsNotValid, MessageStyle.Error)
+            Return New ExecutionResult(Language.Literals.TheNameOfTheUpdateDateColumnIsNotValid, ExecutionResultType.Error)
         End If
         If options.DeletedDateColumnName.IsNotNullOrEmpty AndAlso options.DeletedDateColumnName.ContainsAny({"[", "]"}) Then
-            Return New ExecutionResult(Language.Literals.TheNameOfTheDeleteDateColumnIsNotValid, MessageStyle.Error)
+            Return New ExecutionResult(Language.Literals.TheNameOfTheDeleteDateColumnIsNotValid, ExecutionResultType.Error)
         End If
         If options.StartDateColumnName.IsNotNullOrEmpty AndAlso options.StartDateColumnName.ContainsAny({"[", "]"}) Then
-            Return New ExecutionResult(Language.Literals.TheNameOfTheStartDateColumnIsNotValid, MessageStyle.Error)
+            Return New ExecutionResult(Language.Literals.TheNameOfTheStartDateColumnIsNotValid, ExecutionResultType.Error)
         End If
         If options.EndDateColumnName.IsNotNullOrEmpty AndAlso options.EndDateColumnName.ContainsAny({"[", "]"}) Then
-            Return New ExecutionResult(Language.Literals.TheNameOfTheEndDateColumnIsNotValid, MessageStyle.Error)
+            Return New ExecutionResult(Language.Literals.TheNameOfTheEndDateColumnIsNotValid, ExecutionResultType.Error)
         Else
             ' Information with an empty message means every name passed.
-            Return New ExecutionResult(String.Empty, MessageStyle.Information)
+            Return New ExecutionResult(String.Empty, ExecutionResultType.Info)
         End If
     End Function
 

@@ -18,7 +18,7 @@ Public Module ExtensionesDeWorkflow
         Dim si = wf.GetInstruction(p)
         If si IsNot Nothing Then Return si.Comandos
         ' MainWindow(from) may be Nothing, in which case a Nothing code view is passed on.
-        If wf.WorkflowType = WorkflowType.Archivo Then Return wf.File.Commands(MainWindow(from)?.CodeView, p)
+        If wf.WorkflowType = WorkflowType.Archivo Then Return wf.File.Commands(from.MainWindow()?.CodeView, p)
 
 
         ' The "OpenInEditor" Id identifies the editor command among the others.

@@ -169,7 +169,7 @@ Namespace View
 
             Dim tabActual = TabSeleccionado
 
-            For Each tab In EditoresAbiertos()
+            For Each tab As TabBase In EditoresAbiertos()
                 If tab.EstaModificado AndAlso tab.DebeGuardarse() Then
                     CType(tab.DataContext, TabViewModelBase).Guardar()
                 End If
@@ -472,7 +472,7 @@ Namespace View
         Private Sub OnTabClosed(sender As Object, e As DevExpress.Xpf.Core.TabControlTabRemovingEventArgs) Handles tabControl.TabRemoving
             If TabSeleccionado Is e.Item Then
                 Dim ColaNavegacion = ListaNavegacion.Skip(IndiceNavegacion + 1).Concat(ListaNavegacion.Take(IndiceNavegacion).Reverse())
-                For Each tab In ColaNavegacion.Select(Function(nav) nav.Tab).ToList
+                For Each tab As TabBase In ColaNavegacion.Select(Function(nav) nav.Tab).ToList
                     If tab IsNot e.Item AndAlso Tabs.Contains(tab) Then
                         SelectTab(tab)
                         Exit For

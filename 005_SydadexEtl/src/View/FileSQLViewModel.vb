@@ -109,7 +109,7 @@ Public Class FileSQLViewModel
 				Return Literals.Cancelling
 			Case ExecutionStatus.Error
 				Return $"{Literals.AnErrorOccurredDuringQueryExecution} ({envName})"
-			Case ExecutionStatus.WarningsAndCorrectEnding
+			Case ExecutionStatus.Correct
 				Dim warn = Warning
 				If warn IsNot Nothing Then
 					Return $"{warn.Text} ({envName})"
@@ -126,7 +126,7 @@ Public Class FileSQLViewModel
 
 	Private Function GetStatusIcon() As ImageSource
 		If Status = ExecutionStatus.None Then Return Nothing
-		If Status = ExecutionStatus.WarningsAndCorrectEnding Then
+		If Status = ExecutionStatus.Correct Then
 			If Warning Is Nothing Then
 				Return ImagenesEtl.Check
 			Else
@@ -530,7 +530,7 @@ Public Class FileSQLViewModel
 		Catch ex As Exception
 			SQL = String.Empty
 			SydadexSQL = String.Empty
-			FileEditorSQL.TabsResultado.WriteMessage(ex.Message, MessageStyle.IsError)
+			FileEditorSQL.TabsResultado.WriteMessage(ex.Message, MessageStyleEnum.Error)
 			SelectedTab = TabsResultItem.Messages
 		End Try
 

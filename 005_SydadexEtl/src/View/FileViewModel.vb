@@ -334,6 +334,10 @@ Partial Public Class FileViewModel
 	Protected Overridable Sub AfterSave(fileInfoHasChanged As Boolean)
 
 	End Sub
+	''' <summary>A file in read-only mode is never written.</summary>
+	Private Function PermitirGuardar() As Boolean
+		Return Not IsReadOnly
+	End Function
 	Private Function SaveWithoutAsk(fileInfoHasChanged As Boolean) As Boolean
 		BeforeSave()
 		If PermitirGuardar() Then
@@ -412,6 +416,10 @@ Partial Public Class FileViewModel
 			Return Nothing
 		End If
 	End Function
+	''' <summary>The first CREATE statement of the text (any kind of CREATE), Nothing when there is none.</summary>
+	Private Function FirstCreate() As IStatement
+		Return TryGetStatements().EmptyIfNull().FirstOrDefault(Function(st) st.Type.ToString().StartsWith("Create", StringComparison.OrdinalIgnoreCase))
+	End Function
 	Protected Overridable Function DefaultFileInfo() As FileInfo
 		Dim relativeDirectory As DirectoryInfo = If(Me.FileInfo Is Nothing, Project.Carpeta, Me.FileInfo.Directory)
 		TryGetStatements()
@@ -455,23 +463,23 @@ Partial Public Class FileViewModel
 	End Sub
 
 	Private Sub AutoRenombrar()
-		Dim det As New ExecutionResult(Literals.TelviZoCannotDetermineADefaultNameForThisFile, MessageStyle.error)
+		Dim det As New ExecutionResult(Literals.TelviZoCannotDetermineADefaultNameForThisFile, ExecutionResultType.Error)
 		Dim fi As FileInfo = DefaultFileInfo()
 		If fi IsNot Nothing Then
 			' Only names are compared, so a default name in another folder still counts as a
 			' match.
 			If fi.Name = FileInfo.Name Then
 				det.Message = Literals.TheFileNameAlreadyMatchesTheDefaultName
-				det.Style = MessageStyle.warn
+				det.ResultType = ExecutionResultType.Warning
 			ElseIf fi.Exists Then
 				det.Message = String.Format(Literals.CannotRenameFileBecauseAnotherFileNamedParameterBetweenQuotesAlreadyExists, fi.Name)
-				det.Style = MessageStyle.blocked
+				det.ResultType = ExecutionResultType.Error
 			ElseIf UserInteraction.Question(String.Format(Literals.AskWantRenameThisFileToParameter, fi.Name)) Then
 				Try
 					Renombrar(fi)
 				Catch ex As Exception
 					det.Message = String.Format(Literals.ThereWasAnErrorRenamingTheFileColonParameter, ex.Message)
-					det.Style = MessageStyle.error
+					det.ResultType = ExecutionResultType.Error
 					' Only the error path and the no-name path reach the message box. A successful
 					' rename and a declined question return silently.
 					GoTo noa

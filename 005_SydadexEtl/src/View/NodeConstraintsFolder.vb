@@ -60,7 +60,7 @@ Class NodeTableConstraint
 													   ' Refreshes only on Done, so a failed or cancelled
 													   ' drop leaves the list unchanged; a node with no
 													   ' parent has nothing to refresh.
-													   If status = ExecutionStatus.Done AndAlso NodoPadre IsNot Nothing Then
+													   If status = ExecutionStatus.Correct AndAlso NodoPadre IsNot Nothing Then
 														   NodoPadre.Actualizar()
 													   End If
 												   End Sub

@@ -51,7 +51,7 @@ Public Class NodeExportJobFile : Inherits NodoArchivo
         ShowDataModelDiagramCommand.RaiseCanExecuteChanged()
     End Sub
 
-    Private ReadOnly PropertiesCommand As New Comando(Properties, AddressOf ShowProperties)
+    Private ReadOnly PropertiesCommand As New Comando(Literals.Properties, AddressOf ShowProperties)
 
     Protected ReadOnly ShowDataModelDiagramCommand As New Comando(ShowDataModel, AddressOf ShowDataModelDiagram, Function() Action.Source IsNot Nothing) With {
         .Icono = Recursos.BitmapImage("/Resources/img/16x16/branch.png")

@@ -55,7 +55,7 @@ Class NodeTableIndex
 		Dim onDone As Action(Of ExecutionStatus) = Sub(status)
 													   ' Refreshes the parent only when the drop reached
 													   ' Done and this node is still attached.
-													   If status = ExecutionStatus.Done AndAlso NodoPadre IsNot Nothing Then
+													   If status = ExecutionStatus.Correct AndAlso NodoPadre IsNot Nothing Then
 														   NodoPadre.Actualizar()
 													   End If
 												   End Sub

@@ -11,7 +11,7 @@ Public Class NodoProcedimientosPrincipales : Inherits Wpf.NodoCarpeta
 
     Sub New(p As Proyecto)
         Project = p
-        Texto = Procedures
+        Texto = Literals.Procedures
         Comandos = {
             ActualizarCommand,
             ChangeViewModeCommand
@@ -61,7 +61,7 @@ Public Class NodoProcedimientosPrincipales : Inherits Wpf.NodoCarpeta
         Next
     End Function
 
-    Private ReadOnly ChangeViewModeCommand As New Comando(Show, ChangeViewModeSubCommands)
+    Private ReadOnly ChangeViewModeCommand As New Comando(Literals.Show, ChangeViewModeSubCommands)
 
 End Class
 End Namespace

@@ -63,7 +63,7 @@ Public Class PanelEntorno
         If Not String.IsNullOrEmpty(Name) Then
             MyBase.GuardarCambios()
             Dim r = Project.TrySave
-            If r.Style = MessageStyle.Good Then
+            If r.ResultType = ExecutionResultType.Correct Then
                 Return True
             Else
                 UserInteraction.Box(r)

@@ -36,8 +36,8 @@ Public Class PanelEtlOptions
     Public Overrides Function GuardarCambios() As Boolean
         Dim check = EtlOptions.CheckFields()
         ' Any style other than Ok shows the message and blocks saving.
-        If check.Style <> MessageStyle.Ok Then
-            check.Box()
+        If check.ResultType <> ExecutionResultType.Ok Then
+            Box(check)
             Return False
         End If
         Return True

@@ -163,7 +163,7 @@ Public Class PanelProyecto
     Public Overrides Function GuardarCambios() As Boolean
         ' Options are validated before the base save, and any style other than Ok blocks saving.
         Dim canSave = EtlOptions.CheckFields
-        If canSave.Style <> MessageStyle.Ok Then
+        If canSave.ResultType <> ExecutionResultType.Ok Then
             UserInteraction.Box(canSave)
             Return False
         End If

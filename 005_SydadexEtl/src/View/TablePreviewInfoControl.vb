@@ -73,8 +73,8 @@ Public Class TablePreviewInfoControl
 
             ' CurrentFile is set first so its change handler loads the file text before the editor
             ' jumps to the item's line.
-            dmdc.CurrentFile = MainViewModel.FileInfoFromItem(e.NewValue)
-            Dim loc = MainViewModel.LocationFromItem(e.NewValue)
+            dmdc.CurrentFile = View.MainViewModel.FileInfoFromItem(e.NewValue)
+            Dim loc = View.MainViewModel.LocationFromItem(e.NewValue)
             If loc IsNot Nothing AndAlso dmdc.TextEditor IsNot Nothing Then
                 dmdc.TextEditor.GoToLine(loc.LineNumber)
             End If

@@ -93,6 +93,12 @@ Namespace Global.Sydadex.Sql
             End Get
         End Property
 
+        Public ReadOnly Property AliasWithFullName As String Implements IIdentifier.AliasWithFullName
+            Get
+                Return $"{Name} ({FullName})"
+            End Get
+        End Property
+
         Public ReadOnly Property Location As Location Implements IIdentifier.Location
 
         ''' <summary>Set by the parser from the statement the name is read in; Table by default.</summary>

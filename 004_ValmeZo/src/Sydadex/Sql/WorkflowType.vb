@@ -18,5 +18,9 @@ Namespace Global.Sydadex.Sql
         Release = 7
         Trabajo = 8
         CallAction = 9
+        CallFile = ExecuteFile
+        Procedure = Paquete
+        Table = ExecuteTable
+        BulkTable = 10
     End Enum
 End Namespace
