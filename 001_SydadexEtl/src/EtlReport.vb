@@ -72,8 +72,4 @@ Public Enum EtlReportVisualizationMode
     <Description(GetType(Language.Literals), NameOf(Language.Literals.Gantt))> Gantt
     <Description(GetType(Language.Literals), NameOf(Language.Literals.Map))> Map
     Gauge
-    Sql = OnlyTable
-    Graph = Bars
-    Area = Areas
-    Line = Lines
 End Enum

@@ -11,8 +11,4 @@ Public Enum ProceduresViewMode
     <Sql.Description(GetType(Common.Language.Literals), "ShowProjectFiles")>
     FileList
 
-    Folders = FileList
-    Plain = ProcedureList
-    OnlyMain = Workflow
-    Callings = Workflow
 End Enum

@@ -115,9 +115,9 @@ Public Class EtlReportChartControl
 
                 If ErrorMessage.IsNullOrEmpty Then
                     Dim graphSerie As Series
-                    If EtlReport.VisualizationMode = EtlReportVisualizationMode.Area Then
+                    If EtlReport.VisualizationMode = EtlReportVisualizationMode.Areas Then
                         graphSerie = New AreaSeries2D
-                    ElseIf EtlReport.VisualizationMode = EtlReportVisualizationMode.Line Then
+                    ElseIf EtlReport.VisualizationMode = EtlReportVisualizationMode.Lines Then
                         graphSerie = New LineSeries2D
                     Else
                         graphSerie = New BarSideBySideSeries2D

@@ -26,7 +26,7 @@ Public Class NodoProcedimiento
         ComandoDobleClick = ComandoModificar
         ' Only workflows in Callings view mode get child nodes, one for each procedure they call,
         ' and these nodes expand automatically.
-        If ([proc].EsWorkflow AndAlso [proc].Project.ProceduresViewMode = ProceduresViewMode.Callings) Then
+        If ([proc].EsWorkflow AndAlso [proc].Project.ProceduresViewMode = ProceduresViewMode.Workflow) Then
             ObtenedorHijos = Function(nodo) Me.Nodos()
             ConstructorNodos = Function(n) DirectCast(n, Nodo)
             AutoExpandir = True

@@ -22,16 +22,16 @@ Public Class NodoProcedimientosPrincipales : Inherits Wpf.NodoCarpeta
 
     Private Sub ChangeChildrenMode(view As ProceduresViewMode)
         Select Case view
-            Case ProceduresViewMode.Folders
+            Case ProceduresViewMode.FileList
                 ConstructorNodos = Function(file As SydadexFile) New NodoArchivo(Project, file.FileInfo)
                 ' Folders lists each file once, even when it holds several procedures.
                 ObtenedorHijos = Function() Project.AllProcedures().Select(Function(x) x.SydadexFile).Distinct()
 
-            Case ProceduresViewMode.Plain
+            Case ProceduresViewMode.ProcedureList
                 ConstructorNodos = Function(x As ProcedureStatementInfo) New NodoProcedimiento(x)
                 ObtenedorHijos = Function() Project.AllProcedures().OrderBy(Function(v) DirectCast(v, StatementInfo).Name)
 
-            Case ProceduresViewMode.OnlyMain
+            Case ProceduresViewMode.Workflow
                 ConstructorNodos = Function(x As ProcedureStatementInfo) New NodoProcedimiento(x)
                 ObtenedorHijos = Function() Project.AllMainProcedures().OrderBy(Function(v) DirectCast(v, StatementInfo).Name)
 

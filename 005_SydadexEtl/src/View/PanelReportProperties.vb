@@ -160,7 +160,7 @@ Partial Public Class PanelReportProperties
         End If
 
         ' Sql mode skips parsing the columns, because it displays no columns.
-        If VisualizationMode <> EtlReportVisualizationMode.Sql Then
+        If VisualizationMode <> EtlReportVisualizationMode.OnlyTable Then
 
             If Not ValidateColumns(True) Then Return False
 
@@ -180,13 +180,13 @@ Partial Public Class PanelReportProperties
         ' Graph, Map and Gauge share GraphOptions. Modes not listed leave VisualizationOptions as
         ' loaded.
         Select Case VisualizationMode
-            Case EtlReportVisualizationMode.Graph,
+            Case EtlReportVisualizationMode.Bars,
                 EtlReportVisualizationMode.Map,
                 EtlReportVisualizationMode.Gauge
                 VisualizationOptions = GraphOptions
             Case EtlReportVisualizationMode.Gantt
                 VisualizationOptions = GanttOptions
-            Case EtlReportVisualizationMode.Sql
+            Case EtlReportVisualizationMode.OnlyTable
                 VisualizationOptions = Nothing
         End Select
 
