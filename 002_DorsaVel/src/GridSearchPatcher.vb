@@ -41,7 +41,7 @@ Friend Class GridSearchPatcher
                             ' For example, "1234.5" under en-US becomes "1,234.5" with one
                             ' decimal. The original search is kept and joined by OR with the
                             ' formatted one.
-                            Dim newSearchValue = SydadexSerialize(result.ToString(String.Format("N{0}", result.NumberOfDecimals), CurrentThread.CurrentCulture.NumberFormat))
+                            Dim newSearchValue = ExtensionesDeObject_Sql.SydadexSerialize(result.ToString(String.Format("N{0}", result.NumberOfDecimals), CurrentThread.CurrentCulture.NumberFormat))
                             Return New GroupOperator(GroupOperatorType.Or, theOperator, New FunctionOperator(theOperator.OperatorType, theOperator.Operands(0), CriteriaOperator.Parse(newSearchValue)))
                     End Select
                 End If

@@ -385,7 +385,7 @@ Public Class ReleaseProjectAction
             r.AppendLine(String.Format("Certificate: {0}", CertificateName))
             r.AppendLine(String.Format("Setup: {0}", InvariantSetupUri?.ToString))
             r.AppendLine(String.Format("Updates: {0}", UpdatesUri.ToString))
-            r.AppendLine(String.Format("Architecture32: {0}", SydadexSerialize(Architecture32)))
+            r.AppendLine(String.Format("Architecture32: {0}", ExtensionesDeObject_Sql.SydadexSerialize(Architecture32)))
             r.AppendLine(String.Format("ImmediateUpdate: {0}", ImmediateUpdate))
             r.AppendLine(String.Format("Type: {0}", Project.ProjectType.DescriptionAttribute))
             If Not Project.MainColor.IsNull Then r.AppendLine(String.Format("MainColor: {0}", Project.MainColor.Value.ToHex))

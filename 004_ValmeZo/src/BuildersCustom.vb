@@ -25,7 +25,7 @@ Public Class BuilderColumn
             ' A key column renders as the serialized value, a space, then "#" followed by the name
             ' returned by EncorchetaSiToca.
             If IsKey Then str = "#" + str
-            Return $"{SydadexSerialize(Me.Value)} {str}"
+            Return $"{ExtensionesDeObject_Sql.SydadexSerialize(Me.Value)} {str}"
         End Get
     End Property
 

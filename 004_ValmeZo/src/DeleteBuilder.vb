@@ -30,7 +30,7 @@ Public Class DeleteBuilder : Inherits SqlBuilder
         End If
 
         For Each p In l
-            Dim s As String = $"{p.Name}={SydadexSerialize(p.GetValue(row))}"
+            Dim s As String = $"{p.Name}={ExtensionesDeObject_Sql.SydadexSerialize(p.GetValue(row))}"
             AddWhere(s)
         Next
     End Sub

@@ -106,7 +106,7 @@ Public Class PrintableReport
     End Sub
 
     Public Function FileContent() As String Implements ISaveable.FileContent
-        Return SydadexSerialize(Me)
+        Return Me.SydadexSerialize()
     End Function
 
     Public Sub OnBeforeSave() Implements ISaveable.OnBeforeSave

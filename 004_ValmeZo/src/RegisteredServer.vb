@@ -246,7 +246,7 @@ Public Class RegisteredServer
 #Region "Encrypt"
 
     Public Function Encrypt() As String
-        Return SydadexSerialize(Of RegisteredServer)(Me).Encrypt
+        Return Me.SydadexSerialize(Of RegisteredServer)().Encrypt
     End Function
 
 #End Region

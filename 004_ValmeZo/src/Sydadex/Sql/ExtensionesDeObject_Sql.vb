@@ -25,15 +25,6 @@ Partial Public Module ExtensionesDeObject_Sql
     End Function
 
     ''' <summary>
-    ''' Unqualified calls inside a class (SydadexSerialize(value), SydadexSerialize(Of T)(Me)) bind
-    ''' to the class's own extension methods: the object written is the argument.
-    ''' </summary>
-    <Extension>
-    Public Function SydadexSerialize(Of T)(caller As Object, obj As T) As String
-        Return SdlSerializer.Serialize(obj, GetType(T))
-    End Function
-
-    ''' <summary>
     ''' As SydadexSerialize, or Nothing when the object cannot be written.
     ''' </summary>
     <Extension>
