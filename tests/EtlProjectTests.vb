@@ -298,4 +298,97 @@ Public Class EtlProjectTests
         Assert.Contains(sent, Function(s) s.Contains("CREATE TABLE audit.Logs ("))
     End Sub
 
+    <Fact>
+    Public Sub ExecuteFromHereRunsTheWorkflowCallsFromTheChosenProcedureOn()
+        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+            {"Procedures/dwh.Main.sql", "CREATE PROCEDURE dwh.Main AS" & vbLf & "BEGIN" & vbLf & "EXECUTE dbo.Initialization;" & vbLf &
+                                        "EXECUTE dwh.LoadCustomers;" & vbLf & "EXECUTE [dwh].[Load];" & vbLf & "END"},
+            {"Procedures/dwh.LoadCustomers.sql", CustomersFile}})
+        Dim main = p.BuscarProcedimiento("[dwh].[Main]")
+        ' The command of the procedure node under dwh.Main, on dwh.LoadCustomers.
+        Dim run As New ExecuteChildrenProceduresAction(main, p.BuscarProcedimiento("[dwh].[LoadCustomers]"))
+        Dim sent = run.SubActions.Cast(Of ValmeZo.ExecuteProcedureAction).
+            Select(Function(a) New SydadexSqlExecutionRequest(a.Code, p.EngineContext).SQL).ToList
+        Assert.Equal({"EXECUTE [dwh].[LoadCustomers]", "EXECUTE [dwh].[Load]"}, sent)
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteFromHereInAWorkflowRunsATableNodeAsItsLoad()
+        Dim p = DefaultProject()
+        Dim dates As New Workflow(WorkflowType.ExecuteTable) With {.Table = "dwh.DimDates".ToIdentifier}
+        Dim load As New Workflow(WorkflowType.Paquete) With {.Procedure = "dwh.Load".ToIdentifier}
+        ' The command of a workflow node: that node and the siblings after it, in one unnamed call.
+        Dim run As New ExecuteWorkflowAction(New Workflow(WorkflowType.CallAction) With {.WorkflowItems = {dates, load}.ToList})
+        ' A source no driver opens: the run stops at the first statement it sends, which it records.
+        Dim context = p.EngineContext
+        context.Connection = New DatasourceGeneric With {.Name = "unreachable", .ConnectionString = "Driver={No such driver}", .Dialect = SqlDialect.SqlServer2000}
+        Assert.ThrowsAny(Of Exception)(Sub() context.Execute(run))
+        Dim first = Assert.Single(run.AllSydadexSqlRequests)
+        Assert.Equal("EXECUTE " & dates.Table.DefaultLoadProcedureName, first.SQL)
+    End Sub
+
+    <Fact>
+    Public Sub LoadHistoryAndGanttReportsAreSavedWithTheProjectAndReadTheRunsOfTheName()
+        Dim p = DefaultProject()
+        Dim gantt = "WORKFLOW Load".LastLogGanttSql
+        ' The columns the program's Gantt report options name.
+        For Each column In {"Id", "ParentId", "Description", "StartDate", "EndDate", "MessageError"}
+            Assert.Contains($" AS {column}", gantt)
+        Next
+        Assert.Contains("DECLARE @Name nvarchar(4000) = N'WORKFLOW Load';", gantt)
+        Assert.Contains("JOIN Run AS r ON l.ParentId = r.Id", gantt)
+        Assert.Contains("EXEC sp_executesql @Sql, N'@Name nvarchar(4000)', @Name = @Name;", gantt)
+
+        p.Reports = {New EtlReport With {.Name = "Load history", .SydadexSql = "[dwh].[Load]".LastLogsSql},
+                     New EtlReport With {.Name = "Load", .SydadexSql = gantt, .VisualizationMode = EtlReportVisualizationMode.Gantt,
+                                         .VisualizationOptions = New GanttEtlOptions With {.IdColumn = "Id", .ParentIdColumn = "ParentId", .NameColumn = "Description"}}}
+        p.TrySave()
+        Dim read = Open(p.Carpeta).Reports.ToList
+        Assert.Equal(2, read.Count)
+        Assert.Equal("[dwh].[Load]".LastLogsSql, read(0).SydadexSql)
+        Assert.Equal(EtlReportVisualizationMode.OnlyTable, read(0).VisualizationMode)
+        Assert.Equal(gantt, read(1).SydadexSql)
+        Assert.Equal(EtlReportVisualizationMode.Gantt, read(1).VisualizationMode)
+        Assert.Equal("ParentId", Assert.IsType(Of GanttEtlOptions)(read(1).VisualizationOptions).ParentIdColumn)
+    End Sub
+
+    <Fact>
+    Public Sub CatalogUsageListsTheCatalogsAndItemsReadingATable()
+        Dim catalog As New CommonCatalog With {
+            .Name = "Sales",
+            .Tables = New List(Of ITable) From {New CommonTable With {.TableName = "dwh.DimDates", .TableAlias = "d"}},
+            .Items = New List(Of IBusinessItem) From {New CommonBusinessItem With {.Name = "Year", .Definition = "d.[Year]".ToExpression}}}
+        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+            {"Catalogs/Sales.metadata", catalog.SydadexSerialize},
+            {"Catalogs/Broken.metadata", "CATALOG (TABLES ("}})
+        p.CheckTablesUsedByCatalogs()
+
+        Dim broken = p.CatalogFiles.Single(Function(f) f.File.Name = "Broken.metadata")
+        Assert.Null(broken.Catalog)
+        Assert.NotNull(broken.DeserializationException)
+        Dim sales = p.CatalogFiles.Single(Function(f) f.File.Name = "Sales.metadata").Catalog
+        Assert.Empty(p.BuscarTabla("[audit].[Logs]").CatalogsWithReference)
+        Dim dimDates = p.BuscarTabla("[dwh].[DimDates]")
+        Assert.Same(sales, Assert.Single(dimDates.CatalogsWithReference))
+        ' What the usage panel lists under the catalog: its items reading the table, or one column.
+        Assert.Equal("Year", Assert.Single(sales.GetBusinessItemsByTable(dimDates.CreateITable)).Name)
+        Assert.Equal("Year", Assert.Single(sales.GetBusinessItemsByColumn(dimDates.CreateITable, "Year")).Name)
+        Assert.Empty(sales.GetBusinessItemsByColumn(dimDates.CreateITable, "Month"))
+    End Sub
+
+    <Fact>
+    Public Sub SourcesListNamesTheTablesFromOutsideTheProjectWithTheFilesReadingThem()
+        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+            {"Procedures/dwh.Orders.sql", "CREATE PROCEDURE dwh.Orders AS" & vbLf &
+                                          "SELECT o.Id, d.[Year] FROM erp.Orders o JOIN dwh.DimDates d ON d.DateKey = o.DateKey;" & vbLf &
+                                          "SELECT * FROM staging.Customers;"},
+            {"Procedures/dwh.Refunds.sql", "CREATE PROCEDURE dwh.Refunds AS" & vbLf & "SELECT * FROM STAGING.CUSTOMERS;"}})
+        ' What the export writes: each source in order, with each file reading it.
+        Dim sources = p.Origenes.OrderBy(Function(s) s).ToList
+        Assert.Equal(2, sources.Count)
+        Assert.Equal("[erp].[Orders]", sources(0))
+        Assert.Equal({"dwh.Orders.sql"}, p.GetFilesWithReferenceTo(sources(0)).Select(Function(f) f.FileInfo.Name))
+        Assert.Equal({"dwh.Orders.sql", "dwh.Refunds.sql"}, p.GetFilesWithReferenceTo(sources(1)).Select(Function(f) f.FileInfo.Name))
+    End Sub
+
 End Class

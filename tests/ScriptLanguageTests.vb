@@ -27,4 +27,11 @@ Public Class ScriptLanguageTests
         Assert.True(CBool("'abc' LIKE 'a%' AND 2 BETWEEN 1 AND 3".ToExpression().Evaluate()))
     End Sub
 
+    <Fact>
+    Public Sub AKeywordAfterADotIsPartOfAName()
+        Assert.Single("EXECUTE dwh.Load;".ToInstructions().ToList())
+        Assert.Single("SELECT l.Update FROM staging.Logs l;".ToInstructions().ToList())
+        Assert.Single("CREATE PROCEDURE dwh.Returns AS SELECT 1;".ToInstructions().ToList())
+    End Sub
+
 End Class

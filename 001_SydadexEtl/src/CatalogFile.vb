@@ -36,6 +36,7 @@ Public Class CatalogFile
             If _Catalog Is Nothing Then
                 Try
                     _Catalog = File.SydadexDeserialize(Of ICommonCatalog)
+                    _Catalog?.InitializeCatalog()
                     _DeserializationException = Nothing
                 Catch ex As Exception
                     ' The last failure is kept so DeserializationException can explain why Catalog

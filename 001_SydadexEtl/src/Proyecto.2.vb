@@ -88,7 +88,7 @@ Partial Public Class Proyecto
                 For Each location In CatalogsLocations.EmptyIfNull
                     Try
                         Dim cat = location.SydadexDeserialize(Of ICommonCatalog)()
-                        If cat IsNot Nothing Then read.Add(cat)
+                        If cat IsNot Nothing Then cat.InitializeCatalog() : read.Add(cat)
                     Catch ex As Exception
                         ex.ExcepcionSilenciosa
                     End Try

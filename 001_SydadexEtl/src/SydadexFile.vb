@@ -134,6 +134,8 @@ Public Class SydadexFile
                     Else
                         _Instrucciones = FileInstructions.AllInstructions
                     End If
+                    ' Each statement's location names this file, so it can be opened from there.
+                    _Instrucciones.ForEach(Sub(ins) If ins.Location IsNot Nothing Then ins.Location.File = FileInfo)
                     Excepcion = Nothing
                 Catch ex As Exception
                     Excepcion = ex

@@ -47,6 +47,7 @@ Public Module DXFunctions
         pm.Resources.MergedDictionaries.Add(FixBarItemsUnderscore)
     End Sub
 
+    <Runtime.CompilerServices.Extension>
     Public Function CreateBarItems(items As IEnumerable(Of Comando)) As IEnumerable(Of BarItem)
         Return CreateBarItems(items, False)
     End Function

@@ -146,7 +146,7 @@ Public Class DragDropHelper
     ''' The WPF drag call blocks until drop or cancel. Exceptions are caught so the preview is
     ''' still removed and the dragging object cleared.
     ''' </summary>
-    Private Sub DoDragDrop(data As DataObject,
+    Public Sub DoDragDrop(data As DataObject,
                            o As Object
                           )
         ' Resetting here means the same press cannot start a second drag on the next mouse

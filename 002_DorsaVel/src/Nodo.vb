@@ -14,7 +14,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports Crono.Sql
 
-Public MustInherit Class Nodo
+Partial Public MustInherit Class Nodo
     Inherits TreeViewItem
 
 

@@ -14,12 +14,18 @@ Public Class OpenFileDialogOptions
     Public Property CheckFileExists As Boolean
 
     ''' <summary>
+    ''' The file name preset in the dialog's name box, as SaveFileDialogOptions has it.
+    ''' </summary>
+    Public Property DefaultFileName As String
+
+    ''' <summary>
     ''' The base settings go first, so the open-specific values below are applied last.
     ''' </summary>
     Friend Overrides Sub ApplyToDialog(dialog As Microsoft.Win32.OpenFileDialog)
         MyBase.ApplyToDialog(dialog)
         dialog.Multiselect = IsMultiselect
         dialog.CheckFileExists = CheckFileExists
+        dialog.FileName = DefaultFileName
     End Sub
 
 End Class

@@ -96,6 +96,8 @@ Public Class CommonTableColumn
 
 	Public Property Guid As String Implements ICommonTableColumn.Guid
 
+	Public Property IsPk As Boolean Implements ICommonTableColumn.IsPk
+
 	Public Property IsNullable As Boolean Implements ITableColumn.IsNullable
 
        Public Property IsIdentity As Boolean Implements ITableColumn.IsIdentity

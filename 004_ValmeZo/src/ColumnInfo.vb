@@ -69,7 +69,7 @@ Public Class ColumnInfo
 	Public Property SchemaName As String
 	Public Property TableName As String
 	Public Property ColumnName As String
-	Public Property IsPk As Boolean
+	Public Property IsPk As Boolean Implements ICommonTableColumn.IsPk
 	Public Property Position As Integer
 	Public Property ColumnDefault As Object
 	Public Property DefaultConstraintName As String

@@ -232,6 +232,7 @@ Public Class CronoSqlExecutionRequest
         ' RecordsAffected is only updated when the action returns; on an exception it keeps its
         ' previous value.
         Me.RecordsAffected = dt.Rows.Count
+        dt.ExtendedProperties(ExtensionesDeDataTable.SydadexSqlProperty) = Me.CronoSql
         Return dt
     End Function
 

@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 ''' Each list is fetched once on first use and kept for the life of this object, so later schema
 ''' changes need a new DatabaseInfo.
 ''' </summary>
-Public Class DatabaseInfo
+Partial Public Class DatabaseInfo
 
 	Private ReadOnly DataSource As IDataSource
 

@@ -360,6 +360,7 @@ Public MustInherit Class EngineAction
         ' The request is recorded before it runs, so it appears in the logs and Cancel reaches
         ' it even when execution throws.
         Me.SydadexSqlRequests.Add(sqlRequest)
+        Me.Logger.WriteLine(New StartsSqlExecutionLogMessage)
         ' Uses the QueryName of the last entry on the engine stack when there is one,
         ' otherwise keeps the request's own name. A missing engine or stack leaves the name
         ' unchanged.
@@ -387,6 +388,7 @@ Public MustInherit Class EngineAction
                                  sqlRequest As SydadexSqlExecutionRequest,
                                  engine As EngineContext) As DataTable
         Me.SydadexSqlRequests.Add(sqlRequest)
+        Me.Logger.WriteLine(New StartsSqlExecutionLogMessage)
         sqlRequest.Name = ExtensionesDeObject_Sql.IfIsNull(engine?.Stack?.LastOrDefault()?.QueryName, sqlRequest.Name)
         Dim ret = ds.ExecuteQuery(sqlRequest)
         Me.Logger.WriteLine(String.Format(Language.Literals.ParameterRowsRead, sqlRequest.RecordsAffected))

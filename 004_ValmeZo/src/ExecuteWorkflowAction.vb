@@ -70,6 +70,8 @@ Public Class ExecuteWorkflowAction
 
     Private ReadOnly Property ProcedureName As String
         Get
+            ' A table node runs the table's load procedure, as the table's own EXECUTE does.
+            If WorkflowType = WorkflowType.ExecuteTable AndAlso Workflow.ProcedureName Is Nothing Then Return Workflow.Table?.DefaultLoadProcedureName
             Return Workflow.ProcedureName
         End Get
     End Property

@@ -5,7 +5,7 @@ Imports System.Text
 Imports System.Xml
 Imports Sydadex.Sql
 
-Public Module ExtensionesDeDataTable
+Partial Public Module ExtensionesDeDataTable
     Public Const StatisticsDataTableColumnNameField As String = "ColumnName"
     Public Const StatisticsDataTableColumnTypeField As String = "ColumnType"
     Public Const StatisticsDataTableHasNullsField As String = "HasNull"

@@ -61,6 +61,14 @@ Public Module ExtensionesDeDirectoryInfo
     End Try
   End Sub
 
+  ''' <summary>
+  ''' Opens the folder in the file explorer (AbrirUbicacion).
+  ''' </summary>
+  <Runtime.CompilerServices.Extension>
+  Public Sub OpenInExplorer(di As DirectoryInfo)
+    AbrirUbicacion(di)
+  End Sub
+
 
   ''' <summary>
   ''' Elimina el directorio de forma recursiva

@@ -28,4 +28,28 @@ Partial Public Module ExtensionesDeTable
         Return table.TableColumns.EmptyIfNull.Select(Function(c) c.Name).ToList
     End Function
 
+    ''' <summary>
+    ''' The CREATE TABLE statements of the tables as their database has them (columns with type,
+    ''' identity, nullability and default, the primary key and the foreign keys), one after
+    ''' another with a blank line between them.
+    ''' </summary>
+    <Extension()>
+    Function CreateTablesSydadexSql(tables As IEnumerable(Of TableInfo)) As String
+        Return String.Join(Environment.NewLine & Environment.NewLine, tables.Select(Function(t) t.CreateTableSydadexSql))
+    End Function
+
+    <Extension()>
+    Function CreateTableSydadexSql(table As TableInfo) As String
+        Dim columns = table.Columns.OrderBy(Function(c) c.Position).ToList
+        Dim definitions = columns.Select(Function(c) {c.ColumnName.EncorchetaSiToca, c.FullSqlType, If(c.IsIdentity, "IDENTITY", Nothing), c.NullNotNull,
+                                                      If(c.DefaultConstraintName Is Nothing, Nothing, $"DEFAULT {c.ColumnDefault}")}.SkipNulls.JoinSpace).ToList
+        Dim pk = columns.Where(Function(c) c.IsPk).Select(Function(c) c.ColumnName.EncorchetaSiToca).ToList
+        If pk.Count > 0 Then
+            Dim name = If(String.IsNullOrEmpty(table.PrimaryKeyConstraintName), String.Empty, $"CONSTRAINT {table.PrimaryKeyConstraintName.EncorchetaSiToca} ")
+            definitions.Add($"{name}PRIMARY KEY ({String.Join(", ", pk)})")
+        End If
+        definitions.AddRange(table.GetForeignKeys.Select(Function(fk) fk.SqlDescription))
+        Return $"CREATE TABLE {table.FullTableName}({Environment.NewLine}{definitions.JoinCommaLines.Tabulado}{Environment.NewLine})"
+    End Function
+
 End Module

@@ -1,7 +1,7 @@
 Imports Sydadex.Sql
 
 <SDL("Log message", SerializationModes.Xml)>
-Public Class LogMessage
+Partial Public Class LogMessage
     Implements ILogMessage
 
     ''' <summary>

@@ -45,7 +45,7 @@ Public Class Logger
     ''' <summary>
     ''' The message is always stored, whether or not it is also echoed to the console.
     ''' </summary>
-    Private Sub WriteLine(message As LogMessage)
+    Friend Sub WriteLine(message As LogMessage)
         If IsConsole Then
             WriteConsole(message)
         End If

@@ -20,6 +20,10 @@ Public Class QueryTableModel
         Return Query.Catalog.TranspileSingle(Query.SydadexSql)
     End Function
 
+    Public Overrides Function GetSydadexSql() As String
+        Return Query.SydadexSql
+    End Function
+
     ''' <summary>
     ''' The query's own columns, named by their aliases.
     ''' </summary>

@@ -4,7 +4,7 @@ Imports Sydadex.Sql.SydadexViews
 ''' <summary>
 ''' Information about a database schema
 ''' </summary>
-Public Class SchemaInfo
+Partial Public Class SchemaInfo
     Inherits ItemInfo(Of Schemas)
 
     Public Property DatabaseName As String

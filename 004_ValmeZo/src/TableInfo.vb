@@ -5,7 +5,7 @@ Imports Crono.Sql
 ''' Metadata for one table or view. Columns, indexes, foreign keys and constraints load lazily
 ''' on first access, and stay cached until a Forget method clears them or Load replaces them.
 ''' </summary>
-Public Class TableInfo
+Partial Public Class TableInfo
     Inherits ItemInfo(Of CronoViews.Tables)
 
     Public ReadOnly Property DataSource As IDataSource

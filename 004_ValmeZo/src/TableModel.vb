@@ -37,6 +37,20 @@ Public MustInherit Class TableModel
     Public MustOverride Function SourceSql(engine As EngineContext) As String
 
     ''' <summary>
+    ''' The Sydadex SQL that reads the table, before the engine's replacements.
+    ''' </summary>
+    Public Overridable Function GetSydadexSql() As String
+        Return SourceSql(Nothing)
+    End Function
+
+    ''' <summary>
+    ''' Names of the columns marked as primary key.
+    ''' </summary>
+    Public Function PrimaryKeys() As IEnumerable(Of String)
+        Return Columns.EmptyIfNull.Where(Function(c) c.IsPk).Select(Function(c) c.Name).ToList
+    End Function
+
+    ''' <summary>
     ''' Reads the rows of the table from its source.
     ''' </summary>
     Public Overridable Function ReadData(ds As IDataSource, engine As EngineContext) As DataTable

@@ -140,6 +140,14 @@ Namespace Alternet.Editor.Wpf
       End If
     End Sub
 
+    ''' <summary>
+    ''' Inserts the lines at the caret as one block (selecting it when select is True). The
+    ''' vendor's last flag has no use here.
+    ''' </summary>
+    Public Sub InsertBlock(lines As String(), [select] As Boolean, flag As Boolean)
+      Insert(String.Join(Environment.NewLine, If(lines, New String() {})), [select])
+    End Sub
+
     Public Overridable Sub TempHighlightSearchResults(searchResults As IRangeList)
       Me.SearchResults = searchResults
       OnStateChanged()

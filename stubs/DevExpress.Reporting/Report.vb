@@ -3,6 +3,8 @@ Imports System.ComponentModel
 Imports System.IO
 Imports System.Xml.Linq
 Imports DevExpress.Data.Filtering
+Imports DevExpress.Drawing
+Imports DevExpress.Drawing.Printing
 Imports DevExpress.XtraPrinting
 
 Namespace DevExpress.XtraReports.UI
@@ -59,6 +61,10 @@ Namespace DevExpress.XtraReports.UI
     Public Property ReportUnit As ReportUnit = ReportUnit.HundredthsOfAnInch
     Public Property DisplayName As String
     Public Property Landscape As Boolean
+    ''' <summary>The paper of the pages (A4 in the stand-in until set).</summary>
+    Public Property PaperKind As DXPaperKind = DXPaperKind.A4
+    ''' <summary>The page margins in ReportUnit; Nothing leaves the stand-in's own margins (40 points).</summary>
+    Public Property Margins As DXMargins
     Public ReadOnly Property CalculatedFields As New List(Of CalculatedField)
     Public Property Layout As XDocument
 
@@ -225,10 +231,40 @@ Namespace DevExpress.XtraReports.UI
       End Try
     End Sub
 
-    ''' <summary>A PDF of the lines in Helvetica, A4 (landscape when the report is), paginated.</summary>
+    ''' <summary>A PDF of the lines in Helvetica on the report's paper (landscape when the report is) inside its margins, paginated.</summary>
     Public Sub ExportToPdf(stream As Stream, options As PdfExportOptions)
-      PdfTextWriter.Write(stream, CreateLines().Select(Function(l) String.Join("   ", l)).ToList(), Landscape, If(options?.DocumentOptions?.Title, If(DisplayName, Name)))
+      Dim size = PaperSize()
+      Dim w = If(Landscape, Math.Max(size.Width, size.Height), Math.Min(size.Width, size.Height))
+      Dim h = If(Landscape, Math.Min(size.Width, size.Height), Math.Max(size.Width, size.Height))
+      Dim m = If(Margins, New DXMargins(0, 0, 0, 0))
+      Dim pt = Function(v As Single) If(Margins Is Nothing, 40.0, ToPoints(v))
+      PdfTextWriter.Write(stream, CreateLines().Select(Function(l) String.Join("   ", l)).ToList(), w, h, pt(m.Left), pt(m.Top), pt(m.Bottom), If(options?.DocumentOptions?.Title, If(DisplayName, Name)))
     End Sub
+
+    ''' <summary>Width and height of the paper in points; A4 for a kind with no size here (Custom).</summary>
+    Private Function PaperSize() As (Width As Integer, Height As Integer)
+      Select Case PaperKind
+        Case DXPaperKind.Letter : Return (612, 792)
+        Case DXPaperKind.Tabloid, DXPaperKind.Ledger : Return (792, 1224)
+        Case DXPaperKind.Legal : Return (612, 1008)
+        Case DXPaperKind.Statement : Return (396, 612)
+        Case DXPaperKind.Executive : Return (522, 756)
+        Case DXPaperKind.A3 : Return (842, 1191)
+        Case DXPaperKind.A5 : Return (420, 595)
+        Case DXPaperKind.B4 : Return (709, 1001)
+        Case DXPaperKind.B5 : Return (516, 729)
+        Case DXPaperKind.A6 : Return (298, 420)
+        Case Else : Return (595, 842)
+      End Select
+    End Function
+
+    Private Function ToPoints(value As Single) As Double
+      Select Case ReportUnit
+        Case ReportUnit.TenthsOfAMillimeter : Return value * 72.0 / 254.0
+        Case ReportUnit.HundredthsOfAnInch : Return value * 72.0 / 100.0
+        Case Else : Return value * 72.0 / 96.0
+      End Select
+    End Function
 
     Private Shared Sub WriteText(stream As Stream, text As String, encoding As System.Text.Encoding)
       Dim bytes = encoding.GetBytes(text)
@@ -238,11 +274,10 @@ Namespace DevExpress.XtraReports.UI
 
   ''' <summary>Writes lines of text as a PDF with the standard Helvetica font (WinAnsi text).</summary>
   Friend NotInheritable Class PdfTextWriter
-    Public Shared Sub Write(stream As Stream, lines As IList(Of String), landscape As Boolean, title As String)
+    Public Shared Sub Write(stream As Stream, lines As IList(Of String), w As Integer, h As Integer, marginLeft As Double, marginTop As Double, marginBottom As Double, title As String)
       Dim inv = Globalization.CultureInfo.InvariantCulture
-      Dim w = If(landscape, 842, 595), h = If(landscape, 595, 842)
-      Const size = 10, leading = 13, margin = 40
-      Dim perPage = Math.Max(1, (h - 2 * margin) \ leading)
+      Const size = 10, leading = 13
+      Dim perPage = Math.Max(1, CInt(Math.Floor((h - marginTop - marginBottom) / leading)))
       Dim pages = Enumerable.Range(0, Math.Max(1, CInt(Math.Ceiling(lines.Count / perPage)))).Select(Function(p) lines.Skip(p * perPage).Take(perPage).ToList()).ToList()
       Dim enc = Text.Encoding.Latin1
       Dim offsets As New List(Of Long)
@@ -261,7 +296,7 @@ Namespace DevExpress.XtraReports.UI
       obj(2, "<< /Type /Pages /Count " & pages.Count & " /Kids [" & String.Join(" ", Enumerable.Range(0, pages.Count).Select(Function(i) (4 + i * 2) & " 0 R")) & "] >>")
       obj(3, "<< /Type /Font /Subtype /Type1 /BaseFont /Helvetica /Encoding /WinAnsiEncoding >>")
       For i = 0 To pages.Count - 1
-        Dim content As New Text.StringBuilder("BT /F1 " & size & " Tf " & leading & " TL " & margin & " " & (h - margin) & " Td" & vbLf)
+        Dim content As New Text.StringBuilder("BT /F1 " & size & " Tf " & leading & " TL " & marginLeft.ToString("0.##", inv) & " " & (h - marginTop).ToString("0.##", inv) & " Td" & vbLf)
         For Each l In pages(i)
           content.Append("(" & esc(l) & ") Tj T*" & vbLf)
         Next

@@ -153,9 +153,11 @@ Namespace DevExpress.Xpf.Ribbon
     End Property
   End Class
 
-  ''' <summary>A tab of the ribbon's backstage view.</summary>
+  ''' <summary>A tab of the ribbon's backstage view: Content is its caption, ControlPane what it shows.</summary>
+  <ContentProperty("ControlPane")>
   Public Class BackstageTabItem
     Inherits ContentControl
+    Public Property ControlPane As Object
     Public Property Glyph As ImageSource
     Public Property IsSelected As Boolean
     ''' <summary>The backstage view that holds this tab.</summary>

@@ -14,7 +14,7 @@ Namespace Controls
 ''' file and supplies CreateNewItem and EditItem, while the New, Edit and Delete commands are
 ''' shared.
 ''' </summary>
-Public MustInherit Class ListViewBase(Of T)
+Partial Public MustInherit Class ListViewBase(Of T)
     Inherits Control
     Implements ISortableListControl(Of T)
 

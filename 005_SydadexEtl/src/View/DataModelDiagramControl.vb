@@ -207,7 +207,7 @@ Public Class DataModelDiagramControl : Inherits Control
         PrivateSelectedItem = newSelectedItem
         If previousDiagramSelectedTable IsNot Nothing AndAlso SelectedDiagramTable Is Nothing Then
             ' Looks in the new diagram for a node showing the same table instance as before.
-            Dim diagramNode As MindFusion.Diagramming.Wpf.DiagramNode = DiagramView.Nodes.FirstOrDefault(Function(n As MindFusion.Diagramming.Wpf.DiagramNode) TypeOf n Is DiagramNodeTableModel AndAlso Cast(Of DiagramNodeTableModel)(n).EntityDiagram.Table Is previousDiagramSelectedTable)
+            Dim diagramNode As MindFusion.Diagramming.Wpf.DiagramNode = DiagramView.Nodes.FirstOrDefault(Function(n As MindFusion.Diagramming.Wpf.DiagramNode) TypeOf n Is DiagramNodeTableModel AndAlso ExtensionesDeObject_Common.Cast(Of DiagramNodeTableModel)(n).EntityDiagram.Table Is previousDiagramSelectedTable)
             If diagramNode Is Nothing Then
                 SetValue(SelectedDiagramTableProperty, Nothing)
             Else

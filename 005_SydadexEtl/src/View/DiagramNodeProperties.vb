@@ -9,11 +9,11 @@ Namespace View
     Public Class DiagramNodeProperties
         Inherits DiagramNodeBase
 
-        Public Sub New(project As Proyecto, sqlDiagram As IDiagram)
-            MyBase.New(sqlDiagram)
+        Public Sub New(project As Proyecto, sqlDiagram As IDiagram, diagram As MindFusion.Diagramming.Wpf.Diagram)
+            MyBase.New(sqlDiagram, diagram)
             ' Child diagrams are built with the same project, so nested nodes get the same default
             ' instruction commands in their context menu.
-            ConstructorHijos = Function(subDiagram) New DiagramNodeProperties(project, subDiagram)
+            ConstructorHijos = Function(subDiagram) New DiagramNodeProperties(project, subDiagram, diagram)
             Dim commandsPopup = New DevExpress.Xpf.Bars.PopupMenu()
             ExtensionesDeTabla.AddDefaultInstructionCommandsToPopUp(Me, project.DefaultExecutionOptions(), commandsPopup, MyBase.Text)
             BarManager.SetDXContextMenu(Me, commandsPopup)

@@ -74,7 +74,7 @@ Namespace View
 			If Project IsNot Nothing Then
 				If ParserScheme = SydadexSqlEditorParserScheme.SydadexSQL Then
 					' Miramos si estamos sobre un identificador
-					AddDefaultInstructionCommandsToPopUp(Me, ValidExecutionOptions(), menuInfo.Menu, menuInfo.Text)
+					ExtensionesDeTabla.AddDefaultInstructionCommandsToPopUp(Me, ValidExecutionOptions(), menuInfo.Menu, menuInfo.Text)
 					' Block commands are offered only when the default commands found nothing
 					' under the cursor.
 					If menuInfo.Menu.Items.Count = 0 Then

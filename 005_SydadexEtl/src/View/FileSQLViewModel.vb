@@ -344,7 +344,7 @@ Public Class FileSQLViewModel
 			' first.
 			For Each queryAction As ExecuteQueryAction In (data?.Action?.AllActions.OfType(Of ExecuteQueryAction)()).EmptyIfNull().Reverse()
 				Dim engine = data.EngineContext
-				Dim originalData = queryAction.GetData()
+				Dim originalData = queryAction.GetData(engine)
 				If originalData IsNot Nothing Then
 					AddStatisticsTab(originalData.SydadexSql(), originalData, Nothing, engine)
 				End If
@@ -373,7 +373,7 @@ Public Class FileSQLViewModel
 	End Sub
 
 	Private Function GetSelectedCode() As String
-		Return DirectCast(FileEditorSQL.GetSelectedCode(), String)
+		Return CType(FileEditorSQL.GetSelectedCode(), String)
 	End Function
 
 	Private Sub GetCodeForStatistics(ByVal data As ExecutionData)

@@ -30,7 +30,7 @@ Namespace View
 		End Function
 
 		Protected Overrides Function CreateFirstNode() As Wpf.DiagramNodeBase
-			Return New DiagramNodeProperties(Project, SqlDiagram)
+			Return New DiagramNodeProperties(Project, SqlDiagram, Me)
 		End Function
 
 	End Class

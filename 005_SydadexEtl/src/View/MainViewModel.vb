@@ -656,7 +656,7 @@ Public Class MainViewModel
             Dim names = From f In backups
                         Let actual = f.Directory.Combine(f.NameWithoutExtension)
                         Where actual.Exists
-                        Select Project.Carpeta.TraversalRelativePath(actual)
+                        Select Project.Carpeta.RelativePath(actual)
             ' Count converts to Boolean, so any non-zero count shows the message.
             If names.Count Then
                 Box(String.Format(Literals.TheFollowingFilesHaveBeenRestoredColonParameter, String.Join(vbCrLf, names)))

@@ -162,6 +162,10 @@ Public Class NodoArchivo : Inherits Nodo
         ObtenedorAvisos = Function(o) Warnings()
     End Sub
 
+    Private Sub Modificar()
+        ExtensionesDeTabla.AbrirEnEditor(Me, FileInfo)
+    End Sub
+
     Private Sub OpenWithTextEditor()
         FileInfo.OpenWithTextEditor()
     End Sub

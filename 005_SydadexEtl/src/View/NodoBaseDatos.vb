@@ -15,6 +15,17 @@ Friend Class NodoBaseDatos
     Public ReadOnly Property IsCurrentEnvironment As Boolean
     Private ReadOnly DataSource As IDataSource
 
+    Private _DatabaseInfo As DatabaseInfo
+    ''' <summary>
+    ''' The database read through the node's source, kept for the node's diagrams.
+    ''' </summary>
+    Private ReadOnly Property DatabaseInfo As DatabaseInfo
+        Get
+            If _DatabaseInfo Is Nothing Then _DatabaseInfo = New DatabaseInfo(DataSource)
+            Return _DatabaseInfo
+        End Get
+    End Property
+
 #Region "Comands"
 
     Private ReadOnly PropertiesCommand As New Comando(ValmeZo.Language.Literals.Properties, Sub() PanelDatabaseProperties.ShowDialog(DataSource))
@@ -23,7 +34,7 @@ Friend Class NodoBaseDatos
 #End Region 'Comands
 
     Public Sub New(pyto As Proyecto, info As DbInfo, ds As IDataSource, name As String, isCurrentEnvironment As Boolean)
-        MyBase.New(info)
+        MyBase.New(ds)
         Me.Project = pyto
         Me.DataSource = ds
         Me.Texto = name

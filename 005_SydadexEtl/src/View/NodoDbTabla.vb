@@ -66,7 +66,7 @@ Class NodoDbEsquema
     End Sub
 
     Private Sub ShowDataModelDiagram()
-        Paneles.PanelDataModelDiagram.Show(Schema, Project)
+        PanelDataModelDiagram.Show(Schema, Project)
     End Sub
 
 End Class
@@ -113,7 +113,7 @@ Class NodoDbTabla
         DropCommand = New Comando(ValmeZo.Language.Literals.Delete, Sub() DropTable()) With {.Icono = Recursos.BitmapImage("/Resources/img/32x32/delete2.png")}
         ' Needs a matching project statement, like Open.
         UsesInCatalogsCommand = New Comando(ValmeZo.Language.Literals.UsesInCatalogs, Sub() PanelTableReferencesInCatalogs.Show(Instruccion), Function() Instruccion IsNot Nothing) With {.BindVisibility = True}
-        ShowDiagramCommand = New Comando(ValmeZo.Language.Literals.ShowDiagram, Sub() Paneles.PanelTableDiagram.Show(Instruccion, DbInfo, Table, New ProjectExecutionOptions(Proyecto, False) With {.DataSource = DataSource})) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/branch.png")}
+        ShowDiagramCommand = New Comando(ValmeZo.Language.Literals.ShowDiagram, Sub() PanelTableDiagram.Show(Instruccion, DbInfo, Table, New ProjectExecutionOptions(Proyecto, False) With {.DataSource = DataSource})) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/branch.png")}
         ComandoDobleClick = OpenFileCommand
         ' The list order is the menu order. The diagram entry is added only for tables, and Drop
         ' always stays last.

@@ -18,7 +18,7 @@ Public Class NodoProcedimiento
 
     Private ReadOnly TryOpenByNameCommand As New Comando(Sub() TryOpenByName())
 
-    Sub New([proc] As ProcedureStatementInfo, parent As ProcedureStatementInfo)
+    Sub New([proc] As ProcedureStatementInfo, Optional parent As ProcedureStatementInfo = Nothing)
         MyBase.New([proc])
         Me.Procedimiento = [proc]
         Me.ParentProcedure = parent

@@ -64,7 +64,7 @@ Namespace View
         Private Sub UpdateColumns()
 
             DataSource.EngineContext
-            Dim tinfo = DataSource.GetTableInfo(Me.TableName.ToIdentifier, Nothing)
+            Dim tinfo = DataSource.GetTableInfo(Me.TableName.ToIdentifier)
             Me.Columns = tinfo.Columns
 
             ' A new model is built from the current name, target name and joins, so the node shows

@@ -209,7 +209,7 @@ Public Class PanelReport
 
     Private Sub GridControl_AutoGeneratingColumn(sender As Object, e As AutoGeneratingColumnEventArgs)
         Dim grid = DirectCast(sender, GridControl)
-        e.Column.DarFormato(grid)
+        e.Column.DarFormato(DirectCast(grid.ItemsSource, DataTable))
     End Sub
 
     ''' <summary>

@@ -19,7 +19,7 @@ Partial Public Class PanelReportProperties
         Set(value As PanelReportPropertiesView)
             ' Opening any tab other than General refreshes CurrentColumns from the query without
             ' showing errors. If parsing fails, the previous column list is kept.
-            If value <> PanelReportPropertiesView.General Then
+            If value <> PanelReportPropertiesView.Definition Then
                 ValidateColumns(False)
             End If
             _SelectedView = value
@@ -76,6 +76,15 @@ Partial Public Class PanelReportProperties
     Public ReadOnly Property CurrentColumns As IEnumerable(Of String)
         Get
             Return _CurrentColumns
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A chart mode (bars, areas, lines, map, gauge): the report needs its dimension and indicator.
+    ''' </summary>
+    Private ReadOnly Property IsGraphVisualization As Boolean
+        Get
+            Return VisualizationMode <> EtlReportVisualizationMode.OnlyTable AndAlso VisualizationMode <> EtlReportVisualizationMode.Gantt
         End Get
     End Property
 

@@ -163,6 +163,14 @@ Namespace Global.Sydadex.Sql
                         OrderBy(Function(f) f.FullName, StringComparer.OrdinalIgnoreCase).ToList()
         End Function
 
+        ''' <summary>
+        ''' The first file of that name (or pattern) in the directory or its sub-directories, or Nothing.
+        ''' </summary>
+        <Extension>
+        Public Function FindFile(dir As DirectoryInfo, name As String) As FileInfo
+            Return dir.FindFiles(name, searchAll:=True).FirstOrDefault()
+        End Function
+
     End Module
 
 End Namespace

@@ -142,6 +142,14 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>
+        ''' The first item of that type, or Nothing when there is none.
+        ''' </summary>
+        <Extension>
+        Public Function FirstOrDefaultOfType(Of T)(items As IEnumerable) As T
+            Return items.EmptyIfNull().OfType(Of T)().FirstOrDefault()
+        End Function
+
+        ''' <summary>
         ''' The texts that are neither Nothing nor "".
         ''' </summary>
         <Extension>

@@ -33,7 +33,7 @@ Namespace Global.Sydadex.Sql
         ''' parameter is Nothing. Nothing when no class implements the type.
         ''' </summary>
         <Extension>
-        Public Function Create(t As Type, parameter As Object) As Object
+        Public Function Create(t As Type, Optional parameter As Object = Nothing) As Object
             Dim concrete = ConcreteType(t)
             If concrete Is Nothing Then Return Nothing
             If parameter Is Nothing Then Return Activator.CreateInstance(concrete, nonPublic:=True)

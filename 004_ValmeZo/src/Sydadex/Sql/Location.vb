@@ -9,6 +9,8 @@ Namespace Global.Sydadex.Sql
         Public Property Column As Integer
         Public Property EndLine As Integer
         Public Property EndColumn As Integer
+        ''' <summary>The script file the statement lies in; Nothing for text read from no file.</summary>
+        Public Property File As IO.FileInfo
 
         Public ReadOnly Property [End] As Integer
             Get

@@ -213,6 +213,8 @@ Namespace Global.Sydadex.Sql
             Dim u = tk.Upper
             Dim prev = If(i > 0, T(i - 1), Nothing)
             Dim nxt = If(i + 1 < T.Count, T(i + 1), Nothing)
+            ' dwh.Load, l.Update: a name after a dot is a part of a name.
+            If prev IsNot Nothing AndAlso prev.IsSymbol(".") Then Return False
             ' ON DELETE CASCADE, AFTER INSERT, UPDATE, UNION ALL SELECT, GRANT EXECUTE ...: clauses.
             If prev IsNot Nothing AndAlso {"INSERT", "UPDATE", "DELETE"}.Contains(u) AndAlso prev.IsWord("ON", "FOR", "AFTER", "OF", "GRANT", "DENY", "REVOKE") Then Return False
             If prev IsNot Nothing AndAlso {"SELECT", "EXEC", "EXECUTE"}.Contains(u) AndAlso prev.IsWord("UNION", "ALL", "EXCEPT", "INTERSECT", "FOR", "GRANT", "DENY", "REVOKE") Then Return False
@@ -531,7 +533,7 @@ Namespace Global.Sydadex.Sql
                 If tk.Kind = SqlTokenKind.BatchSeparator Then Throw Fail("AS?")
                 If tk.IsSymbol("(") Then depth += 1
                 If tk.IsSymbol(")") Then depth -= 1
-                If depth = 0 AndAlso tk.IsWord("AS") AndAlso Not (P > 0 AndAlso T(P - 1).Kind = SqlTokenKind.Variable) AndAlso Not IsWordAt(-1, "RETURNS", "EXECUTE") Then Exit While
+                If depth = 0 AndAlso tk.IsWord("AS") AndAlso Not (P > 0 AndAlso T(P - 1).Kind = SqlTokenKind.Variable) AndAlso Not (IsWordAt(-1, "RETURNS", "EXECUTE") AndAlso Not (P > 1 AndAlso T(P - 2).IsSymbol("."))) Then Exit While
                 If depth = 0 AndAlso tk.IsWord("ON") AndAlso type = InstructionType.Triggers Then
                     P += 1
                     Dim t = ReadIdentifier()

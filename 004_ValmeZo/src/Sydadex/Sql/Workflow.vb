@@ -43,6 +43,11 @@ Namespace Global.Sydadex.Sql
             End Get
         End Property
 
+        ''' <summary>What the run of this node is logged as (the text of its action).</summary>
+        Public Function ShortDescription() As String
+            Return New ValmeZo.ExecuteWorkflowAction(Me).ToString
+        End Function
+
         Public Overrides Function ToString() As String
             Return If(Name, If(Table?.FullName, If(ProcedureName, WorkflowType.ToString)))
         End Function
