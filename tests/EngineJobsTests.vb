@@ -56,6 +56,15 @@ Public Class EngineJobsTests
     End Sub
 
     <Fact>
+    Public Sub AnActionStatementInAScriptRunsAsItsAction()
+        Dim script As New ExecuteTelviZoCodeAction("SELECT 1 AS One;" & vbLf & "ACTION SHELL COMMAND (EXECUTABLE '/bin/echo' ARGUMENTS ('from the script'));", "Script", Nothing)
+        Dim actions = script.SubActions.ToList
+        Assert.IsType(Of ExecuteQueryAction)(actions(0))
+        Assert.IsNotType(Of ExecuteNonQueryAction)(actions(1))
+        Assert.Equal("SHELL COMMAND (EXECUTABLE '/bin/echo' ARGUMENTS ('from the script'))".SydadexDeserialize(Of EngineAction)().GetType, actions(1).GetType)
+    End Sub
+
+    <Fact>
     Public Sub AJobSavesItsTextLogInTheMonthlyLogFolder()
         Dim folder = NewFolder()
         Dim environment = ValmeZo.Config.Common.Environment

@@ -187,8 +187,8 @@ Public Class EtlProjectTests
         Assert.Equal("EXECUTE " & table.DefaultLoadProcedureName, New Sydadex.Etl.ExecuteProcedureAction(table.DefaultLoadProcedureName).Code)
 
         Dim logs = table.LastLogsSql
-        Assert.Contains($"DECLARE @Name nvarchar(4000) = N'{table.DefaultLoadProcedureName.Replace("'", "''")}';", logs)
-        Assert.Contains("EXEC sp_executesql @Sql, N'@Name nvarchar(4000)', @Name = @Name;", logs)
+        Assert.Contains($", N'@Name nvarchar(4000)', @Name = N'{table.DefaultLoadProcedureName.Replace("'", "''")}'", logs)
+        Assert.Contains("EXEC sp_executesql @Sql, N''@Name nvarchar(4000)'', @Name = @Name;", logs)
         Assert.Contains("N'O''Brien'", "O'Brien".LastLogsSql)
     End Sub
 
@@ -335,9 +335,17 @@ Public Class EtlProjectTests
         For Each column In {"Id", "ParentId", "Description", "StartDate", "EndDate", "MessageError"}
             Assert.Contains($" AS {column}", gantt)
         Next
-        Assert.Contains("DECLARE @Name nvarchar(4000) = N'WORKFLOW Load';", gantt)
         Assert.Contains("JOIN Run AS r ON l.ParentId = r.Id", gantt)
-        Assert.Contains("EXEC sp_executesql @Sql, N'@Name nvarchar(4000)', @Name = @Name;", gantt)
+        ' As the report panel runs it: one query sending the whole text at once (T-SQL variables
+        ' live within one request), its rows those of the dynamic query, the name passed as @Name.
+        For Each report In {gantt, "[dwh].[Load]".LastLogsSql}
+            Assert.IsType(Of ExecuteQueryAction)(Assert.Single(New ExecuteTelviZoCodeAction(report, "Report", p.StrategiesFile).SubActions))
+            Assert.Equal(report, New SydadexSqlExecutionRequest(report.ToInstruction, p.EngineContext).SQL)
+            Assert.Equal(report, String.Join(vbLf, p.Transpile(report)))
+        Next
+        Assert.StartsWith("EXEC sp_executesql N'DECLARE @Sql nvarchar(max);", gantt)
+        Assert.Contains("ELSE EXEC sp_executesql @Sql, N''@Name nvarchar(4000)'', @Name = @Name;', N'@Name nvarchar(4000)', @Name = N'WORKFLOW Load'", gantt)
+        Assert.EndsWith("WITH RESULT SETS ((Id bigint NULL, ParentId bigint NULL, Description nvarchar(max) NULL, StartDate datetime2 NULL, EndDate datetime2 NULL, MessageError nvarchar(max) NULL))", gantt)
 
         p.Reports = {New EtlReport With {.Name = "Load history", .SydadexSql = "[dwh].[Load]".LastLogsSql},
                      New EtlReport With {.Name = "Load", .SydadexSql = gantt, .VisualizationMode = EtlReportVisualizationMode.Gantt,

@@ -7,7 +7,8 @@ Imports Sydadex.Sql
 ''' T-SQL that reads the engine's log table (the table whose columns carry the extended property
 ''' Crono$Audit, as LogTableInfo writes it) for the runs of a procedure, table load or workflow.
 ''' The name is passed to the query as the parameter @Name of sp_executesql; a run matches when
-''' its description contains the name.
+''' its description contains the name. Each text is one EXEC statement declaring its result set,
+''' so the engine sends it as one request and reads its rows (a report runs each statement apart).
 ''' </summary>
 Public Module ExtensionesDeLastLogs
 
@@ -27,7 +28,8 @@ Public Module ExtensionesDeLastLogs
     Public Function LastLogsSql(name As String) As String
         Return LogQuerySql(name,
             LogsCte & " SELECT TOP (100) *, DATEDIFF(second, StartDate, EndDate) AS Seconds FROM Logs " &
-            "WHERE CHARINDEX(@Name, Description) > 0 ORDER BY StartDate DESC")
+            "WHERE CHARINDEX(@Name, Description) > 0 ORDER BY StartDate DESC",
+            LogColumns & ", RowsCount bigint NULL, MessageError nvarchar(max) NULL, Seconds int NULL")
     End Function
 
     ''' <summary>
@@ -42,8 +44,13 @@ Public Module ExtensionesDeLastLogs
             LogsCte & " SELECT TOP (1) @Id = Id FROM Logs WHERE CHARINDEX(@Name, Description) > 0 ORDER BY StartDate DESC; " &
             LogsCte & ", Run AS (SELECT Id, ParentId, Description, StartDate, EndDate, MessageError FROM Logs WHERE Id = @Id " &
             "UNION ALL SELECT l.Id, l.ParentId, l.Description, l.StartDate, l.EndDate, l.MessageError FROM Logs AS l JOIN Run AS r ON l.ParentId = r.Id) " &
-            "SELECT * FROM Run ORDER BY StartDate OPTION (MAXRECURSION 0)")
+            "SELECT * FROM Run ORDER BY StartDate OPTION (MAXRECURSION 0)",
+            LogColumns & ", MessageError nvarchar(max) NULL")
     End Function
+
+    ''' <summary>The first columns of both result sets, as WITH RESULT SETS declares them.</summary>
+    Private Const LogColumns As String =
+        "Id bigint NULL, ParentId bigint NULL, Description nvarchar(max) NULL, StartDate datetime2 NULL, EndDate datetime2 NULL"
 
     ''' <summary>
     ''' The log table's rows under the names the reports use; {Column} marks are filled with the
@@ -55,9 +62,10 @@ Public Module ExtensionesDeLastLogs
 
     ''' <summary>
     ''' A batch that finds the log table, writes the query with its column names and runs it with
-    ''' @Name. A column the table does not have reads as NULL.
+    ''' @Name; the batch runs through sp_executesql with the name as @Name, its rows declared by
+    ''' resultSet. A column the table does not have reads as NULL.
     ''' </summary>
-    Private Function LogQuerySql(name As String, query As String) As String
+    Private Function LogQuerySql(name As String, query As String, resultSet As String) As String
         Dim columns As New Dictionary(Of String, String) From {
             {"Table", "QUOTENAME(SchemaName) + N'.' + QUOTENAME(TableName)"},
             {"Id", "QUOTENAME(AuditIdColumn)"},
@@ -71,12 +79,13 @@ Public Module ExtensionesDeLastLogs
         ' the expression giving that column's quoted name.
         Dim parts = Regex.Split(query, "\{(\w+)\}")
         Dim expression = String.Join(" + ", parts.Select(Function(part, i) If(i Mod 2 = 1, columns(part), SqlLiteral(part))))
-        Return String.Join(vbCrLf, {
-            $"DECLARE @Name nvarchar(4000) = {SqlLiteral(name)};",
+        Dim batch = String.Join(vbCrLf, {
             "DECLARE @Sql nvarchar(max);",
             $"SELECT TOP (1) @Sql = {expression} FROM ({SydadexViews.Definition(SydadexViews.Prefix & NameOf(CronoViewName.LogTable))}) AS LogTable;",
             "IF @Sql IS NULL RAISERROR(N'The database has no log table.', 16, 1);",
             "ELSE EXEC sp_executesql @Sql, N'@Name nvarchar(4000)', @Name = @Name;"})
+        Return $"EXEC sp_executesql {SqlLiteral(batch)}, N'@Name nvarchar(4000)', @Name = {SqlLiteral(name)}" & vbCrLf &
+               $"WITH RESULT SETS (({resultSet}))"
     End Function
 
     Private Function SqlLiteral(text As String) As String

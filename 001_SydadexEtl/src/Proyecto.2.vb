@@ -2,6 +2,7 @@ Imports ValmeZo
 Imports Sydadex.Sql
 
 Partial Public Class Proyecto
+    Implements IDataModel
 
 #Region "Reports"
 
@@ -145,6 +146,28 @@ Partial Public Class Proyecto
                 ToList
         End Get
     End Property
+
+#End Region
+
+#Region "Data model"
+
+    ''' <summary>
+    ''' The project as a data model (the data-model view's diagram): its tables.
+    ''' </summary>
+    Private ReadOnly Property TableModels As IEnumerable(Of ITableModel) Implements IDataModel.TableModels
+        Get
+            Return Tablas.Cast(Of ITableModel)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Drops the statements parsed from every file, so the next read parses the files again.
+    ''' </summary>
+    Public Sub Forget() Implements IDataModel.Forget
+        For Each f In SydadexFiles
+            f.ClearInstructions()
+        Next
+    End Sub
 
 #End Region
 

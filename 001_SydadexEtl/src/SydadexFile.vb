@@ -249,7 +249,7 @@ Public Class SydadexFile
         ClearInstructions()
         Project.RaiseProjectFilesChanged()
     End Sub
-    Private Sub ClearInstructions()
+    Friend Sub ClearInstructions()
         Me.DicInstrucciones.Clear()
         Me._FileInstructions = Nothing
         Me._Instrucciones = Nothing

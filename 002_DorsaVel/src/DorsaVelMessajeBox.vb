@@ -15,11 +15,11 @@ Public Class DorsaVelMessajeBox
     End Sub
 
     Public Sub Message(msg As Message) Implements IMessageBox.Message
-        Show(msg, Nothing)
+        Show(msg, Nothing, False)
     End Sub
 
     Public Function Question(msg As Message) As QuestionResult Implements IMessageBox.Question
-        Select Case Show(msg, Nothing)
+        Select Case Show(msg, Nothing, True)
             Case MessageBoxResult.Yes, MessageBoxResult.OK
                 Return QuestionResult.Yes
             Case MessageBoxResult.No
@@ -33,20 +33,21 @@ Public Class DorsaVelMessajeBox
     ''' Asks msg with extra command buttons beside Yes and No.
     ''' </summary>
     Public Shared Function AskQuestion(msg As Message, commands As IEnumerable(Of DorsaVelMessageBoxComandInfo)) As MessageBoxResult
-        Return Show(msg, commands)
+        Return Show(msg, commands, True)
     End Function
 
     ''' <summary>
-    ''' Questions offer Yes, No (unless a cancelable question hides it) and Cancel when cancelable;
-    ''' other messages offer OK. Closing the window counts as Cancel (as No without Cancel).
+    ''' Questions (asked ones, whatever their MessageType: BoxCancelable asks with Info) offer Yes,
+    ''' No (unless a cancelable question hides it) and Cancel when cancelable; other messages offer
+    ''' OK. Closing the window counts as Cancel (as No without Cancel).
     ''' </summary>
-    Private Shared Function Show(msg As Message, commands As IEnumerable(Of DorsaVelMessageBoxComandInfo)) As MessageBoxResult
+    Private Shared Function Show(msg As Message, commands As IEnumerable(Of DorsaVelMessageBoxComandInfo), asked As Boolean) As MessageBoxResult
         Dim dispatcher = Application.Current?.Dispatcher
         If dispatcher IsNot Nothing AndAlso Not dispatcher.CheckAccess Then
-            Return dispatcher.Invoke(Function() Show(msg, commands))
+            Return dispatcher.Invoke(Function() Show(msg, commands, asked))
         End If
 
-        Dim isQuestion = msg.MessageType = MessageType.Question OrElse msg.MessageType = MessageType.WarningQuestion
+        Dim isQuestion = asked OrElse msg.MessageType = MessageType.Question OrElse msg.MessageType = MessageType.WarningQuestion
         Dim closedResult = If(Not isQuestion, MessageBoxResult.OK, If(msg.Cancelable, MessageBoxResult.Cancel, MessageBoxResult.No))
         Dim result = closedResult
 

@@ -20,7 +20,7 @@ Public Class EngineActionConverter
     End Sub
 
     Sub New(stm As ActionStatement)
-        Convert = CType(GetType(EngineAction).InvokeConstructor(stm), EngineAction)
+        Convert = stm.Sdl.SydadexDeserialize(Of EngineAction)
     End Sub
 
     Sub New(stm As IQueryStatement)
@@ -28,10 +28,11 @@ Public Class EngineActionConverter
     End Sub
 
     ''' <summary>
-    ''' Any statement that matches no more specific overload runs as a non-query action.
+    ''' Any statement that matches no more specific overload runs as a non-query action, but an
+    ''' EXEC declaring its result sets is read as a query (see ExecuteQueryAction.ReturnsRows).
     ''' </summary>
     Sub New(stm As IStatement)
-        Convert = New ExecuteNonQueryAction(stm)
+        Convert = If(ExecuteQueryAction.ReturnsRows(stm), New ExecuteQueryAction(stm), CType(New ExecuteNonQueryAction(stm), EngineAction))
     End Sub
 
 End Class

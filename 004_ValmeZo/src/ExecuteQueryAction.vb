@@ -9,12 +9,23 @@ Public Class ExecuteQueryAction : Inherits EngineAction
     Friend ReadOnly Statement As Sql.IStatement
     Sub New(query As IStatement)
         ' Only query statements are accepted, so Invoke always has a query to run.
-        If Not TypeOf query Is Sql.IQueryStatement Then
+        If Not ReturnsRows(query) Then
             Throw New SydadexException(Literals.InstructionNotASELECTStatement)
         Else
             Me.Statement = query
         End If
     End Sub
+
+    ''' <summary>
+    ''' True for a query, and for an EXEC that declares the rows it returns (EXEC ... WITH RESULT
+    ''' SETS ((columns))): a batch whose rows come from dynamic SQL is sent as one such EXEC.
+    ''' </summary>
+    Friend Shared Function ReturnsRows(stm As Sql.IStatement) As Boolean
+        If TypeOf stm Is Sql.IQueryStatement Then Return True
+        If stm.Type <> InstructionType.Exec Then Return False
+        Dim t = SqlToken.Tokenize(stm.SydadexSql)
+        Return Enumerable.Range(0, Math.Max(0, t.Count - 3)).Any(Function(i) t(i).IsWord("WITH") AndAlso t(i + 1).IsWord("RESULT") AndAlso t(i + 2).IsWord("SETS") AndAlso t(i + 3).IsSymbol("("))
+    End Function
 
     ''' <summary>
     ''' Tabla con los resultados de la consulta.

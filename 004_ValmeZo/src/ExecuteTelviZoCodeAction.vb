@@ -54,6 +54,9 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
     End Sub
 
     Protected Overrides Function CreateActions() As IEnumerable(Of EngineAction)
+        ' A job's text is one engine action in SDL (JOB (...) NAME 'Load'): it runs as that action.
+        Dim job = Code.TrySydadexDeserialize(Of EngineAction)
+        If job IsNot Nothing Then Return {job}
         ' Each parsed statement becomes one sub-action, in source order.
         Return Code.ToInstructions(StrategyFile).Select(Function(stm) stm.ConvertTo(Of EngineAction)).ToList
     End Function

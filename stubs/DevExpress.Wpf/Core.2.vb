@@ -1,6 +1,11 @@
 ' Stand-in for DevExpress.Xpf.Core (DevExpress WPF Core): further members of its tab item.
 Namespace DevExpress.Xpf.Core
   Partial Public Class DXTabItem
+    ''' <summary>Its own default style (Themes/Generic.xaml): the header shown by a HeaderContainerPresenter named container, as the vendor's.</summary>
+    Shared Sub New()
+      DefaultStyleKeyProperty.OverrideMetadata(GetType(DXTabItem), New System.Windows.FrameworkPropertyMetadata(GetType(DXTabItem)))
+    End Sub
+
     ''' <summary>Whether the user may drag the tab to another place (kept as set: the stand-in's tabs are not dragged).</summary>
     Public Property AllowDrag As Boolean = True
 

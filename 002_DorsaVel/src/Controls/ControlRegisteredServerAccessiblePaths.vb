@@ -37,6 +37,17 @@ Public Class ControlRegisteredServerAccessiblePaths
     ''' </summary>
     Private Shared Sub OnServerPropertyChanged(crsap As ControlRegisteredServerAccessiblePaths, e As DependencyPropertyChangedEventArgs)
         crsap.UpdateServerCommand.RaiseCanExecuteChanged()
+        crsap.UpdateRootNode()
+    End Sub
+
+    ''' <summary>
+    ''' The tree's root: the paths of the server's folder, with the extensions allowed (Nothing
+    ''' without a server or before the template exists).
+    ''' </summary>
+    Private Sub UpdateRootNode()
+        If _TreeView Is Nothing Then Return
+        Dim location = Server?.DirectoryLocation
+        _TreeView.NodoPadre = If(location Is Nothing, Nothing, New NodeServerAccessiblePaths(location, FileExtensions, ShowOnlyFiles))
     End Sub
 
     Private Shared ReadOnly IsUpdatingPropertyKey As DependencyPropertyKey = DependencyProperty.RegisterReadOnly("IsUpdating", GetType(Boolean), GetType(ControlRegisteredServerAccessiblePaths), New FrameworkPropertyMetadata(False))
@@ -140,6 +151,7 @@ Public Class ControlRegisteredServerAccessiblePaths
         _TreeView = ExtensionesDeControl.FindTemplateElement(Of TreeViewExtendido)(Me, "PART_TreeView")
         ' Keeps SelectedAccessiblePath following the user's selection in the tree.
         AddHandler _TreeView.SelectedItemChanged, AddressOf OnTreeViewSelectedItemChanged
+        UpdateRootNode()
 
         ' Applies a SelectedPath that was set before the template existed.
         UpdateSelectedPathOnTreeView()

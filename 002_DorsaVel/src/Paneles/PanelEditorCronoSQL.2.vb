@@ -7,6 +7,15 @@ Namespace Paneles
 ''' </summary>
 Partial Public Class PanelEditorCronoSQL
 
+    ''' <summary>
+    ''' The commands shown as buttons in the panel's right corner (style botonComando).
+    ''' </summary>
+    Public ReadOnly Property Actions As IEnumerable(Of Comando)
+        Get
+            Return {ExecuteCommand, VerifyCommand}
+        End Get
+    End Property
+
     Public Shared Function EditSydadexSql(sydadexSql As String, context As EngineContext) As String
         Return EditCronoSql(sydadexSql, context)
     End Function

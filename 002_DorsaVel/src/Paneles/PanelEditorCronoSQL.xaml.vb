@@ -138,9 +138,9 @@ Partial Public Class PanelEditorCronoSQL
     ''' resultados.
     ''' </summary>
     Public Property ExecuteCommand As Comando = New Comando(
-        Sub() Execute())
+        Sub() Execute()) With {.Name = Literals.Execute}
     Public Property VerifyCommand As Comando = New Comando(
-        Sub() UserInteraction.Box(Verify))
+        Sub() UserInteraction.Box(Verify)) With {.Name = Literals.Verify}
 
     Private Async Sub Execute()
         If EngineContext?.Connection IsNot Nothing Then

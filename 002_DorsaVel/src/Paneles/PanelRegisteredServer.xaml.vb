@@ -63,6 +63,22 @@ Public Class PanelRegisteredServer : Inherits PanelBase
             Return RegisteredServerType = RegisteredServerType.SydadexServer
         End Get
     End Property
+
+    ''' <summary>
+    ''' The address field shows only for a Sydadex server, the directory only for the other types
+    ''' (the one GuardarCambios keeps).
+    ''' </summary>
+    Public ReadOnly Property VisibleIfSydadexServerType As Visibility
+        Get
+            Return If(IsSydadexServer, Visibility.Visible, Visibility.Collapsed)
+        End Get
+    End Property
+
+    Public ReadOnly Property VisibleIfLocalType As Visibility
+        Get
+            Return If(IsSydadexServer, Visibility.Collapsed, Visibility.Visible)
+        End Get
+    End Property
 #End Region
 
 

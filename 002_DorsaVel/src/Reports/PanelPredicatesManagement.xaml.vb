@@ -26,6 +26,24 @@ Partial Public Class PanelPredicatesManagement
         End Set
     End Property
 
+    ''' <summary>
+    ''' The list shown: the default view of DataTarget, which the search box (PanelBuscador) filters.
+    ''' </summary>
+    Public ReadOnly Property FilteredSource As ComponentModel.ICollectionView
+        Get
+            Return CollectionViewSource.GetDefaultView(DataTarget)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The wrapper the panel is bound through (its DataContext), for the buttons' bar.
+    ''' </summary>
+    Public ReadOnly Property Clon As Clon
+        Get
+            Return TryCast(DataContext, Clon)
+        End Get
+    End Property
+
     Private _SelectedPredicate As PredicateBase
     ''' <summary>
     ''' Predicado seleccionado en la lista

@@ -58,6 +58,8 @@ Partial Public Class FileEditorSDL
     Private Sub Initialize(f As IO.FileInfo, ByVal app As App)
         InitializeComponent()
         DataContext = New FileSDLViewModel(Me, f, app)
+        ' The job's property editors (queries, connections) run on the project's engine context.
+        EngineContext = app.Proyecto?.EngineContext
         BotonesAcciones = New RibbonAccionesEjecutarSDL(Me)
     End Sub
 

@@ -37,6 +37,9 @@ Partial Public Class FileEditorSQL
         Me.App = App
         InitializeComponent()
         SyntaxEditor.Project = App.Proyecto
+        TabsResultado.GridRowsChangedDelegate = AddressOf RaiseNumRegistrosVisiblesChanged
+        TabsResultado.ExportStartedDelegate = AddressOf OnExportStarted
+        TabsResultado.ExportFinishedDelegate = AddressOf OnExportFinished
         DataContext = New FileSQLViewModel(Me, fi, App)
         Me.BotonesAcciones = New RibbonAccionesEjecutarSQL(Me)
     End Sub

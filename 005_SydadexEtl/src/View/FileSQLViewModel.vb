@@ -412,6 +412,7 @@ Public Class FileSQLViewModel
 		' Clear the previous run's error and SQL before starting, so stale values are not shown
 		' during the new run.
 		CurrentError = Nothing
+		FileEditorSQL.TabsResultado.ClearMessages()
 		TimerEjecucion.Start()
 		SQL = String.Empty
 		SydadexSQL = String.Empty
@@ -445,6 +446,7 @@ Public Class FileSQLViewModel
 			If LastAction Is data.Action Then
 				SelectedTab = TabsResultItem.Messages
 				CurrentError = ex
+				FileEditorSQL.TabsResultado.WriteMessage(ex.Message, MessageStyleEnum.Error)
 			End If
 		Finally
 			Dim action = data?.Action
@@ -458,6 +460,7 @@ Public Class FileSQLViewModel
 				' Tables must be set before OnStatusChanged so the row and column counts it raises
 				' reflect the new results.
 				Tables = action?.Tables
+				FileEditorSQL.TabsResultado.Action = action
 				ShowTabs = True
 				SQL = action?.SqlInfo
 				SydadexSQL = action?.SydadexSqlInfo
@@ -493,6 +496,8 @@ Public Class FileSQLViewModel
 	End Sub
 
 	Private Sub OnCurrentActionNewMessage(ByVal logMessage As LogMessage)
+		' Every message of the run goes to the Messages tab as it comes.
+		FileEditorSQL.TabsResultado.WriteMessage(logMessage.Text, logMessage.TextStyle)
 		If TypeOf logMessage Is StartsSqlExecutionLogMessage Then
 			' The SQL panels are filled as soon as SQL execution starts, not only when the run
 			' ends.

@@ -219,11 +219,11 @@ Public Class MainViewModel
                 Case AvailableViews.Jobs
                     Return Project.Carpeta.GetFilesAllDirectories(FileExtensions.Sql.Pattern)
                 Case AvailableViews.Tables
-                    Return Project.Tablas.Concat(Project.Vistas).Distinct(Function(p) p.NameInvariant)
+                    Return Project.Tablas.Cast(Of TableOrViewStatementInfo).Concat(Project.Vistas).Distinct(Function(p) p.NameInvariant)
                 Case AvailableViews.Procedures
-                    Return Project.Procedimientos.Concat(Project.Funciones).Distinct(Function(p) p.NameInvariant)
+                    Return Project.Procedimientos.Cast(Of StatementInfo).Concat(Project.Funciones).Distinct(Function(p) p.NameInvariant)
                 Case AvailableViews.Others
-                    Return Project.Databases.Concat(Project.Esquemas).Concat(Project.Loads).Where(Function(ins) Not ins.HasParent).Distinct(Function(p) p.NameInvariant)
+                    Return Project.Databases.Cast(Of StatementInfo).Concat(Project.Esquemas).Concat(Project.Loads).Where(Function(ins) Not ins.HasParent).Distinct(Function(p) p.NameInvariant)
                 Case Else 'ProjectDiagram y SQLEditor
                     Return Nothing
             End Select

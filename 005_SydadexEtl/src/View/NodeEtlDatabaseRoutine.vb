@@ -10,7 +10,7 @@ Class NodeEtlDatabaseRoutines
     Private ReadOnly DropRoutinesCommand As Comando
 
     Public Sub New(p As Proyecto, db As DbInfo, ds As IDataSource)
-        MyBase.New(db)
+        MyBase.New(ds)
         Project = p
         DataSource = ds
         DropRoutinesCommand = New Comando(ValmeZo.Language.Literals.DeleteAllMalePlural, Sub() Project.ExecutionHandler(DataSource).DropRoutines())

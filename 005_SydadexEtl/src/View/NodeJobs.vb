@@ -38,6 +38,7 @@ Namespace View
             Dim eajob As New ExportJobAction With {.Name = fn.NameWithoutExtension}
             ' Cancelling the panel discards the job, and no node is added.
             If Not PanelExportJob.Show(eajob) Then Exit Sub
+            fn.WriteText(eajob.SydadexSerialize(Of ExportJobAction))
             Me.AddNodo(New NodeExportJobFile(fn, eajob, Project))
         End Sub
 

@@ -12,7 +12,7 @@ Class NodeEtlDatabaseTables
     Private ReadOnly DropTablesCommand As Comando
 
     Public Sub New(p As Proyecto, info As DbInfo, ds As IDataSource)
-        MyBase.New(info)
+        MyBase.New(ds)
         Project = p
         DataSource = ds
         GenerateStriptOfTableCreationCommand = New Comando(ValmeZo.Language.Literals.GenerateTableCreationScript, Sub() Me.GenerateStriptOfTableCreation())

@@ -31,8 +31,14 @@ Public Class NodoEntorno
 	Private ReadOnly Project As Proyecto
 
 	Private ReadOnly PropiedadesEntornoCommand As Comando = New Comando(Properties, AddressOf ShowProperties)
-	Private ReadOnly DuplicarCommand As Comando = New Comando(DuplicateEnvironment, Sub() Entornos.Duplicar(Entorno))
-	Private ReadOnly EliminarCommand As Comando = New Comando(Delete, Sub() Entorno.EliminarEntorno()) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/delete2.png")}
+	Private ReadOnly DuplicarCommand As Comando = New Comando(DuplicateEnvironment, Sub()
+																		Entornos.Duplicar(Entorno)
+																		Project.TrySave()
+																	End Sub)
+	Private ReadOnly EliminarCommand As Comando = New Comando(Delete, Sub()
+															   Entorno.EliminarEntorno()
+															   Project.TrySave()
+														   End Sub) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/delete2.png")}
 	Private ReadOnly DefaultEnvironmentCommand As Comando = New Comando(DefaultEnvironment, Function() Entorno.IsDefault, AddressOf AlternateIsDefault, Function() True)
 	Private ReadOnly SeleccionarCommand As Comando = New Comando(_Select, AddressOf AlternateActive)
 

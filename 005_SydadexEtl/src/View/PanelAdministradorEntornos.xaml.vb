@@ -54,7 +54,10 @@ Public Class PanelAdministradorEntornos
                                                             VentanaBase.MostrarVentana(New PanelEntorno(EntornoSeleccionado, Me.Proyecto))
                                                         End Sub,
                                                         Function() EntornoSeleccionado IsNot Nothing)
-    Public Property EliminarEntornoCommand As New Comando(Sub() EntornoSeleccionado.EliminarEntorno(), Function() EntornoSeleccionado IsNot Nothing)
+    Public Property EliminarEntornoCommand As New Comando(Sub()
+                                                              EntornoSeleccionado.EliminarEntorno()
+                                                              Me.Proyecto.TrySave()
+                                                          End Sub, Function() EntornoSeleccionado IsNot Nothing)
 
 
     Private Sub listaEntornos_SelectedItemChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles listaEntornos.SelectedItemChanged

@@ -33,8 +33,8 @@ Partial Public Class PanelTableDiagram
 
 	Public Shared Sub Show(table As TableStatementInfo, dbInfo As DbInfo, tableInfo As TableInfo, executionOptions As ProjectExecutionOptions)
 		' Every caller of this overload gets a DiagramNodeTableModelEtl built from the table,
-		' database info and execution options.
-		Dim nodo As DiagramNodeTableModel = New DiagramNodeTableModelEtl(table, dbInfo, tableInfo, executionOptions)
+		' the database of the table's source (its data model) and execution options.
+		Dim nodo As DiagramNodeTableModel = New DiagramNodeTableModelEtl(table, New DatabaseInfo(tableInfo.DataSource), tableInfo, executionOptions)
 		Show(nodo, executionOptions.Project)
 	End Sub
 

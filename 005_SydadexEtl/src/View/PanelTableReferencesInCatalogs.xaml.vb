@@ -40,6 +40,8 @@ Partial Public Class PanelTableReferencesInCatalogs
 		Else
 			SelectedColumn = Nothing
 		End If
+		' The catalogs tree lists the items that use the selected column, or the whole table.
+		treeViewCatalogs.NodoPadre = New NodeCatalogsUsingTable(Table, SelectedColumn)
 		' SelectedColumn raises no change notification itself, so bindings through the Clon
 		' wrapper update only after this call.
 		DirectCast(DataContext, Wpf.Clon).NotifyPropertyChanged("SelectedColumn")

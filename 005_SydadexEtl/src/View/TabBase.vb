@@ -21,6 +21,8 @@ Public MustInherit Class TabBase
 
     Protected Sub New()
         BotonesAcciones = New List(Of BarItem)
+        ' The header shows the view model's name (its DataContext, a TabViewModelBase).
+        SetBinding(HeaderProperty, New System.Windows.Data.Binding(NameOf(TabViewModelBase.Nombre)))
     End Sub
 #Region "Properties"
 
@@ -116,6 +118,24 @@ Public MustInherit Class TabBase
     End Sub
 
     Public MustOverride Function EstaModificado() As Boolean
+
+    ''' <summary>
+    ''' The header's menu holds the view model's commands: those of its file (save as, rename,
+    ''' delete, copy names...) and its own, then closing this tab or the others.
+    ''' </summary>
+    Private Sub OnDataContextChanged() Handles Me.DataContextChanged
+        Dim vm = TryCast(DataContext, TabViewModelBase)
+        If vm Is Nothing Then Exit Sub
+        Dim file = TryCast(vm, FileViewModel)
+        Dim commands As New List(Of Comando)
+        If file IsNot Nothing Then
+            commands.AddRange({file.GuardarComoCommand, file.RenombrarCommand, file.AutoRenombrarCommand, file.RecargarDesdeDiscoCommand, file.EliminarCommand, Nothing,
+                               file.CopiarNombreArchivoCommand, file.CopiarNombreCompletoArchivoCommand, file.CopiarRutaArchivoCommand, file.AbrirUbicacionCommand, file.OpenWithTextEditorCommand, Nothing})
+            If file.CustomCommands IsNot Nothing Then commands.AddRange(file.CustomCommands.Concat({Nothing}))
+        End If
+        commands.AddRange({vm.CerrarCommand, vm.CerrarTodosMenosEsteCommand, vm.CerrarTodosLosGuardadosCommand, vm.CerrarTodosLosNoGuardablesCommand, vm.CerrarTodosCommand})
+        HeaderContextMenu = DXFunctions.CrearPopUpMenu(commands)
+    End Sub
 
 End Class
 End Namespace

@@ -5,12 +5,9 @@ Namespace Global.Sydadex.Sql
     ''' deduce del tipo y de la cadena de conexión (ver ExtensionesDeDataSource.DataProvider).
     ''' </summary>
     Public Interface IDataSource
-
-        ''' <summary>
-        ''' Nombre con el que una conexión del equipo se guarda en la configuración y se
-        ''' referencia desde un DatasourceNamed.
-        ''' </summary>
-        Property Name As String
+        ' Name (ISource): con él una conexión del equipo se guarda en la configuración y se
+        ' referencia desde un DatasourceNamed, y una importación masiva la nombra como fuente.
+        Inherits ISource
 
         ''' <summary>
         ''' Cadena de conexión del proveedor; puede llevar @@ARCHITECTURE, que se sustituye al
