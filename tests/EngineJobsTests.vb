@@ -65,6 +65,15 @@ Public Class EngineJobsTests
     End Sub
 
     <Fact>
+    Public Sub AScriptFileRunsWithoutItsYamlHeader()
+        Dim file As New FileInfo(Path.Combine(NewFolder().FullName, "Report.sql"))
+        IO.File.WriteAllText(file.FullName, "---" & vbLf & "title: Report" & vbLf & "---" & vbLf & "SELECT 1 AS One;")
+        Dim script As New ExecuteTelviZoCodeAction(file)
+        Assert.DoesNotContain("title", script.Code)
+        Assert.IsType(Of ExecuteQueryAction)(Assert.Single(script.SubActions))
+    End Sub
+
+    <Fact>
     Public Sub AJobSavesItsTextLogInTheMonthlyLogFolder()
         Dim folder = NewFolder()
         Dim environment = ValmeZo.Config.Common.Environment

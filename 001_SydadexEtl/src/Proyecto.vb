@@ -719,7 +719,6 @@ Partial Public Class Proyecto
             ' The file leaves the project's lists now, as it would on the next load.
             _ProjectFiles.RemoveAll(Function(f) f.FilePath.EsEquivalente(subjectFile.FilePath))
             Me.RaiseProjectFilesChanged()
-            Me.TrySave()
         End If
     End Sub
 

@@ -8,17 +8,17 @@ Imports ValmeZo
 ''' </summary>
 Public Class EntityDiagram
 
-    Public Sub New(table As Object, model As IDataModel)
+    Public Sub New(table As ITableModel, model As IDataModel)
         Me.New(table, model, Nothing)
     End Sub
 
-    Public Sub New(table As Object, model As IDataModel, parentNode As EntityDiagram)
+    Public Sub New(table As ITableModel, model As IDataModel, parentNode As EntityDiagram)
         Me.Table = table
         Me.DataModel = model
         Me.ParentNode = parentNode
     End Sub
 
-    Public ReadOnly Property Table As Object
+    Public ReadOnly Property Table As ITableModel
     Public ReadOnly Property DataModel As IDataModel
     Public ReadOnly Property ParentNode As EntityDiagram
 

@@ -18,7 +18,7 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
     Sub New(file As FileInfo, Optional strategyFile As FileInfo = Nothing)
         ' The file name becomes the query name, and the YAML header is removed before the text is
         ' parsed.
-        Me.New(RemoveYamlHeader(ReadAllText(file)), file.Name, strategyFile)
+        Me.New(ExtensionesParaParser.RemoveYamlHeader(ReadAllText(file)), file.Name, strategyFile)
     End Sub
 
     Public ReadOnly _Tables As New ObservableCollection(Of DataTable)

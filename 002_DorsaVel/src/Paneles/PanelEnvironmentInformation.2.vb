@@ -24,7 +24,7 @@ Partial Public Class PanelEnvironmentInformation
                 .MachineName = Environment.MachineName,
                 .Culture = CultureInfo.CurrentCulture.Name,
                 .UICulture = CultureInfo.CurrentUICulture.Name}.JsonSerialize)
-        _DocumentInfo = New InfoRetriever(Function() If(documentInfo Is Nothing, String.Empty, CObj(documentInfo).JsonSerialize))
+        _DocumentInfo = New InfoRetriever(Function() If(documentInfo Is Nothing, String.Empty, ExtensionesDeObject_Common.JsonSerialize(CObj(documentInfo))))
         _ServerInfo = New InfoRetriever(
             Function() If(documentInfo Is Nothing, String.Empty, New With {
                 documentInfo.UsesServerEndPoints,

@@ -75,8 +75,11 @@ Namespace Global.Sydadex.Sql
         ''' literal of its value (texts, comments and @@system variables are left alone).
         ''' </summary>
         Public Function ApplyValues(statement As ISydadexSql) As String
-            If statement Is Nothing Then Return Nothing
-            Dim text = statement.SydadexSql
+            Return ApplyValues(statement?.SydadexSql)
+        End Function
+
+        Public Function ApplyValues(text As String) As String
+            If text Is Nothing Then Return Nothing
             Dim sb As New System.Text.StringBuilder
             Dim pos = 0
             For Each tk In SqlToken.Tokenize(text)

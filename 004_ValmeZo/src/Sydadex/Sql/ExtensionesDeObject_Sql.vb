@@ -30,7 +30,7 @@ Partial Public Module ExtensionesDeObject_Sql
     <Extension>
     Public Function TrySydadexSerialize(obj As Object) As String
         Try
-            Return obj.SydadexSerialize()
+            Return SydadexSerialize(obj)
         Catch ex As Exception
             Return Nothing
         End Try
