@@ -22,6 +22,18 @@ Public Class Parameter
     ''' </summary>
     Public Property Value As IExpression
     ''' <summary>
+    ''' The value as its text, as the parameter panel edits it (empty text: no value).
+    ''' </summary>
+    <NoSerialize>
+    Public Property ValueSql As String
+        Get
+            Return Value?.SydadexSql
+        End Get
+        Set(text As String)
+            Value = If(String.IsNullOrWhiteSpace(text), Nothing, Global.Sydadex.Sql.ExtensionesDeString.ToExpression(text))
+        End Set
+    End Property
+    ''' <summary>
     ''' Business item whose values are offered as the list of values to choose from.
     ''' </summary>
     Public Property LOVObjectGUID As String
