@@ -258,8 +258,8 @@ Public Class ReleaseJobsTests
     <Fact>
     Public Sub GitHubGistAndTokenCheck()
         Assert.NotNull(Services.GitHubUrl) ' starts the GitHub API stand-in on first use
-        Assert.Equal(ExecutionResultType.Ok, New GitHubToken(ReleaseServices.Token).Verify.ResultType)
-        Assert.NotEqual(ExecutionResultType.Ok, New GitHubToken("wrong").Verify.ResultType)
+        Assert.Equal(ExecutionResultType.Correct, New GitHubToken(ReleaseServices.Token).Verify.ResultType)
+        Assert.NotEqual(ExecutionResultType.Correct, New GitHubToken("wrong").Verify.ResultType)
 
         Dim client As New DralaZa.GitHubClient(ReleaseServices.Token)
         Dim newGist As New Octokit.NewGist With {.Description = "release log", .Public = False}

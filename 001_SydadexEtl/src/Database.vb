@@ -3,7 +3,7 @@ Imports Crono.Sql
 ''' <summary>
 ''' Tags this class with the CREATE_DATABASE instruction type; the type name is a fixed literal.
 ''' </summary>
-<TipoCreate(InstructionType.CREATE_DATABASE)>
+<TipoCreate(InstructionType.CreateDatabase)>
 Public Class Database
     Inherits DatabaseStatementInfo
     Public Sub New(file As SydadexFile, create As IStatement)

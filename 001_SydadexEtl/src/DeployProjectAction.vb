@@ -37,11 +37,11 @@ Public Class DeployProjectAction
                        New DeployStepAction(Me, InstructionType.Sequences),
                        New DeployStepAction(Me, InstructionType.Types_ColumnsTypes),
                        New DeployStepAction(Me, InstructionType.Types_TableTypes),
-                       New DeployStepAction(Me, InstructionType.Tables),
-                       New DeployStepAction(Me, InstructionType.Tables_Views),
+                       New DeployStepAction(Me, InstructionType.CreateTable),
+                       New DeployStepAction(Me, InstructionType.CreateView),
                        New DeployStepAction(Me, InstructionType.Tables_Fks),
-                       New DeployStepAction(Me, InstructionType.Tables_Indexes),
-                       New DeployStepAction(Me, InstructionType.Functions),
+                       New DeployStepAction(Me, InstructionType.CreateIndex),
+                       New DeployStepAction(Me, InstructionType.CreateFunction),
                        New DeployProceduresAction(Me),
                        New DeployStepAction(Me, InstructionType.Triggers)})
 

@@ -20,7 +20,7 @@ Public Class DeployStepAction
         ' Takes only instructions of this step's type, in file order. ToList fixes the set
         ' when the actions are created.
         Dim instructions = Me.DeployProject.Instructions.Where(Function(i) i.Type = Me.InstructionType).ToList
-        If Me.InstructionType = Global.Sydadex.Sql.InstructionType.Tables Then instructions = ReferencedTablesFirst(instructions)
+        If Me.InstructionType = Global.Sydadex.Sql.InstructionType.CreateTable Then instructions = ReferencedTablesFirst(instructions)
         Return instructions.Select(Function(i) New ExecuteInstructionAction(i)).ToList
     End Function
 

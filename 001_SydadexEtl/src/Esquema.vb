@@ -4,7 +4,7 @@ Imports Crono.Sql
 ''' Tags this class with CREATE_SCHEMA; the shown type name comes from
 ''' Common.Language.Literals.Scheme.
 ''' </summary>
-<TipoCreate(InstructionType.CREATE_SCHEMA)>
+<TipoCreate(InstructionType.Schemas)>
 Public Class Esquema
     Inherits StatementInfo
     Public Sub New(file As SydadexFile, create As IStatement)

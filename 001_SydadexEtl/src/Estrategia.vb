@@ -20,7 +20,7 @@ Public Class Estrategia
     ''' </summary>
     Public ReadOnly Property Name As String
         Get
-            If InstructionType = Sql.InstructionType.CREATE_LOGGER Then
+            If InstructionType = Sql.InstructionType.Logger Then
                 Return "LOGGER " & Instruccion.MainIdentifier.FullName
             Else
                 Return Instruccion.MainIdentifier.FullName

@@ -3,7 +3,7 @@ Imports Crono.Sql
 ''' <summary>
 ''' Tags this class with CREATE_FUNCTION; shown with the function icon and the literal type name.
 ''' </summary>
-<TipoCreate(InstructionType.CREATE_FUNCTION)>
+<TipoCreate(InstructionType.CreateFunction)>
 Public Class Funcion
     Inherits FunctionStatementInfo
 

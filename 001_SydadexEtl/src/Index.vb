@@ -1,6 +1,6 @@
 Imports Crono.Sql
 
-<TipoCreate(InstructionType.CREATE_INDEX)>
+<TipoCreate(InstructionType.CreateIndex)>
 Public Class Index
     Inherits IndexStatementInfo
     Public Sub New(file As SydadexFile, i As IStatement)

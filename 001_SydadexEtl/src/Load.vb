@@ -3,9 +3,9 @@ Imports Crono.Sql
 ''' <summary>
 ''' One class covers every load statement kind listed here.
 ''' </summary>
-<TipoCreate(InstructionType.LOAD_DELETE,
-    InstructionType.LOAD_INSERT_SELECT, InstructionType.LOAD_INSERT_VALUES, InstructionType.LOAD_MERGE, InstructionType.LOAD_REPLACE, InstructionType.LOAD_REPLACE_ALL,
-    InstructionType.LOAD_UPDATE, InstructionType.LOAD_UPSERT, InstructionType.TruncateTable, InstructionType.CheckTable, InstructionType.RebuildIndexes)>
+<TipoCreate(InstructionType.Delete,
+    InstructionType.Insert, InstructionType.LOAD_INSERT_VALUES, InstructionType.Merge, InstructionType.LOAD_REPLACE, InstructionType.LOAD_REPLACE_ALL,
+    InstructionType.Update, InstructionType.LOAD_UPSERT, InstructionType.TruncateTable, InstructionType.CheckTable, InstructionType.RebuildIndexes)>
 Public Class Load
     Inherits LoadStatementInfo
 

@@ -1,6 +1,6 @@
 Imports Crono.Sql
 
-<TipoCreate(InstructionType.CREATE_LOGGER)>
+<TipoCreate(InstructionType.Logger)>
 Public Class Logger
     Inherits LoggerStatementInfo
 

@@ -1,6 +1,6 @@
 Imports Crono.Sql
 
-<TipoCreate(InstructionType.CREATE_PROCEDURE)>
+<TipoCreate(InstructionType.CreateProcedure)>
 Public Class Procedimiento
     Inherits ProcedureStatementInfo
 

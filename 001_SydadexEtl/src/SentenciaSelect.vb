@@ -1,4 +1,4 @@
-<TipoCreate(New Sql.InstructionType() {Sql.InstructionType.SingleSelect})>
+<TipoCreate(New Sql.InstructionType() {Sql.InstructionType.[Select]})>
 Public Class SentenciaSelect
     Inherits SelectStatementInfo
 

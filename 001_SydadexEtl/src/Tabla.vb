@@ -4,7 +4,7 @@ Imports Sydadex.Sql
 ''' <summary>
 ''' Entidad Tabla
 ''' </summary>
-<TipoCreate(Sql.InstructionType.Table)>
+<TipoCreate(Sql.InstructionType.CreateTable)>
 Public Class Tabla
     Inherits TableStatementInfo
 

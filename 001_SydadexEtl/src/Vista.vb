@@ -3,7 +3,7 @@ Imports ValmeZo
 ''' <summary>
 ''' Entidad Tabla
 ''' </summary>
-<TipoCreate(Sql.InstructionType.View)>
+<TipoCreate(Sql.InstructionType.CreateView)>
 Public Class Vista
     Inherits ViewStatementInfo
 

@@ -169,17 +169,17 @@ Public Module ExtensionesDePredicate
     Function NewAppliesToCommands(pred As PredicateBase, panel As IPanel) As IEnumerable(Of Comando)
         Dim commands As IEnumerable(Of Comando) =
             {
-            New Comando(ValmeZo.Language.Literals.FilterOnAllPanels, Function() pred.PanelFilterMode = PanelFilterMode.Global,
-                        Sub() pred.PanelFilterMode = PanelFilterMode.Global),
-            New Comando(ValmeZo.Language.Literals.FilterOnTheFollowingPanels, Function() pred.PanelFilterMode = PanelFilterMode.GlobalBelow,
-            Sub() pred.PanelFilterMode = PanelFilterMode.GlobalBelow),
-            New Comando(ValmeZo.Language.Literals.FilterOnlyInThisPanel, Function() pred.PanelFilterMode = PanelFilterMode.Panel,
-            Sub() pred.PanelFilterMode = PanelFilterMode.Panel)
+            New Comando(ValmeZo.Language.Literals.FilterOnAllPanels, Function() pred.PanelFilterMode = PanelFilterMode.AllPanels,
+                        Sub() pred.PanelFilterMode = PanelFilterMode.AllPanels),
+            New Comando(ValmeZo.Language.Literals.FilterOnTheFollowingPanels, Function() pred.PanelFilterMode = PanelFilterMode.NextPanels,
+            Sub() pred.PanelFilterMode = PanelFilterMode.NextPanels),
+            New Comando(ValmeZo.Language.Literals.FilterOnlyInThisPanel, Function() pred.PanelFilterMode = PanelFilterMode.OwnerPanel,
+            Sub() pred.PanelFilterMode = PanelFilterMode.OwnerPanel)
             }
 
         If Not panel.Sheet?.Panels.IsNullOrEmpty Then
             Dim c = New Comando(ValmeZo.Language.Literals.FilterOn, NewPanelsAppliesToCommands(pred, panel))
-            If pred.PanelFilterMode = PanelFilterMode.PanelExcluded Then
+            If pred.PanelFilterMode = PanelFilterMode.SpecificPanels Then
                 c.Icono = Recursos.BitmapImage("/Resources/img/16x16/check_grayscale.png")
             End If
             commands = commands.Concat({c})
@@ -353,21 +353,21 @@ Public Module ExtensionesDePredicate
             Dim sheet = originPanel.Sheet
             ' From Global, the list becomes every panel on the sheet except the clicked one. For
             ' example, with panels A, B, C and D and a click on C, the list is A, B and D.
-            If pred.PanelFilterMode = PanelFilterMode.Global Then
+            If pred.PanelFilterMode = PanelFilterMode.AllPanels Then
                 Dim guids = sheet.Panels.Where(Function(p) p IsNot panel).Select(Function(p) p.Guid).ToList
                 pred.PanelsFiltered = guids
-                pred.PanelFilterMode = PanelFilterMode.PanelExcluded
+                pred.PanelFilterMode = PanelFilterMode.SpecificPanels
             Else
                 ' From GlobalBelow, the list starts as the panels after the origin by index, and
                 ' then the clicked panel is toggled. For example, with panels A, B, C and D,
                 ' origin B and a click on D, the start is C and D and the result is C.
-                If pred.PanelFilterMode = PanelFilterMode.GlobalBelow Then
+                If pred.PanelFilterMode = PanelFilterMode.NextPanels Then
                     Dim guids = sheet.Panels.Where(Function(p) sheet.Panels.IndexOf(p) > sheet.Panels.IndexOf(originPanel)).Select(Function(p) p.Guid).ToList
                     pred.PanelsFiltered = panel.SwitchIsContainedIn(guids)
-                    pred.PanelFilterMode = PanelFilterMode.PanelExcluded
-                ElseIf pred.PanelFilterMode = PanelFilterMode.Panel Then
+                    pred.PanelFilterMode = PanelFilterMode.SpecificPanels
+                ElseIf pred.PanelFilterMode = PanelFilterMode.OwnerPanel Then
                     pred.PanelsFiltered = {panel.Guid}
-                    pred.PanelFilterMode = PanelFilterMode.PanelExcluded
+                    pred.PanelFilterMode = PanelFilterMode.SpecificPanels
                 Else
                     pred.PanelsFiltered = panel.SwitchIsContainedIn(pred.PanelsFiltered)
                 End If
@@ -440,14 +440,14 @@ Public Module ExtensionesDePredicate
     Iterator Function NewAppliesToCommands(pred As PredicateBase, sheet As ISheet) As IEnumerable(Of Comando)
         Yield pred.NewFilterAllSheetsCommand
         ' Checked only when the filter lists exactly this one sheet.
-        Yield New Comando(ValmeZo.Language.Literals.FilterOnlyOnThisSheet, Function() pred.SheetFilterMode = SheetFilterMode.Panel AndAlso
+        Yield New Comando(ValmeZo.Language.Literals.FilterOnlyOnThisSheet, Function() pred.SheetFilterMode = SheetFilterMode.NotGlobal AndAlso
                                                       pred.SheetsFiltered.Contains(sheet.Guid) AndAlso pred.SheetsFiltered.Count = 1,
                                                          Sub() pred.FilterInSingleSheet(sheet))
         If Not sheet?.Report?.Sheets.IsNullOrEmpty Then
             Dim comm = New Comando(ValmeZo.Language.Literals.FilterOn, pred.NewSheetsAppliesToCommands(sheet.Report.Sheets))
             ' The grayscale check on FilterOn marks a filter limited to more than one sheet, which
             ' the single-sheet entry above cannot show.
-            If pred.SheetFilterMode = SheetFilterMode.Panel AndAlso pred.SheetsFiltered.Count > 1 Then
+            If pred.SheetFilterMode = SheetFilterMode.NotGlobal AndAlso pred.SheetsFiltered.Count > 1 Then
                 comm.Icono = Recursos.BitmapImage("/Resources/img/16x16/check_grayscale.png")
             End If
             Yield comm

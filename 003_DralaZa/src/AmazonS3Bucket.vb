@@ -201,7 +201,7 @@ Public Class AmazonS3Bucket
     Public Function FilePermission(key As String) As AccessType
         Dim amazonKey = TryCast(Me.CurrentCredentials, IAmazonKey)
         If amazonKey Is Nothing OrElse amazonKey.UseAnonymousAccess Then
-            Return If(FileExists(key), AccessType.Read, AccessType.D)
+            Return If(FileExists(key), AccessType.R, AccessType.D)
         End If
         Try
             Using c = Client()
@@ -209,7 +209,7 @@ Public Class AmazonS3Bucket
                 Dim ownerId = acl.Owner?.Id
                 Dim writes = If(acl.Grants, New List(Of S3Grant)).Any(Function(g) (g.Permission = S3Permission.FULL_CONTROL OrElse g.Permission = S3Permission.WRITE) AndAlso
                                                                              (g.Grantee?.CanonicalUser = ownerId OrElse ownerId Is Nothing))
-                Return If(writes, AccessType.ReadWrite, AccessType.Read)
+                Return If(writes, AccessType.RW, AccessType.R)
             End Using
         Catch ex As AmazonS3Exception
             Return AccessType.D

@@ -59,7 +59,7 @@ Public Class AmazonS3FileLocation
             If Bucket IsNot Nothing Then
                 ' Only an exact ReadWrite permission makes the location writable. Any other access
                 ' type leaves it read-only.
-                IsReadOnly = Not Bucket.FilePermission(Path) = AccessType.ReadWrite
+                IsReadOnly = Not Bucket.FilePermission(Path) = AccessType.RW
             End If
         Catch ex As Exception
             ' Any failure while resolving credentials or permissions leaves the location

@@ -26,7 +26,7 @@ Public Class GitHubToken
                 ' Fetching the current user makes GitHub authenticate the token and tells us
                 ' its login.
                 Dim user = GitHubDrive.ProductHeader.CreateNewClient(Me).User.Current().Result
-                resultado = New ExecutionResult(Language.Literals.TheCredentialsAreCorrectTheUserAssociatedToThisAccountIsColonParameter.Formato(user.Login), ExecutionResultType.Ok)
+                resultado = New ExecutionResult(Language.Literals.TheCredentialsAreCorrectTheUserAssociatedToThisAccountIsColonParameter.Formato(user.Login), ExecutionResultType.Correct)
             Catch ex As AggregateException
                 ' The task wraps the API error, so the inner exception carries the useful
                 ' message.

@@ -11,7 +11,7 @@ Public Class ReleaseProjectAction
 
     Public Overloads Property UpdateInfo As UpdateInfo
 
-    Public Overloads Property ReleaseMode As ReleaseMode = ReleaseMode.NoRelease Implements IReleaseProjectAction.ReleaseMode
+    Public Overloads Property ReleaseMode As ReleaseMode = ReleaseMode.None Implements IReleaseProjectAction.ReleaseMode
 
     Public Overloads Property IsInitialRelease As Boolean Implements IReleaseProjectAction.IsInitialRelease
 
@@ -224,7 +224,7 @@ Public Class ReleaseProjectAction
         ' ExpirationMonths (6 by default) months after publication, passed through Monday.
         updateInfo0.VersionExpirationDate = Date.Now.AddMonths(ExpirationMonths).Monday
         updateInfo0.ImmediateUpdate = ImmediateUpdate
-        updateInfo0.Architecture = If(Architecture32, Architectures.X86, Architectures.X64)
+        updateInfo0.Architecture = If(Architecture32, Architectures.x32, Architectures.X64)
         UpdateInfo = updateInfo0
 
         SubActions.Execute(engine)
@@ -336,7 +336,7 @@ Public Class ReleaseProjectAction
     ''' </summary>
     Public ReadOnly Property SetupName As String
         Get
-            Dim arquitectura As String = If(Architecture = Architectures.X86, "32", "")
+            Dim arquitectura As String = If(Architecture = Architectures.x32, "32", "")
             If ReleaseMode = ReleaseMode.Squirrel Then
                 Return String.Format("Setup{0}{1}-{2}.exe", Project.Name, arquitectura, Version.Version3).NoTranslate
             ElseIf ReleaseMode = ReleaseMode.MSI Then
@@ -407,7 +407,7 @@ Public Class ReleaseProjectAction
 
     Public ReadOnly Property Architecture As Architectures
         Get
-            Return If(Architecture32, Architectures.X86, Architectures.X64)
+            Return If(Architecture32, Architectures.x32, Architectures.X64)
         End Get
     End Property
 
@@ -483,7 +483,7 @@ Public Class ReleaseProjectAction
     ''' actions, not when CreateActions is called.
     ''' </summary>
     Protected Overrides Iterator Function CreateActions() As IEnumerable(Of EngineAction)
-        If ReleaseMode = ReleaseMode.NoRelease Then Throw New SydadexException(LNG.TheReleaseModeHasNotBeenSet)
+        If ReleaseMode = ReleaseMode.None Then Throw New SydadexException(LNG.TheReleaseModeHasNotBeenSet)
         If ReleaseMode = ReleaseMode.MSI And UpgradeCode Is Nothing Then Throw New SydadexException(LNG.TheUpgradeCodeHasNotBeenSet)
         ' Version must be set from here on: NugetPackage, SetupName, EventName and the tag name
         ' read Version and throw a NullReferenceException if it is Nothing.

@@ -8,7 +8,7 @@ Public Class ApiData
 
     Public ReadOnly Property IsDirectory As Boolean Implements IApiData.IsDirectory
         Get
-            Return Me.DirectoryKind<>ApiDirectoryKind.NotDirectory
+            Return Me.DirectoryKind<>ApiDirectoryKind.None
         End Get
     End Property
 

@@ -21,24 +21,12 @@ Public Enum Architectures
     x32
     <NonTranslatableDescription("x64")>
     x64
-    ''' <summary>
-    ''' The 32-bit architecture under its usual name.
-    ''' </summary>
-    X86 = x32
     <NonTranslatableDescription("AnyCPU")>
     AnyCPU
 End Enum
 
 Public Enum ExecutionResultType
     Correct
-    ''' <summary>
-    ''' The same as Correct.
-    ''' </summary>
-    Ok = Correct
-    ''' <summary>
-    ''' A correct result whose message is shown to the user as information.
-    ''' </summary>
-    Info = Correct
     Warning
     [Error]
     Cancel
@@ -46,8 +34,4 @@ Public Enum ExecutionResultType
     ''' Nothing was run: the result is known without running (a join guaranteed by a foreign key).
     ''' </summary>
     [Nothing]
-    ''' <summary>
-    ''' The same as Correct.
-    ''' </summary>
-    Success = Correct
 End Enum

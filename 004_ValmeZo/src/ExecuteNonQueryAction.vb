@@ -17,7 +17,7 @@ Public Class ExecuteNonQueryAction : Inherits EngineAction
         ' An explicit Connection takes precedence over the engine's connection.
         Dim cnx = Connection.IfIsNull(engine.Connection)
         ' Only the local cnx is replaced by the clone. The Connection property is left unchanged.
-        If Sentence.Type = InstructionType.CREATE_DATABASE Then cnx = cnx.CloneWithoutDefaultDatabase()
+        If Sentence.Type = InstructionType.CreateDatabase Then cnx = cnx.CloneWithoutDefaultDatabase()
         Dim req = New SydadexSqlExecutionRequest(Sentence, engine)
         Me.ExecuteNonQuery(cnx, req, engine)
     End Sub

@@ -16,16 +16,6 @@ Public Enum ExecutionStatus
     <Image(Images16.Delete, Images24.Delete)>
     [Error]
     ''' <summary>
-    ''' Not started yet: the same as Waiting.
-    ''' </summary>
-    <Image(Images24.Clock)>
-    Pending = Waiting
-    ''' <summary>
-    ''' Ended correctly: the same as Correct.
-    ''' </summary>
-    <Image(Images16.Check, Images24.Check)>
-    Completed = Correct
-    ''' <summary>
     ''' Nothing run yet.
     ''' </summary>
     None = -1

@@ -18,7 +18,7 @@ Public Module ExtensionesDeAuthenticationMode
 
     <Extension> Public Function HasReadAccess(accesType As AccessType) As Boolean
         ' Only All and Read grant read access.
-        Return accesType = AccessType.All Or accesType = AccessType.Read
+        Return accesType = AccessType.All Or accesType = AccessType.R
     End Function
 
 End Module

@@ -56,7 +56,7 @@ Public Module ExtensionesDeCatalogos
     Public Function TodosLosIdiomasDelCatalogo(ByVal cat As ICommonCatalog) As IEnumerable(Of Languages)
         ' Except also removes duplicates and keeps first-seen order. Example: default A with
         ' secondary {B, A, None} gives {A, B}.
-        Return ({cat.DefaultLanguage}.Concat(cat.SecondaryLanguages.EmptyIfNull)).Except({Languages.None})
+        Return ({cat.DefaultLanguage}.Concat(cat.SecondaryLanguages.EmptyIfNull)).Except({Languages.SystemLanguage})
     End Function
     <Runtime.CompilerServices.Extension()> _
     Public Function ObjetosQueUsanElParametro(ByVal cat As ICommonCatalog, ByVal param As Parameter) As IEnumerable(Of ICommonBusinessItem)

@@ -41,7 +41,7 @@ Public Module ExtensionesDeReport
     ''' null or empty list affects no sheet.
     ''' </summary>
     <Extension()> Public Function IsAffectedBy(sheet As ISheet, p As PredicateBase) As Boolean
-        If p.SheetFilterMode = SheetFilterMode.AllSheets Then Return True
+        If p.SheetFilterMode = SheetFilterMode.[Global] Then Return True
         Return Not p.SheetsFiltered.IsNullOrEmpty AndAlso p.SheetsFiltered.Contains(sheet.Guid)
     End Function
 
@@ -54,7 +54,7 @@ Public Module ExtensionesDeReport
         If pred.PanelFilterMode = PanelFilterMode.AllPanels OrElse panel Is panelOwner Then Return True
         ' Affects panels at or after the owner's position. With the owner at index 1, panels 1, 2
         ' and 3 are affected but panel 0 is not.
-        If pred.PanelFilterMode = PanelFilterMode.PreviousAndOwnerPanels Then Return panelOwner.Sheet.Panels.IndexOf(panelOwner) <= panelOwner.Sheet.Panels.IndexOf(panel)
+        If pred.PanelFilterMode = PanelFilterMode.NextPanels Then Return panelOwner.Sheet.Panels.IndexOf(panelOwner) <= panelOwner.Sheet.Panels.IndexOf(panel)
         If pred.PanelFilterMode = PanelFilterMode.OwnerPanel Then Return panel Is panelOwner
         ' Any other mode falls back to the explicit list of panel guids.
         Return pred.PanelsFiltered.Contains(panel.Guid)

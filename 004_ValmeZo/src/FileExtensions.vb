@@ -127,25 +127,6 @@ Public Enum FileExtensions
     ''' </summary>
     Unknown
     ''' <summary>
-    ''' Other names the ETL program uses for the kinds above: an ETL script is a .sql file, a
-    ''' serialized engine action (cro, YRJ) is a job, a catalog is a .metadata file. Each
-    ''' repeats its kind's description, so either name of the value finds it.
-    ''' </summary>
-    <ExtensionDescription(GetType(Language.Literals), "SqlFiles", "*.sql")>
-    etl = sql
-    <ExtensionDescription(GetType(Language.Literals), "Job", "*.job")>
-    cro = job
-    <ExtensionDescription(GetType(Language.Literals), "Job", "*.job")>
-    YRJ = job
-    <ExtensionDescription("Backup", "*.bak")>
-    BackUp = bak
-    <ExtensionDescription(GetType(Language.Literals), "Catalog", "*.metadata")>
-    SydadexCatalog = metadata
-    <ExtensionDescription("Markdown", "*.md|*.markdown")>
-    MarkdownFile = md
-    <ExtensionDescription("Microsoft Excel", "*.xlsx")>
-    Excel = xlsx
-    ''' <summary>
     ''' A wrapped script: the extension before .fw (x.sql.fw) says what it holds.
     ''' </summary>
     <ExtensionDescription("Framework", "*.fw")>
@@ -161,14 +142,6 @@ Public Enum FileExtensions
     ''' No extension: a file dialog without a default extension.
     ''' </summary>
     Empty
-    <ExtensionDescription(GetType(Language.Literals), "LocalCube", "*.cube")>
-    Cubo = cube
-    <ExtensionDescription(GetType(Language.Literals), "LocalCube", "*.cube")>
-    Cubes_XML = cube
-    <ExtensionDescription(GetType(Language.Literals), "All", "*.*")>
-    AllFiles = all
-    <ExtensionDescription(GetType(Language.Literals), "Job", "*.job")>
-    SydadexJob = job
     <ExtensionDescription("BACO", "*.baco")>
     BACO
     <ExtensionDescription("CCO", "*.cco")>

@@ -93,32 +93,6 @@ Public Enum Images16
     function_16x16
     Cube_Blue_16x16
     Schema
-    ''' <summary>
-    ''' Old names the desktop image map still uses, each the same value as the member it means.
-    ''' </summary>
-    FolderInformation = FolderInfo
-    BookOpen = Catalog
-    [Date] = DimensionDate
-    Number = DimensionNumber
-    Information2 = DimensionInfo
-    BulletBallBlueOpacity = BallBlueOpacity
-    BulletSquareYellow = SquareYellow
-    BDPSig = DocumentChart
-    DataBaseTable = Database
-    SqlTable = TableSql
-    SelectionAll = TableSqlSelected
-    UnitedKingdom = FlagEngland
-    France = FlagFrance
-    Germany = FlagGermany
-    Portugal = FlagPortugal
-    Spain = FlagSpain
-    Catalonia = FlagCatalonia
-    BasqueCountry = FlagBasque
-    Italy = FlagItaly
-    ArabLeague = FlagArab
-    Norway = FlagNorway
-    RussianFederation = FlagRussia
-    LoadingAnimado = Loading
 End Enum
 
 ''' <summary>
@@ -130,11 +104,6 @@ Public Enum Images24
     Loading
     RedLoading
     Delete
-    ''' <summary>
-    ''' Old names the desktop image map still uses, each the same value as the member it means.
-    ''' </summary>
-    LoadingAnimado = Loading
-    Forbidden = Delete
 End Enum
 
 ''' <summary>
@@ -160,21 +129,6 @@ Public Enum Images32
     FlagGermany
     FlagNorway
     FlagRussia
-    ''' <summary>
-    ''' Old names the desktop image map still uses, each the same value as the member it means.
-    ''' </summary>
-    BDPSig = DocumentChart
-    UnitedKingdom = FlagEngland
-    France = FlagFrance
-    Germany = FlagGermany
-    Portugal = FlagPortugal
-    Spain = FlagSpain
-    Catalonia = FlagCatalonia
-    BasqueCountry = FlagBasque
-    Italy = FlagItaly
-    ArabLeague = FlagArab
-    Norway = FlagNorway
-    RussianFederation = FlagRussia
 End Enum
 
 ''' <summary>

@@ -13,21 +13,6 @@ Public Enum Languages
     <Image(Images32.FlagGeneric)>
     <UITranslationAvailable>
     SystemLanguage = 0
-    ''' <summary>
-    ''' No language chosen: the system's. Same attributes as SystemLanguage, so that the name the
-    ''' value shows as does not matter.
-    ''' </summary>
-    <DescriptionAttribute(GetType(Literals), "SystemLanguage")>
-    <Image(Images32.FlagGeneric)>
-    <UITranslationAvailable>
-    None = SystemLanguage
-    ''' <summary>
-    ''' Any language: the same as SystemLanguage.
-    ''' </summary>
-    <DescriptionAttribute(GetType(Literals), "SystemLanguage")>
-    <Image(Images32.FlagGeneric)>
-    <UITranslationAvailable>
-    Any = SystemLanguage
 
     <DescriptionAttribute("es", GetType(Literals), "Spanish")>
     <Image(Images16.FlagSpain, Images32.FlagSpain)>

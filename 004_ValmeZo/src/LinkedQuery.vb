@@ -71,7 +71,7 @@ Public Class LinkedQuery
          Dim activeFilters = LinkedQueries?.Predicates?.EmptyIfNull _
               .Select(Of PredicateBase)(Function(p) CType(p, PredicateBase)) _
               .Where(Function(p) p.IsEnabled AndAlso EsCompatibleCon(p))
-         strFilters = TiposUnionFiltros.Y.ConcatFilters(activeFilters)
+         strFilters = TiposUnionFiltros.[And].ConcatFilters(activeFilters)
       End If
       Dim qry As String
       Dim params = ParameterDependent?.Parameters?.EmptyIfNull

@@ -38,7 +38,7 @@ Public Class NetworkProxy
   Public Shared Sub ConfigureProxy()
     ' A missing proxy configuration is treated the same as SystemDefault.
     With Config.Common.Environment?.Proxy
-      If .IsNull OrElse .ProxyType = ProxyTypes.SystemDefault Then
+      If .IsNull OrElse .ProxyType = ProxyTypes.Auto Then
         'Proxy del sistema:
         WebRequest.DefaultWebProxy = WebRequest.GetSystemWebProxy
       ElseIf .ProxyType = ProxyTypes.Proxy Then
@@ -67,7 +67,7 @@ Public Class NetworkProxy
   ''' <remarks></remarks>
   Public Shared Function CurrentProxyDescription() As String
     With Config.Common.Environment?.Proxy
-      If .IsNull OrElse .ProxyType = ProxyTypes.SystemDefault Then
+      If .IsNull OrElse .ProxyType = ProxyTypes.Auto Then
         Dim u = SydadexServerAnalysisInfo.DemoServerUri
         Dim proxy As Uri = Nothing
         If WebRequest.DefaultWebProxy IsNot Nothing Then proxy = WebRequest.DefaultWebProxy.GetProxy(u)

@@ -11,20 +11,6 @@ Public Enum PanelFilterMode
 
     SpecificPanels 'A una llista especifica de panels
 
-    ''' <summary>
-    ''' Name of NextPanels as the filters of the panels read it: the owner panel and the panels
-    ''' after it.
-    ''' </summary>
-    PreviousAndOwnerPanels = NextPanels
 
-    ''' <summary>
-    ''' The names the desktop filter commands use: Global is every panel, GlobalBelow the owner
-    ''' panel and the ones after it, Panel only the owner panel, PanelExcluded the panels listed
-    ''' in PanelsFiltered.
-    ''' </summary>
-    [Global] = AllPanels
-    GlobalBelow = NextPanels
-    Panel = OwnerPanel
-    PanelExcluded = SpecificPanels
 
 End Enum

@@ -25,15 +25,5 @@ Public Enum ParametersDataType
     ''' </summary>
     <DescriptionAttribute(GetType(Literals), "Image")>
     Picture
-    ''' <summary>
-    ''' The same as BusinessItem.
-    ''' </summary>
-    <DescriptionAttribute(GetType(Literals), "BusinessItem")>
-    CatalogItem = BusinessItem
-    ''' <summary>
-    ''' The same as String.
-    ''' </summary>
-    <DescriptionAttribute(GetType(Literals), "_String")>
-    PlainText = [String]
 End Enum
 #End If

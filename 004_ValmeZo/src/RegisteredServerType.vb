@@ -4,12 +4,4 @@ Public Enum RegisteredServerType
     ''' </summary>
     Server
     Location
-    ''' <summary>
-    ''' A Sydadex server, reached at its address: the same as Server.
-    ''' </summary>
-    SydadexServer = Server
-    ''' <summary>
-    ''' An external server reached as a directory location: the same as Location.
-    ''' </summary>
-    ExternalServer = Location
 End Enum

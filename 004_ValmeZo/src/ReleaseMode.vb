@@ -1,10 +1,6 @@
 Public Enum ReleaseMode
     <NonTranslatableDescription("Development")>
     None
-    ''' <summary>
-    ''' No release mode chosen yet: the same value as None.
-    ''' </summary>
-    NoRelease = None
 
     <NonTranslatableDescription("Standard Release")>
     Squirrel

@@ -337,7 +337,7 @@ Public Class Report
                         query.EsCompatibleCon(crit)
 
     If Not filters.IsNullOrEmpty Then
-      Yield Sql.TiposUnionFiltros.Y.ConcatFilters(filters)
+      Yield Sql.TiposUnionFiltros.[And].ConcatFilters(filters)
     End If
   End Function
 End Class

@@ -264,7 +264,7 @@ Public Class SiteRouter
         ' Mode Ninguno grants access to every route. Any other mode needs read access on the
         ' route's handler.
         If user.Mode = SydadexAuthenticationMode.None Then Return True
-        Return user.IsAuthorized(route.Handler, AccessType.Read)
+        Return user.IsAuthorized(route.Handler, AccessType.R)
     End Function
 
     ''' <summary>

@@ -27,11 +27,6 @@ Public Enum SydadexProducts
     SydadexErp
     <Description("Sydadex Jobs")>
     SydadexJobs
-    ''' <summary>
-    ''' The job executor: the same as SydadexJobs.
-    ''' </summary>
-    <Description("Sydadex Jobs")>
-    Executor = SydadexJobs
     <Description("Sydadex Server")>
     SydadexServer
     ''' <summary>

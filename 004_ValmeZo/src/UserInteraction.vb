@@ -66,7 +66,7 @@ Public MustInherit Class UserInteraction
     End Sub
     Public Shared Sub Box(exeResult As ExecutionResult)
         Select Case exeResult.ResultType
-            Case ExecutionResultType.Info
+            Case ExecutionResultType.Correct
                 Box(exeResult.Message)
             Case ExecutionResultType.Warning
                 BoxWarning(exeResult.Message)
@@ -86,12 +86,12 @@ Public MustInherit Class UserInteraction
         Dim head As String = String.Format(Language.Literals.JoinDateAndDurationOfVerificationParameters, exeResult.Date.ToLocalDateTimeString, exeResult.Duration?.Round(2))
         ' A plain Info result with no duration shows only its message. Info with a duration shows
         ' only the header, and the message is left out.
-        If exeResult.ResultType = ExecutionResultType.Info AndAlso exeResult.Message.IsNotNullOrEmpty AndAlso exeResult.Duration Is Nothing Then
+        If exeResult.ResultType = ExecutionResultType.Correct AndAlso exeResult.Message.IsNotNullOrEmpty AndAlso exeResult.Duration Is Nothing Then
             Box(exeResult.Message)
             Return
         End If
         Select Case exeResult.ResultType
-            Case ExecutionResultType.Info
+            Case ExecutionResultType.Correct
                 Box(head)
             Case ExecutionResultType.Warning
                 BoxWarning(head & vbNewLine & vbNewLine & exeResult.Message)

@@ -27,7 +27,7 @@ Public Module ExtensionesDeEtlOptions
             Return New ExecutionResult(Language.Literals.TheNameOfTheEndDateColumnIsNotValid, ExecutionResultType.Error)
         Else
             ' Information with an empty message means every name passed.
-            Return New ExecutionResult(String.Empty, ExecutionResultType.Info)
+            Return New ExecutionResult(String.Empty, ExecutionResultType.Correct)
         End If
     End Function
 

@@ -40,7 +40,7 @@ Friend Module ExtensionesDeFileInfo
     ''' </summary>
     <System.Runtime.CompilerServices.Extension()>
     Public Function IsTempFilename(ByVal file As FileInfo) As Boolean
-        Return file IsNot Nothing AndAlso file.FileExtension() = FileExtensions.BackUp AndAlso file.NameWithoutExtension.Contains(".")
+        Return file IsNot Nothing AndAlso file.FileExtension() = FileExtensions.bak AndAlso file.NameWithoutExtension.Contains(".")
     End Function
 
     ''' <summary>

@@ -18,7 +18,7 @@ Public Module ExtensionesDeWorkflow
         Dim si = wf.GetInstruction(p)
         If si IsNot Nothing Then Return si.Comandos
         ' MainWindow(from) may be Nothing, in which case a Nothing code view is passed on.
-        If wf.WorkflowType = WorkflowType.Archivo Then Return wf.File.Commands(from.MainWindow()?.CodeView, p)
+        If wf.WorkflowType = WorkflowType.ExecuteFile Then Return wf.File.Commands(from.MainWindow()?.CodeView, p)
 
 
         ' The "OpenInEditor" Id identifies the editor command among the others.
@@ -32,14 +32,14 @@ Public Module ExtensionesDeWorkflow
     <Runtime.CompilerServices.Extension>
     Public Function Icon(ByVal wf As Workflow, ByVal p As Proyecto) As System.Windows.Media.ImageSource
         If wf.WorkflowType = WorkflowType.Source Then Return Recursos.BitmapImage("/Resources/img/16x16/elements1.png")
-        If wf.WorkflowType = WorkflowType.Archivo Then Return wf.File.Icono
+        If wf.WorkflowType = WorkflowType.ExecuteFile Then Return wf.File.Icono
         If wf.WorkflowType = WorkflowType.Release Then Return Recursos.BitmapImage("/Resources/img/16x16/elements2.png")
         If wf.WorkflowType = WorkflowType.Paquete Then Return Recursos.BitmapImage("/Resources/img/16x16/package.png")
         If wf.WorkflowType = WorkflowType.Trabajo Then Return Recursos.BitmapImage("/Resources/img/16x16/worker.png")
         ' The same table type gets a different icon when the project resolves its full name to
         ' a view.
-        If wf.WorkflowType = WorkflowType.Tabla Then Return If(TypeOf p.BuscarTablaOVista(wf.Table.FullName) Is ViewStatementInfo, Recursos.BitmapImage("/Resources/img/16x16/icon_databaseview.gif"), Recursos.BitmapImage("/Resources/img/16x16/table_sql.png"))
-        If wf.WorkflowType = WorkflowType.Carpeta Then Return Recursos.BitmapImage("/Resources/img/16x16/branch.png")
+        If wf.WorkflowType = WorkflowType.ExecuteTable Then Return If(TypeOf p.BuscarTablaOVista(wf.Table.FullName) Is ViewStatementInfo, Recursos.BitmapImage("/Resources/img/16x16/icon_databaseview.gif"), Recursos.BitmapImage("/Resources/img/16x16/table_sql.png"))
+        If wf.WorkflowType = WorkflowType.Serie Then Return Recursos.BitmapImage("/Resources/img/16x16/branch.png")
         ' Unlisted workflow types get no icon.
         Return Nothing
     End Function
@@ -53,11 +53,11 @@ Public Module ExtensionesDeWorkflow
 
     <Runtime.CompilerServices.Extension>
     Public Function LastLogsSql(ByVal wf As Workflow) As String
-        If wf.WorkflowType = WorkflowType.Tabla Then Return wf.Table.LastLogsSql
+        If wf.WorkflowType = WorkflowType.ExecuteTable Then Return wf.Table.LastLogsSql
         ' Package logs are keyed by the procedure name, bracketed where needed.
         If wf.WorkflowType = WorkflowType.Paquete Then Return wf.ProcedureName.EncorchetaSiToca.LastLogsSql
         ' File items have no log query.
-        If wf.WorkflowType = WorkflowType.Archivo Then Return Nothing
+        If wf.WorkflowType = WorkflowType.ExecuteFile Then Return Nothing
         ' Remaining types are logged under "WORKFLOW <name>", e.g. "WORKFLOW Load" for a
         ' workflow named Load.
         Return $"WORKFLOW {wf.Name}".NoTranslate.LastLogsSql

@@ -28,7 +28,7 @@ Public Class FileSDLViewModel
 	End Function
 	
 	Protected Overrides Function DefaultExtension() As FileExtensions
-		Return FileExtensions.YRJ
+		Return FileExtensions.job
 	End Function
 	
 	Protected Overrides Function DefaultDirectory() As IO.DirectoryInfo

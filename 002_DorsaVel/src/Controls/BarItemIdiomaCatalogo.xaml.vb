@@ -21,7 +21,7 @@ Public Class BarItemIdiomaCatalogo : Inherits DevExpress.Xpf.Bars.BarButtonItem
     End Property
 
     ''' <summary>
-    ''' Reads the language from the new catalog. The value is Languages.Any when there is no catalog
+    ''' Reads the language from the new catalog. The value is Languages.SystemLanguage when there is no catalog
     ''' or it returns no language.
     ''' </summary>
     Private Shared Sub CatalogoCambiado(biic As BarItemIdiomaCatalogo, e As DependencyPropertyChangedEventArgs)
@@ -52,7 +52,7 @@ Public Class BarItemIdiomaCatalogo : Inherits DevExpress.Xpf.Bars.BarButtonItem
 #End Region
 
     Private Sub UpdateSelectedCatalogLanguage()
-        SelectedCatalogLanguage = (Catalogo?.GetSelectedLanguage).IfIsNull(Languages.Any)
+        SelectedCatalogLanguage = (Catalogo?.GetSelectedLanguage).IfIsNull(Languages.SystemLanguage)
     End Sub
 
     Public ReadOnly Property ChangeCatalogLanguageCommand As Comando = New Comando(AddressOf ChangeCatalogLanguage)

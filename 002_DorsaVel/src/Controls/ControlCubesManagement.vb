@@ -88,7 +88,7 @@ Public Class ControlCubesManagement
         If LocalCubesFolder Is Nothing OrElse Not LocalCubesFolder.Exists Then Return
         ' Only files in the top folder that match the cube pattern are read. Subfolders are
         ' skipped.
-        For Each file In LocalCubesFolder.GetFilesTopDirectory(FileExtensions.Cubo.Pattern)
+        For Each file In LocalCubesFolder.GetFilesTopDirectory(FileExtensions.cube.Pattern)
             Cubes.Add(New Cube(New FileLocation(file)))
         Next
     End Sub

@@ -79,7 +79,7 @@ Public Class ControlProxy
             Dim nuevoProxy As NetworkProxy = Nothing
             ' Choosing SinProxy stores Nothing. Any other type builds a new NetworkProxy from all
             ' fields on every edit, rather than changing the bound object.
-            If _ProxyType.SelectedValue <> ProxyTypes.SinProxy Then
+            If _ProxyType.SelectedValue <> ProxyTypes.None Then
                 nuevoProxy = New NetworkProxy() With {.ProxyType = _ProxyType.SelectedValue, .Address = _Address.Text, .Port = _Port.EditValue, .Username = _User.Text, .Password = _Password.Text, .Domain = _Domain.Text}
             End If
             Me.Proxy = nuevoProxy
@@ -100,7 +100,7 @@ Public Class ControlProxy
                     _Password.Text = Proxy.Password
                 Else
                     ' Only the selector is reset; the other boxes keep their last text.
-                    _ProxyType.SelectedValue = ProxyTypes.SinProxy
+                    _ProxyType.SelectedValue = ProxyTypes.None
                 End If
             End If
             IsUpdatingProperties = False

@@ -72,7 +72,7 @@ Public Class ControlRegisteredServerAccessiblePaths
     ''' The one-element default array is a single instance shared by every control, so it must not
     ''' be modified.
     ''' </summary>
-    Public Shared ReadOnly FileExtensionsProperty As DependencyProperty = DependencyProperty.Register("FileExtensions", GetType(IEnumerable(Of FileExtensions)), GetType(ControlRegisteredServerAccessiblePaths), New FrameworkPropertyMetadata({ValmeZo.FileExtensions.AllFiles}))
+    Public Shared ReadOnly FileExtensionsProperty As DependencyProperty = DependencyProperty.Register("FileExtensions", GetType(IEnumerable(Of FileExtensions)), GetType(ControlRegisteredServerAccessiblePaths), New FrameworkPropertyMetadata({ValmeZo.FileExtensions.all}))
     Public Property SelectedPath As String
         Get
             Return GetValue(SelectedPathProperty)

@@ -59,7 +59,7 @@ Public Class ListViewCubes
         ' The properties panel opens even when LocalCubesFolder is Nothing. In that case the new
         ' cube gets no file, is discarded, and nothing is added.
         If PanelCubeProperties.EditCube(newCube) AndAlso LocalCubesFolder IsNot Nothing Then
-            Dim file As FileInfo = LocalCubesFolder.FindAvailableFileName(newCube.DataBaseSchema, FileExtensions.Cubes_XML)
+            Dim file As FileInfo = LocalCubesFolder.FindAvailableFileName(newCube.DataBaseSchema, FileExtensions.cube)
             newCube.CubeLocation = New FileLocation(file)
             ' Saved before being returned, so every cube added to the list already has its file.
             newCube.Save()

@@ -61,7 +61,7 @@ Namespace Paneles
             ' Task.Run keeps the connection attempt off the UI thread so the panel stays
             ' responsive while it waits.
             Dim res = Await System.Threading.Tasks.Task.Run(Function() dts.TestConnection)
-            If res.ResultType = ExecutionResultType.Ok Then
+            If res.ResultType = ExecutionResultType.Correct Then
                 img.Foreground = Brushes.Green
                 img.Text = Literals.Available
                 img.ImageSource = Recursos.BitmapImage("/Resources/img/24x24/check2.png")

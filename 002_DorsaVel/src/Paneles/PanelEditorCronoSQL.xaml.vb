@@ -203,7 +203,7 @@ Partial Public Class PanelEditorCronoSQL
         End If
 
         If VerificationError Is Nothing Then
-            Return New ExecutionResult(Literals.TheSQLStatementIsCorrect, ExecutionResultType.Ok)
+            Return New ExecutionResult(Literals.TheSQLStatementIsCorrect, ExecutionResultType.Correct)
         Else
             Return New ExecutionResult(VerificationError)
         End If
@@ -289,7 +289,7 @@ Partial Public Class PanelEditorCronoSQL
         ' The changes count as accepted only when verification is Ok. Otherwise the result is
         ' shown to the user and False is returned.
         Dim result = Verify
-        If result.ResultType = ExecutionResultType.Ok Then
+        If result.ResultType = ExecutionResultType.Correct Then
             Return True
         Else
             UserInteraction.Box(result)

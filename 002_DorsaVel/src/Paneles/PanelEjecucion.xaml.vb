@@ -116,17 +116,17 @@ Public Partial Class PanelEjecucion
         VentanaBase.MostrarVentanaNoModal(New PanelEjecucion(action, engineContext))
     End Sub
 
-    Public ReadOnly Property ShowLogCommand As New Comando(AddressOf ShowLog, Function() Me.Status <> ExecutionStatus.Pending)
+    Public ReadOnly Property ShowLogCommand As New Comando(AddressOf ShowLog, Function() Me.Status <> ExecutionStatus.Waiting)
     ''' <summary>
     ''' Stays enabled while Executing, because calling Ejecutar then cancels the run. The same
     ''' button doubles as cancel.
     ''' </summary>
-    Public ReadOnly Property ExecuteCommand As New Comando(AddressOf Ejecutar, Function() {ExecutionStatus.Pending, ExecutionStatus.Executing}.Contains(Me.Status))
+    Public ReadOnly Property ExecuteCommand As New Comando(AddressOf Ejecutar, Function() {ExecutionStatus.Waiting, ExecutionStatus.Executing}.Contains(Me.Status))
     ''' <summary>
     ''' Folder and action properties can only be edited before the job runs.
     ''' </summary>
-    Public ReadOnly Property OpenEnginePropertiesCommand As New Comando(AddressOf OpenEngineProperties, Function() Me.Status = ExecutionStatus.Pending)
-    Public ReadOnly Property OpenActionPropertiesCommand As New Comando(AddressOf OpenActionProperties, Function() Me.Status = ExecutionStatus.Pending)
+    Public ReadOnly Property OpenEnginePropertiesCommand As New Comando(AddressOf OpenEngineProperties, Function() Me.Status = ExecutionStatus.Waiting)
+    Public ReadOnly Property OpenActionPropertiesCommand As New Comando(AddressOf OpenActionProperties, Function() Me.Status = ExecutionStatus.Waiting)
 
     Private Sub OpenEngineProperties()
         PanelFolderProperties.Show(EngineContext)
@@ -217,12 +217,12 @@ Public Class ActionViewModel
 
     Public ReadOnly Property Duration As Double?
         Get
-            If Status <> ExecutionStatus.Pending Then Return Me.Action.Duration.TotalSeconds
+            If Status <> ExecutionStatus.Waiting Then Return Me.Action.Duration.TotalSeconds
             Return Nothing
         End Get
     End Property
 
-    Private _Status As ExecutionStatus = ExecutionStatus.Pending
+    Private _Status As ExecutionStatus = ExecutionStatus.Waiting
     Public Property Status As ExecutionStatus
         Get
             Return _Status

@@ -107,7 +107,7 @@ Namespace Paneles
                         ' are shown like a success message.
                         Try
                             testHost.DownloadString(0)
-                            box = New ExecutionResult(String.Format(Literals.ParameterHasBeenAccessedSuccessfully, testHost.ToString), ExecutionResultType.Info)
+                            box = New ExecutionResult(String.Format(Literals.ParameterHasBeenAccessedSuccessfully, testHost.ToString), ExecutionResultType.Correct)
                         Catch ex As Exception
                             box = New ExecutionResult(ex.Message, ExecutionResultType.Error)
                         End Try

@@ -21,13 +21,13 @@ Partial Public Class PanelParametro
         Set(value As PanelParametroViews)
             Select Case value
                 Case PanelParametroViews.BusinessItem
-                    Parameter.DataType = ParametersDataType.CatalogItem
+                    Parameter.DataType = ParametersDataType.BusinessItem
                 Case PanelParametroViews.Expression
                     Parameter.DataType = ParametersDataType.Expression
                 Case Else
                     ' _View still holds the previous view here. When it is 0, the first assignment
                     ' does not reset the loaded DataType to PlainText.
-                    If _View <> 0 Then Parameter.DataType = ParametersDataType.PlainText
+                    If _View <> 0 Then Parameter.DataType = ParametersDataType.[String]
             End Select
             _View = value
         End Set
@@ -62,7 +62,7 @@ Partial Public Class PanelParametro
     ''' </summary>
     Private Sub OnLoaded()
         If Parameter?.Value Is Nothing Then Return
-        If Parameter.DataType = ParametersDataType.CatalogItem Then
+        If Parameter.DataType = ParametersDataType.BusinessItem Then
             View = PanelParametroViews.BusinessItem
         ElseIf Parameter.DataType = ParametersDataType.Expression Then
             View = PanelParametroViews.Expression

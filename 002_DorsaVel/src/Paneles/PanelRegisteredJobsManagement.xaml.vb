@@ -10,7 +10,7 @@ Partial Public Class PanelRegisteredJobsManagement
     ''' </summary>
     Public ReadOnly Property ShowStatusBar As Boolean
         Get
-            Return EntryAssembly.Product = SydadexProducts.Executor
+            Return EntryAssembly.Product = SydadexProducts.SydadexJobs
         End Get
     End Property
 

@@ -60,7 +60,7 @@ Public Class PanelRegisteredServer : Inherits PanelBase
 
     Public ReadOnly Property IsSydadexServer As Boolean
         Get
-            Return RegisteredServerType = RegisteredServerType.SydadexServer
+            Return RegisteredServerType = RegisteredServerType.Server
         End Get
     End Property
 
@@ -127,7 +127,7 @@ Public Class PanelRegisteredServer : Inherits PanelBase
         End Try
     End Sub
 
-    Public ReadOnly Property ShowContentCommand As New Comando(AddressOf ShowContent, Function() RegisteredServerType = RegisteredServerType.ExternalServer)
+    Public ReadOnly Property ShowContentCommand As New Comando(AddressOf ShowContent, Function() RegisteredServerType = RegisteredServerType.Location)
 
     Private Sub ShowContent()
         PanelRegisteredServerExplorer.Show(New RegisteredServer() With {
@@ -141,7 +141,7 @@ Public Class PanelRegisteredServer : Inherits PanelBase
     ''' <summary>
     ''' Needs an absolute URI, because credentials are keyed by its host.
     ''' </summary>
-    Public ReadOnly Property ConfigureCredentialsCommand As New Comando(AddressOf ConfigureCredentials, Function() RegisteredServerType = RegisteredServerType.SydadexServer AndAlso ServerUri.IsWellFormedAbsoluteUri)
+    Public ReadOnly Property ConfigureCredentialsCommand As New Comando(AddressOf ConfigureCredentials, Function() RegisteredServerType = RegisteredServerType.Server AndAlso ServerUri.IsWellFormedAbsoluteUri)
 
     Private Sub ConfigureCredentials()
         Dim credentials = Me.CurrentServerCredentials
@@ -164,7 +164,7 @@ Public Class PanelRegisteredServer : Inherits PanelBase
         End If
     End Sub
 
-    Public ReadOnly Property DeleteCredentialsCommand As New Comando(AddressOf DeleteCredentials, Function() RegisteredServerType = RegisteredServerType.SydadexServer AndAlso ServerUri.IsWellFormedAbsoluteUri)
+    Public ReadOnly Property DeleteCredentialsCommand As New Comando(AddressOf DeleteCredentials, Function() RegisteredServerType = RegisteredServerType.Server AndAlso ServerUri.IsWellFormedAbsoluteUri)
 
     Private Sub DeleteCredentials()
         Dim credentialsToDelete = CurrentServerCredentials
@@ -177,7 +177,7 @@ Public Class PanelRegisteredServer : Inherits PanelBase
     Public Overrides Function GuardarCambios() As Boolean
         ' Only the location that matches the chosen type is kept. The other is cleared before
         ' saving.
-        If RegisteredServerType = RegisteredServerType.SydadexServer Then
+        If RegisteredServerType = RegisteredServerType.Server Then
             DirectoryLocation = Nothing
         Else
             ServerUri = Nothing

@@ -13,7 +13,7 @@ Public Class PanelSelectDefaultConnection
 #Disable Warning CA1065
     Public ReadOnly Property IsCustomServer As Boolean
         Get
-            Return SqlServerVersion = SqlServerVersions.Custom
+            Return SqlServerVersion = SqlServerVersions.Other
         End Get
     End Property
 #Enable Warning CA1065
@@ -37,12 +37,12 @@ Public Class PanelSelectDefaultConnection
             ' string, empty included, is treated as a custom server name.
             If Value.Server = SqlServerVersions.SqlServer2008R2.DescriptionAttribute Then
                 SqlServerVersion = SqlServerVersions.SqlServer2008R2
-            ElseIf Value.Server = SqlServerVersions.SqlServer2012.DescriptionAttribute Then
-                SqlServerVersion = SqlServerVersions.SqlServer2012
-            ElseIf Value.Server = SqlServerVersions.SqlServer2014.DescriptionAttribute Then
-                SqlServerVersion = SqlServerVersions.SqlServer2014
+            ElseIf Value.Server = SqlServerVersions.v11.DescriptionAttribute Then
+                SqlServerVersion = SqlServerVersions.v11
+            ElseIf Value.Server = SqlServerVersions.v12.DescriptionAttribute Then
+                SqlServerVersion = SqlServerVersions.v12
             Else
-                SqlServerVersion = SqlServerVersions.Custom
+                SqlServerVersion = SqlServerVersions.Other
                 ServerName = Value.Server
             End If
             IntegratedSecurity = Value.IntegratedSecurity
@@ -58,7 +58,7 @@ Public Class PanelSelectDefaultConnection
         Get
             ' For a named version the server name is the version description, so text stored for a
             ' custom server is ignored.
-            If SqlServerVersion = SqlServerVersions.Custom Then Return ServerNameProperty Else Return SqlServerVersion.DescriptionAttribute
+            If SqlServerVersion = SqlServerVersions.Other Then Return ServerNameProperty Else Return SqlServerVersion.DescriptionAttribute
         End Get
         Set(ByVal Value As String)
             ServerNameProperty = Value
@@ -147,7 +147,7 @@ Public Class PanelSelectDefaultConnection
         ' The test runs first, so an unreachable server is reported as a result message instead of
         ' failing inside the action.
         Dim Result = ConnectionToServer.TestConnection
-        If Result.ResultType = ExecutionResultType.Success Then
+        If Result.ResultType = ExecutionResultType.Correct Then
             Dim Context As New Common.EngineContext With {.Connection = ConnectionToServer}
             Dim Action As New CreateDatabaseAction(DatabaseName)
             Try
@@ -168,7 +168,7 @@ Public Class PanelSelectDefaultConnection
             Exit Sub
         End If
         Dim Result = ConnectionToServer.TestConnection
-        If Result.ResultType = ExecutionResultType.Success Then
+        If Result.ResultType = ExecutionResultType.Correct Then
             ' Dropping deletes the whole database and its content, so it runs only after the user
             ' confirms. A "no" answer does nothing.
             If UserInteraction.Question(String.Format(ValmeZo.Language.Literals.TheDatabaseParameterIsGoingToBeDeletedWithAllItsContentAskAreSureWantContinue, DatabaseName)) Then

@@ -15,7 +15,7 @@ Partial Public Class PanelSelectRegisteredJob
 
     Private Sub NewJob()
         Dim Options As New OpenFileDialogOptions With {.Title = Literals.SelectTheJob,
-                                                       .Extensions = {FileExtensions.SydadexJob}}
+                                                       .Extensions = {FileExtensions.job}}
         Dim File = OpenFileDialog.SelectFile(Options)
         ' Nothing means the dialog was cancelled, and the list stays unchanged.
         If File IsNot Nothing Then

@@ -89,14 +89,14 @@ Public Class PanelSmtpAccount
           message.From = AmazonSimpleMailAction.DefaultFromAddress(FromAddress, DisplayName)
           action.ExecuteDefault
           ' To was given exactly one address, so Single finds it.
-          result = New ExecutionResult(String.Format(ValmeZo.Language.Literals.EmailSentToParameter, message.To.Single.Address), ExecutionResultType.Success)
+          result = New ExecutionResult(String.Format(ValmeZo.Language.Literals.EmailSentToParameter, message.To.Single.Address), ExecutionResultType.Correct)
         Catch ex As Exception
           result = New ExecutionResult(ex.RelevantException.Message, ExecutionResultType.Error)
           ex.ExcepcionSilenciosa
         End Try
       End Sub)
     End If
-    If result.ResultType = ExecutionResultType.Success Then
+    If result.ResultType = ExecutionResultType.Correct Then
       VerificationImage = Recursos.BitmapImage("/Resources/img/32x32/server_from_client.png")
     Else
       VerificationImage = Recursos.BitmapImage("/Resources/img/32x32/server_error.png")

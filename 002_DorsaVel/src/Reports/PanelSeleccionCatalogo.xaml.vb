@@ -291,7 +291,7 @@ Partial Public Class PanelSeleccionCatalogo
 
         Dim visor As New Wpf.OpenFileDialogOptions
 
-        visor.Extensions = {FileExtensions.SydadexCatalog}
+        visor.Extensions = {FileExtensions.metadata}
         fs = OpenFileDialog.SelectFile(visor)
 
         ' A cancelled file dialog leaves the current selection untouched.

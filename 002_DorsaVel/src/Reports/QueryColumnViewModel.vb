@@ -127,7 +127,7 @@ Public Class QueryColumnViewModel
         ShowCommand = New Comando(Literals.Display, Sub() Visible = True, Function() Not Visible)
 
         BundleCommand = New Comando(Literals.Bundle,
-                                 Sub() SetBundleType(BundleType.Hidden),
+                                 Sub() SetBundleType(BundleType.Hide),
                                  Function() Not IsQueryBlocked() AndAlso Not Query.HasBundledColumnsHidden)
 
         BundleModeCommand = New Comando(Literals.Bundled,
@@ -1160,7 +1160,7 @@ Public Class QueryColumnViewModel
     ''' offered only for calculated columns.
     ''' </summary>
     Private Iterator Function BundleModeCommands() As IEnumerable(Of Comando)
-        Yield CreateBundleCommand(Literals.Hide, BundleType.Hidden)
+        Yield CreateBundleCommand(Literals.Hide, BundleType.Hide)
         Yield CreateBundleCommand(Literals.GroupVerb, BundleType.Groupper, Nothing)
         ' Recalculate is offered only to calculated columns. The check runs when the sequence is
         ' enumerated, not when the command is built.

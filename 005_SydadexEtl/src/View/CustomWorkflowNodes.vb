@@ -86,15 +86,15 @@ Namespace View
             ' EXECUTE, ExecuteFromHere, LastLogs.
             AddLastLogsCommand()
             AddExecuteFromHereCommand()
-            If wf.WorkflowType = WorkflowType.CallFile Then
+            If wf.WorkflowType = WorkflowType.ExecuteFile Then
                 Me.Texto = wf.File.Name
                 ' The missing-file check runs only when the node is built.
                 If Not wf.File.Exists Then
                     Me.Foreground = Brushes.Red
                 End If
-            ElseIf wf.WorkflowType = WorkflowType.Procedure Then
+            ElseIf wf.WorkflowType = WorkflowType.Paquete Then
                 Me.Texto = wf.Procedure.FullName
-            ElseIf wf.WorkflowType = WorkflowType.Table Then
+            ElseIf wf.WorkflowType = WorkflowType.ExecuteTable Then
                 Me.Texto = wf.Table.FullName
             ElseIf wf.WorkflowType = WorkflowType.BulkTable Then
                 Me.Texto = $"BULK {wf.Table.FullName}".NoTranslate

@@ -168,9 +168,9 @@ Namespace View
 			Yield New Comando(Literals.Execute, Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteNonQuery(i.SydadexSql))
 			' DROP PROCEDURE is offered only for procedure-creation statements, and the value and
 			' statistics commands only for SELECT.
-			If i.Type = InstructionType.DDLCreateProcedure Then
+			If i.Type = InstructionType.CreateProcedure Then
 				Yield New Comando("DROP PROCEDURE", Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteNonQuery($"DROP PROCEDURE {i.MainIdentifier.FullName}"))
-			ElseIf i.Type = InstructionType.DQLSelect Then
+			ElseIf i.Type = InstructionType.[Select] Then
 				Yield New Comando(Literals.ShowValues, Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery($"SELECT * {i.SydadexSql}".NoTranslate())) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
 				Yield New Comando(Literals.ShowValuesParenthesesOnlyThousandRows, Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery($"SELECT TOP 1000 * {i.SydadexSql}")) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
 				Yield New Comando(Literals.CountValues, Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery("SELECT count(*) " & i.SydadexSql))

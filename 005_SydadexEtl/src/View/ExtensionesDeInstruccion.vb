@@ -24,7 +24,7 @@ Module ExtensionesDeInstruccion
     <Extension>
     Public Iterator Function Commands(i As IStatement, p As Proyecto) As IEnumerable(Of Comando)
         Yield New Comando(Literals.Execute, Sub() p.ExecuteNonQuery(i.SydadexSql))
-        If i.Type = InstructionType.Procedimiento Then
+        If i.Type = InstructionType.CreateProcedure Then
             Yield New Comando("DROP PROCEDURE", Sub() p.ExecuteNonQuery($"DROP PROCEDURE {i.MainIdentifier.FullName}"))
 
         ElseIf i.Type = InstructionType.Select Then

@@ -272,7 +272,7 @@ Partial Public Class FileViewModel
 		End If
 	End Sub
 	Private Function ShouldIncludeFileInProject() As Boolean
-		Return FileInfo.FileExtension = FileExtensions.etl
+		Return FileInfo.FileExtension = FileExtensions.sql
 	End Function
 	Public Overrides Function Guardar() As Boolean
 		If FileInfo IsNot Nothing Then
@@ -292,7 +292,7 @@ Partial Public Class FileViewModel
 		Return MainViewModel.EtlExtensions
 	End Function
 	Protected Overridable Function DefaultExtension() As FileExtensions
-		Return FileExtensions.etl
+		Return FileExtensions.sql
 	End Function
 	Protected Overridable Function DefaultDirectory() As DirectoryInfo
 		Return Project.Carpeta.CombineDirectory("My Files")
@@ -431,7 +431,7 @@ Partial Public Class FileViewModel
 		' serialized EngineAction saved with the cro extension. If that ToString is empty, there
 		' is no default name.
 		If primerCreate Is Nothing And singleLoad Is Nothing Then
-			extension = FileExtensions.cro
+			extension = FileExtensions.job
 			Dim accion As EngineAction = Texto.TrySydadexDeserialize(Of EngineAction)()
 			fileName = accion?.ToString.NullIfEmpty
 		ElseIf primerCreate IsNot Nothing Then

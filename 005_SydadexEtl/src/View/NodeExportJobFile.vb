@@ -126,7 +126,7 @@ Public Class NodeExportQuery : Inherits Nodo
 #Region "Export to excel"
 
     Private Sub ExportToExcel()
-        Dim f = TempDirectory.GetTempFile(FileExtensions.Excel)
+        Dim f = TempDirectory.GetTempFile(FileExtensions.xlsx)
 
         ' The workbook is disposed before the file is opened, so the save is finished when it
         ' starts.

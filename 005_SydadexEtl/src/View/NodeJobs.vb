@@ -59,7 +59,7 @@ Namespace View
 
         Private Sub NewMarkdownMail()
             Dim fn = New SaveFileDialogOptions With {
-                    .Extensions = {FileExtensions.MarkdownFile},
+                    .Extensions = {FileExtensions.md},
                     .InitialDirectory = Project.JobsDirectory,
                     .Title = ValmeZo.Language.Literals.NewMarkdownMail
                 }.SelectFile

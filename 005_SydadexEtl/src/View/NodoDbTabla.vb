@@ -152,7 +152,7 @@ Class NodoDbTabla
         Dim a = Sub(status As ExecutionStatus)
                     ' Only a completed drop refreshes, and only when the parent is a schema node.
                     ' Otherwise no refresh happens here.
-                    If status = ExecutionStatus.Completed AndAlso TypeOf NodoPadre Is NodoDbEsquema Then
+                    If status = ExecutionStatus.Correct AndAlso TypeOf NodoPadre Is NodoDbEsquema Then
                         NodoPadre.Cast(Of NodoDbEsquema).Actualizar()
                     End If
                 End Sub
@@ -204,7 +204,7 @@ Class NodeEtlForeignKey
         Dim a = Sub(status As ExecutionStatus)
                     ' Refreshes the parent folder only after a completed drop. The Nothing check
                     ' covers a node with no parent.
-                    If status = ExecutionStatus.Completed AndAlso NodoPadre IsNot Nothing Then
+                    If status = ExecutionStatus.Correct AndAlso NodoPadre IsNot Nothing Then
                         NodoPadre.Actualizar()
                     End If
                 End Sub

@@ -117,7 +117,7 @@ Public Class PanelEngineContext
                                         result = MailAccount.TestSmtpAccount
                                     End Sub)
         ' Runs after the Await, so result holds the outcome of the test.
-        If result.ResultType = ExecutionResultType.Success Then
+        If result.ResultType = ExecutionResultType.Correct Then
             ImagenSmtp = ImagenesEtl.IcoServerFromClient
         Else
             ImagenSmtp = ImagenesEtl.IcoServerError

@@ -36,7 +36,7 @@ Public Class PanelEtlOptions
     Public Overrides Function GuardarCambios() As Boolean
         Dim check = EtlOptions.CheckFields()
         ' Any style other than Ok shows the message and blocks saving.
-        If check.ResultType <> ExecutionResultType.Ok Then
+        If check.ResultType <> ExecutionResultType.Correct Then
             Box(check)
             Return False
         End If

@@ -80,7 +80,7 @@ Partial Public Class PanelExportJob
     End Sub
 
     Private Sub AddCatalog()
-        Dim f = Wpf.OpenFileDialog.SelectFile(New OpenFileDialogOptions With {.Extensions = {FileExtensions.SydadexCatalog}})
+        Dim f = Wpf.OpenFileDialog.SelectFile(New OpenFileDialogOptions With {.Extensions = {FileExtensions.metadata}})
         If f IsNot Nothing AndAlso Not Catalogs.Any(Function(c) c.IsSameFile(f)) Then Catalogs.Add(f)
     End Sub
 

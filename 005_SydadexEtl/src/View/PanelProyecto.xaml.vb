@@ -163,7 +163,7 @@ Public Class PanelProyecto
     Public Overrides Function GuardarCambios() As Boolean
         ' Options are validated before the base save, and any style other than Ok blocks saving.
         Dim canSave = EtlOptions.CheckFields
-        If canSave.ResultType <> ExecutionResultType.Ok Then
+        If canSave.ResultType <> ExecutionResultType.Correct Then
             UserInteraction.Box(canSave)
             Return False
         End If

@@ -7,8 +7,6 @@ Namespace Global.Sydadex.Sql
         D
         R
         RW
-        Read = R
-        ReadWrite = RW
         All
     End Enum
 End Namespace

@@ -13,7 +13,6 @@ Namespace Global.Sydadex.Sql
         Ignore
         Remove
         Hide
-        Hidden = Hide
         Groupper
         StartGroup
         EndGroup

@@ -31,13 +31,13 @@ Namespace Global.Sydadex.Sql
                 _EtlType = ScriptParser.LoadKinds(k)
             End If
             Select Case _EtlType
-                Case EtlType.Insert : Type = If(IsValues, InstructionType.LOAD_INSERT_VALUES, InstructionType.LOAD_INSERT_SELECT)
-                Case EtlType.Update : Type = InstructionType.LOAD_UPDATE
+                Case EtlType.Insert : Type = If(IsValues, InstructionType.LOAD_INSERT_VALUES, InstructionType.Insert)
+                Case EtlType.Update : Type = InstructionType.Update
                 Case EtlType.Upsert : Type = InstructionType.LOAD_UPSERT
-                Case EtlType.Remove : Type = InstructionType.LOAD_DELETE
+                Case EtlType.Remove : Type = InstructionType.Delete
                 Case EtlType.EraseInsert : Type = InstructionType.LOAD_REPLACE
                 Case EtlType.EraseAllInsert : Type = InstructionType.LOAD_REPLACE_ALL
-                Case Else : Type = InstructionType.LOAD_MERGE
+                Case Else : Type = InstructionType.Merge
             End Select
         End Sub
 

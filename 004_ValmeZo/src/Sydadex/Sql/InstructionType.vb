@@ -1,39 +1,24 @@
 Namespace Global.Sydadex.Sql
     ''' <summary>
-    ''' Kind of a parsed statement. Synonyms share a value: the deploy steps (Types, Schemas,
-    ''' Tables, Tables_Views ...) select the statements by this same value, and the old names of
-    ''' the first script model (CREATE_PROCEDURE, SCRIPT ...) stay readable.
+    ''' Kind of a parsed statement; the deploy steps (Types, Schemas, CreateTable, CreateView ...)
+    ''' select the statements by this same value.
     ''' </summary>
     Public Enum InstructionType As Integer
         <System.ComponentModel.Description("Statements")> Statements = 0
-        SCRIPT = 0
         <System.ComponentModel.Description("Block")> Blocks = 1
         <System.ComponentModel.Description("Use")> Use = 2
         <System.ComponentModel.Description("Database")> CreateDatabase = 3
-        CREATE_DATABASE = 3
         <System.ComponentModel.Description("Schema")> Schemas = 4
-        CREATE_SCHEMA = 4
         <System.ComponentModel.Description("Type")> Types = 5
         <System.ComponentModel.Description("Column type")> Types_ColumnsTypes = 6
         <System.ComponentModel.Description("Table type")> Types_TableTypes = 7
         <System.ComponentModel.Description("Sequence")> Sequences = 8
         <System.ComponentModel.Description("Table")> CreateTable = 9
-        Table = 9
-        Tables = 9
         <System.ComponentModel.Description("View")> CreateView = 10
-        View = 10
-        Tables_Views = 10
         <System.ComponentModel.Description("Foreign key")> Tables_Fks = 11
         <System.ComponentModel.Description("Index")> CreateIndex = 12
-        CREATE_INDEX = 12
-        Tables_Indexes = 12
         <System.ComponentModel.Description("Function")> CreateFunction = 13
-        CREATE_FUNCTION = 13
-        Functions = 13
         <System.ComponentModel.Description("Procedure")> CreateProcedure = 14
-        CREATE_PROCEDURE = 14
-        Procedimiento = 14
-        DDLCreateProcedure = 14
         <System.ComponentModel.Description("Trigger")> Triggers = 15
         <System.ComponentModel.Description("Strategy")> Strategy = 16
         <System.ComponentModel.Description("If schema")> IfSchema = 17
@@ -41,21 +26,13 @@ Namespace Global.Sydadex.Sql
         <System.ComponentModel.Description("Bulk")> Bulk = 19
         <System.ComponentModel.Description("ETL process")> CreateEtlProcess = 20
         <System.ComponentModel.Description("Exec")> Exec = 21
-        CALL_PROCEDURE = 21
         <System.ComponentModel.Description("Logger")> Logger = 22
-        CREATE_LOGGER = 22
         <System.ComponentModel.Description("Select")> [Select] = 23
-        SingleSelect = 23
-        DQLSelect = 23
         <System.ComponentModel.Description("Insert")> Insert = 24
-        LOAD_INSERT_SELECT = 24
         <System.ComponentModel.Description("Insert values")> LOAD_INSERT_VALUES = 25
         <System.ComponentModel.Description("Update")> Update = 26
-        LOAD_UPDATE = 26
         <System.ComponentModel.Description("Delete")> Delete = 27
-        LOAD_DELETE = 27
         <System.ComponentModel.Description("Merge")> Merge = 28
-        LOAD_MERGE = 28
         <System.ComponentModel.Description("Upsert")> LOAD_UPSERT = 29
         <System.ComponentModel.Description("Replace")> LOAD_REPLACE = 30
         <System.ComponentModel.Description("Replace all")> LOAD_REPLACE_ALL = 31

@@ -715,7 +715,7 @@ Namespace Global.Sydadex.Sql
             End If
             node.References.AddRange(node.SourceQuery.References)
             P = sourceEnd
-            NodeFor(InstructionType.LOAD_INSERT_SELECT, first, P, node)
+            NodeFor(InstructionType.Insert, first, P, node)
             node.SourceQuery.ParentNode = node
             node.ApplyKind()
             SkipSemicolon()

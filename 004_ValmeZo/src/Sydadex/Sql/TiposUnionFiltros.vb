@@ -6,7 +6,6 @@ Namespace Global.Sydadex.Sql
     Public Enum TiposUnionFiltros
         Ninguna
         [And]
-        Y = [And]
         [Or]
     End Enum
 End Namespace

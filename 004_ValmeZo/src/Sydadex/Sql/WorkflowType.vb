@@ -1,26 +1,19 @@
 Namespace Global.Sydadex.Sql
     ''' <summary>
     ''' What a workflow node runs: its children in series or in parallel, a table's load, a
-    ''' file, a procedure (package) ... The Spanish names of the project tree share the values
-    ''' of the engine's names.
+    ''' file, a procedure (package) ...
     ''' </summary>
     Public Enum WorkflowType
         Serie = 0
-        Carpeta = 0
         Paralell = 1
         ParalellBranch = 2
         ExecuteTable = 3
-        Tabla = 3
         ExecuteFile = 4
-        Archivo = 4
         Paquete = 5
         Source = 6
         Release = 7
         Trabajo = 8
         CallAction = 9
-        CallFile = ExecuteFile
-        Procedure = Paquete
-        Table = ExecuteTable
         BulkTable = 10
     End Enum
 End Namespace
