@@ -10,6 +10,14 @@ Public Class CoreTests
     End Sub
 
     <Fact>
+    Public Sub EachFileKindHasItsOwnValueAndExtensions()
+        Dim kinds = GetType(FileExtensions).GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static)
+        Assert.Equal(kinds.Length, kinds.Select(Function(f) f.GetValue(Nothing)).Distinct.Count)
+        Assert.Equal({".fw"}, FileExtensions.fw.Extensions)
+        Assert.Equal({".sdl"}, FileExtensions.sdl.Extensions)
+    End Sub
+
+    <Fact>
     Public Sub ServiceLocatorFindsTheImplementationInTheLoadedParts()
         Dim timeZones = Sydadex.Sql.CurrentDomain.CreateConcreteType(Of IIanaTimeZone)()
         Assert.IsType(Of DralaZa.IanaTimeZone)(timeZones)
