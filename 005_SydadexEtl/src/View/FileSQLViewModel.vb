@@ -340,13 +340,11 @@ Public Class FileSQLViewModel
 	Private Sub AddStatisticsResultTabs(ByVal data As ExecutionData)
 		If HasResult Then
 
-			' A missing action yields an empty sequence. Query actions are visited from last to
-			' first.
-			For Each queryAction As ExecuteQueryAction In (data?.Action?.AllActions.OfType(Of ExecuteQueryAction)()).EmptyIfNull().Reverse()
-				Dim engine = data.EngineContext
-				Dim originalData = queryAction.GetData(engine)
-				If originalData IsNot Nothing Then
-					AddStatisticsTab(originalData.SydadexSql(), originalData, Nothing, engine)
+			' A missing action yields an empty sequence. The tables the queries read (they keep
+			' their SQL; a chart's table does not) are visited from last to first.
+			For Each originalData As DataTable In (data?.Action?.Tables).EmptyIfNull().Reverse()
+				If originalData?.SydadexSql() IsNot Nothing Then
+					AddStatisticsTab(originalData.SydadexSql(), originalData, Nothing, data.EngineContext)
 				End If
 			Next
 		End If
