@@ -227,7 +227,7 @@ Namespace Global.Sydadex.Sql
             Dim cat = If(exp.Catalog, n?.Catalog)
             If n Is Nothing OrElse n.Kind <> ExpressionNode.NodeKind.Name OrElse cat Is Nothing Then Return Nothing
             Dim wanted = n.Parts.Last
-            Return cat.Items?.FirstOrDefault(Function(i) i IsNot Nothing AndAlso (String.Equals(i.Name, wanted, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(i.Guid, wanted, StringComparison.OrdinalIgnoreCase)))
+            Return cat.AllBusinessItems.OfType(Of IBusinessItem).FirstOrDefault(Function(i) Not i.EsCarpeta AndAlso (String.Equals(i.Name, wanted, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(i.Guid, wanted, StringComparison.OrdinalIgnoreCase)))
         End Function
 
         <Extension>
