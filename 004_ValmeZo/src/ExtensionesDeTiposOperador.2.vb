@@ -11,7 +11,8 @@ Partial Public Module ExtensionesDeTiposOperador
     ''' <summary>The operators that take a whole list of values.</summary>
     <Runtime.CompilerServices.Extension>
     Public Function EsLista(op As OperatorType) As Boolean
-        Return op = OperatorType.In Or op = OperatorType.NotIn Or op = OperatorType.IgualMultiple
+        Return op = OperatorType.In Or op = OperatorType.NotIn Or op = OperatorType.IgualMultiple Or
+            op = OperatorType.ExistInList Or op = OperatorType.BelonsTo Or op = OperatorType.DontExistInList Or op = OperatorType.NotBelonsTo
     End Function
 
 End Module

@@ -61,16 +61,16 @@ Partial Public Module ExtensionesDeTiposOperador
 
             ' GreaterThan and LessThan are inclusive here. Only the *Exclusive members map to
             ' strict > and <, and Description labels them the same way.
-            Case OperatorType.GreaterThan
+            Case OperatorType.GreaterThan, OperatorType.MayorEqual
                 Return "{0} >= {1}"
 
-            Case OperatorType.GreaterThanExclusive
+            Case OperatorType.GreaterThanExclusive, OperatorType.Mayor
                 Return "{0} > {1}"
 
             Case OperatorType.LessThan
                 Return "{0} <= {1}"
 
-            Case OperatorType.LessThanExclusive
+            Case OperatorType.LessThanExclusive, OperatorType.Min
                 Return "{0} < {1}"
 
             Case OperatorType.Like
@@ -87,10 +87,10 @@ Partial Public Module ExtensionesDeTiposOperador
 
             ' The list form and the subquery form share one pattern because both put the values
             ' inside the parentheses.
-            Case OperatorType.In, OperatorType.InSubquery
+            Case OperatorType.In, OperatorType.InSubquery, OperatorType.ExistInList, OperatorType.BelonsTo
                 Return "{0} IN ({1})"
 
-            Case OperatorType.NotIn, OperatorType.NotInSubquery
+            Case OperatorType.NotIn, OperatorType.NotInSubquery, OperatorType.DontExistInList, OperatorType.NotBelonsTo
                 Return "NOT {0} IN ({1})"
 
             Case OperatorType.Between
@@ -144,25 +144,25 @@ Partial Public Module ExtensionesDeTiposOperador
             Case OperatorType.Equal
                 Return Language.Literals.Equal
 
-            Case OperatorType.In
+            Case OperatorType.In, OperatorType.ExistInList, OperatorType.BelonsTo
                 Return Language.Literals.InTheList
 
             Case OperatorType.Distinct
                 Return Language.Literals.Distinct
 
-            Case OperatorType.NotIn
+            Case OperatorType.NotIn, OperatorType.DontExistInList, OperatorType.NotBelonsTo
                 Return Language.Literals.OutOfTheList
 
-            Case OperatorType.LessThanExclusive
+            Case OperatorType.LessThanExclusive, OperatorType.Min
                 Return Language.Literals.LessThan
 
-            Case OperatorType.GreaterThanExclusive
+            Case OperatorType.GreaterThanExclusive, OperatorType.Mayor
                 Return Language.Literals.GreaterThan
 
             Case OperatorType.LessThan
                 Return Language.Literals.LessThanOrEqualTo
 
-            Case OperatorType.GreaterThan
+            Case OperatorType.GreaterThan, OperatorType.MayorEqual
                 Return Language.Literals.GreaterThanOrEqualTo
 
             Case OperatorType.Between

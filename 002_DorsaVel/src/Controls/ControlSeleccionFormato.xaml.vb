@@ -73,6 +73,8 @@ Namespace Controls
 
         Private Sub ListBox_SelectionChanged(sender As System.Object, e As SelectionChangedEventArgs)
 
+            ' The preset picked in the list becomes the group's selected one, which Format returns.
+            If e.AddedItems.Count > 0 Then ViewModel.GrupoSeleccionado.FormatoSeleccionado = e.AddedItems(0)
             ViewModel.OnListBoxSelectionChanged()
 
         End Sub

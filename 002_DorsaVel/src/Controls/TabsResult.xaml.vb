@@ -117,8 +117,8 @@ Namespace Controls
         End Property
 
         ''' <summary>
-        ''' Rebuilding results uses the tab control and dock layout found in OnApplyTemplate, so
-        ''' Action should be set only after the template is applied.
+        ''' Rebuilding results uses the tab control and dock layout found in OnApplyTemplate, which
+        ''' UpdateResults applies first.
         ''' </summary>
         Private Shared Sub OnActionChanged(ByVal tb As TabsResult, ByVal e As DependencyPropertyChangedEventArgs)
             tb.UpdateResults()
@@ -249,8 +249,10 @@ Namespace Controls
             Next
         End Sub
         Private Sub UpdateResults()
-            ' Old chart tabs must be removed before new ones are added, or each change of Action
-            ' would pile up another set.
+            ' The tabs may still be collapsed (ShowTabs is set after Action), so the template is
+            ' applied here. Old chart tabs must be removed before new ones are added, or each
+            ' change of Action would pile up another set.
+            Me.ApplyTemplate()
             Me.RemoveCustomTabs()
             _DockLayout.PopulateWithDataTables(Me.Action?.Tables)
             Me.GenerateChartTabs()

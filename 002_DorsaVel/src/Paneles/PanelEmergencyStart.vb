@@ -34,7 +34,7 @@ Namespace Paneles
 
         Private Sub LoadInstalledVersions()
             Dim versions As New List(Of InstalledVersionViewModel)
-            For Each installDir As IO.DirectoryInfo In CronoDirectories.SquirrelRoot.GetDirectories("app-*")
+            For Each installDir As IO.DirectoryInfo In If(CronoDirectories.SquirrelRoot?.GetDirectories("app-*"), Array.Empty(Of IO.DirectoryInfo)())
                 Dim installedVersion As New InstalledVersionViewModel(installDir)
                 ' Folders without a readable UPDATES file are left out of the list.
                 If installedVersion.UpdateInfo IsNot Nothing Then

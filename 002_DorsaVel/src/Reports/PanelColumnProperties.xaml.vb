@@ -37,6 +37,7 @@ Partial Public Class PanelColumnProperties
         InitializeComponent()
         Modules = RegisteredModules.Values.Select(Function(fabric) fabric(c, con)).ToList
         For Each m In Modules
+            m.DataContext = m
             PageView.Items.Add(m)
             If m.RibbonButton IsNot Nothing Then RibbonGroup.Items.Add(m.RibbonButton)
         Next

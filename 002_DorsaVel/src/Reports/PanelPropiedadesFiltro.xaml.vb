@@ -509,6 +509,9 @@ Partial Public Class PanelPropiedadesFiltro
             End Get
         End Property
 
+        ''' <summary>The operators to pick from: those of PredicateOperators, without the separators of its groups.</summary>
+        ReadOnly Property Operators As IEnumerable(Of EnumItem(Of OperatorType)) = PredicateOperators.Operators.Where(Function(op) op IsNot Nothing).ToList
+
         Property [Operator] As OperatorType
             Get
                 Dim q = TryCast(CurrentPredicate, Predicate)

@@ -1,5 +1,4 @@
 Imports System.ComponentModel
-Imports System.Runtime.CompilerServices
 
 Namespace Model
 
@@ -12,7 +11,7 @@ Namespace Model
 
         Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
-        Public Sub RaisePropertyChanged(<CallerMemberName> Optional propertyName As String = Nothing)
+        Public Sub RaisePropertyChanged(Optional propertyName As String = Nothing)
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
         End Sub
 

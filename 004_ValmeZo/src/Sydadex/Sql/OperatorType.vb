@@ -1,7 +1,8 @@
 Namespace Global.Sydadex.Sql
     ''' <summary>
     ''' Comparison operators of predicates. The numbers are those of the stored projects (see
-    ''' OperatorTypeSerializer.TiposOperadorObosleto); the other names are synonyms the screens use.
+    ''' OperatorTypeSerializer.TiposOperadorObosleto); the other names are synonyms, but each one the
+    ''' filter screens list as a choice (PredicateOperators) has its own number, so it reads back as itself.
     ''' </summary>
     Public Enum OperatorType As Integer
         [Default] = 0
@@ -20,27 +21,27 @@ Namespace Global.Sydadex.Sql
         IgualMultiple = 3
         [In] = 5
         ContainInList = 5
-        ExistInList = 5
-        BelonsTo = 5
+        ExistInList = 36
+        BelonsTo = 37
         NotIn = 6
         Not_In = 6
         NotInList = 6
         NotContainInList = 6
-        DontExistInList = 6
-        NotBelonsTo = 6
+        DontExistInList = 38
+        NotBelonsTo = 39
         LessThanExclusive = 7
         Less = 7
-        Min = 7
+        Min = 35
         GreaterThanExclusive = 8
         Greater = 8
-        Mayor = 8
+        Mayor = 33
         LessThan = 9
         LessThanOrEqual = 9
         MinEqual = 9
         GreaterThan = 10
         GreaterThanOrEqual = 10
         GreaterEqual = 10
-        MayorEqual = 10
+        MayorEqual = 34
         Contains = 11
         Contain = 11
         NotContains = 12
