@@ -18,7 +18,8 @@ Public Class ExecuteFileAction : Inherits EngineAction
         Else
             ' A missing .job file also lands here, because IsJob needs the file to exist.
             If Not Name.Exists Then Throw New FileNotFoundException(Name.ToString)
-            Dim code = Name.ReadAllText.ToInstructions
+            ' The YAML header is removed before the text is parsed, as ExecuteTelviZoCodeAction does.
+            Dim code = ExtensionesParaParser.RemoveYamlHeader(Name.ReadAllText).ToInstructions
             Call (New ExecuteSqlCodeAction With {.Code = code}).Execute(engine)
         End If
     End Sub

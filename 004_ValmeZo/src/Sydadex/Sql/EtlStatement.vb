@@ -39,6 +39,10 @@ Namespace Global.Sydadex.Sql
                 Case EtlType.EraseAllInsert : Type = InstructionType.LOAD_REPLACE_ALL
                 Case Else : Type = InstructionType.Merge
             End Select
+            ' A load that can't be written as T-SQL (kinds that list the columns with a source that
+            ' names none, CREATE TABLE from VALUES) is a syntax error of its file, found as it is read.
+            If Not IsValues AndAlso {EtlType.Update, EtlType.Upsert, EtlType.Merge, EtlType.History, EtlType.HistoricoMaestro}.Contains(_EtlType) Then NeedColumns()
+            If IsValues AndAlso WithCreateTable Then Throw New Global.Crono.Sql.SyntaxErrorException($"{ValmeZo.Language.Literals.ThereIsASyntaxError} LOAD ... CREATE TABLE VALUES", Location)
         End Sub
 
         Public ReadOnly Property TargetTable As IIdentifier Implements IEtlStatement.TargetTable

@@ -196,6 +196,13 @@ Namespace Global.Sydadex.Sql
                     Return ParseSimple(InstructionType.Set)
                 Case "DROP"
                     Return ParseNamed(InstructionType.Drop, 2)
+                Case "SQL"
+                    ' SQL `free text`: the text between the backquotes is the statement's T-SQL.
+                    If Tok(1) Is Nothing OrElse Not Tok(1).Text.StartsWith("`") Then Return ParseSimple(InstructionType.Other)
+                    Dim n = NodeFor(InstructionType.Other, P, P + 2, New FreeSqlStatement)
+                    P += 2
+                    SkipSemicolon()
+                    Return n
                 Case "END", "ELSE"
                     Throw Fail(w)
                 Case Else
@@ -219,6 +226,8 @@ Namespace Global.Sydadex.Sql
             If prev IsNot Nothing AndAlso {"INSERT", "UPDATE", "DELETE"}.Contains(u) AndAlso prev.IsWord("ON", "FOR", "AFTER", "OF", "GRANT", "DENY", "REVOKE") Then Return False
             If prev IsNot Nothing AndAlso {"SELECT", "EXEC", "EXECUTE"}.Contains(u) AndAlso prev.IsWord("UNION", "ALL", "EXCEPT", "INTERSECT", "FOR", "GRANT", "DENY", "REVOKE") Then Return False
             If prev IsNot Nothing AndAlso prev.IsSymbol(",") AndAlso u <> "SELECT" Then Return False
+            ' ... WITH ROLLBACK IMMEDIATE, CREATE OR ALTER ...: the same statement.
+            If prev IsNot Nothing AndAlso ((u = "ROLLBACK" AndAlso prev.IsWord("WITH")) OrElse (u = "ALTER" AndAlso prev.IsWord("OR"))) Then Return False
             ' CREATE TABLE IF NOT EXISTS, DROP TABLE IF EXISTS, ADD IF NOT EXISTS ...
             If u = "IF" AndAlso prev IsNot Nothing AndAlso prev.IsWord("TABLE", "INDEX", "SCHEMA", "DATABASE", "ADD", "VIEW", "PROCEDURE", "PROC", "FUNCTION", "SEQUENCE", "TYPE", "TRIGGER", "CONSTRAINT", "COLUMN") Then Return False
             If first = "MERGE" Then Return u = "CREATE" OrElse u = "LOAD"

@@ -82,8 +82,8 @@ Namespace Global.Sydadex.Sql
                         End If
                     Loop
                     list.Add(New SqlToken With {.Kind = SqlTokenKind.String, .Text = text.Substring(s, i - s), .Start = s})
-                ElseIf c = "["c OrElse c = """"c Then
-                    Dim close = If(c = "["c, "]"c, """"c)
+                ElseIf c = "["c OrElse c = """"c OrElse c = "`"c Then
+                    Dim close = If(c = "["c, "]"c, c)
                     Dim s = i
                     i += 1
                     Do

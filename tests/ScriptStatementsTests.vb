@@ -1,0 +1,142 @@
+Imports System.IO
+Imports ValmeZo
+Imports Sydadex.Sql
+Imports Sydadex.Etl
+
+''' <summary>
+''' Statements that the program writes and sends itself, through the action or the project that
+''' sends them. The SQL Server ones go to a source no driver opens: the action stops at the
+''' request it sends, and the request gives the T-SQL it carries.
+''' </summary>
+Public Class ScriptStatementsTests
+    Implements IDisposable
+
+    Private ReadOnly Folders As New List(Of DirectoryInfo)
+    Private ReadOnly Opened As New List(Of Proyecto)
+
+    Private Shared Function Unreachable() As DatasourceGeneric
+        Return New DatasourceGeneric With {.Name = "unreachable", .ConnectionString = "Driver={No such driver}", .Dialect = SqlDialect.SqlServer2000}
+    End Function
+
+    Private Function NewFolder() As DirectoryInfo
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "stm-" & Guid.NewGuid().ToString("N")))
+        Folders.Add(dir)
+        Return dir
+    End Function
+
+    ''' <summary>The default project with some files more, opened from its folder.</summary>
+    Private Function Project(Optional extraFiles As Dictionary(Of String, String) = Nothing) As Proyecto
+        Dim dir = NewFolder()
+        Proyecto.CreateProject(dir, Nothing, copyDemoProject:=True)
+        For Each f In If(extraFiles, New Dictionary(Of String, String))
+            File.WriteAllText(Path.Combine(dir.FullName, f.Key), f.Value)
+        Next
+        Dim p = Proyecto.Read(dir)
+        Opened.Add(p)
+        Return p
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p In Opened
+            p.ClearResources()
+            p.FileWatcher.Dispose()
+        Next
+        For Each folder In Folders
+            Try
+                folder.Delete(True)
+            Catch ex As IOException
+            End Try
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub BackupSendsTheTextBetweenTheBackquotes()
+        Dim dir = NewFolder()
+        Dim backup As New BackupDatabaseAction(New BackupAction With {.Connection = Unreachable(), .OutDirectory = dir, .ZipFiles = False}, "Ventas")
+        Assert.ThrowsAny(Of Exception)(Sub() Unreachable().NewEngineContext().Execute(backup))
+        Dim bak = BackupDatabaseAction.GetFilename(dir, "Ventas", Date.Today, "bak").FullName
+        Dim request = Assert.Single(CronoSqlExecutionRequest.AllRequests, Function(r) r.CronoSql IsNot Nothing AndAlso r.CronoSql.Contains(dir.FullName))
+        Assert.Equal($"BACKUP DATABASE Ventas TO DISK='{bak}' WITH INIT,CHECKSUM", request.SQL)
+    End Sub
+
+    <Fact>
+    Public Sub DisconnectEveryoneKeepsWithRollbackImmediateInItsStatement()
+        Dim action As New DisconnectEveryoneAction With {.Connection = Unreachable(), .DatabaseName = "Ventas"}
+        Assert.ThrowsAny(Of Exception)(Sub() Unreachable().NewEngineContext().Execute(action))
+        Dim request = Assert.Single(action.SydadexSqlRequests)
+        Assert.Equal("ALTER DATABASE [Ventas] SET single_user with rollback immediate" & vbCrLf & vbCrLf &
+                     "ALTER DATABASE [Ventas] SET MULTI_USER", request.SQL)
+    End Sub
+
+    <Fact>
+    Public Sub CatalogTableDeploySendsCreateOrAlterAsOneStatement()
+        Dim table As New CommonTable("dwh", "Clientes") With {.PkColumns = {"Id"}}
+        table.TableColumns = {New CommonTableColumn With {.Name = "Id", .DataType = "int", .IsIdentity = True, .Table = table},
+                              New CommonTableColumn With {.Name = "Nombre", .DataType = "nvarchar(50)", .IsNullable = True, .Table = table}}
+        Dim action As New DeployCatalogTableAction(table)
+        Assert.ThrowsAny(Of Exception)(Sub() Unreachable().NewEngineContext().Execute(action))
+        Dim request = Assert.Single(action.SydadexSqlRequests)
+        Assert.Equal(action.SydadexSqlCode.Trim, request.SQL)
+        Assert.StartsWith("CREATE OR ALTER TABLE dwh.Clientes(", request.SQL)
+    End Sub
+
+    <Fact>
+    Public Sub LoggerMakesNoTSql()
+        Dim p = Project()
+        Assert.Equal({"SELECT 1"}, p.Transpile("LOGGER audit.Logs;" & vbLf & "SELECT 1;", True, Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub LoadsThatCannotBeWrittenAsTSqlAreErrorsOfTheirFile()
+        Dim p = Project(New Dictionary(Of String, String) From {
+            {"Procedures/dwh.LoadCustomers.sql", "CREATE PROCEDURE AS" & vbLf & "LOAD MERGE INTO dwh.Customers KEY (Id) FROM staging.Customers;"},
+            {"Procedures/dwh.LoadRegions.sql", "CREATE PROCEDURE AS" & vbLf & "LOAD INSERT INTO dwh.Regions CREATE TABLE VALUES (1, 'Norte');"}})
+        For Each fileName In {"dwh.LoadCustomers.sql", "dwh.LoadRegions.sql"}
+            Dim file = p.SydadexFiles.Single(Function(f) f.FileInfo.Name = fileName)
+            Assert.Empty(file.Instrucciones)
+            Assert.True(file.HasErrors)
+            Assert.Contains("LOAD", file.Error)
+        Next
+        Assert.DoesNotContain(p.Loads, Function(l) l.Name = "[dwh].[Customers]" OrElse l.Name = "[dwh].[Regions]")
+        Assert.DoesNotContain(p.Tablas, Function(t) t.Name = "[dwh].[Regions]")
+    End Sub
+
+End Class
+
+''' <summary>The statements the program sends that PostgreSQL runs as well.</summary>
+<Collection("ODBC database")>
+Public Class OdbcScriptStatementsTests
+    Inherits OdbcDatabaseTests
+
+    Private Shared Function NewTable() As String
+        Dim name = "t" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Scalar($"CREATE SCHEMA IF NOT EXISTS odbc_script; CREATE TABLE odbc_script.{name} (id integer, codigo varchar(10)); SELECT 1")
+        Return name
+    End Function
+
+    <Fact>
+    Public Sub CreateTableIndexNamesTheIndexAfterItsTableAndColumn()
+        Dim name = NewTable()
+        Dim action As New CreateTableIndexAction($"odbc_script.{name}".ToIdentifier, "codigo", True)
+        Engine().Execute(action)
+        Assert.Equal(ActionStatus.Correct, action.Status)
+        Assert.Equal($"IX_{name}_codigo", CStr(Scalar($"SELECT indexname FROM pg_indexes WHERE schemaname = 'odbc_script' AND tablename = '{name}'")))
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteFileRunsAScriptWithAYamlHeader()
+        Dim name = NewTable()
+        Dim file = New FileInfo(Path.Combine(Path.GetTempPath(), $"{name}.sql"))
+        IO.File.WriteAllText(file.FullName, "---" & vbLf & "title: Carga" & vbLf & "---" & vbLf & vbLf &
+                             $"INSERT INTO odbc_script.{name} (id, codigo) VALUES (1, 'a'), (2, 'b');")
+        Dim action As New ExecuteFileAction With {.Name = file}
+        Try
+            Engine().Execute(action)
+        Finally
+            file.Delete()
+        End Try
+        Assert.Equal(ActionStatus.Correct, action.Status)
+        Assert.Equal(2L, Convert.ToInt64(Scalar($"SELECT count(*) FROM odbc_script.{name}")))
+    End Sub
+
+End Class
