@@ -20,13 +20,13 @@ Public MustInherit Class InstruccionBase
     ''' </summary>
     Public ReadOnly Property HasParent As Boolean
         Get
-            Return Not IsNothing(Instruccion.Parent) AndAlso (Instruccion.Parent.Type <> InstructionType.Statements OrElse Not IsNothing(Instruccion.Parent.Parent))
+            Return Not IsNothing(Instruccion.Parent) AndAlso (Instruccion.Parent.Type <> InstructionType.SCRIPT OrElse Not IsNothing(Instruccion.Parent.Parent))
         End Get
     End Property
 
     Public Overridable ReadOnly Property Icon As Common.Images16
         Get
-            Return Common.Images16.Database
+            Return Common.Images16.Databasetable
         End Get
     End Property
 

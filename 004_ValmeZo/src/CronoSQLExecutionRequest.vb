@@ -62,6 +62,18 @@ Public Class CronoSqlExecutionRequest
 
     Property CronoSql As String
 
+    ''' <summary>
+    ''' Current name of CronoSql (SydadexSqlExecutionRequest is this class under its current name).
+    ''' </summary>
+    Property SydadexSql As String
+        Get
+            Return Me.CronoSql
+        End Get
+        Set(value As String)
+            Me.CronoSql = value
+        End Set
+    End Property
+
     Private ReadOnly Property Sentences As IEnumerable(Of Sql.IStatement)
 
     Private ReadOnly Property TranspilingContext As EngineContext
@@ -195,6 +207,12 @@ Public Class CronoSqlExecutionRequest
                 .AppendLine(Me.CommentInfo)
                 Return .ToString
             End With
+        End Get
+    End Property
+
+    ReadOnly Property SydadexSqlInfo As String
+        Get
+            Return Me.CronoSqlInfo
         End Get
     End Property
 

@@ -84,7 +84,7 @@ Public Class PanelDataTableStatistics : Inherits PanelBase
     ''' Runs the statement on the engine's connection and shows statistics for the rows it returns.
     ''' </summary>
     Public Shared Sub Show(ins As IStatement, engine As Common.EngineContext)
-        Dim request = New Common.SydadexSqlExecutionRequest(ins, engine)
+        Dim request = New SydadexSqlExecutionRequest(ins, engine)
         VentanaBase.MostrarVentana(New PanelDataTableStatistics(engine.Connection.ExecuteQuery(request)))
     End Sub
 End Class
