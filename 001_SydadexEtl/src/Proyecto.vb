@@ -478,11 +478,12 @@ Partial Public Class Proyecto
         ' file.
         Dim estrategiaFile As IO.FileInfo = If(applyStrategy, StrategiesFile, Nothing)
 
-        ' Empty code returns no instructions without calling the parser.
+        ' Empty code returns no instructions without calling the parser. The variables of the
+        ' active environment are replaced before the parse, as in CheckSydadexSql.
         If sydadexSql.IsEmptyCode Then
             Return {}
         Else
-            Return sydadexSql.ToInstructions(estrategiaFile)
+            Return sydadexSql.ApplyReplacements(EntornoActivo?.Variables).ToInstructions(estrategiaFile)
         End If
 
     End Function
