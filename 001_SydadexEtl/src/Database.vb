@@ -10,4 +10,13 @@ Public Class Database
         MyBase.New(file, create)
     End Sub
 
+    Public Overrides ReadOnly Property Icon As Common.Images16
+        Get
+            Return ValmeZo.Images16.Database
+        End Get
+    End Property
+
+    Public Overrides Function GetInstructionType() As String
+        Return "Database"
+    End Function
 End Class

@@ -1,8 +1,8 @@
 Imports ValmeZo
 
 ''' <summary>
-''' Runs a procedure of the project (or one named), through the engine's EXECUTE PROCEDURE action:
-''' the name goes into the statement unquoted, and no parameters are passed.
+''' Runs a procedure of the project (or one named) as EXEC through an ExecuteNonQueryAction: the
+''' name goes into the statement unquoted, and no parameters are passed.
 ''' </summary>
 Public Class ExecuteProcedureAction
     Inherits ValmeZo.ExecuteProcedureAction
@@ -20,5 +20,11 @@ Public Class ExecuteProcedureAction
     Public Overrides Function ToString() As String
         Return If(Procedure?.Name, Name)
     End Function
+
+    Public Overrides Sub Invoke(engine As EngineContext)
+        ' The name goes into the statement unquoted, and no parameters are passed.
+        Dim consulta = "EXEC " & If(Procedure?.Name, Name)
+        Call New ExecuteNonQueryAction(consulta).Execute(engine)
+    End Sub
 
 End Class

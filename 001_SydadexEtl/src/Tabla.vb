@@ -11,6 +11,29 @@ Public Class Tabla
     Public Sub New(file As SydadexFile, i As Sql.IStatement)
         MyBase.New(file, i)
     End Sub
+    Public Shadows ReadOnly Property IsAutocreatedTable As Boolean
+        Get
+            ' Any instruction that is not a CREATE TABLE counts as auto-created; such tables
+            ' have no fact-table flag and no foreign tables.
+            Return TypeOf Me.Instruccion IsNot Sql.ICreateTable
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Icon As Images16
+        Get
+            If IsAutocreatedTable Then
+                Return Images16.table_16x16
+            Else
+                ' The cast holds here because auto-created tables were handled above.
+                If CType(Me.Instruccion, Sql.ICreateTable).IsFactTable Then
+                    Return Images16.DataTable_Yellow_16x16
+                Else
+                    Return Images16.table_16x16
+                End If
+            End If
+        End Get
+    End Property
+
     Public Function TablasForaneas() As IEnumerable(Of String)
         If IsAutocreatedTable Then
             Return {}
@@ -24,6 +47,18 @@ Public Class Tabla
         End If
     End Function
 
+    Public Overrides Function GetInstructionType() As String
+        If IsAutocreatedTable Then
+            Return Common.Language.Literals.Table
+        Else
+            If CType(Me.Instruccion, Sql.ICreateTable).IsFactTable Then
+                Return Common.Language.Literals.FactTable
+            Else
+                Return Common.Language.Literals.Table
+            End If
+        End If
+    End Function
+
     ''' <summary>
     ''' Yields tables whose foreign tables name this one, then procedures and functions that
     ''' reference it by name. A table with several foreign keys to this one is yielded once per
@@ -33,11 +68,13 @@ Public Class Tabla
         'Tal vez sean lo mismo. Nos quedamos con Dependencias, pero, el objetivo inicial de esta función es
         'añadir esta hoja a todas las que dependen de ella.
         For Each tbl In Project.AllTables()
-            For Each foraneTabla In tbl.TablasForaneas()
-                If foraneTabla.EsIgualA(Me.Name) Then
-                    Yield tbl
-                End If
-            Next
+            With tbl
+                For Each foraneTabla In .TablasForaneas()
+                    If foraneTabla.EsIgualA(Me.Name) Then
+                        Yield tbl
+                    End If
+                Next
+            End With
         Next
 
         For Each prc In Project.AllProcedures()

@@ -15,4 +15,14 @@ Public Class Vista
         MyBase.New(file, i)
     End Sub
 
+    Public Overrides ReadOnly Property Icon As Images16
+        Get
+            Return Images16.VisualBasicView_16x16
+        End Get
+    End Property
+
+    Public Overrides Function GetInstructionType() As String
+        Return Common.Language.Literals.View
+    End Function
+
 End Class

@@ -6,7 +6,7 @@ Partial Public Module ExtensionesDeEnum
 
 #Region "DescriptionAttribute"
     <Extension()> Function DescripcionTraducida(valor As [Enum]) As String
-        Return valor.DescriptionAttribute
+        Return Language.Traducir(valor)
     End Function
 #End Region
 
