@@ -1,0 +1,75 @@
+Imports System.IO
+Imports ValmeZo
+Imports Sydadex.Sql
+Imports Sydadex.Etl
+
+''' <summary>
+''' The deploy of an ETL project as the program runs it: the project's deploy action executed by the
+''' engine on the active environment, and a flow's deploy.
+''' </summary>
+<Collection("ODBC database")>
+Public Class DeployTests
+    Inherits OdbcDatabaseTests
+    Implements IDisposable
+
+    Private ReadOnly Folders As New List(Of DirectoryInfo)
+    Private ReadOnly Opened As New List(Of Proyecto)
+
+    ''' <summary>A new project on the data source, its scripts those given (the blank project's go).</summary>
+    Private Function NewProject(ds As IDataSource, scripts As Dictionary(Of String, String)) As Proyecto
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "deploy-" & Guid.NewGuid().ToString("N")))
+        Folders.Add(dir)
+        Proyecto.CreateProject(dir, ds, copyDemoProject:=False)
+        For Each f In dir.GetFiles("*.sql", SearchOption.AllDirectories).Where(Function(x) x.Name <> "Strategies.sql")
+            f.Delete()
+        Next
+        For Each s In scripts
+            File.WriteAllText(Path.Combine(dir.FullName, s.Key), s.Value)
+        Next
+        Dim p = Proyecto.Read(dir)
+        Opened.Add(p)
+        p.EntornoActivo = p.Entornos.First()
+        Return p
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p In Opened
+            p.ClearResources()
+            p.FileWatcher.Dispose()
+        Next
+        For Each folder In Folders
+            Try
+                folder.Delete(True)
+            Catch ex As IOException
+            End Try
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DeployProjectRunsEveryStepOnTheEnvironmentWithItsVariables()
+        Scalar("DROP SCHEMA IF EXISTS deploy_tests CASCADE; CREATE SCHEMA deploy_tests; SELECT 1")
+        Dim p = NewProject(Source(), New Dictionary(Of String, String) From {
+            {"Tables/Regions.sql", "CREATE TABLE $(Schema).Regions (Id int PRIMARY KEY, Name varchar(50));"},
+            {"Procedures/RegionNames.sql", "CREATE VIEW $(Schema).RegionNames AS SELECT Name FROM $(Schema).Regions;"}})
+        p.EntornoActivo.Variables.Add(New Replacement("$(Schema)", "deploy_tests"))
+
+        Dim deploy As New DeployProjectAction(p)
+        p.CreateEngineContext().Execute(deploy)
+
+        Assert.Equal(2, deploy.AllSydadexSqlRequests.Count)
+        Assert.Equal(2L, CLng(Scalar("SELECT count(*) FROM information_schema.tables WHERE table_schema = 'deploy_tests'")))
+    End Sub
+
+    <Fact>
+    Public Sub FlowDeployFindsTheProcedureItNamesWithoutBrackets()
+        Dim p = NewProject(New DatasourceSqlServer With {.Server = "localhost", .DatabaseName = "Deploy"}, New Dictionary(Of String, String) From {
+            {"Procedures/dwh.LoadOrders.sql", "CREATE PROCEDURE [dwh].[LoadOrders] AS" & vbLf & "SELECT 1 AS One;"}})
+        Dim wf As New Workflow(WorkflowType.Paquete) With {.ProcedureName = "dwh.LoadOrders"}
+
+        Dim deployed = Assert.Single(New DeployProceduresAction(p, wf).SubActions)
+        Dim sql = New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL
+        Assert.Contains("PROCEDURE [dwh].[LoadOrders]", sql)
+        Assert.Contains("SELECT 1 AS One", sql)
+    End Sub
+
+End Class
