@@ -151,7 +151,7 @@ Partial Public Class Sheet
 	''' <summary>
 	''' Consultas que se deberían ejecutar para generar la pestaña
 	''' </summary>
-	Public ReadOnly Property CronoSqlRequests As IEnumerable(Of SydadexSqlExecutionRequest)
+	Public ReadOnly Property CronoSqlRequests As IEnumerable(Of CronoSqlExecutionRequest)
 		Get
 			' This is evaluated lazily, so it reflects the panels present when it is enumerated.
 			Return Paneles.SelectMany(Function(p) p.SydadexSqlRequests)

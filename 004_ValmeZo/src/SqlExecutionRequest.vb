@@ -11,11 +11,11 @@ Friend Class SqlExecutionRequest
   Public Property StartDate As Date?
   Public Property EndDate As Date?
   Public Property RecordsAffected As Integer?
-  Public Property SydadexSql As CronoSqlExecutionRequest
+  Public Property SydadexSql As SydadexSqlExecutionRequest
   Public Property Command As DbCommand
   Public Property Exception As Exception
 
-  Public Sub New(ByVal cronosql As CronoSqlExecutionRequest, ByVal sql As String)
+  Public Sub New(ByVal cronosql As SydadexSqlExecutionRequest, ByVal sql As String)
     Me.SydadexSql = cronosql
     Me.Sql = sql
   End Sub
