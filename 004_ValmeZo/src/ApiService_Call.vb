@@ -18,8 +18,8 @@ Partial Public Class ApiService
         Dim Real = Json.JsonDeserialize(Of IEnumerable(Of T))
         Return Real
     End Function
-    Public Function GetObject(Of T)(path As String, user As AuthenticatedUser) As T
-        Dim Result = GetDictionary(path, user)
+    Public Function GetObject(Of T)(path As String, user As AuthenticatedUser, Optional filter As Object = Nothing) As T
+        Dim Result As ObjectDictionary = [Get](path, user, filter)
         Dim Json = Result.JsonSerialize
         Dim Real = Json.JsonDeserialize(Of T)
         Return Real

@@ -12,13 +12,16 @@ Public Module ExtensionesDeCatalogo
 #Region "Model"
 
     ''' <summary>
-    ''' Links every table, join and business item (and the expressions of the items) back to the
-    ''' catalog, once it has been read or built.
+    ''' Links every table (and its columns), join, business item and API data (and the expressions
+    ''' of the items and data) back to the catalog, once it has been read or built.
     ''' </summary>
     <Extension>
     Public Sub InitializeCatalog(cat As ICatalog)
         For Each tbl In cat.Tables.EmptyIfNull
             tbl.Catalog = cat
+            For Each col In tbl.TableColumns.EmptyIfNull
+                col.Table = tbl
+            Next
         Next
         For Each jn In cat.Joins.EmptyIfNull.OfType(Of ICommonJoin)
             jn.Catalog = cat
@@ -29,7 +32,24 @@ Public Module ExtensionesDeCatalogo
                 expr.Catalog = cat
             Next
         Next
+        For Each apiItem In ApiDatas(cat.ApiResourceRoot)
+            For Each expr In {apiItem.Expression, TryCast(apiItem, ApiData)?.Predicate}.Where(Function(e) e IsNot Nothing)
+                expr.Catalog = cat
+            Next
+        Next
     End Sub
+
+    Private Iterator Function ApiDatas(resource As IApiResource) As IEnumerable(Of IApiData)
+        If resource Is Nothing Then Return
+        For Each apiItem In resource.Data.AllItems
+            Yield apiItem
+        Next
+        For Each child In resource.Items.EmptyIfNull
+            For Each apiItem In ApiDatas(child)
+                Yield apiItem
+            Next
+        Next
+    End Function
 
     Private Iterator Function ItemExpressions(item As IBusinessItem) As IEnumerable(Of IExpression)
         Dim expressions As New List(Of IExpression) From {item.Definition, item.LovOrderBy, item.LovPredicate, item.Hyperlink,

@@ -28,7 +28,7 @@ Partial Public Class TypeScriptGenerator
     Public Overrides Function GetClassDefinition(data As IApiData) As String
         Dim classDefinition As New StringBuilder
         classDefinition.Append($"export interface {data.Cast(Of ApiData).EntityName} ")
-        classDefinition.AppendLine(GetTypeName(CType(data, ApiData)))
+        classDefinition.AppendLine(GetEntityTypeName(CType(data, ApiData)))
 
         Return classDefinition.ToString
     End Function

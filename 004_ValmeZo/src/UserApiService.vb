@@ -26,7 +26,7 @@ Public Class UserApiService
 	End Property
 
 	Function GetObject(Of T)(path As String, Optional filter As Object = Nothing) As T
-		Return Api.GetObject(Of T)(path:=path, user:=User)
+		Return Api.GetObject(Of T)(path:=path, user:=User, filter:=filter)
 	End Function
 
 	Function GetObjectArray(Of T)(path As String, Optional filter As Object = Nothing) As IEnumerable(Of T)

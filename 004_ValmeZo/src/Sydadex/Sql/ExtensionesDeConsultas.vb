@@ -108,7 +108,7 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' The catalog a query reads: its own, or the one of that name among the catalogs of the
-        ''' context (an engine context or a list of catalogs).
+        ''' context (an engine context or a list of catalogs); with no name, the first of them.
         ''' </summary>
         <Extension>
         Public Function ResolveCatalog(query As ISydadexConsulta, context As Object) As ICommonCatalog
@@ -120,7 +120,7 @@ Namespace Global.Sydadex.Sql
                 catalogs = CType(context, IEnumerable(Of ICatalog))
             End If
             If catalogs Is Nothing Then Return Nothing
-            Return TryCast(catalogs.GetCatalogByName(query.CatalogName), ICommonCatalog)
+            Return TryCast(If(query.CatalogName = "", catalogs.FirstOrDefault, catalogs.GetCatalogByName(query.CatalogName)), ICommonCatalog)
         End Function
 
         ''' <summary>

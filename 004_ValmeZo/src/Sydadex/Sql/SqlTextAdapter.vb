@@ -1,9 +1,9 @@
 Imports ValmeZo
 Namespace Global.Sydadex.Sql
     ''' <summary>
-    ''' Last touches of the T-SQL of a statement for where it runs: the metadata views
-    ''' (Crono$Tables ...) read as their definitions, and for Ansi sources "x" instead of [x] and
-    ''' LIMIT n instead of TOP n.
+    ''' Last touches of the T-SQL of a statement for where it runs: the variables of the parse
+    ''' options written as their values, the metadata views (Crono$Tables ...) read as their
+    ''' definitions, and for Ansi sources "x" instead of [x] and LIMIT n instead of TOP n.
     ''' </summary>
     Friend Module SqlTextAdapter
 
@@ -18,6 +18,8 @@ Namespace Global.Sydadex.Sql
 
         Friend Function Adapt(text As String, context As Object) As String
             If String.IsNullOrEmpty(text) Then Return text
+            Dim variables = TryCast(context, ISharedContext)?.ParseOptions?.Variables
+            If variables IsNot Nothing Then text = New ExpressionDictionary(variables.Where(Function(v) v IsNot Nothing).Select(Function(v) New KeyValuePair(Of String, IExpression)(v.Name, v.Expression))).ApplyValues(text)
             text = ExpandViews(text)
             If DialectOf(context) = SqlDialect.Ansi Then text = ToAnsi(text)
             Return text
