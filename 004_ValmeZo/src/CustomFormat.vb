@@ -21,6 +21,6 @@ Public Class CustomFormat
     End Function
 
     Public Function ToDxFormat() As Dictionary(Of String, Object) Implements IFormat.ToDxFormat
-        Return StringFormat.ToDxFormat
+        Return StringFormat.ToDxFormat(precision:=Nothing)
     End Function
 End Class

@@ -30,7 +30,7 @@ Public Class DateTimeFormat
     Public Function ToDxFormat() As Dictionary(Of String, Object) Implements IFormat.ToDxFormat
         ' Only exactly "d" maps to a short date. Every other pattern, "D" and date-only custom
         ' ones included, maps to date with time.
-        If StringFormat = "d" Then Return "shortdate".ToDxFormat
-        Return "shortDateShortTime".ToDxFormat
+        If StringFormat = "d" Then Return "shortdate".ToDxFormat(precision:=Nothing)
+        Return "shortDateShortTime".ToDxFormat(precision:=Nothing)
     End Function
 End Class

@@ -56,6 +56,8 @@ Public Module ExtensionesDeDataSource
 
     <Runtime.CompilerServices.Extension>
     Public Function ExecuteNonQuery(ds As IDataSource, cronoSql As String, Optional context As EngineContext = Nothing) As Integer?
+        ' With no context the SQL is written for the data source's own dialect, as ExecuteQuery does.
+        If context Is Nothing Then context = New EngineContext With {.ParseOptions = New ParseOptions() With {.SqlDialect = ds.ActualDialect}}
         Dim req As New CronoSqlExecutionRequest(cronoSql, context)
         Return ds.ExecuteNonQuery(req)
     End Function

@@ -234,7 +234,7 @@ Namespace Global.Sydadex.Sql
                 Case "OPEN", "CLOSE"
                     Return nxt Is Nothing OrElse Not nxt.IsSymbol("(")
                 Case "SELECT", "EXEC", "EXECUTE"
-                    If allowance > 0 AndAlso (first = "INSERT" OrElse first = "LOAD" OrElse first = "VIEW" OrElse first = "WITH" OrElse first = "QUERY") Then allowance -= 1 : Return False
+                    If allowance > 0 AndAlso (first = "INSERT" OrElse first = "UPDATE" OrElse first = "LOAD" OrElse first = "VIEW" OrElse first = "WITH" OrElse first = "QUERY") Then allowance -= 1 : Return False
                     If u = "SELECT" AndAlso prev IsNot Nothing AndAlso prev.IsSymbol("(") Then Return False
                     Return True
                 Case "INSERT", "UPDATE", "DELETE", "MERGE"
@@ -378,8 +378,10 @@ Namespace Global.Sydadex.Sql
                 If IsWordAt(0, "INTO", "FROM") Then P += 1
             End If
             Dim id = ReadIdentifier()
+            ' The builders' forms (UPDATE t SELECT, MERGE t NO_ALTER, INSERT t) get their own T-SQL.
+            Dim builderForm = (type = InstructionType.Update AndAlso IsWordAt(0, "SELECT")) OrElse (type = InstructionType.Merge AndAlso IsWordAt(0, "NO_ALTER")) OrElse (type = InstructionType.Insert AndAlso nameAt = 1)
             P = first
-            Dim n = ParseSimple(type, Nothing, firstWord)
+            Dim n = ParseSimple(type, If(builderForm, New BuilderDmlStatement, Nothing), firstWord)
             ' UPDATE c ... FROM dbo.Clientes c: the target is an alias, as its reference says.
             Dim same = TryCast(n.References.FirstOrDefault(Function(r) id IsNot Nothing AndAlso r.Equals(id)), Identifier)
             If same IsNot Nothing Then id.Type = same.Type
