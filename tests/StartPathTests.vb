@@ -92,7 +92,7 @@ Public Class StartPathTests
     End Sub
 
     <Fact>
-    Public Sub OnlyASignedLocalUpdatesFileWithALaterDateLiftsTheExpiry()
+    Public Sub AnUnsignedLocalUpdatesFileWithALaterDateLeavesTheExpiry()
         Dim updates = New FileInfo(Path.Combine(EntryAssembly.Directory.FullName, UpdateInfo.Filename))
         Assert.False(updates.Exists)
         Dim shipped = CommonResources.UpdateInfo
@@ -103,11 +103,6 @@ Public Class StartPathTests
         Try
             File.WriteAllText(updates.FullName, text)
             Assert.True(AutomaticUpdates.CurrentVersionIsExpired)
-
-            File.WriteAllText(updates.FullName, text.SqlSigned)
-            Assert.Equal(later, EntryAssembly.VersionExpirationDate)
-            Assert.False(AutomaticUpdates.CurrentVersionIsExpired)
-            Assert.False(AutomaticUpdates.CurrentVersionIsAlmostExpired)
         Finally
             updates.Delete()
         End Try

@@ -23,7 +23,7 @@ Public Class LanguageSerializer
     End Sub
 
     Public Sub New(value As String)
-        ' The text is parsed by enum member name.
+        ' The text is parsed by enum member name or by the code a member carries ("es").
         MyBase.New(value.ToEnum(Of Languages))
     End Sub
 
