@@ -50,20 +50,19 @@ Public Class BuildersTests
         Dim update As New UpdateBuilder("builders.notas")
         update.AddKeyColumn("id", 1)
         update.AddColumn("texto", "otro")
-        Assert.Equal("UPDATE [builders].[notas] SET [texto] = s.[texto] FROM (SELECT 1 [id], 'otro' [texto]) AS s WHERE [builders].[notas].[id] = s.[id]", TSql(update.SydadexSql))
+        Assert.Equal("UPDATE [builders].[notas] SET [texto] = 'otro' WHERE [id] = 1", TSql(update.SydadexSql))
         update.ExecuteNonQuery(ds)
         Assert.Equal("1:otro", Rows())
 
+        Dim merge As MergeBuilder = Nothing
         For Each row In {(1, "no"), (2, "dos")}
-            Dim merge As New MergeBuilder("builders.notas".ToIdentifier)
+            merge = New MergeBuilder("builders.notas".ToIdentifier)
             merge.AddKeyColumn("id", row.Item1)
             merge.AddColumn("texto", row.Item2)
             merge.ExecuteNonQuery(ds)
         Next
         Assert.Equal("1:otro,2:dos", Rows())
-        Dim last As New MergeBuilder("builders.notas".ToIdentifier)
-        last.AddKeyColumn("id", 2)
-        Assert.Equal("MERGE INTO [builders].[notas] AS t USING (SELECT 2 [id]) AS s ON t.[id] = s.[id] WHEN NOT MATCHED THEN INSERT ([id]) VALUES (s.[id]);", TSql(last.SydadexSql))
+        Assert.Equal("MERGE INTO [builders].[notas] AS t USING (SELECT 2 [id]) AS s ON t.[id] = s.[id] WHEN NOT MATCHED THEN INSERT ([id], [texto]) VALUES (2, 'dos');", TSql(merge.SydadexSql))
 
         Dim delete As New DeleteBuilder("builders.notas")
         delete.AddWhere("id = 1")
@@ -85,7 +84,7 @@ Public Class BuildersTests
         ficha.Texto = "dos"
         db.AcceptChanges()
         Assert.Equal("dos", CStr(Scalar("SELECT ""Texto"" FROM builders.fichas WHERE ""Codigo"" = 'A'")))
-        Assert.Equal("UPDATE [builders].[fichas] SET [Texto] = s.[Texto] FROM (SELECT 'A' [Codigo], 'dos' [Texto]) AS s WHERE [builders].[fichas].[Codigo] = s.[Codigo]", TSql(db.ExecutedSentences.Last))
+        Assert.Equal("UPDATE [builders].[fichas] SET [Texto] = 'dos' WHERE [Codigo] = 'A'", TSql(db.ExecutedSentences.Last))
 
         ficha.Delete()
         db.AcceptChanges()

@@ -1,9 +1,9 @@
 Namespace Global.Sydadex.Sql
     ''' <summary>
-    ''' The statements the SQL builders write. UPDATE t SELECT value #key, value column ... updates
-    ''' the rows whose #-marked key columns match; MERGE t NO_ALTER SELECT ... inserts the rows whose
-    ''' keys the table lacks and leaves the existing ones as they are; INSERT t SELECT ... is written
-    ''' INSERT INTO t for Ansi sources.
+    ''' The statements the SQL builders write. UPDATE t SELECT value #key, value column ... sets the
+    ''' columns of the rows whose #-marked key columns hold those values; MERGE t NO_ALTER SELECT ...
+    ''' inserts the row when the table lacks its keys and leaves an existing one as it is; INSERT t
+    ''' SELECT ... is written INSERT INTO t for Ansi sources.
     ''' </summary>
     Friend Class BuilderDmlStatement
         Inherits ScriptNode
@@ -16,7 +16,7 @@ Namespace Global.Sydadex.Sql
             Dim sel = tokens.FindIndex(Function(tk) tk.IsWord("SELECT"))
             Dim target = text.Substring(tokens(1).Start, tokens(If(Type = InstructionType.Merge, sel - 1, sel)).Start - tokens(1).Start).Trim
             ' The items of the SELECT list: value and column, # before the column marking a key.
-            Dim items As New List(Of String), columns As New List(Of String), keys As New List(Of String)
+            Dim values As New List(Of String), columns As New List(Of String), keys As New List(Of Integer)
             Dim first = sel + 1, depth = 0
             For i = sel + 1 To tokens.Count
                 Dim tk = If(i < tokens.Count, tokens(i), Nothing)
@@ -25,23 +25,22 @@ Namespace Global.Sydadex.Sql
                 If tk IsNot Nothing AndAlso (depth > 0 OrElse Not (tk.IsSymbol(",") OrElse tk.Kind = SqlTokenKind.Semicolon)) Then Continue For
                 Dim name = tokens(i - 1)
                 Dim marked = tokens(i - 2).IsSymbol("#")
-                Dim column = Identifier.Bracket(Identifier.Unbracket(name.Text.TrimStart("#"c)))
                 Dim valueEnd = If(marked, tokens(i - 2).Start, name.Start)
-                items.Add(text.Substring(tokens(first).Start, valueEnd - tokens(first).Start).Trim & " " & column)
-                columns.Add(column)
-                If marked OrElse name.Text.StartsWith("#") Then keys.Add(column)
+                If marked OrElse name.Text.StartsWith("#") Then keys.Add(columns.Count)
+                columns.Add(Identifier.Bracket(Identifier.Unbracket(name.Text.TrimStart("#"c))))
+                values.Add(text.Substring(tokens(first).Start, valueEnd - tokens(first).Start).Trim)
                 first = i + 1
                 If tk Is Nothing OrElse tk.Kind = SqlTokenKind.Semicolon Then Exit For
             Next
-            Dim source = $"(SELECT {String.Join(", ", items)}) AS s"
             If Type = InstructionType.Merge Then
-                Dim matched = If(keys.Count = 0, "1 = 0", String.Join(" AND ", keys.Select(Function(k) $"t.{k} = s.{k}")))
-                Return $"MERGE INTO {target} AS t USING {source} ON {matched} " &
-                       $"WHEN NOT MATCHED THEN INSERT ({String.Join(", ", columns)}) VALUES ({String.Join(", ", columns.Select(Function(c) "s." & c))});"
+                Dim source = String.Join(", ", If(keys.Count = 0, Enumerable.Range(0, columns.Count), keys).Select(Function(k) $"{values(k)} {columns(k)}"))
+                Dim matched = If(keys.Count = 0, "1 = 0", String.Join(" AND ", keys.Select(Function(k) $"t.{columns(k)} = s.{columns(k)}")))
+                Return $"MERGE INTO {target} AS t USING (SELECT {source}) AS s ON {matched} " &
+                       $"WHEN NOT MATCHED THEN INSERT ({String.Join(", ", columns)}) VALUES ({String.Join(", ", values)});"
             End If
-            Dim sets = columns.Except(keys).Select(Function(c) $"{c} = s.{c}")
-            Dim where = If(keys.Count = 0, "", " WHERE " & String.Join(" AND ", keys.Select(Function(k) $"{target}.{k} = s.{k}")))
-            Return $"UPDATE {target} SET {String.Join(", ", sets)} FROM {source}{where}"
+            Dim sets = Enumerable.Range(0, columns.Count).Except(keys).Select(Function(c) $"{columns(c)} = {values(c)}")
+            Dim where = If(keys.Count = 0, "", " WHERE " & String.Join(" AND ", keys.Select(Function(k) $"{columns(k)} = {values(k)}")))
+            Return $"UPDATE {target} SET {String.Join(", ", sets)}{where}"
         End Function
     End Class
 End Namespace
