@@ -1,0 +1,46 @@
+Namespace Global.Sydadex.Sql
+    ''' <summary>
+    ''' The statements the SQL builders write. UPDATE t SELECT value #key, value column ... sets the
+    ''' columns of the rows whose #-marked key columns hold those values; MERGE t NO_ALTER SELECT ...
+    ''' inserts the row when the table lacks its keys and leaves an existing one as it is; INSERT t
+    ''' SELECT ... is written INSERT INTO t for Ansi sources.
+    ''' </summary>
+    Friend Class BuilderDmlStatement
+        Inherits ScriptNode
+
+        Protected Overrides Function TranspileText(text As String, context As Object) As String
+            Dim tokens = SqlToken.Tokenize(text)
+            If Type = InstructionType.Insert Then
+                Return If(SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi, text.Insert(tokens(0).End, " INTO"), text)
+            End If
+            Dim sel = tokens.FindIndex(Function(tk) tk.IsWord("SELECT"))
+            Dim target = text.Substring(tokens(1).Start, tokens(If(Type = InstructionType.Merge, sel - 1, sel)).Start - tokens(1).Start).Trim
+            ' The items of the SELECT list: value and column, # before the column marking a key.
+            Dim values As New List(Of String), columns As New List(Of String), keys As New List(Of Integer)
+            Dim first = sel + 1, depth = 0
+            For i = sel + 1 To tokens.Count
+                Dim tk = If(i < tokens.Count, tokens(i), Nothing)
+                If tk IsNot Nothing AndAlso tk.IsSymbol("(") Then depth += 1
+                If tk IsNot Nothing AndAlso tk.IsSymbol(")") Then depth -= 1
+                If tk IsNot Nothing AndAlso (depth > 0 OrElse Not (tk.IsSymbol(",") OrElse tk.Kind = SqlTokenKind.Semicolon)) Then Continue For
+                Dim name = tokens(i - 1)
+                Dim marked = tokens(i - 2).IsSymbol("#")
+                Dim valueEnd = If(marked, tokens(i - 2).Start, name.Start)
+                If marked OrElse name.Text.StartsWith("#") Then keys.Add(columns.Count)
+                columns.Add(Identifier.Bracket(Identifier.Unbracket(name.Text.TrimStart("#"c))))
+                values.Add(text.Substring(tokens(first).Start, valueEnd - tokens(first).Start).Trim)
+                first = i + 1
+                If tk Is Nothing OrElse tk.Kind = SqlTokenKind.Semicolon Then Exit For
+            Next
+            If Type = InstructionType.Merge Then
+                Dim source = String.Join(", ", If(keys.Count = 0, Enumerable.Range(0, columns.Count), keys).Select(Function(k) $"{values(k)} {columns(k)}"))
+                Dim matched = If(keys.Count = 0, "1 = 0", String.Join(" AND ", keys.Select(Function(k) $"t.{columns(k)} = s.{columns(k)}")))
+                Return $"MERGE INTO {target} AS t USING (SELECT {source}) AS s ON {matched} " &
+                       $"WHEN NOT MATCHED THEN INSERT ({String.Join(", ", columns)}) VALUES ({String.Join(", ", values)});"
+            End If
+            Dim sets = Enumerable.Range(0, columns.Count).Except(keys).Select(Function(c) $"{columns(c)} = {values(c)}")
+            Dim where = If(keys.Count = 0, "", " WHERE " & String.Join(" AND ", keys.Select(Function(k) $"{columns(k)} = {values(k)}")))
+            Return $"UPDATE {target} SET {String.Join(", ", sets)}{where}"
+        End Function
+    End Class
+End Namespace
