@@ -154,6 +154,7 @@ End Class
 ''' The release jobs of 003 (S3, SES, GitHub, git tags, markdown, a build step) run through 003's own
 ''' classes against the local services.
 ''' </summary>
+<Collection("Release services")>
 Public Class ReleaseJobsTests
     Implements IClassFixture(Of ReleaseServices)
     Implements IDisposable

@@ -106,14 +106,14 @@ Public MustInherit Class CommonResources
     End Property
 
     ''' <summary>
-    ''' The root component of markdown pages: its "component content" placeholder takes the
-    ''' elements of the page that uses it.
+    ''' The root component of markdown pages: one div whose "component content" placeholder takes
+    ''' the elements of the page that uses it.
     ''' </summary>
     Public Shared ReadOnly Property DefaultMarkdownTemplate As ICmlElement
         Get
-            Dim element As New CmlElement With {.Attributes = New StringDictionary(Of IExpression)}
+            Dim element As New CmlElement With {.Name = "COMPONENT", .Attributes = New StringDictionary(Of IExpression)}
             element.Attributes.Add("Name", ExtensionesDeObject_Sql.SydadexSerialize(CmlComponent.DefaultMarkdownTemplateName).ToExpression)
-            element.Items = {New CmlElement With {.Name = "component content", .Attributes = New StringDictionary(Of IExpression)}}
+            element.Items = {New CmlElement With {.Name = "div", .Attributes = New StringDictionary(Of IExpression), .Items = {New CmlElement With {.Name = "component content", .Attributes = New StringDictionary(Of IExpression)}}}}
             Return element
         End Get
     End Property

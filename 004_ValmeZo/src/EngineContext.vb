@@ -356,7 +356,7 @@ Public Class EngineContext
     Public Function ApplyValues(query As ScriptNode) As IStatement Implements IExpressionProvider.ApplyValues
 
         If Keys.Count <> 1 Then
-            query = ExpressionStack.Dictionary.ApplyValues(query).ToInstruction
+            query = ExpressionStack.Dictionary.ApplyValues(query, Connection.ActualDialect).ToInstruction
         End If
 
         Return query

@@ -9,7 +9,6 @@ Public Class ExecuteWorkflowAction
     Inherits EngineAction
 #Region "Propiedades"
 #Region "Workflow"
-    <NoSerialize>
     Public Property Workflow As Workflow
 
     Private _File As IO.FileInfo

@@ -40,7 +40,7 @@ Public Module ExtensionesDeMethodInfo
 
 	<Extension>
 	Public Function DescriptionAttribute(method As MethodInfo) As String
-		Return method.GetAttribute(Of DescriptionAttribute)?.Description
+		Return method.GetAttribute(Of Sydadex.Sql.DescriptionAttribute)?.Description
 	End Function
 
 	<Extension>

@@ -170,7 +170,7 @@ Public Class RouteFile
                 ' component.
                 res = New CmlElement With {.Name = "markdown"}
                 res.Attributes = New StringDictionary(Of IExpression)
-                res.Attributes.Add("file", Handler.FullName.ToExpression)
+                res.Attributes.Add("file", Handler.FullName.ToExpression(Of String)())
 
                 If rootComponentX Is Nothing Then
                     rootComponentX = "DefaultMarkdownTemplate"

@@ -25,7 +25,7 @@ Public Class SendLogMailAction
         If isError Then subject += Job.ErrorMark Else subject += Job.OkMark
         Dim mailAction As New SendMailAction With {
             .ToAddresses = Job.SendLogTo,
-            .Subject = subject.ToExpression,
+            .Subject = subject.ToExpression(Of String)(),
             .Content = ActualLogContent(engine)}
         Execute(mailAction, engine)
     End Sub
@@ -45,7 +45,7 @@ Public Class SendLogMailAction
             sb.AppendLine(infoLogSaved)
             Dim issueUrl = Job.FinalAction?.IssueUrl
             If issueUrl IsNot Nothing Then sb.AppendLine($"{Language.Literals.IssueCreatedColon} {issueUrl}")
-            Return sb.ToString.ToExpression
+            Return sb.ToString.ToExpression(Of String)()
         End If
     End Function
 

@@ -74,11 +74,11 @@ Namespace Global.Sydadex.Sql
         ''' The statement's text with each @variable of this dictionary written as the T-SQL
         ''' literal of its value (texts, comments and @@system variables are left alone).
         ''' </summary>
-        Public Function ApplyValues(statement As ISydadexSql) As String
-            Return ApplyValues(statement?.SydadexSql)
+        Public Function ApplyValues(statement As ISydadexSql, Optional dialect As SqlDialect = SqlDialect.Anything) As String
+            Return ApplyValues(statement?.SydadexSql, dialect)
         End Function
 
-        Public Function ApplyValues(text As String) As String
+        Public Function ApplyValues(text As String, Optional dialect As SqlDialect = SqlDialect.Anything) As String
             If text Is Nothing Then Return Nothing
             Dim sb As New System.Text.StringBuilder
             Dim pos = 0
@@ -87,7 +87,7 @@ Namespace Global.Sydadex.Sql
                 Dim exp = Find(tk.Text)
                 If exp Is Nothing Then Continue For
                 sb.Append(text, pos, tk.Start - pos)
-                sb.Append(SydadexConvert.ToSQL(ExtensionesDeIExpression.EvaluateExpression(exp, Me, Nothing, Nothing, 0)))
+                sb.Append(SydadexConvert.ToSQL(ExtensionesDeIExpression.EvaluateExpression(exp, Me, Nothing, Nothing, 0), dialect))
                 pos = tk.End
             Next
             sb.Append(text, pos, text.Length - pos)

@@ -115,6 +115,8 @@ Namespace Global.Sydadex.Sql
                 Return list
             End If
             If t Is GetType(IEnumerable(Of String)) OrElse t Is GetType(IEnumerable) Then Return New List(Of String) From {ExpressionNode.ToText(value)}
+            ' A value read where an expression is expected (a header variable) is its constant.
+            If t Is GetType(IExpression) Then Return AsExpression(value)
             Return t.CreateFrom(value, Nothing)
         End Function
 

@@ -39,7 +39,7 @@ Public NotInheritable Class SdlSerializer
         GetType(Short), GetType(UShort), GetType(Integer), GetType(UInteger), GetType(Long), GetType(ULong), GetType(Single),
         GetType(Double), GetType(Decimal), GetType(Date), GetType(DateTimeOffset), GetType(TimeSpan), GetType(Guid),
         GetType(System.Version), GetType(Uri), GetType(FileInfo), GetType(DirectoryInfo), GetType(CultureInfo), GetType(Byte()),
-        GetType(DBNull)}
+        GetType(DBNull), GetType(ValmeZo.PathString), GetType(XDocument)}
 
     Private Shared Function IsScalar(t As Type) As Boolean
         t = If(Nullable.GetUnderlyingType(t), t)
@@ -1596,6 +1596,8 @@ Public NotInheritable Class SdlSerializer
                     Return CultureInfo.GetCultureInfo(text)
                 Case GetType(Byte())
                     Return Convert.FromHexString(If(text.StartsWith("0x", StringComparison.OrdinalIgnoreCase), text.Substring(2), text))
+                Case GetType(XDocument)
+                    Return XDocument.Parse(text)
             End Select
             If GetType(Type).IsAssignableFrom(target) Then Return Type.GetType(text, True)
             If GetType(IExpression).IsAssignableFrom(target) Then
@@ -1619,6 +1621,8 @@ Public NotInheritable Class SdlSerializer
         If itemType IsNot Nothing AndAlso TypeOf value Is IEnumerable AndAlso Not TypeOf value Is String Then
             Return MakeList(target, itemType, DirectCast(value, IEnumerable).Cast(Of Object).ToList)
         End If
+        ' One text where a list of texts is expected: the list of that one text.
+        If itemType Is GetType(String) AndAlso text IsNot Nothing Then Return MakeList(target, itemType, New List(Of Object) From {text})
 
         ' A dictionary of expressions (the header of a file) gives an object of the class with those properties.
         If TypeOf value Is ExpressionDictionary AndAlso target.IsClass AndAlso Not target.IsAbstract AndAlso target.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
@@ -1658,6 +1662,9 @@ Public NotInheritable Class SdlSerializer
         ' The converters and serializers made for t first, then its own classes, then obsolete
         ' serializers (kept to read old texts); for each, exact parameter types before conversions.
         Dim candidates = helpers.Where(Function(h) Not IsObsolete(h)).Concat(classes).Concat(helpers.Where(AddressOf IsObsolete)).ToList
+        ' A class made from exactly this kind of object (CmdAction from a CmdStatement) comes before
+        ' the converters taking any statement.
+        If Not IsScalar(value.GetType) Then candidates = candidates.OrderBy(Function(c) If(c.GetConstructors.Any(Function(x) x.GetParameters.Length = 1 AndAlso x.GetParameters(0).ParameterType Is value.GetType), 0, 1)).ToList
         ' An address with a protocol (s3://, github://) is read as a path first: its protocol chooses the location.
         Dim isAddress = TypeOf value Is String AndAlso New GenericPathString(CStr(value)).Protocol IsNot Nothing
         For Each c In candidates

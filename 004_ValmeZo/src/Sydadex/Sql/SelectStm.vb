@@ -249,7 +249,7 @@ Namespace Global.Sydadex.Sql
             For Each v In If(variables, Enumerable.Empty(Of ISqlVariable))
                 If v IsNot Nothing Then dic(v.Name) = v.Expression
             Next
-            Return dic.ApplyValues(String.Join(vbCrLf, Transpile(Nothing)))
+            Return dic.ApplyValues(String.Join(vbCrLf, Transpile(Nothing)), dialect)
         End Function
 #End Region
     End Class

@@ -46,14 +46,14 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>
-        ''' Literal SQL del valor: NULL, N'texto' con las comillas dobladas, fechas ISO 8601,
+        ''' Literal SQL del valor: NULL, N'texto' con las comillas dobladas ('texto' en Ansi), fechas ISO 8601,
         ''' 1/0 para booleanos, números en formato invariante y 0x... para binarios.
         ''' </summary>
         Public Shared Function ToSQL(value As Object, Optional dialect As SqlDialect = SqlDialect.Anything) As String
             If value Is Nothing OrElse TypeOf value Is DBNull Then Return "NULL"
             Select Case True
                 Case TypeOf value Is String, TypeOf value Is Char, TypeOf value Is Guid
-                    Return $"N'{value.ToString().Replace("'", "''")}'"
+                    Return $"{If(dialect = SqlDialect.Ansi, "", "N")}'{value.ToString().Replace("'", "''")}'"
                 Case TypeOf value Is Date
                     Return $"'{CDate(value).ToString("yyyy-MM-ddTHH:mm:ss.fff", CultureInfo.InvariantCulture)}'"
                 Case TypeOf value Is DateTimeOffset
@@ -69,7 +69,7 @@ Namespace Global.Sydadex.Sql
                 Case TypeOf value Is IFormattable
                     Return DirectCast(value, IFormattable).ToString(Nothing, CultureInfo.InvariantCulture)
                 Case Else
-                    Return $"N'{value.ToString().Replace("'", "''")}'"
+                    Return $"{If(dialect = SqlDialect.Ansi, "", "N")}'{value.ToString().Replace("'", "''")}'"
             End Select
         End Function
 
