@@ -25,7 +25,7 @@ Namespace Global.Sydadex.Sql
         Public Property Kind As NodeKind
         ''' <summary>Operator (=, +, AND, LIKE, IN, BETWEEN, IS NULL, NOT ...) or function name.</summary>
         Public Property Op As String
-        ''' <summary>Variable or name parts.</summary>
+        ''' <summary>Variable name, or the guid of a name written [Name]|[guid].</summary>
         Public Property Name As String
         Public Property Parts As List(Of String)
         Public Property Constant As Object
@@ -102,6 +102,7 @@ Namespace Global.Sydadex.Sql
                 Case NodeKind.Variable
                     Return Name
                 Case NodeKind.Name
+                    If Name IsNot Nothing Then Return $"[{Parts(0).Replace("]", "]]")}]|[{Name.Replace("]", "]]")}]"
                     Return String.Join(".", Parts.Select(Function(p) EncloseName(p)))
                 Case NodeKind.Star
                     Return "*"

@@ -317,7 +317,10 @@ Namespace Global.Sydadex.Sql
                         If fn.Op.Equals("EXPRESSION_LIST", StringComparison.OrdinalIgnoreCase) Then Return New ExpressionNode With {.Kind = ExpressionNode.NodeKind.List, .Args = fn.Args}
                         Return fn
                     End If
-                    Return New ExpressionNode With {.Kind = ExpressionNode.NodeKind.Name, .Parts = parts}
+                    ' [Name]|[guid]: a catalog item named with its guid.
+                    Dim guid As String = Nothing
+                    If parts.Count = 1 AndAlso IsSym(0, "|") AndAlso Tok(1)?.Kind = SqlTokenKind.QuotedIdentifier Then guid = Identifier.Unbracket(Tok(1).Text) : P += 2
+                    Return New ExpressionNode With {.Kind = ExpressionNode.NodeKind.Name, .Parts = parts, .Name = guid}
                 Case Else
                     Throw Fail(tk.Text)
             End Select

@@ -138,7 +138,18 @@ Namespace Global.Sydadex.Sql
             Dim groupBy As New List(Of String)
             Dim anyAggregate = False
             Dim texts As New List(Of String)
+            ' Calculated columns and the final filter (QUALIFY) read the columns of the result by
+            ' their aliases: the query then reads them from the SELECT of the catalog's tables.
+            Dim outer As New List(Of String)
+            Dim anyCalculated = False
             For Each col In query.Columns.EmptyIfNull
+                Dim [alias] = $"[{If(col.Alias, "").Replace("]", "]]")}]"
+                If col.IsCalculated Then
+                    outer.Add($"{col.Expression.SydadexSqlWithoutGuids} AS {[alias]}")
+                    anyCalculated = True
+                    Continue For
+                End If
+                If Not String.IsNullOrEmpty(col.Alias) Then outer.Add([alias])
                 Dim sql = ExpandBusinessItems(items, col.Expression?.SydadexSql, New HashSet(Of ICommonBusinessItem))
                 If String.IsNullOrWhiteSpace(sql) Then Continue For
                 texts.Add(sql)
@@ -152,8 +163,15 @@ Namespace Global.Sydadex.Sql
             Dim conditions As New List(Of String)
             Dim where = ExpandBusinessItems(items, query.Predicates?.SydadexSql, New HashSet(Of ICommonBusinessItem))
             If Not String.IsNullOrWhiteSpace(where) Then conditions.Add(where) : texts.Add(where)
-            Dim orderBy = ExpandBusinessItems(items, OrderByOf(query.SydadexSql), New HashSet(Of ICommonBusinessItem))
-            If Not String.IsNullOrWhiteSpace(orderBy) Then texts.Add(orderBy)
+            Dim qualify = ClauseOf(query.SydadexSql, "QUALIFY", "ORDER")
+            Dim wrapped = anyCalculated OrElse qualify IsNot Nothing
+            Dim orderBy = OrderByOf(query.SydadexSql)
+            If wrapped Then
+                orderBy = ExtensionesDeCatalogo.RemoveGuids(Nothing, orderBy)
+            Else
+                orderBy = ExpandBusinessItems(items, orderBy, New HashSet(Of ICommonBusinessItem))
+                If Not String.IsNullOrWhiteSpace(orderBy) Then texts.Add(orderBy)
+            End If
 
             ' Tables are found by the aliases the expanded texts qualify their columns with.
             Dim aliases = texts.SelectMany(Function(t) AliasesIn(t)).Distinct(StringComparer.OrdinalIgnoreCase).ToList
@@ -163,15 +181,43 @@ Namespace Global.Sydadex.Sql
             Next
 
             Dim sb As New Text.StringBuilder
+            Dim top = If(query.IsTop, $" TOP ({query.TopLimit}){If(query.IsPercent, " PERCENT", "")}", "")
             sb.Append("SELECT")
             If query.IsSelectDistinct Then sb.Append(" DISTINCT")
-            If query.IsTop Then sb.Append($" TOP ({query.TopLimit}){If(query.IsPercent, " PERCENT", "")}")
+            If Not wrapped Then sb.Append(top)
             sb.AppendLine()
             sb.AppendLine(vbTab & String.Join("," & vbCrLf & vbTab, columns))
             If tables.Count > 0 Then sb.Append(FromClause(cat, tables))
             If conditions.Count > 0 Then sb.AppendLine("WHERE " & String.Join(" AND ", conditions.Select(Function(c) $"({c})")))
             If anyAggregate AndAlso groupBy.Count > 0 Then sb.AppendLine("GROUP BY " & String.Join(", ", groupBy.Distinct))
+            If wrapped Then
+                Dim names = query.Columns.EmptyIfNull.Select(Function(c) c.Alias).Where(Function(a) Not String.IsNullOrEmpty(a)).ToList
+                Dim calculatedSelect = $"SELECT {String.Join(", ", outer.Select(Function(c) BracketAliases(c, names)))} FROM ({sb}) AS [Q]"
+                sb.Clear.AppendLine($"SELECT{top} * FROM ({calculatedSelect}) AS [F]")
+                If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify), names))
+            End If
             If Not String.IsNullOrWhiteSpace(orderBy) Then sb.AppendLine(orderBy)
+            Return sb.ToString
+        End Function
+
+        ''' <summary>
+        ''' The text with each bare name that is one of the aliases written between brackets, so
+        ''' that it names that column of the result whatever the dialect does with plain names.
+        ''' </summary>
+        Private Function BracketAliases(sql As String, aliases As List(Of String)) As String
+            Dim tokens As List(Of SqlToken)
+            Try
+                tokens = SqlToken.Tokenize(sql)
+            Catch ex As Exception
+                Return sql
+            End Try
+            Dim sb As New Text.StringBuilder(sql)
+            For i = tokens.Count - 1 To 0 Step -1
+                Dim tk = tokens(i)
+                If tk.Kind <> SqlTokenKind.Word OrElse Not aliases.Contains(tk.Text, StringComparer.OrdinalIgnoreCase) Then Continue For
+                If (i > 0 AndAlso (tokens(i - 1).IsSymbol(".") OrElse tokens(i - 1).IsWord("AS"))) OrElse (i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("(")) Then Continue For
+                sb.Remove(tk.Start, tk.Length).Insert(tk.Start, $"[{tk.Text}]")
+            Next
             Return sb.ToString
         End Function
 
@@ -180,7 +226,9 @@ Namespace Global.Sydadex.Sql
         ''' joins of the catalog.
         ''' </summary>
         Private Function FromClause(cat As ICatalog, tables As List(Of ITable)) As String
-            Dim center = CentralTableFor(cat, tables)
+            ' From the first table of the query that reaches the others, so that a query over
+            ' master tables gives each master once; else from the central table.
+            Dim center = If(tables.FirstOrDefault(Function(t) tables.All(Function(x) t.ExistsPathTo(x))), CentralTableFor(cat, tables))
             If center Is Nothing Then Throw New SydadexException($"{Language.Literals.JoinBetweenTablesNotFound} ({String.Join(", ", tables.Select(Function(t) t.TableAlias))})")
             ' The join that first reaches each table, walking out from the centre.
             Dim reachedBy As New Dictionary(Of ITable, IJoin)
@@ -289,6 +337,32 @@ Namespace Global.Sydadex.Sql
                 End If
             Next
             Return result
+        End Function
+
+        ''' <summary>
+        ''' The text of a clause of the main SELECT (after its word, up to the next given word, a
+        ''' semicolon or the end), or Nothing.
+        ''' </summary>
+        Private Function ClauseOf(sql As String, word As String, nextWord As String) As String
+            If String.IsNullOrEmpty(sql) Then Return Nothing
+            Dim tokens As List(Of SqlToken)
+            Try
+                tokens = SqlToken.Tokenize(sql)
+            Catch ex As Exception
+                Return Nothing
+            End Try
+            Dim depth = 0, start = -1
+            For i = 0 To tokens.Count - 1
+                If tokens(i).IsSymbol("(") Then depth += 1
+                If tokens(i).IsSymbol(")") Then depth -= 1
+                If depth <> 0 Then Continue For
+                If start < 0 AndAlso tokens(i).IsWord(word) AndAlso i + 1 < tokens.Count Then
+                    start = tokens(i + 1).Start
+                ElseIf start >= 0 AndAlso (tokens(i).IsWord(nextWord) OrElse tokens(i).Kind = SqlTokenKind.Semicolon) Then
+                    Return sql.Substring(start, tokens(i).Start - start).Trim
+                End If
+            Next
+            Return If(start < 0, Nothing, sql.Substring(start).Trim)
         End Function
 
         ''' <summary>

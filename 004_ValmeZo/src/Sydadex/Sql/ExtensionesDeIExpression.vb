@@ -227,7 +227,9 @@ Namespace Global.Sydadex.Sql
             Dim cat = If(exp.Catalog, n?.Catalog)
             If n Is Nothing OrElse n.Kind <> ExpressionNode.NodeKind.Name OrElse cat Is Nothing Then Return Nothing
             Dim wanted = n.Parts.Last
-            Return cat.AllBusinessItems.OfType(Of IBusinessItem).FirstOrDefault(Function(i) Not i.EsCarpeta AndAlso (String.Equals(i.Name, wanted, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(i.Guid, wanted, StringComparison.OrdinalIgnoreCase)))
+            Dim items = cat.AllBusinessItems.OfType(Of IBusinessItem).Where(Function(i) Not i.EsCarpeta).ToList
+            Return If(items.FirstOrDefault(Function(i) n.Name IsNot Nothing AndAlso String.Equals(i.Guid, n.Name, StringComparison.OrdinalIgnoreCase)),
+                      items.FirstOrDefault(Function(i) String.Equals(i.Name, wanted, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(i.Guid, wanted, StringComparison.OrdinalIgnoreCase)))
         End Function
 
         <Extension>
@@ -557,13 +559,13 @@ Namespace Global.Sydadex.Sql
 #Region "Text"
         <Extension>
         Public Function SydadexSqlWithGuids(exp As IExpression) As String
-            Return exp?.SydadexSql
+            Return ExtensionesDeCatalogo.AddGuids(TryCast(exp?.Catalog, ICommonCatalog), exp?.SydadexSql)
         End Function
 
         ''' <summary>The text with catalog items written by name.</summary>
         <Extension>
         Public Function SydadexSqlWithoutGuids(exp As IExpression) As String
-            Return exp?.SydadexSql
+            Return ExtensionesDeCatalogo.RemoveGuids(Nothing, exp?.SydadexSql)
         End Function
 
         <Extension>
@@ -573,12 +575,12 @@ Namespace Global.Sydadex.Sql
 
         <Extension>
         Public Function CronoSqlWithGuids(exp As IExpression) As String
-            Return exp?.SydadexSql
+            Return exp.SydadexSqlWithGuids
         End Function
 
         <Extension>
         Public Function CronoSqlWithoutGuids(exp As IExpression) As String
-            Return exp?.SydadexSql
+            Return exp.SydadexSqlWithoutGuids
         End Function
 
         <Extension>

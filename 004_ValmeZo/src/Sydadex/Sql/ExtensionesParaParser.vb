@@ -133,6 +133,7 @@ Namespace Global.Sydadex.Sql
         Public Function ParseSingleSelect(sydadexSql As String, catalog As ICommonCatalog) As SelectStm
             Dim q = TryCast(sydadexSql.ToInstruction, SelectStm)
             If q Is Nothing Then Throw New Global.Crono.Sql.SyntaxErrorException($"{ValmeZo.Language.Literals.ThereIsASyntaxError} SELECT?")
+            If catalog IsNot Nothing Then q.Catalog = catalog
             Return q
         End Function
 

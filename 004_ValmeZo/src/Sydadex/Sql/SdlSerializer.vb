@@ -1177,6 +1177,8 @@ Public NotInheritable Class SdlSerializer
             ElseIf topLevel Then
                 ReadClauses(obj, obj.GetType, False)
             End If
+            ' Once its properties are read, as the JSON reader does.
+            If TypeOf obj Is IInitialize Then DirectCast(obj, IInitialize).Initialize()
             Return Finish(obj, expected)
         End Function
 

@@ -72,7 +72,7 @@ Namespace Global.Sydadex.Sql
                 If tk.IsSymbol(")") Then depth -= 1
                 If depth = 0 AndAlso tk.IsWord("CASE") Then caseDepth += 1
                 If depth = 0 AndAlso tk.IsWord("END") AndAlso caseDepth > 0 Then caseDepth -= 1
-                Dim boundary = depth = 0 AndAlso caseDepth = 0 AndAlso (tk.IsWord("FROM", "INTO", "WHERE", "GROUP", "ORDER", "UNION", "HAVING", "OPTION", "EXCEPT", "INTERSECT") OrElse tk.Kind = SqlTokenKind.Semicolon)
+                Dim boundary = depth = 0 AndAlso caseDepth = 0 AndAlso (tk.IsWord("FROM", "INTO", "WHERE", "GROUP", "ORDER", "UNION", "HAVING", "OPTION", "EXCEPT", "INTERSECT", "QUALIFY") OrElse tk.Kind = SqlTokenKind.Semicolon)
                 If boundary Then
                     If clause = "WHERE" AndAlso whereEnd < 0 Then whereEnd = tk.Start
                     clause = tk.Upper
@@ -198,10 +198,12 @@ Namespace Global.Sydadex.Sql
                             exprTokens = item.Take(item.Count - If(item(item.Count - 2).IsWord("AS"), 2, 1)).ToList
                             If exprTokens.Count = 0 OrElse exprTokens.Last.IsSymbol(".") Then exprTokens = item
                         End If
+                        ' CALCULATE expression: a column calculated over the other columns of the result.
+                        Dim calculated = exprTokens.Count > 1 AndAlso exprTokens.First.IsWord("CALCULATE")
+                        If calculated Then exprTokens = exprTokens.Skip(1).ToList
                         Dim exprText = text.Substring(exprTokens.First.Start, exprTokens.Last.End - exprTokens.First.Start)
                         Dim exp = exprText.TryToExpression(Catalog)
-                        Dim plain = exp IsNot Nothing AndAlso TypeOf exp Is ExpressionNode AndAlso DirectCast(exp, ExpressionNode).Kind = ExpressionNode.NodeKind.Name
-                        Return CType(New SelectColumn With {.Alias = If(name, exprText), .Expression = exp, .IsCalculated = Not plain}, ISydadexColumn)
+                        Return CType(New SelectColumn With {.Alias = If(name, exprText), .Expression = exp, .IsCalculated = calculated}, ISydadexColumn)
                     End Function).ToList
             End Get
         End Property
