@@ -1,6 +1,8 @@
 Imports System.Data
 Imports System.IO
+Imports System.Xml.Linq
 Imports Sydadex.Sql
+Imports DralaZa
 Imports ValmeZo
 
 ''' <summary>
@@ -91,6 +93,55 @@ WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWE
         Assert.Equal({"Cliente", "Importe"}, read.Columns.Select(Function(c) c.Alias))
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(read.SydadexSql, cat.EngineContext))
         Assert.Equal({"Adela|5.00", "Alba|7.00", "Ana|4.50"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+    End Sub
+
+    ''' <summary>The catalog saved in its file, as the catalog editor saves it.</summary>
+    Protected Shared Function CatalogFile() As FileInfo
+        Dim file As New FileInfo(Path.Combine(Path.GetTempPath(), $"ventas-{Guid.NewGuid():N}.catalog"))
+        file.SaveObject(Of ICommonCatalog)(Catalog())
+        Return file
+    End Function
+
+    ''' <summary>Clientes de Madrid (master, keyed by IdCliente) and their Pedidos (detail).</summary>
+    Private Shared Function MasterDetail(cat As ICommonCatalog) As LinkedQueries
+        Dim master As New LinkedQuery(cat, "SELECT [IdCliente], [Cliente] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Madrid'") With {.Name = "Clientes"}
+        master.Columns.First.IsKey = True
+        master.Items = {New LinkedQuery(cat, "SELECT [Pedido], [Importe] FROM DATABASE [Ventas]") With {.Name = "Pedidos"}}
+        Return New LinkedQueries With {.Catalog = cat, .Items = {master}}
+    End Function
+
+    <Fact>
+    Public Sub ALinkedQueryGivesEachMasterOnceWithItsDetails()
+        Dim file = CatalogFile()
+        Dim report As New PrintableReport With {.LinkedQueries = MasterDetail(Catalog())}
+        report.Initialize()
+        report.SetCatalog(Catalog(), file.ToFileLocation)
+        Dim data = report.CreateDataSet(True)
+        file.Delete()
+        Dim rows = Function(name As String) data.Tables(name).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).OrderBy(Function(t) t).ToList
+        Assert.Equal({"1|Ana", "4|Alba", "6|Adela"}, rows("Clientes"))
+        Assert.Equal({"1|10|25.50", "1|11|4.50"}, rows("Pedidos").Where(Function(r) r.StartsWith("1|")))
+        Assert.Equal(8, data.Tables("Pedidos").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub APrintableReportOverALinkedQueryExportsItsFile()
+        Dim catalogFile = Me.CatalogFile()
+        Dim report As New PrintableReport With {.LinkedQueries = MasterDetail(Catalog()),
+            .CatalogLocation = catalogFile.ToFileLocation,
+            .Layout = XDocument.Parse("<XtraReportsLayoutSerializer DataMember=""Clientes""><Bands>
+                <Item1 ControlType=""DetailBand"" Name=""Detail""><Controls>
+                  <Item1 ControlType=""XRLabel"" Name=""nombre""><ExpressionBindings><Item1 PropertyName=""Text"" Expression=""[Cliente]""/></ExpressionBindings></Item1>
+                </Controls></Item1></Bands></XtraReportsLayoutSerializer>")}
+        Dim output As New FileInfo(Path.Combine(Path.GetTempPath(), $"madrid-{Guid.NewGuid():N}.csv"))
+        Using stream = output.Create()
+            report.CreateXtraReport(True, True).ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
+        End Using
+        Dim lines = IO.File.ReadAllLines(output.FullName)
+        catalogFile.Delete()
+        output.Delete()
+        Assert.Empty(report.Parameters)
+        Assert.Equal({"Adela", "Alba", "Ana"}, lines.OrderBy(Function(l) l))
     End Sub
 
 End Class

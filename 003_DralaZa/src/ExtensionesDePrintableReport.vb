@@ -40,7 +40,7 @@ Public Module ExtensionesDePrintableReport
         For Each query In printable.LinkedQueries.AllDescendants
             Dim table As DataTable
             If loadData Then
-                table = DirectCast(query, ISydadexConsulta).Execute(connection)
+                table = connection.ExecuteQuery(New SydadexSqlExecutionRequest(DirectCast(query, LinkedQuery).SydadexSql, printable.Catalog.EngineContext)).Copy
             Else
                 table = New DataTable
             End If
