@@ -144,4 +144,22 @@ WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWE
         Assert.Equal({"Adela", "Alba", "Ana"}, lines.OrderBy(Function(l) l))
     End Sub
 
+    <Fact>
+    Public Sub ADataPanelOverACatalogReadFromItsFilePivotsAndFiltersTheNextPanelWithItsSelection()
+        Dim file = CatalogFile()
+        Dim sheet = New Dashboard(file).NewReport().NewSheet()
+        Dim byCity = sheet.NuevoPanel("SELECT [Pais], [Ciudad], [Importe] FROM DATABASE [Ventas]")
+        byCity.Type = PanelType.PivotTable
+        byCity.ExcuteAsync()
+        Dim pivot = byCity.DataTableActivo
+        Dim clients = sheet.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas]")
+        byCity.Consulta.Columns.Single(Function(c) c.Alias = "Importe").IsFilteringWhenSelected = False
+        byCity.RowsSeleccionadas = byCity.DataTable.Rows.Cast(Of DataRow).Where(Function(r) CStr(r("Ciudad")) = "Sevilla").ToList
+        clients.ExcuteAsync()
+        file.Delete()
+        Assert.Equal({"Ciudad", "Importe España", "Importe Francia"}, pivot.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+        Assert.Equal({"Lyon||100.00", "Madrid|42.00|", "Sevilla|87.00|"}, pivot.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).OrderBy(Function(t) t))
+        Assert.Equal({"Amparo|12.00", "Andrés|15.00", "Luis|60.00"}, clients.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).OrderBy(Function(t) t))
+    End Sub
+
 End Class

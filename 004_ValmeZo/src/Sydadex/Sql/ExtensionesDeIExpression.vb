@@ -461,6 +461,8 @@ Namespace Global.Sydadex.Sql
             If bi IsNot Nothing Then
                 Dim p = bi.GetType.GetProperty("IsMeasure")
                 If p IsNot Nothing AndAlso p.PropertyType Is GetType(Boolean) Then Return CBool(p.GetValue(bi))
+                ' An item of the catalog measures when its definition aggregates.
+                If bi.Definition IsNot Nothing AndAlso bi.Definition IsNot exp Then Return bi.Definition.IsMeasure
             End If
             Dim n = TryNodeOf(exp)
             Return n IsNot Nothing AndAlso HasAggregate(n)
