@@ -64,11 +64,11 @@ Public Class CatalogQueryTests
     <Fact>
     Public Sub ACatalogQueryReadsItemsOfFoldersWithCalculatedColumnFiltersOrderAndTop()
         Dim cat = Catalog()
-        Dim query As New Query(cat, "SELECT TOP 2 [Cliente], [Ciudad], [Importe], CALCULATE [Importe] * 2 AS [Doble] FROM DATABASE [Ventas]
+        Dim query As New Query(cat, "SELECT TOP 2 [Cliente], [Ciudad], [Importe] AS [Total], CALCULATE [Total] * 2 AS [Doble] FROM DATABASE [Ventas]
 WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWEEN '2026-01-01' AND '2026-05-31' AND [Cliente] LIKE 'A%'")
         query.FinalFilter = New ExpressionFilterable("[Doble] > 20".ToExpression)
-        query.Columns.Single(Function(c) c.Alias = "Importe").OrderByPosition = 1
-        query.Columns.Single(Function(c) c.Alias = "Importe").IsDescending = True
+        query.Columns.Single(Function(c) c.Alias = "Total").OrderByPosition = 1
+        query.Columns.Single(Function(c) c.Alias = "Total").IsDescending = True
         Dim sql = query.SydadexSql
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
         Assert.Equal({"Ana|Madrid|30.00|60.00", "Andrés|Sevilla|15.00|30.00"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
@@ -78,12 +78,13 @@ WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWE
     Public Sub AQueryBuiltInTheEditorIsSavedAsSdlAndReadBackWhole()
         Dim cat = Catalog()
         Dim items = cat.AllBusinessItems.ToDictionary(Function(bi) bi.Name)
-        Dim query As New Query(cat) With {.Name = "Madrid"}
+        Dim query As New Query(cat)
         query.Columns.AddColumna(items("Cliente"))
         query.Columns.AddColumna(items("Importe"))
         query.Predicates.Predicados.AddPredicate(items("Madrileños"))
         query.Predicates.Predicados.AddPredicate(items("DesdeFebrero"))
         query.Columns.First.OrderByPosition = 1
+        query.FinalFilter = New ExpressionFilterable("[Importe] >= 5".ToExpression)
         Dim file As New FileInfo(Path.Combine(Path.GetTempPath(), $"query-{Guid.NewGuid():N}.sdl"))
         file.SaveObject(Of Query)(query)
         Dim read = file.SydadexDeserialize(Of Query)()
@@ -92,7 +93,7 @@ WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWE
         Assert.Equal(query.SydadexSql, read.SydadexSql)
         Assert.Equal({"Cliente", "Importe"}, read.Columns.Select(Function(c) c.Alias))
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(read.SydadexSql, cat.EngineContext))
-        Assert.Equal({"Adela|5.00", "Alba|7.00", "Ana|4.50"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+        Assert.Equal({"Adela|5.00", "Alba|7.00"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
     End Sub
 
     ''' <summary>The catalog saved in its file, as the catalog editor saves it.</summary>
@@ -113,9 +114,10 @@ WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWE
     <Fact>
     Public Sub ALinkedQueryGivesEachMasterOnceWithItsDetails()
         Dim file = CatalogFile()
-        Dim report As New PrintableReport With {.LinkedQueries = MasterDetail(Catalog())}
+        Dim cat = Catalog()
+        Dim report As New PrintableReport With {.LinkedQueries = MasterDetail(cat)}
         report.Initialize()
-        report.SetCatalog(Catalog(), file.ToFileLocation)
+        report.SetCatalog(cat, file.ToFileLocation)
         Dim data = report.CreateDataSet(True)
         file.Delete()
         Dim rows = Function(name As String) data.Tables(name).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).OrderBy(Function(t) t).ToList

@@ -153,7 +153,8 @@ Namespace Global.Sydadex.Sql
             If stm Is Nothing Then Return Nothing
             For Each c In stm.Columns
                 If c.Expression Is Nothing Then Return c.Alias
-                If catalog Is Nothing Then Continue For
+                ' A calculated column names the columns of the result, not the catalog.
+                If catalog Is Nothing OrElse c.IsCalculated Then Continue For
                 Dim n = ExtensionesDeIExpression.NodeOf(c.Expression)
                 n.Catalog = catalog
                 For Each nameParts In NamesIn(n)
