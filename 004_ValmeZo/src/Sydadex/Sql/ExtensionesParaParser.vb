@@ -133,6 +133,7 @@ Namespace Global.Sydadex.Sql
         Public Function ParseSingleSelect(sydadexSql As String, catalog As ICommonCatalog) As SelectStm
             Dim q = TryCast(sydadexSql.ToInstruction, SelectStm)
             If q Is Nothing Then Throw New Global.Crono.Sql.SyntaxErrorException($"{ValmeZo.Language.Literals.ThereIsASyntaxError} SELECT?")
+            If catalog IsNot Nothing Then q.Catalog = catalog
             Return q
         End Function
 
@@ -152,7 +153,8 @@ Namespace Global.Sydadex.Sql
             If stm Is Nothing Then Return Nothing
             For Each c In stm.Columns
                 If c.Expression Is Nothing Then Return c.Alias
-                If catalog Is Nothing Then Continue For
+                ' A calculated column names the columns of the result, not the catalog.
+                If catalog Is Nothing OrElse c.IsCalculated Then Continue For
                 Dim n = ExtensionesDeIExpression.NodeOf(c.Expression)
                 n.Catalog = catalog
                 For Each nameParts In NamesIn(n)
