@@ -79,7 +79,7 @@ Public Class BuildersTests
         ficha.Texto = "uno"
         db.AcceptChanges()
         Assert.Equal("uno", CStr(Scalar("SELECT ""Texto"" FROM builders.fichas WHERE ""Codigo"" = 'A'")))
-        Assert.Equal("INSERT [builders].[fichas] SELECT 'A' Codigo, 'uno' Texto", TSql(db.ExecutedSentences.Last))
+        Assert.Equal("INSERT [builders].[fichas] ([Codigo], [Texto]) SELECT 'A', 'uno'", TSql(db.ExecutedSentences.Last))
 
         ficha.Texto = "dos"
         db.AcceptChanges()

@@ -70,6 +70,16 @@ Public Class EtlProjectTests
         Next
     End Function
 
+    ''' <summary>
+    ''' The T-SQL an action sends when the project's engine runs it on a source no driver reaches:
+    ''' the request is recorded before the connection fails.
+    ''' </summary>
+    Private Shared Function SentBy(action As EngineAction, p As Proyecto) As String
+        Dim context = p.CreateEngineContext(New DatasourceGeneric With {.ConnectionString = "Driver={No such driver}"})
+        Assert.ThrowsAny(Of Exception)(Sub() context.Execute(action))
+        Return Assert.Single(action.AllSydadexSqlRequests).SQL
+    End Function
+
     Private Const CustomersFile As String =
         "CREATE VIEW staging.ActiveCustomers AS SELECT Id, Name FROM staging.Customers WHERE Active = 1;" & vbLf &
         "GO" & vbLf &
@@ -159,7 +169,7 @@ Public Class EtlProjectTests
         Assert.Equal(2, sent.Count)
         Assert.StartsWith("CREATE OR ALTER PROCEDURE dbo.Initialization", sent(0))
         Assert.StartsWith("CREATE OR ALTER PROCEDURE dwh.Load", sent(1))
-        Assert.Equal("EXECUTE [dwh].[Load]", New Sydadex.Etl.ExecuteProcedureAction(load).Code)
+        Assert.Equal("EXEC [dwh].[Load]", SentBy(New Sydadex.Etl.ExecuteProcedureAction(load), p))
     End Sub
 
     <Fact>
@@ -184,7 +194,7 @@ Public Class EtlProjectTests
         Assert.Equal("SELECT COUNT(*) AS [Count] FROM [dwh].[DimDates]", table.SelectCountSql)
         Assert.Contains("DELETE FROM [dwh].[DimDates]", table.DeleteTableSql)
         Assert.Contains("TRUNCATE TABLE [dwh].[DimDates]", table.TruncateTableSql)
-        Assert.Equal("EXECUTE " & table.DefaultLoadProcedureName, New Sydadex.Etl.ExecuteProcedureAction(table.DefaultLoadProcedureName).Code)
+        Assert.Equal("EXEC " & table.DefaultLoadProcedureName, SentBy(New Sydadex.Etl.ExecuteProcedureAction(table.DefaultLoadProcedureName), p))
 
         Dim logs = table.LastLogsSql
         Assert.Contains($", N'@Name nvarchar(4000)', @Name = N'{table.DefaultLoadProcedureName.Replace("'", "''")}'", logs)

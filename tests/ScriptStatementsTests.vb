@@ -84,6 +84,7 @@ Public Class ScriptStatementsTests
     Public Sub LoggerMakesNoTSql()
         Dim p = Project()
         Assert.Equal({"SELECT 1"}, p.Transpile("LOGGER audit.Logs;" & vbLf & "SELECT 1;", True, Nothing))
+        Assert.Equal({"SELECT 1"}, p.Transpile("STRATEGY Daily;" & vbLf & "SELECT 1;", True, Nothing))
     End Sub
 
     <Fact>

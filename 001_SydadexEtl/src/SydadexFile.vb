@@ -124,12 +124,13 @@ Public Class SydadexFile
                 Try
                     Dim sf = Me.Project?.StrategiesFile
                     ' Other files are parsed against the project's strategies file, with
-                    ' RootReplacement passed to the header step. A strategy file is parsed on its
-                    ' own, so it is never applied to itself.
+                    ' RootReplacement passed to the header step and the active environment's
+                    ' variables replaced, as in Proyecto.GetInstructions. A strategy file is parsed
+                    ' on its own, so it is never applied to itself.
                     If Not IsStrategyFile And sf IsNot Nothing Then
                         Dim r = RootReplacement(FileInfo)
                         Dim i = FileInfo.RemoveYamlHeader(
-                            {r}.SkipNulls).ToInstructions(sf)
+                            {r}.SkipNulls).ApplyReplacements(Project.EntornoActivo?.Variables).ToInstructions(sf)
                         _Instrucciones = i.AllInstructions.ToList
                     Else
                         _Instrucciones = FileInstructions.AllInstructions

@@ -3,17 +3,18 @@ Namespace Global.Sydadex.Sql
     ''' The statements the SQL builders write. UPDATE t SELECT value #key, value column ... sets the
     ''' columns of the rows whose #-marked key columns hold those values; MERGE t NO_ALTER SELECT ...
     ''' inserts the row when the table lacks its keys and leaves an existing one as it is; INSERT t
-    ''' SELECT ... is written INSERT INTO t for Ansi sources.
+    ''' SELECT value column, ... fills the named columns (INSERT INTO t for Ansi sources).
     ''' </summary>
     Friend Class BuilderDmlStatement
         Inherits ScriptNode
 
         Protected Overrides Function TranspileText(text As String, context As Object) As String
             Dim tokens = SqlToken.Tokenize(text)
-            If Type = InstructionType.Insert Then
-                Return If(SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi, text.Insert(tokens(0).End, " INTO"), text)
-            End If
+            Dim into = If(SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi, " INTO", "")
             Dim sel = tokens.FindIndex(Function(tk) tk.IsWord("SELECT"))
+            ' INSERT t (columns) ..., INSERT t VALUES and INSERT t SELECT ... FROM fill the columns in order.
+            Dim positional = Type = InstructionType.Insert AndAlso (sel < 2 OrElse tokens.Take(sel).Any(Function(tk) tk.IsSymbol("(")) OrElse tokens.Any(Function(tk) tk.IsWord("FROM")))
+            If positional Then Return text.Insert(tokens(0).End, into)
             Dim target = text.Substring(tokens(1).Start, tokens(If(Type = InstructionType.Merge, sel - 1, sel)).Start - tokens(1).Start).Trim
             ' The items of the SELECT list: value and column, # before the column marking a key.
             Dim values As New List(Of String), columns As New List(Of String), keys As New List(Of Integer)
@@ -32,6 +33,10 @@ Namespace Global.Sydadex.Sql
                 first = i + 1
                 If tk Is Nothing OrElse tk.Kind = SqlTokenKind.Semicolon Then Exit For
             Next
+            If Type = InstructionType.Insert Then
+                If values.Any(Function(v) v.Length = 0) Then Return text.Insert(tokens(0).End, into)
+                Return $"INSERT{into} {target} ({String.Join(", ", columns)}) SELECT {String.Join(", ", values)}"
+            End If
             If Type = InstructionType.Merge Then
                 Dim source = String.Join(", ", If(keys.Count = 0, Enumerable.Range(0, columns.Count), keys).Select(Function(k) $"{values(k)} {columns(k)}"))
                 Dim matched = If(keys.Count = 0, "1 = 0", String.Join(" AND ", keys.Select(Function(k) $"t.{columns(k)} = s.{columns(k)}")))

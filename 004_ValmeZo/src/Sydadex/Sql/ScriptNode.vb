@@ -103,8 +103,8 @@ Namespace Global.Sydadex.Sql
         ''' kinds override it with the T-SQL they stand for.
         ''' </summary>
         Public Overridable Function Transpile(context As Object) As IEnumerable(Of String) Implements IStatement.Transpile
-            ' LOGGER name is a named marker: no T-SQL.
-            If Type = InstructionType.Logger Then Return {}
+            ' LOGGER name and STRATEGY name are named markers: no T-SQL.
+            If Type = InstructionType.Logger OrElse Type = InstructionType.Strategy Then Return {}
             Return {TranspileBody(context)}
         End Function
 
