@@ -53,6 +53,18 @@ Public Class CommonConfiguration
         End Set
     End Property
     Private _InterfaceLanguage As Languages
+    ''' <summary>
+    ''' The name the options panel edits Language under.
+    ''' </summary>
+    <NoSerialize>
+    Public Property InterfaceLanguage As Languages
+        Get
+            Return Language
+        End Get
+        Set(value As Languages)
+            Language = value
+        End Set
+    End Property
 
     Public ReadOnly Property CultureInfo As Globalization.CultureInfo
         Get

@@ -1159,6 +1159,8 @@ Namespace DevExpress.Xpf.Grid
       End With
       AddHandler PresentedGrid.SelectionChanged, AddressOf OnPresentedSelectionChanged
       AddHandler PresentedGrid.MouseDoubleClick, AddressOf OnPresentedDoubleClick
+      ' The view is not in the visual tree: the grid's left-button release is raised on it.
+      PresentedGrid.AddHandler(UIElement.MouseLeftButtonUpEvent, New MouseButtonEventHandler(Sub(s, e) View?.RaiseEvent(New MouseButtonEventArgs(e.MouseDevice, e.Timestamp, e.ChangedButton) With {.RoutedEvent = UIElement.MouseLeftButtonUpEvent, .Source = View})), True)
       AddHandler PresentedGrid.PreviewMouseRightButtonUp, AddressOf OnPresentedRightClick
       AddHandler PresentedGrid.Sorting, AddressOf OnPresentedSorting
       Present()

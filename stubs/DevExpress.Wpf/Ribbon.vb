@@ -26,6 +26,25 @@ Namespace DevExpress.Xpf.Ribbon
 
     Public Event RibbonPopupMenuShowing As EventHandler(Of RibbonPopupMenuShowingEventArgs)
 
+    ''' <summary>Shows the application button (it opens and closes ApplicationMenu), the pages, and ApplicationMenu under them.</summary>
+    Public Sub New()
+      Dim root As New FrameworkElementFactory(GetType(StackPanel))
+      Dim button As New FrameworkElementFactory(GetType(System.Windows.Controls.Primitives.ToggleButton), "PART_ApplicationButton")
+      button.SetValue(ContentControl.ContentProperty, "File")
+      button.SetValue(HorizontalAlignmentProperty, HorizontalAlignment.Left)
+      button.SetBinding(System.Windows.Controls.Primitives.ToggleButton.IsCheckedProperty, New Binding("ApplicationMenu.IsOpen") With {.RelativeSource = RelativeSource.TemplatedParent, .Mode = BindingMode.TwoWay})
+      root.AppendChild(button)
+      root.AppendChild(New FrameworkElementFactory(GetType(ItemsPresenter)))
+      Dim menu As New FrameworkElementFactory(GetType(ContentPresenter))
+      menu.SetBinding(ContentPresenter.ContentProperty, New Binding("ApplicationMenu") With {.RelativeSource = RelativeSource.TemplatedParent})
+      root.AppendChild(menu)
+      Template = New ControlTemplate(GetType(RibbonControl)) With {.VisualTree = root}
+    End Sub
+    Public Overrides Sub OnApplyTemplate()
+      MyBase.OnApplyTemplate()
+      DirectCast(GetTemplateChild("PART_ApplicationButton"), UIElement).Visibility = If(ShowApplicationButton AndAlso ApplicationMenu IsNot Nothing, Visibility.Visible, Visibility.Collapsed)
+    End Sub
+
     ''' <summary>Page categories of the ribbon.</summary>
     Public ReadOnly Property Categories As IEnumerable(Of RibbonPageCategoryBase)
       Get
@@ -199,12 +218,21 @@ Namespace DevExpress.Xpf.Ribbon
     End Sub
   End Class
 
-  ''' <summary>The ribbon's backstage (application menu) view; shown while IsOpen.</summary>
+  ''' <summary>The ribbon's backstage (application menu) view, shown while IsOpen: its tabs on the left (a BackstageTabItem shows its Content as caption and its ControlPane when selected) and its buttons.</summary>
   Public Class BackstageViewControl
-    Inherits ItemsControl
+    Inherits TabControl
+    Protected Overrides Function IsItemItsOwnContainerOverride(item As Object) As Boolean
+      Return Not TypeOf item Is BackstageTabItem
+    End Function
+    Protected Overrides Sub PrepareContainerForItemOverride(element As DependencyObject, item As Object)
+      MyBase.PrepareContainerForItemOverride(element, item)
+      Dim tab = TryCast(item, BackstageTabItem)
+      If tab IsNot Nothing Then DirectCast(element, TabItem).Header = tab.Content : DirectCast(element, TabItem).Content = tab.ControlPane
+    End Sub
     Public Shared ReadOnly IsOpenProperty As DependencyProperty = DependencyProperty.Register("IsOpen", GetType(Boolean), GetType(BackstageViewControl), New FrameworkPropertyMetadata(False, Sub(d, e) DirectCast(d, BackstageViewControl).Visibility = If(CBool(e.NewValue), Visibility.Visible, Visibility.Collapsed)))
     Public Sub New()
       Visibility = Visibility.Collapsed
+      TabStripPlacement = Dock.Left
     End Sub
     Public Property IsOpen As Boolean
       Get

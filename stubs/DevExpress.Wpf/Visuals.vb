@@ -40,9 +40,11 @@ Namespace DevExpress.Xpf.Bars
         Case TypeOf item Is BarLinkContainerItem
           Dim c = DirectCast(item, BarLinkContainerItem)
           Dim ic As New ItemsControl With {.ItemsPanel = New ItemsPanelTemplate(New FrameworkElementFactory(GetType(StackPanel)) With {.Name = Nothing})}
-          If c.ItemLinksSource IsNot Nothing Then
-            ic.ItemsSource = c.ItemLinksSource
+          If c.ItemLinks.Count = 0 Then
+            ' Follows ItemLinksSource; a bar item in it, or made by ItemTemplate inside a ContentControl, shows as its element.
+            ic.SetBinding(ItemsControl.ItemsSourceProperty, New Binding("ItemLinksSource") With {.Source = c})
             ic.ItemTemplate = c.ItemTemplate
+            ic.Resources.Add(New DataTemplateKey(GetType(BarItem)), BarItemTemplate)
           Else
             For Each i In c.ItemLinks
               ic.Items.Add(CreateVisual(i))
@@ -100,6 +102,22 @@ Namespace DevExpress.Xpf.Bars
       End If
       Return mi
     End Function
+
+    Private ReadOnly BarItemTemplate As New DataTemplate(GetType(BarItem)) With {.VisualTree = BarItemVisualTree()}
+    Private Function BarItemVisualTree() As FrameworkElementFactory
+      Dim f As New FrameworkElementFactory(GetType(ContentPresenter))
+      f.SetBinding(ContentPresenter.ContentProperty, New Binding() With {.Converter = New BarItemToVisual})
+      Return f
+    End Function
+    Private Class BarItemToVisual
+      Implements IValueConverter
+      Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.Convert
+        Return CreateVisual(value)
+      End Function
+      Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
+        Throw New NotSupportedException()
+      End Function
+    End Class
 
     Private Class GlyphToImage
       Implements IValueConverter

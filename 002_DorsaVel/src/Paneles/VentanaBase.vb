@@ -30,10 +30,14 @@ Public Class VentanaBase
         Owner = SydadexApplication.Current?.GetActiveWindow()
         If Owner Is Nothing Then WindowStartupLocation = WindowStartupLocation.CenterScreen
 
-        ' Size: the panel's start size when it has one, otherwise the size of its content.
+        ' Size: the panel's start size when it has one (its width only, the height then follows the
+        ' content), otherwise the size of its content.
         If panel.StartSize.Width > 0 AndAlso panel.StartSize.Height > 0 Then
             Width = panel.StartSize.Width
             Height = panel.StartSize.Height
+        ElseIf panel.StartSize.Width > 0 Then
+            Width = panel.StartSize.Width
+            SizeToContent = SizeToContent.Height
         ElseIf panel.IsWidthSizable AndAlso panel.IsHeightSizable Then
             SizeToContent = SizeToContent.WidthAndHeight
         ElseIf panel.IsWidthSizable Then

@@ -16,6 +16,8 @@ Public Class PanelEntorno
         Me.Entorno = e
         Me.StartSize = New System.Windows.Size(550, 500)
         EstablecerViewModel(e, False)
+        ' The grid edits Replacement items; each change comes back as the model's IReplacement list.
+        Me.DataGridVariables.Replacements = Replacements?.Cast(Of Sql.Replacement).ToList
         ' Star width makes the last column fill the grid's remaining width.
         Me.DataGridVariables.Columns.Last.Width = New DataGridLength(1, DataGridLengthUnitType.Star)
     End Sub
@@ -74,6 +76,9 @@ Public Class PanelEntorno
             Return False
         End If
     End Function
+    Private Sub OnReplacementsChanged() Handles DataGridVariables.Changed
+        Replacements = DataGridVariables.Replacements.Cast(Of Sql.IReplacement).ToList
+    End Sub
     Private ReadOnly Project As Proyecto
 End Class
 End Namespace
