@@ -3,7 +3,6 @@ Namespace Amazon.SimpleEmail.Model
 
     Public Class Content
         Public Property Data As String
-        Public Property Charset As String
     End Class
 
     Public Class Body

@@ -38,13 +38,10 @@ Namespace Alternet.Editor.Wpf
   Public Enum SelectionOptions
     None = 0
     NoFirstSelectionEventForSelectionStart = 1
-    SelectLineOnDblClick = 2
-    DisableDragging = 4
   End Enum
   <Flags>
   Public Enum BracesOptions
     None = 0
-    Highlight = 1
     HighlightBounds = 2
   End Enum
 

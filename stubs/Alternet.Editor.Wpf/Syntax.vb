@@ -28,11 +28,6 @@ Namespace Alternet.Syntax
         Next
       Next
     End Sub
-    Public Sub LoadFile(path As String)
-      Using r As New IO.StreamReader(path)
-        LoadStream(r)
-      End Using
-    End Sub
   End Class
 
   ''' <summary>A lexer configured by a scheme.</summary>

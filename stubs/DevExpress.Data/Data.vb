@@ -21,15 +21,6 @@ Namespace DevExpress.Data
     Calculate
     Finalize
   End Enum
-  Public Enum UnboundColumnType
-    Bound
-    [Integer]
-    [Decimal]
-    [DateTime]
-    [String]
-    [Boolean]
-    [Object]
-  End Enum
 
   ''' <summary>One step of a custom summary: Start, Calculate per row, Finalize; TotalValue carries the result.</summary>
   Public Class CustomSummaryEventArgs

@@ -48,7 +48,6 @@ Namespace DevExpress.XtraPrinting
   Public Class PdfExportOptions
     Inherits ExportOptionsBase
     Public Property DocumentOptions As New PdfDocumentOptions
-    Public Property ConvertImagesToJpeg As Boolean = True
   End Class
   Public Class PdfDocumentOptions
     Public Property Title As String

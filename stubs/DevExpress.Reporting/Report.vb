@@ -12,7 +12,6 @@ Namespace DevExpress.XtraReports.UI
   Public Enum ReportUnit
     HundredthsOfAnInch
     TenthsOfAMillimeter
-    Pixels
   End Enum
 
   ''' <summary>A control of a band (label, table cell...): a text, or an expression giving it.</summary>

@@ -9,8 +9,6 @@ Namespace DevExpress.Xpf.Bars
   Public Enum RibbonItemStyles
     [Default] = 0
     Large = 1
-    SmallWithText = 2
-    SmallWithoutText = 4
     All = 7
   End Enum
 
@@ -88,14 +86,11 @@ Namespace DevExpress.Xpf.Bars
     Public Shared ReadOnly CommandParameterProperty As DependencyProperty = Reg("CommandParameter", GetType(Object), GetType(BarItem))
     Public Shared ReadOnly CommandTargetProperty As DependencyProperty = Reg("CommandTarget", GetType(IInputElement), GetType(BarItem))
     Public Shared ReadOnly IsVisibleProperty As DependencyProperty = Reg("IsVisible", GetType(Boolean), GetType(BarItem), True)
-    Public Shared ReadOnly HintProperty As DependencyProperty = Reg("Hint", GetType(Object), GetType(BarItem))
     Public Shared ReadOnly DescriptionProperty As DependencyProperty = Reg("Description", GetType(Object), GetType(BarItem))
     Public Shared ReadOnly RibbonStyleProperty As DependencyProperty = Reg("RibbonStyle", GetType(RibbonItemStyles), GetType(BarItem))
     Public Shared ReadOnly BarItemDisplayModeProperty As DependencyProperty = Reg("BarItemDisplayMode", GetType(BarItemDisplayMode), GetType(BarItem))
     Public Shared ReadOnly GlyphSizeProperty As DependencyProperty = Reg("GlyphSize", GetType(GlyphSize), GetType(BarItem))
     Public Shared ReadOnly AllowGlyphThemingProperty As DependencyProperty = Reg("AllowGlyphTheming", GetType(Boolean), GetType(BarItem))
-    Public Shared ReadOnly KeyGestureProperty As DependencyProperty = Reg("KeyGesture", GetType(KeyGesture), GetType(BarItem))
-    Public Shared ReadOnly ContentTemplateProperty As DependencyProperty = Reg("ContentTemplate", GetType(DataTemplate), GetType(BarItem))
 
     Public Event ItemClick As ItemClickEventHandler
 
@@ -172,14 +167,6 @@ Namespace DevExpress.Xpf.Bars
         SetValue(IsVisibleProperty, value)
       End Set
     End Property
-    Public Property Hint As Object
-      Get
-        Return GetValue(HintProperty)
-      End Get
-      Set(value As Object)
-        SetValue(HintProperty, value)
-      End Set
-    End Property
     Public Property Description As Object
       Get
         Return GetValue(DescriptionProperty)
@@ -218,22 +205,6 @@ Namespace DevExpress.Xpf.Bars
       End Get
       Set(value As Boolean)
         SetValue(AllowGlyphThemingProperty, value)
-      End Set
-    End Property
-    Public Property KeyGesture As KeyGesture
-      Get
-        Return GetValue(KeyGestureProperty)
-      End Get
-      Set(value As KeyGesture)
-        SetValue(KeyGestureProperty, value)
-      End Set
-    End Property
-    Public Property ContentTemplate As DataTemplate
-      Get
-        Return GetValue(ContentTemplateProperty)
-      End Get
-      Set(value As DataTemplate)
-        SetValue(ContentTemplateProperty, value)
       End Set
     End Property
 
@@ -584,13 +555,6 @@ Namespace DevExpress.Xpf.Bars
         If GetType(BarSubItemLink).IsAssignableFrom(t) Then Return New BarSubItemLinkControl()
         Return New BarItemLinkControl()
       End Function)
-    ''' <summary>Creates the control of a link through the registered type and joins them.</summary>
-    Public Shared Function CreateFor(link As BarItemLink) As BarItemLinkControl
-      Dim c = [Default].Create(link.GetType(), link)
-      c.Link = link
-      link.LinkControl = c
-      Return c
-    End Function
   End Class
 
   Public NotInheritable Class BarItemLinkControlStrategyCreator

@@ -27,7 +27,6 @@ Namespace DevExpress.Xpf.Charts
   End Enum
   Public Enum AxisAlignment
     Near
-    Far
     Zero
   End Enum
 
@@ -50,7 +49,6 @@ Namespace DevExpress.Xpf.Charts
     Public Property MaxValue As Object
     Public Property StartSideMargin As Double = Double.NaN
     Public Property EndSideMargin As Double = Double.NaN
-    Public Property AutoSideMargins As Boolean = True
     Public Property AlwaysShowZeroLevel As Boolean
       Get
         Return GetValue(AlwaysShowZeroLevelProperty)
@@ -91,7 +89,6 @@ Namespace DevExpress.Xpf.Charts
     Inherits Control
     Public Property Title As AxisTitle
     Public Property WholeRange As Range = New Range()
-    Public Property VisualRange As Range = New Range()
     Public Property GridLinesVisible As Boolean
     Public Property Interlaced As Boolean
     Public Property NumericScaleOptions As ScaleOptionsBase
@@ -160,16 +157,12 @@ Namespace DevExpress.Xpf.Charts
     Public Shared Sub SetSeriesAxisY(series As XYSeries2D, axis As SecondaryAxisY2D)
       series.AxisY = axis
     End Sub
-    Public Shared Function GetSeriesAxisY(series As XYSeries2D) As SecondaryAxisY2D
-      Return series.AxisY
-    End Function
   End Class
 
   ''' <summary>Diagram without axes (pies, funnels, donuts).</summary>
   Public Class SimpleDiagram2D
     Inherits Diagram
     Public Property Dimension As Integer = 3
-    Public Property LayoutDirection As Orientation
   End Class
 
   ''' <summary>A point of a series: argument and value.</summary>
@@ -230,11 +223,7 @@ Namespace DevExpress.Xpf.Charts
     Public Property ValueDataMember As String
     Public Property DisplayName As String
     Public Property ArgumentScaleType As ScaleType = ScaleType.Auto
-    Public Property ValueScaleType As ScaleType = ScaleType.Numerical
-    Public Property LabelsVisibility As Boolean
-    Public Property ShowInLegend As Boolean = True
     Public Property Brush As Brush
-    Public Property AnimationAutoStartMode As Object
     Private _DataSource As Object
     Public Property DataSource As Object
       Get
@@ -300,7 +289,6 @@ Namespace DevExpress.Xpf.Charts
   End Class
   Public Class LineSeries2D
     Inherits XYSeries2D
-    Public Property MarkerVisible As Boolean
   End Class
   Public Class LineStepSeries2D
     Inherits LineSeries2D
@@ -329,13 +317,8 @@ Namespace DevExpress.Xpf.Charts
   Public Class SplineAreaFullStackedSeries2D
     Inherits AreaFullStackedSeries2D
   End Class
-  Public Class PointSeries2D
-    Inherits XYSeries2D
-  End Class
   Public Class BubbleSeries2D
     Inherits XYSeries2D
-    Public Property MarkerModel As Marker2DModel
-    Public Property WeightDataMember As String
   End Class
   Public Class FinancialSeries2D
     Inherits XYSeries2D
@@ -348,7 +331,6 @@ Namespace DevExpress.Xpf.Charts
   End Class
   Public Class PieSeries2D
     Inherits Series
-    Public Property HoleRadiusPercent As Double
   End Class
   Public Class NestedDonutSeries2D
     Inherits PieSeries2D
@@ -384,13 +366,7 @@ Namespace DevExpress.Xpf.Charts
     Public ReadOnly Property Type As Type
     Public ReadOnly Property Name As String
   End Class
-  Public Class CircleMarker2DModel
-    Inherits Marker2DModel
-  End Class
   Public Class RingMarker2DModel
-    Inherits Marker2DModel
-  End Class
-  Public Class SquareMarker2DModel
     Inherits Marker2DModel
   End Class
 
@@ -625,8 +601,6 @@ Namespace DevExpress.Xpf.Charts
     Public ReadOnly Property Titles As New ObservableCollection(Of Title)
     Public Property Palette As Palette
     Public Property DataSource As Object
-    Public Property AnimationMode As Object
-    Public Property CrosshairEnabled As Boolean = True
     Private InitCount As Integer
     Public Overloads Sub BeginInit()
       InitCount += 1

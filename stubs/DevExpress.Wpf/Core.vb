@@ -9,10 +9,6 @@ Namespace DevExpress.Xpf.Core
   ''' <summary>The vendor's window with a themed title bar: a plain Window here.</summary>
   Public Class ThemedWindow
     Inherits Window
-    Public Property ShowIcon As Boolean = True
-    Public Property ShowTitle As Boolean = True
-    Public ReadOnly Property HeaderItems As New ObservableCollection(Of Object)
-    Public Property ControlBoxButtonSet As Object
   End Class
 
   Public Class ThemedWindowIcon
@@ -29,9 +25,7 @@ Namespace DevExpress.Xpf.Core
 
   Public Enum NewButtonShowMode
     NoWhere
-    InHeaderArea
     InTabPanel
-    InHeaderAreaAndTabPanel
   End Enum
 
   ''' <summary>How the tab headers are laid out.</summary>
@@ -55,20 +49,9 @@ Namespace DevExpress.Xpf.Core
         SetValue(NewButtonShowModeProperty, value)
       End Set
     End Property
-    Public Property RemoveTabItemsOnHiding As Boolean
-    Public Property HideButtonShowMode As Object
     Protected Overrides Function CreateInstanceCore() As Freezable
       Return DirectCast(Activator.CreateInstance(Me.GetType()), Freezable)
     End Function
-  End Class
-  Public Class TabControlScrollView
-    Inherits TabControlViewBase
-  End Class
-  Public Class TabControlMultiLineView
-    Inherits TabControlViewBase
-  End Class
-  Public Class TabControlStretchView
-    Inherits TabControlViewBase
   End Class
 
   Public Class TabControlTabHidingEventArgs
@@ -108,7 +91,6 @@ Namespace DevExpress.Xpf.Core
     Public Property BackgroundTemplate As DataTemplate
 
     Public Event TabHiding As EventHandler(Of TabControlTabHidingEventArgs)
-    Public Event TabHidden As EventHandler
     Public Event TabRemoving As EventHandler(Of TabControlTabRemovingEventArgs)
     Public Event TabRemoved As EventHandler
     Public Event TabAdded As EventHandler
@@ -140,21 +122,6 @@ Namespace DevExpress.Xpf.Core
       Return item
     End Function
 
-    ''' <summary>Hides a tab (raising TabHiding, which may cancel); with RemoveTabItemsOnHiding it is removed.</summary>
-    Public Function HideTabItem(item As Object) As Boolean
-      Dim index = Items.IndexOf(item)
-      If index < 0 Then Return False
-      Dim e As New TabControlTabHidingEventArgs(item, index)
-      RaiseEvent TabHiding(Me, e)
-      If e.Cancel Then Return False
-      If View IsNot Nothing AndAlso View.RemoveTabItemsOnHiding Then
-        Return RemoveTabItem(item)
-      End If
-      Dim container = TryCast(ItemContainerGenerator.ContainerFromItem(item), UIElement)
-      If container IsNot Nothing Then container.Visibility = Visibility.Collapsed
-      RaiseEvent TabHidden(Me, EventArgs.Empty)
-      Return True
-    End Function
 
     ''' <summary>Removes a tab (raising TabRemoving, which may cancel).</summary>
     Public Function RemoveTabItem(item As Object) As Boolean
@@ -207,17 +174,7 @@ Namespace DevExpress.Xpf.Core
   ''' <summary>Shows a loading indicator over its content while IsSplashScreenShown (here: a plain decorator).</summary>
   Public Class LoadingDecorator
     Inherits ContentControl
-    Public Shared ReadOnly IsSplashScreenShownProperty As DependencyProperty = Reg("IsSplashScreenShown", GetType(Boolean?), GetType(LoadingDecorator))
-    Public Property IsSplashScreenShown As Boolean?
-      Get
-        Return GetValue(IsSplashScreenShownProperty)
-      End Get
-      Set(value As Boolean?)
-        SetValue(IsSplashScreenShownProperty, value)
-      End Set
-    End Property
     Public Property OwnerLock As Object
-    Public Property SplashScreenTemplate As DataTemplate
   End Class
 
   ''' <summary>A wait indicator shown while DeferedVisibility is True.</summary>

@@ -11,7 +11,6 @@ Namespace DevExpress.Xpf.Docking
   End Enum
   Public Enum ClosingBehavior
     [Default]
-    HideToClosedPanelsCollection
     ImmediatelyRemove
   End Enum
 
@@ -45,12 +44,7 @@ Namespace DevExpress.Xpf.Docking
         SetValue(ItemHeightProperty, value)
       End Set
     End Property
-    Public Property AllowClose As Boolean = True
-    Public Property AllowFloat As Boolean = True
     Public Property AllowHide As Boolean = True
-    Public Property ShowCaption As Boolean = True
-    Public Property CaptionImage As ImageSource
-    Public Property IsActive As Boolean
     ''' <summary>The group that holds this item.</summary>
     Public Property Parent As LayoutGroup
   End Class
@@ -63,9 +57,6 @@ Namespace DevExpress.Xpf.Docking
     Inherits ContentItem
   End Class
 
-  Public Class DocumentPanel
-    Inherits LayoutPanel
-  End Class
 
   Public Class BaseLayoutItemCollection
     Inherits ObservableCollection(Of BaseLayoutItem)
@@ -145,16 +136,12 @@ Namespace DevExpress.Xpf.Docking
     Public Sub Add(item As BaseLayoutItem)
       Items.Add(item)
     End Sub
-    Public Property SelectedTabIndex As Integer
   End Class
 
   Public Class TabbedGroup
     Inherits LayoutGroup
   End Class
 
-  Public Class DocumentGroup
-    Inherits TabbedGroup
-  End Class
 
   ''' <summary>Holds the layout tree and the active item.</summary>
   Public Class DockLayoutManager
@@ -196,22 +183,6 @@ Namespace DevExpress.Xpf.Docking
         SetValue(ClosingBehaviorProperty, value)
       End Set
     End Property
-    ''' <summary>Every item of the tree, depth first.</summary>
-    Public Function GetItems() As IEnumerable(Of BaseLayoutItem)
-      Dim result As New List(Of BaseLayoutItem)
-      Dim walk As Action(Of BaseLayoutItem) = Nothing
-      walk = Sub(i)
-               If i Is Nothing Then Return
-               result.Add(i)
-               If TypeOf i Is LayoutGroup Then
-                 For Each c In DirectCast(i, LayoutGroup).Items
-                   walk(c)
-                 Next
-               End If
-             End Sub
-      walk(LayoutRoot)
-      Return result
-    End Function
   End Class
 
 End Namespace

@@ -11,8 +11,6 @@ Namespace DevExpress.Xpf.Editors
     DateTime
     DateTimeAdvancingCaret
     Numeric
-    RegEx
-    Regular
     Simple
     TimeSpan
   End Enum
@@ -80,8 +78,6 @@ Namespace DevExpress.Xpf.Editors
       End Set
     End Property
     Public Property MaskUseAsDisplayFormat As Boolean
-    Public Property ShowNullText As Boolean
-    Public Property NullText As String
 
     Private Shared Sub OnEditValueChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
       Dim t = DirectCast(d, TextEdit)
@@ -130,9 +126,6 @@ Namespace DevExpress.Xpf.Editors
     Inherits TextEdit
   End Class
 
-  Public Class ButtonEdit
-    Inherits TextEdit
-  End Class
 
   ''' <summary>Check box; EditValue follows IsChecked.</summary>
   Public Class CheckEdit
@@ -173,7 +166,6 @@ Namespace DevExpress.Xpf.Editors
     Public Shared ReadOnly ValueProperty As DependencyProperty = DependencyProperty.Register("Value", GetType(Decimal), GetType(SpinEdit), New FrameworkPropertyMetadata(0D, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, AddressOf OnValueChanged, AddressOf CoerceValue))
     Public Property MinValue As Decimal? = Nothing
     Public Property MaxValue As Decimal? = Nothing
-    Public Property Increment As Decimal = 1D
     Public Property Value As Decimal
       Get
         Return GetValue(ValueProperty)
@@ -202,9 +194,6 @@ Namespace DevExpress.Xpf.Editors
     End Sub
   End Class
 
-  Public Class ComboBoxEditItem
-    Inherits ComboBoxItem
-  End Class
 
   ''' <summary>Combo box; EditValue is the selected item's ValueMember (or the item, or the typed text).</summary>
   <ContentProperty("Items")>
@@ -249,16 +238,6 @@ Namespace DevExpress.Xpf.Editors
     End Property
     Public Property AllowAutoComplete As Boolean = True
     Public Property DisplayFormatString As String
-    Public Property AutoComplete As Boolean
-    Public Property ImmediatePopup As Boolean
-    Public Property IsTextEditable As Boolean
-      Get
-        Return IsEditable
-      End Get
-      Set(value As Boolean)
-        IsEditable = value
-      End Set
-    End Property
 
     ''' <summary>The caret position of the editable text box of the template.</summary>
     Public Property CaretIndex As Integer
@@ -307,9 +286,6 @@ Namespace DevExpress.Xpf.Editors
 
   ''' <summary>Style settings of a combo box with a search box (kept as a marker).</summary>
   Public Class SearchComboBoxStyleSettings
-    Inherits DependencyObject
-  End Class
-  Public Class ComboBoxStyleSettings
     Inherits DependencyObject
   End Class
 
@@ -382,14 +358,6 @@ Namespace DevExpress.Xpf.Editors.DateNavigator
         SetValue(EditValueProperty, value)
       End Set
     End Property
-    Public Property IsMultiSelect As Boolean
-      Get
-        Return SelectionMode = CalendarSelectionMode.MultipleRange
-      End Get
-      Set(value As Boolean)
-        SelectionMode = If(value, CalendarSelectionMode.MultipleRange, CalendarSelectionMode.SingleDate)
-      End Set
-    End Property
     ''' <summary>The selected dates; setting it replaces the selection.</summary>
     Public Shadows Property SelectedDates As IList(Of Date)
       Get
@@ -441,20 +409,5 @@ Namespace DevExpress.Xpf.Editors.Settings
     Public Property Mask As String
     Public Property MaskUseAsDisplayFormat As Boolean
     Public Property TextWrapping As TextWrapping
-  End Class
-  Public Class CheckEditSettings
-    Inherits BaseEditSettings
-  End Class
-  Public Class ImageEditSettings
-    Inherits BaseEditSettings
-  End Class
-  Public Class HyperlinkEditSettings
-    Inherits BaseEditSettings
-  End Class
-  Public Class ComboBoxEditSettings
-    Inherits BaseEditSettings
-    Public Property ItemsSource As IEnumerable
-    Public Property DisplayMember As String
-    Public Property ValueMember As String
   End Class
 End Namespace

@@ -77,10 +77,6 @@ Namespace DevExpress.Xpf.Grid
       _ActiveEditor = editor
     End Sub
 
-    ''' <summary>Closes the editor of the focused cell.</summary>
-    Public Sub HideEditor()
-      _ActiveEditor = Nothing
-    End Sub
   End Class
 
   Partial Public Class GridSummaryItemCollection

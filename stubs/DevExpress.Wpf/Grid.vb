@@ -13,12 +13,10 @@ Namespace DevExpress.Xpf.Grid
     None
     Row
     Cell
-    MultipleRow
   End Enum
   Public Enum AutoGenerateColumnsMode
     None
     AddNew
-    KeepOld
     RemoveOld
   End Enum
   Public Enum HeaderPresenterType
@@ -37,14 +35,12 @@ Namespace DevExpress.Xpf.Grid
     GroupPanel
     TotalSummary
     FixedTotalSummary
-    GroupSummary
     Band
   End Enum
   Public Enum ClipboardCopyMode
     [Default]
     None
     ExcludeHeader
-    IncludeHeader
   End Enum
   Public Enum ClipboardMode
     PlainText
@@ -53,7 +49,6 @@ Namespace DevExpress.Xpf.Grid
   Public Enum ColumnFilterPopupMode
     [Default]
     List
-    CheckedList
     Excel
   End Enum
 
@@ -73,24 +68,12 @@ Namespace DevExpress.Xpf.Grid
   Public Enum ShowSearchPanelMode
     [Default]
     Always
-    HotKey
     Never
-  End Enum
-  Public Enum NavigationStyle
-    Row
-    Cell
-    None
   End Enum
   Public Enum FixedStyle
     None
     Left
     Right
-  End Enum
-  Public Enum ColumnSortMode
-    [Default]
-    Value
-    DisplayText
-    Custom
   End Enum
 
   ''' <summary>A column of a grid or tree list.</summary>
@@ -108,12 +91,8 @@ Namespace DevExpress.Xpf.Grid
     Public Shared ReadOnly HeaderToolTipProperty As DependencyProperty = Reg("HeaderToolTip", GetType(Object), GetType(ColumnBase))
     Public Shared ReadOnly EditSettingsProperty As DependencyProperty = Reg("EditSettings", GetType(Editors.Settings.BaseEditSettings), GetType(ColumnBase))
     Public Shared ReadOnly CellTemplateProperty As DependencyProperty = Reg("CellTemplate", GetType(DataTemplate), GetType(ColumnBase))
-    Public Shared ReadOnly HeaderTemplateProperty As DependencyProperty = Reg("HeaderTemplate", GetType(DataTemplate), GetType(ColumnBase))
     Public Shared ReadOnly FixedProperty As DependencyProperty = Reg("Fixed", GetType(FixedStyle), GetType(ColumnBase))
     Public Shared ReadOnly AllowSortingProperty As DependencyProperty = Reg("AllowSorting", GetType(DevExpress.Utils.DefaultBoolean), GetType(ColumnBase), DevExpress.Utils.DefaultBoolean.Default)
-    Public Shared ReadOnly SortModeProperty As DependencyProperty = Reg("SortMode", GetType(ColumnSortMode), GetType(ColumnBase))
-    Public Shared ReadOnly UnboundTypeProperty As DependencyProperty = Reg("UnboundType", GetType(UnboundColumnType), GetType(ColumnBase))
-    Public Shared ReadOnly UnboundExpressionProperty As DependencyProperty = Reg("UnboundExpression", GetType(String), GetType(ColumnBase))
 
     Public Property Header As Object
       Get
@@ -216,14 +195,6 @@ Namespace DevExpress.Xpf.Grid
         SetValue(CellTemplateProperty, value)
       End Set
     End Property
-    Public Property HeaderTemplate As DataTemplate
-      Get
-        Return GetValue(HeaderTemplateProperty)
-      End Get
-      Set(value As DataTemplate)
-        SetValue(HeaderTemplateProperty, value)
-      End Set
-    End Property
     Public Property Fixed As FixedStyle
       Get
         Return GetValue(FixedProperty)
@@ -238,30 +209,6 @@ Namespace DevExpress.Xpf.Grid
       End Get
       Set(value As DevExpress.Utils.DefaultBoolean)
         SetValue(AllowSortingProperty, value)
-      End Set
-    End Property
-    Public Property SortMode As ColumnSortMode
-      Get
-        Return GetValue(SortModeProperty)
-      End Get
-      Set(value As ColumnSortMode)
-        SetValue(SortModeProperty, value)
-      End Set
-    End Property
-    Public Property UnboundType As UnboundColumnType
-      Get
-        Return GetValue(UnboundTypeProperty)
-      End Get
-      Set(value As UnboundColumnType)
-        SetValue(UnboundTypeProperty, value)
-      End Set
-    End Property
-    Public Property UnboundExpression As String
-      Get
-        Return GetValue(UnboundExpressionProperty)
-      End Get
-      Set(value As String)
-        SetValue(UnboundExpressionProperty, value)
       End Set
     End Property
 
@@ -279,11 +226,6 @@ Namespace DevExpress.Xpf.Grid
     Public ReadOnly Property ActualVisibleIndex As Integer
       Get
         Return VisibleIndex
-      End Get
-    End Property
-    Public ReadOnly Property ActualHeaderWidth As Double
-      Get
-        Return If(Double.IsNaN(Width.Value), 0, Width.Value)
       End Get
     End Property
     ''' <summary>The grid or tree list that holds this column.</summary>
@@ -304,9 +246,6 @@ Namespace DevExpress.Xpf.Grid
     Public Property DisplayMemberBinding As BindingBase
     Public Property Binding As BindingBase
     Public Property ShowInColumnChooser As Boolean = True
-    Public Property AllowResizing As DevExpress.Utils.DefaultBoolean
-    Public Property AllowMoving As DevExpress.Utils.DefaultBoolean
-    Public Property AllowColumnFiltering As DevExpress.Utils.DefaultBoolean
   End Class
 
   ''' <summary>Column width: a number of pixels or Star.</summary>
@@ -350,11 +289,6 @@ Namespace DevExpress.Xpf.Grid
         SetValue(GroupIndexProperty, value)
       End Set
     End Property
-    Public ReadOnly Property IsGrouped As Boolean
-      Get
-        Return GroupIndex >= 0
-      End Get
-    End Property
   End Class
 
   Public Class GridColumn
@@ -392,7 +326,6 @@ Namespace DevExpress.Xpf.Grid
     Public Shared ReadOnly FieldNameProperty As DependencyProperty = Reg("FieldName", GetType(String), GetType(GridSummaryItem))
     Public Shared ReadOnly SummaryTypeProperty As DependencyProperty = Reg("SummaryType", GetType(SummaryItemType), GetType(GridSummaryItem))
     Public Shared ReadOnly DisplayFormatProperty As DependencyProperty = Reg("DisplayFormat", GetType(String), GetType(GridSummaryItem))
-    Public Shared ReadOnly ShowInColumnProperty As DependencyProperty = Reg("ShowInColumn", GetType(String), GetType(GridSummaryItem))
     Public Property FieldName As String
       Get
         Return GetValue(FieldNameProperty)
@@ -415,14 +348,6 @@ Namespace DevExpress.Xpf.Grid
       End Get
       Set(value As String)
         SetValue(DisplayFormatProperty, value)
-      End Set
-    End Property
-    Public Property ShowInColumn As String
-      Get
-        Return GetValue(ShowInColumnProperty)
-      End Get
-      Set(value As String)
-        SetValue(ShowInColumnProperty, value)
       End Set
     End Property
     Public Property Tag As Object
@@ -514,7 +439,6 @@ Namespace DevExpress.Xpf.Grid
   Public Class CopyingToClipboardEventArgsBase
     Inherits RoutedEventArgs
     Public Property RowHandles As IEnumerable(Of Integer)
-    Public Property CopyColumnHeaders As Boolean
   End Class
 
   ''' <summary>A cell: row handle and column.</summary>
@@ -607,12 +531,6 @@ Namespace DevExpress.Xpf.Grid
       MyBase.New(menu, GridMenuType.Column, column)
     End Sub
   End Class
-  Public Class GridTotalSummaryMenuInfo
-    Inherits GridMenuInfo
-    Public Sub New(menu As DataControlPopupMenu, column As ColumnBase)
-      MyBase.New(menu, GridMenuType.TotalSummary, column)
-    End Sub
-  End Class
 
   ''' <summary>The context menu of a grid view.</summary>
   Public Class DataControlPopupMenu
@@ -650,8 +568,6 @@ Namespace DevExpress.Xpf.Grid
   Public MustInherit Class DataControlBase
     Inherits Control
     Public Const InvalidRowHandle As Integer = Integer.MinValue + 1
-    Public Const NewItemRowHandle As Integer = -2147483647 + 1
-    Public Const AutoFilterRowHandle As Integer = -2147483647 + 2
 
     Public Shared ReadOnly ItemsSourceProperty As DependencyProperty = DependencyProperty.Register("ItemsSource", GetType(Object), GetType(DataControlBase), New FrameworkPropertyMetadata(Nothing, AddressOf OnItemsSourceChanged))
     Public Shared ReadOnly ViewProperty As DependencyProperty = DependencyProperty.Register("View", GetType(DataViewBase), GetType(DataControlBase), New FrameworkPropertyMetadata(Nothing, AddressOf OnViewChanged))
@@ -890,15 +806,6 @@ Namespace DevExpress.Xpf.Grid
     Public Function GetRow(rowHandle As Integer) As Object
       Return If(IsValidRowHandle(rowHandle), Rows(rowHandle), Nothing)
     End Function
-    Public Function GetRowHandleByListIndex(listIndex As Integer) As Integer
-      Return If(IsValidRowHandle(listIndex), listIndex, InvalidRowHandle)
-    End Function
-    Public Function GetListIndexByRowHandle(rowHandle As Integer) As Integer
-      Return If(IsValidRowHandle(rowHandle), rowHandle, -1)
-    End Function
-    Public Function GetRowHandleByVisibleIndex(visibleIndex As Integer) As Integer
-      Return GetRowHandleByListIndex(visibleIndex)
-    End Function
     Public Function FindRow(row As Object) As Integer
       Dim i = Rows.IndexOf(row)
       Return If(i < 0, InvalidRowHandle, i)
@@ -988,62 +895,15 @@ Namespace DevExpress.Xpf.Grid
       SelectedItem = Nothing
       RaiseEvent SelectionChanged(Me, New GridSelectionChangedEventArgs(CollectionChangeAction.Refresh, InvalidRowHandle))
     End Sub
-    Public Sub BeginSelection()
-    End Sub
-    Public Sub EndSelection()
-    End Sub
-    Public Sub BeginDataUpdate()
-    End Sub
-    Public Sub EndDataUpdate()
-      RefreshData()
-    End Sub
 
-    ''' <summary>Calculates a total of a field over all rows, asking CustomSummary for the Custom type.</summary>
-    Public Function CalculateSummary(item As GridSummaryItem) As Object
-      Dim values = Rows.Select(Function(r) ReadField(r, item.FieldName)).ToList()
-      Select Case item.SummaryType
-        Case SummaryItemType.Count
-          Return values.Count
-        Case SummaryItemType.Sum
-          Return values.Where(Function(v) v IsNot Nothing AndAlso Not TypeOf v Is DBNull).Sum(Function(v) Convert.ToDecimal(v))
-        Case SummaryItemType.Average
-          Dim n = values.Where(Function(v) v IsNot Nothing AndAlso Not TypeOf v Is DBNull).ToList()
-          Return If(n.Count = 0, Nothing, CObj(n.Average(Function(v) Convert.ToDecimal(v))))
-        Case SummaryItemType.Min
-          Return values.Where(Function(v) v IsNot Nothing AndAlso Not TypeOf v Is DBNull).Min()
-        Case SummaryItemType.Max
-          Return values.Where(Function(v) v IsNot Nothing AndAlso Not TypeOf v Is DBNull).Max()
-        Case SummaryItemType.Custom
-          Dim e As New CustomSummaryEventArgs(item, CustomSummaryProcess.Start, Nothing, InvalidRowHandle) With {.TotalValue = DevExpress.Xpf.Core.Undefined.Value}
-          RaiseEvent CustomSummary(Me, e)
-          For i = 0 To Rows.Count - 1
-            e = New CustomSummaryEventArgs(item, CustomSummaryProcess.Calculate, values(i), i, Rows(i)) With {.TotalValue = e.TotalValue}
-            RaiseEvent CustomSummary(Me, e)
-          Next
-          e = New CustomSummaryEventArgs(item, CustomSummaryProcess.Finalize, Nothing, InvalidRowHandle) With {.TotalValue = e.TotalValue}
-          RaiseEvent CustomSummary(Me, e)
-          Return e.TotalValue
-      End Select
-      Return Nothing
-    End Function
 
-    ''' <summary>Compares two rows' values of a column, asking CustomColumnSort for columns in Custom sort mode.</summary>
-    Public Function CompareRows(column As ColumnBase, rowHandle1 As Integer, rowHandle2 As Integer) As Integer
-      Return CompareValues(column, GetCellValue(rowHandle1, column), GetCellValue(rowHandle2, column), rowHandle1, rowHandle2)
-    End Function
 
     Private Function CompareValues(column As ColumnBase, v1 As Object, v2 As Object, rowHandle1 As Integer, rowHandle2 As Integer) As Integer
-      If column.SortMode = ColumnSortMode.Custom Then
-        Dim e As New CustomColumnSortEventArgs(column, v1, v2, rowHandle1, rowHandle2, column.SortOrder)
-        RaiseEvent CustomColumnSort(Me, e)
-        If e.Handled Then Return e.Result
-      End If
       Return Comparer.Default.Compare(If(TypeOf v1 Is DBNull, Nothing, v1), If(TypeOf v2 Is DBNull, Nothing, v2))
     End Function
 
 
     ' ---- layout ----
-    Public Shared ReadOnly Property LayoutProperties As String() = {"FieldName", "Header", "Width", "Visible", "VisibleIndex", "SortOrder", "SortIndex", "GroupIndex", "FilterString", "FormatConditions"}
 
     ''' <summary>Saves columns and filter as XML; each property is asked through DXSerializer.AllowProperty.</summary>
     Public Sub SaveLayoutToStream(stream As IO.Stream)
@@ -1107,7 +967,6 @@ Namespace DevExpress.Xpf.Grid
     Inherits DataControlBase
     Public ReadOnly Property Columns As New GridColumnCollection
     Public ReadOnly Property TotalSummary As New GridSummaryItemCollection
-    Public ReadOnly Property GroupSummary As New GridSummaryItemCollection
     ''' <summary>The sort of the grid; changing it re-sorts the columns and the rows.</summary>
     Public ReadOnly Property SortInfo As New GridSortInfoCollection
     Public Event AutoGeneratingColumn As AutoGeneratingColumnEventHandler
@@ -1282,20 +1141,6 @@ Namespace DevExpress.Xpf.Grid
       Dim c = Columns.GetColumnByFieldName(fieldName)
       If c IsNot Nothing Then c.GroupIndex = Columns.Max(Function(x) x.GroupIndex) + 1
     End Sub
-    Public Sub ClearGrouping()
-      For Each c In Columns
-        c.GroupIndex = -1
-      Next
-    End Sub
-    Public Sub SortBy(column As GridColumn, order As ColumnSortOrder)
-      column.SortOrder = order
-    End Sub
-    Public Sub ClearSorting()
-      For Each c In Columns
-        c.SortOrder = ColumnSortOrder.None
-        c.SortIndex = -1
-      Next
-    End Sub
 
     ''' <summary>With AutoGenerateColumns on, one column per field of the source, each announced by AutoGeneratingColumn.</summary>
     Public Sub PopulateColumns()
@@ -1339,11 +1184,6 @@ Namespace DevExpress.Xpf.Grid
 
   Public Enum IconSetType
     None = -1
-    Arrows3 = 0
-    Arrows4 = 1
-    Flags3 = 2
-    TrafficLights3 = 3
-    Stars3 = 4
   End Enum
   Public Class IconSetFormat
     Public Property IconSetType As IconSetType = IconSetType.None
@@ -1377,10 +1217,6 @@ Namespace DevExpress.Xpf.Grid
     Public Property Format As Object
   End Class
 
-  Public Interface IDataViewBase
-    ReadOnly Property DataControl As DataControlBase
-  End Interface
-
   Public Interface ITableView
     ReadOnly Property DataControl As DataControlBase
     Property ShowGroupPanel As Boolean
@@ -1395,14 +1231,13 @@ Namespace DevExpress.Xpf.Grid
   ''' <summary>A view of a data control: presentation options, menus, focus and export.</summary>
   Public MustInherit Class DataViewBase
     Inherits Control
-    Implements IDataViewBase, DevExpress.Xpf.Printing.IPrintableControl
+    Implements DevExpress.Xpf.Printing.IPrintableControl
 
     Public Shared ReadOnly AllowEditingProperty As DependencyProperty = Reg("AllowEditing", GetType(Boolean), GetType(DataViewBase), True)
     Public Shared ReadOnly ShowTotalSummaryProperty As DependencyProperty = Reg("ShowTotalSummary", GetType(Boolean), GetType(DataViewBase))
     Public Shared ReadOnly ShowFixedTotalSummaryProperty As DependencyProperty = Reg("ShowFixedTotalSummary", GetType(Boolean), GetType(DataViewBase))
     Public Shared ReadOnly ShowSearchPanelModeProperty As DependencyProperty = Reg("ShowSearchPanelMode", GetType(ShowSearchPanelMode), GetType(DataViewBase))
     Public Shared ReadOnly SearchStringProperty As DependencyProperty = DependencyProperty.Register("SearchString", GetType(String), GetType(DataViewBase), New FrameworkPropertyMetadata(Nothing, Sub(d, e) DirectCast(d, DataViewBase).DataControl?.RefreshData()))
-    Public Shared ReadOnly NavigationStyleProperty As DependencyProperty = Reg("NavigationStyle", GetType(NavigationStyle), GetType(DataViewBase))
     Public Shared ReadOnly FocusedRowHandleProperty As DependencyProperty = Reg("FocusedRowHandle", GetType(Integer), GetType(DataViewBase), DataControlBase.InvalidRowHandle)
     Public Shared ReadOnly AllowColumnMenuProperty As DependencyProperty = Reg("AllowColumnMenu", GetType(Boolean), GetType(DataViewBase), True)
     Public Shared ReadOnly AutoScrollOnSortingProperty As DependencyProperty = Reg("AutoScrollOnSorting", GetType(Boolean), GetType(DataViewBase), True)
@@ -1412,15 +1247,9 @@ Namespace DevExpress.Xpf.Grid
     Public Shared ReadOnly ShowSearchPanelFindButtonProperty As DependencyProperty = Reg("ShowSearchPanelFindButton", GetType(Boolean), GetType(DataViewBase))
     Public Shared ReadOnly ShowGridMenuEvent As RoutedEvent = EventManager.RegisterRoutedEvent("ShowGridMenu", RoutingStrategy.Direct, GetType(GridMenuEventHandler), GetType(DataViewBase))
 
-    Public Property DataControl As DataControlBase Implements IDataViewBase.DataControl
+    Public Property DataControl As DataControlBase
     Public Event CustomRowAppearance As EventHandler(Of CustomRowAppearanceEventArgs)
 
-    ''' <summary>The value of a row's appearance property (Foreground, Background...): the default unless a CustomRowAppearance handler gives another.</summary>
-    Public Function GetRowAppearance(rowHandle As Integer, [property] As DependencyProperty, defaultValue As Object) As Object
-      Dim e As New CustomRowAppearanceEventArgs(rowHandle, [property], defaultValue)
-      RaiseEvent CustomRowAppearance(Me, e)
-      Return If(e.Handled, e.Result, defaultValue)
-    End Function
     Public ReadOnly Property FormatConditions As New ObservableCollection(Of FormatCondition)
     Public ReadOnly Property Behaviors As New ObservableCollection(Of Object)
     Public Property ColumnHeaderDragIndicatorTemplate As DataTemplate
@@ -1477,14 +1306,6 @@ Namespace DevExpress.Xpf.Grid
         SetValue(SearchStringProperty, value)
       End Set
     End Property
-    Public Property NavigationStyle As NavigationStyle
-      Get
-        Return GetValue(NavigationStyleProperty)
-      End Get
-      Set(value As NavigationStyle)
-        SetValue(NavigationStyleProperty, value)
-      End Set
-    End Property
     Public Property FocusedRowHandle As Integer
       Get
         Return GetValue(FocusedRowHandleProperty)
@@ -1501,19 +1322,12 @@ Namespace DevExpress.Xpf.Grid
         SetValue(AllowColumnMenuProperty, value)
       End Set
     End Property
-    Public Property ShowGridMenuOnRightClick As Boolean = True
     Public Property AllowPerPixelScrolling As Boolean
-    Public Property ShowColumnHeaders As Boolean = True
 
     ''' <summary>The grid this view belongs to.</summary>
     Public ReadOnly Property Grid As GridControl
       Get
         Return TryCast(DataControl, GridControl)
-      End Get
-    End Property
-    Public ReadOnly Property FocusedRow As Object
-      Get
-        Return DataControl?.GetRow(FocusedRowHandle)
       End Get
     End Property
 
@@ -1685,9 +1499,6 @@ Namespace DevExpress.Xpf.Grid
     End Sub
     Public Sub Print()
       Link().Print()
-    End Sub
-    Public Sub ShowPrintPreview(owner As FrameworkElement)
-      Link().ShowPrintPreview(owner)
     End Sub
 
     ''' <summary>Shows the hidden columns in a window; choosing one makes it visible again.</summary>
@@ -1956,9 +1767,6 @@ Namespace DevExpress.Xpf.Grid
     End Function
     Public Property KeyFieldName As String
     Public Property ParentFieldName As String
-    Public Property ChildNodesPath As String
-    Public Property TreeDerivationMode As Object
-    Public Property AutoExpandAllNodes As Boolean
     Public Event CustomUnboundColumnData As EventHandler(Of TreeList.TreeListUnboundColumnDataEventArgs)
     Public Event CustomColumnSort As EventHandler(Of TreeList.TreeListCustomColumnSortEventArgs)
     Public Shared ReadOnly RowDoubleClickEvent As RoutedEvent = TableView.RowDoubleClickEvent.AddOwner(GetType(TreeListView))
@@ -2005,7 +1813,6 @@ Namespace DevExpress.Xpf.Grid
   ''' <summary>Shows a summary of the selected cells (a view behavior; keeps the view it is attached to).</summary>
   Public Class GridSelectionSummaryService
     Inherits Freezable
-    Public Property AssociatedObject As DataViewBase
     Protected Overrides Function CreateInstanceCore() As Freezable
       Return New GridSelectionSummaryService()
     End Function
@@ -2060,11 +1867,6 @@ Namespace DevExpress.Xpf.Grid.TreeList
     Public ReadOnly Property Column As ColumnBase
     Public ReadOnly Property Node As Object
     Public ReadOnly Property IsGetData As Boolean
-    Public ReadOnly Property IsSetData As Boolean
-      Get
-        Return Not IsGetData
-      End Get
-    End Property
     Public Property Value As Object
   End Class
 End Namespace
@@ -2098,7 +1900,6 @@ Namespace DevExpress.Xpf.Grid.Themes
   Public Enum GridRowThemeKeys
     LightweightCellStyle
     CellStyle
-    RowStyle
   End Enum
   ''' <summary>Resource key of a grid row theme resource (the generic theme of this assembly holds LightweightCellStyle).</summary>
   Public Class GridRowThemeKeyExtension

@@ -20,9 +20,6 @@ Namespace DevExpress.Xpf.NavBar
   Public Class SideBarView
     Inherits NavBarViewBase
   End Class
-  Public Class ExplorerBarView
-    Inherits NavBarViewBase
-  End Class
   Public Enum DisplaySource
     Items
     Content

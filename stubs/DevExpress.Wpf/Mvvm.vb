@@ -56,8 +56,6 @@ Namespace DevExpress.Mvvm
   Public Enum NotificationTemplate
     LongText
     ShortHeaderAndLongText
-    LongHeaderAndShortText
-    ShortHeaderAndTwoTextFields
   End Enum
 
   Public Interface INotification

@@ -214,9 +214,6 @@ Namespace DevExpress.Xpf.Printing
       Dim w As New Window With {.Title = DocumentName, .Content = viewer, .Owner = owner, .Width = 900, .Height = 700}
       w.ShowDialog()
     End Sub
-    Public Sub ShowPrintPreview(owner As FrameworkElement)
-      ShowPrintPreviewDialog(Window.GetWindow(owner))
-    End Sub
 
     ''' <summary>Prints through the system print dialog.</summary>
     Public Sub Print()

@@ -8,8 +8,6 @@ Namespace DevExpress.Xpf.Ribbon
   Public Enum RibbonStyle
     Office2007
     Office2010
-    TabletOffice
-    OfficeSlim
     Office2019
   End Enum
 
@@ -21,8 +19,6 @@ Namespace DevExpress.Xpf.Ribbon
     Public Property ShowApplicationButton As Boolean = True
     Public Property ToolbarShowCustomizationButton As Boolean = True
     Public Property ApplicationMenu As Object
-    Public ReadOnly Property ToolbarItems As New BarItemCollection
-    Public ReadOnly Property PageHeaderItems As New BarItemCollection
 
     Public Event RibbonPopupMenuShowing As EventHandler(Of RibbonPopupMenuShowingEventArgs)
 
@@ -45,19 +41,7 @@ Namespace DevExpress.Xpf.Ribbon
       DirectCast(GetTemplateChild("PART_ApplicationButton"), UIElement).Visibility = If(ShowApplicationButton AndAlso ApplicationMenu IsNot Nothing, Visibility.Visible, Visibility.Collapsed)
     End Sub
 
-    ''' <summary>Page categories of the ribbon.</summary>
-    Public ReadOnly Property Categories As IEnumerable(Of RibbonPageCategoryBase)
-      Get
-        Return Items.OfType(Of RibbonPageCategoryBase)()
-      End Get
-    End Property
 
-    ''' <summary>Every page, from categories and from items placed directly.</summary>
-    Public ReadOnly Property ActualPages As IEnumerable(Of RibbonPage)
-      Get
-        Return Categories.SelectMany(Function(c) c.Pages).Concat(Items.OfType(Of RibbonPage)()).ToList()
-      End Get
-    End Property
 
     Public Shared ReadOnly SelectedPageProperty As DependencyProperty = Reg("SelectedPage", GetType(RibbonPage), GetType(RibbonControl))
     Public Property SelectedPage As RibbonPage
@@ -86,21 +70,12 @@ Namespace DevExpress.Xpf.Ribbon
   Public Class RibbonPageCategoryBase
     Inherits ItemsControl
     Public Property Caption As Object
-    Public ReadOnly Property Pages As IEnumerable(Of RibbonPage)
-      Get
-        Return Items.OfType(Of RibbonPage)()
-      End Get
-    End Property
   End Class
 
   Public Class RibbonDefaultPageCategory
     Inherits RibbonPageCategoryBase
   End Class
 
-  Public Class RibbonPageCategory
-    Inherits RibbonPageCategoryBase
-    Public Property Color As Color
-  End Class
 
   ''' <summary>A ribbon tab: holds page groups.</summary>
   Public Class RibbonPage
@@ -116,11 +91,6 @@ Namespace DevExpress.Xpf.Ribbon
     End Property
     Public Property Text As String
     Public Property IsSelected As Boolean
-    Public ReadOnly Property Groups As IEnumerable(Of RibbonPageGroup)
-      Get
-        Return Items.OfType(Of RibbonPageGroup)()
-      End Get
-    End Property
   End Class
 
   ''' <summary>The element of a page group on the ribbon (the group itself here).</summary>
@@ -164,7 +134,6 @@ Namespace DevExpress.Xpf.Ribbon
       End Set
     End Property
     Public Property CaptionButtonVisibility As Visibility = Visibility.Visible
-    Public Property ShowCaptionButton As Boolean
     Public ReadOnly Property ItemLinks As ItemCollection
       Get
         Return Items
@@ -247,19 +216,12 @@ Namespace DevExpress.Xpf.Ribbon
     End Sub
   End Class
 
-  ''' <summary>Status bar under a ribbon window.</summary>
-  Public Class RibbonStatusBarControl
-    Inherits Control
-    Public ReadOnly Property LeftItems As New BarItemCollection
-    Public ReadOnly Property RightItems As New BarItemCollection
-  End Class
 
 End Namespace
 
 Namespace DevExpress.Xpf.Ribbon.Themes
   Public Enum RibbonThemeKeys
     ReduceLevelTemplate
-    PageGroupTemplate
   End Enum
   ''' <summary>Resource key of a ribbon theme resource.</summary>
   Public Class RibbonThemeKeyExtension

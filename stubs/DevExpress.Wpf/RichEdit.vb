@@ -9,7 +9,6 @@ Namespace DevExpress.XtraRichEdit.API.Native
     Dotted
     Dashed
     Thick
-    Wave
   End Enum
   Public Enum StrikeoutType
     None

@@ -9,7 +9,6 @@ Namespace DevExpress.Xpf.Bars
     Private Sub BindCommon(target As FrameworkElement, item As BarItem)
       target.SetBinding(UIElement.IsEnabledProperty, New Binding("IsEnabled") With {.Source = item, .Mode = BindingMode.OneWay})
       target.SetBinding(UIElement.VisibilityProperty, New Binding("IsVisible") With {.Source = item, .Converter = New BooleanToVisibilityConverter()})
-      target.SetBinding(FrameworkElement.ToolTipProperty, New Binding("Hint") With {.Source = item})
       target.Tag = item
     End Sub
 

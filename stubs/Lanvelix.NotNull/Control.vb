@@ -1,4 +1,4 @@
-' Stand-in for the NotNull XAML library (Control.AllowNull): the list of properties of a control that may be null, kept as an attached value and readable as names.
+' Stand-in for the NotNull XAML library (Control.AllowNull): the list of properties of a control that may be null, kept as an attached value.
 Imports System.Windows
 Imports System.Windows.Markup
 
@@ -13,11 +13,5 @@ Namespace Lanvelix.NotNull
     Public Shared Sub SetAllowNull(element As DependencyObject, value As String)
       element.SetValue(AllowNullProperty, value)
     End Sub
-    ''' <summary>Whether a property of the element is in its AllowNull list.</summary>
-    Public Shared Function IsNullAllowed(element As DependencyObject, propertyName As String) As Boolean
-      Dim list = GetAllowNull(element)
-      If String.IsNullOrEmpty(list) Then Return False
-      Return list.Split(","c).Any(Function(p) p.Trim().Equals(propertyName, StringComparison.Ordinal))
-    End Function
   End Class
 End Namespace

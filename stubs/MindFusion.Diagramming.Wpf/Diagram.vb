@@ -8,7 +8,6 @@ Namespace MindFusion.Diagramming.Wpf
     None
     Triangle
     Arrow
-    PointerArrow
   End Enum
   Public Enum Anchoring
     Ignore
@@ -26,7 +25,6 @@ Namespace MindFusion.Diagramming.Wpf
     Public Property Text As String
     Public Property TextBrush As Brush
     Public Property TextAlignment As TextAlignment
-    Public Property Locked As Boolean
     Public Property Selected As Boolean
     ''' <summary>The diagram that holds this item.</summary>
     Public Property Parent As Diagram
@@ -54,7 +52,6 @@ Namespace MindFusion.Diagramming.Wpf
     Public ReadOnly Property IncomingLinks As New List(Of DiagramLink)
     Public ReadOnly Property OutgoingLinks As New List(Of DiagramLink)
     Public Property Expandable As Boolean
-    Public Property Expanded As Boolean = True
     Public Function GetCenter() As Point
       Return New Point(_Bounds.X + _Bounds.Width / 2, _Bounds.Y + _Bounds.Height / 2)
     End Function
@@ -79,9 +76,6 @@ Namespace MindFusion.Diagramming.Wpf
     End Property
   End Class
 
-  Public Class ShapeNode
-    Inherits DiagramNode
-  End Class
 
   ''' <summary>A link from an origin node to a destination node, drawn as a line between their centres.</summary>
   Public Class DiagramLink
@@ -127,13 +121,6 @@ Namespace MindFusion.Diagramming.Wpf
     End Sub
     Public ReadOnly Property Node As DiagramNode
   End Class
-  Public Class LinkEventArgs
-    Inherits EventArgs
-    Public Sub New(link As DiagramLink)
-      Me.Link = link
-    End Sub
-    Public ReadOnly Property Link As DiagramLink
-  End Class
 
   ''' <summary>Creates items of a diagram.</summary>
   Public Class Factory
@@ -153,7 +140,6 @@ Namespace MindFusion.Diagramming.Wpf
     Inherits Canvas
     Public Event NodeClicked As EventHandler(Of NodeEventArgs)
     Public Event NodeDoubleClicked As EventHandler(Of NodeEventArgs)
-    Public Event LinkClicked As EventHandler(Of LinkEventArgs)
     Public Event SelectionChanged As EventHandler
 
     Public Sub New()
@@ -242,10 +228,6 @@ Namespace MindFusion.Diagramming.Wpf
       Dim z = ZoomFactor / 100
       Return New Point(pt.X / z + ScrollX, pt.Y / z + ScrollY)
     End Function
-    Public Function DocToClient(pt As Point) As Point
-      Dim z = ZoomFactor / 100
-      Return New Point((pt.X - ScrollX) * z, (pt.Y - ScrollY) * z)
-    End Function
     Public Sub ScrollTo(pt As Point)
       ScrollX = pt.X
       ScrollY = pt.Y
@@ -281,10 +263,6 @@ Namespace MindFusion.Diagramming.Wpf
       ZoomFactor = Math.Min(w / r.Right, h / r.Bottom) * 100
     End Sub
 
-    Public Sub ClearAll()
-      Links.Clear()
-      Nodes.Clear()
-    End Sub
   End Class
 
 End Namespace

@@ -3,8 +3,6 @@ Namespace MindFusion.Diagramming.Wpf.Layout
 
   Public Enum TreeLayoutType
     Centered
-    Cascading
-    Radial
   End Enum
   Public Enum TreeLayoutDirections
     TopToBottom
@@ -14,8 +12,6 @@ Namespace MindFusion.Diagramming.Wpf.Layout
   End Enum
   Public Enum TreeLayoutBalance
     Balanced
-    UpperLeft
-    LowerRight
   End Enum
 
   ''' <summary>Places the nodes of a diagram.</summary>
