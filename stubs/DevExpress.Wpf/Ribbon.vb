@@ -151,7 +151,7 @@ Namespace DevExpress.Xpf.Ribbon
     ''' <summary>The backstage view that holds this tab.</summary>
     Public ReadOnly Property Backstage As BackstageViewControl
       Get
-        Return DevExpress.Xpf.Core.Native.LayoutHelper.FindParentObject(Of BackstageViewControl)(Me)
+        Return TryCast(Parent, BackstageViewControl)
       End Get
     End Property
   End Class

@@ -488,6 +488,7 @@ Public Class MainViewModel
         RaisePropertyChanged("Reports")
         RaisePropertyChanged("MaxRows")
         RaiseVisibleViewsChanged()
+        If Project IsNot Nothing AndAlso Not SelectedView.IsVisible(Project) Then SelectedView = AvailableViews.Tables
         OpenFileCommand.RaiseCanExecuteChanged()
         DeployProjectCommand.RaiseCanExecuteChanged()
         NewTempFileCommand.RaiseCanExecuteChanged()
