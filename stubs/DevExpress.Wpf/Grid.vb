@@ -697,9 +697,10 @@ Namespace DevExpress.Xpf.Grid
     Private Shared Sub OnViewChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
       Dim c = DirectCast(d, DataControlBase)
       Dim oldView = TryCast(e.OldValue, DataViewBase)
-      If oldView IsNot Nothing Then oldView.DataControl = Nothing
+      If oldView IsNot Nothing Then oldView.DataControl = Nothing : c.RemoveLogicalChild(oldView)
       Dim newView = TryCast(e.NewValue, DataViewBase)
-      If newView IsNot Nothing Then newView.DataControl = c
+      ' The view is a logical child of the grid, so it takes the grid's DataContext (its command bindings).
+      If newView IsNot Nothing Then newView.DataControl = c : c.AddLogicalChild(newView)
     End Sub
     Private Shared Sub OnFilterStringChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
       Dim c = DirectCast(d, DataControlBase)
