@@ -165,7 +165,7 @@ Public Module ExtensionesDeCatalogo
         For Each bi In cat.GetBusinessItemsByTable(table)
             Dim tables = bi.TablesUsed.EmptyIfNull.ToList
             Dim aliases = tables.Where(Function(t) t.EsTablaEquivalente(table)).Select(Function(t) t.TableAlias).ToList
-            Dim tokens = TryTokenize(bi.Definition.SydadexSql)
+            Dim tokens = SqlToken.TryTokenize(bi.Definition.SydadexSql)
             If tokens Is Nothing Then Continue For
             For i = 0 To tokens.Count - 1
                 If Not tokens(i).IsName OrElse Not String.Equals(Unbracket(tokens(i).Text), columnName, StringComparison.OrdinalIgnoreCase) Then Continue For
@@ -192,7 +192,7 @@ Public Module ExtensionesDeCatalogo
     <Extension>
     Public Function AddGuids(cat As ICommonCatalog, sydadexSql As String) As String
         If cat Is Nothing OrElse String.IsNullOrEmpty(sydadexSql) Then Return sydadexSql
-        Dim tokens = TryTokenize(sydadexSql)
+        Dim tokens = SqlToken.TryTokenize(sydadexSql)
         If tokens Is Nothing Then Return sydadexSql
         Dim byName = cat.AllBusinessItems.Where(Function(bi) bi.Definition IsNot Nothing AndAlso Not String.IsNullOrEmpty(bi.Guid)).
                          GroupBy(Function(bi) bi.Name, StringComparer.OrdinalIgnoreCase).
@@ -223,7 +223,7 @@ Public Module ExtensionesDeCatalogo
     <Extension>
     Public Function RemoveGuids(cat As ICommonCatalog, sydadexSql As String) As String
         If String.IsNullOrEmpty(sydadexSql) Then Return sydadexSql
-        Dim tokens = TryTokenize(sydadexSql)
+        Dim tokens = SqlToken.TryTokenize(sydadexSql)
         If tokens Is Nothing Then Return Regex.Replace(sydadexSql, "(?<=[\]\w])\|\[[^\]\r\n]*\]", "")
         Dim sb As New Text.StringBuilder(sydadexSql)
         For i = tokens.Count - 2 To 1 Step -1
@@ -242,7 +242,7 @@ Public Module ExtensionesDeCatalogo
     Public Function RemoveUnnecessaryGuids(cat As ICommonCatalog, sydadexSql As String) As String
         If cat Is Nothing Then Return cat.RemoveGuids(sydadexSql)
         If String.IsNullOrEmpty(sydadexSql) Then Return sydadexSql
-        Dim tokens = TryTokenize(sydadexSql)
+        Dim tokens = SqlToken.TryTokenize(sydadexSql)
         If tokens Is Nothing Then Return sydadexSql
         Dim names = cat.AllBusinessItems.Where(Function(bi) bi.Definition IsNot Nothing).
                         GroupBy(Function(bi) bi.Name, StringComparer.OrdinalIgnoreCase).
@@ -271,7 +271,7 @@ Public Module ExtensionesDeCatalogo
 
     Private Function Normalized(cat As ICommonCatalog, sydadexSql As String) As String
         Dim text = cat.RemoveGuids(sydadexSql)
-        Dim tokens = TryTokenize(text)
+        Dim tokens = SqlToken.TryTokenize(text)
         If tokens Is Nothing Then Return Regex.Replace(text, "\s+", " ").Trim.ToUpperInvariant
         Return String.Join(" ", tokens.Select(Function(t) t.Upper))
     End Function
@@ -295,7 +295,7 @@ Public Module ExtensionesDeCatalogo
 
     Private Sub CollectVariables(cat As ICommonCatalog, sydadexSql As String, result As List(Of String), visited As HashSet(Of String))
         If String.IsNullOrEmpty(sydadexSql) Then Return
-        Dim tokens = TryTokenize(sydadexSql)
+        Dim tokens = SqlToken.TryTokenize(sydadexSql)
         If tokens Is Nothing Then
             For Each m As Match In Regex.Matches(sydadexSql, "(?<!@)@[\w#$]+")
                 AddVariable(result, m.Value)
@@ -328,15 +328,6 @@ Public Module ExtensionesDeCatalogo
     End Sub
 
 #End Region
-
-    Private Function TryTokenize(sydadexSql As String) As List(Of SqlToken)
-        Try
-            Return SqlToken.Tokenize(sydadexSql)
-        Catch ex As Exception
-            ' Unfinished text (an open string or bracket) is handled without tokens.
-            Return Nothing
-        End Try
-    End Function
 
     Private Function Unbracket(name As String) As String
         If name Is Nothing OrElse name.Length < 2 Then Return name

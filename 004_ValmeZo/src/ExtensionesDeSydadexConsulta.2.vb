@@ -46,12 +46,8 @@ Partial Public Module ExtensionesDeSydadexConsulta
     End Function
 
     Private Function WithoutRows(sql As String) As String
-        Dim tokens As List(Of SqlToken)
-        Try
-            tokens = SqlToken.Tokenize(sql)
-        Catch ex As Exception
-            Return sql
-        End Try
+        Dim tokens = SqlToken.TryTokenize(sql)
+        If tokens Is Nothing Then Return sql
         Dim depth = 0
         For i = 0 To tokens.Count - 1
             Dim tk = tokens(i)

@@ -205,12 +205,8 @@ Namespace Global.Sydadex.Sql
         ''' that it names that column of the result whatever the dialect does with plain names.
         ''' </summary>
         Private Function BracketAliases(sql As String, aliases As List(Of String)) As String
-            Dim tokens As List(Of SqlToken)
-            Try
-                tokens = SqlToken.Tokenize(sql)
-            Catch ex As Exception
-                Return sql
-            End Try
+            Dim tokens = SqlToken.TryTokenize(sql)
+            If tokens Is Nothing Then Return sql
             Dim sb As New Text.StringBuilder(sql)
             For i = tokens.Count - 1 To 0 Step -1
                 Dim tk = tokens(i)
@@ -267,12 +263,8 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Private Function ExpandBusinessItems(items As List(Of ICommonBusinessItem), sql As String, expanding As HashSet(Of ICommonBusinessItem)) As String
             If String.IsNullOrEmpty(sql) Then Return sql
-            Dim tokens As List(Of SqlToken)
-            Try
-                tokens = SqlToken.Tokenize(sql)
-            Catch ex As Exception
-                Return sql
-            End Try
+            Dim tokens = SqlToken.TryTokenize(sql)
+            If tokens Is Nothing Then Return sql
             Dim sb As New Text.StringBuilder
             Dim copied = 0
             For i = 0 To tokens.Count - 1
@@ -307,12 +299,8 @@ Namespace Global.Sydadex.Sql
         ''' True when the text calls an aggregate function (SUM, COUNT, AVG...).
         ''' </summary>
         Private Function IsAggregated(sql As String) As Boolean
-            Dim tokens As List(Of SqlToken)
-            Try
-                tokens = SqlToken.Tokenize(sql)
-            Catch ex As Exception
-                Return False
-            End Try
+            Dim tokens = SqlToken.TryTokenize(sql)
+            If tokens Is Nothing Then Return False
             For i = 0 To tokens.Count - 2
                 If tokens(i).Kind = SqlTokenKind.Word AndAlso AggregateFunctions.Contains(tokens(i).Text) AndAlso tokens(i + 1).IsSymbol("(") Then Return True
             Next
@@ -324,12 +312,8 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Private Function AliasesIn(sql As String) As IEnumerable(Of String)
             Dim result As New List(Of String)
-            Dim tokens As List(Of SqlToken)
-            Try
-                tokens = SqlToken.Tokenize(sql)
-            Catch ex As Exception
-                Return result
-            End Try
+            Dim tokens = SqlToken.TryTokenize(sql)
+            If tokens Is Nothing Then Return result
             For i = 0 To tokens.Count - 3
                 If tokens(i).IsName AndAlso tokens(i + 1).IsSymbol(".") AndAlso tokens(i + 2).IsName AndAlso
                    Not (i > 0 AndAlso tokens(i - 1).IsSymbol(".")) Then
@@ -345,12 +329,8 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Private Function ClauseOf(sql As String, word As String, nextWord As String) As String
             If String.IsNullOrEmpty(sql) Then Return Nothing
-            Dim tokens As List(Of SqlToken)
-            Try
-                tokens = SqlToken.Tokenize(sql)
-            Catch ex As Exception
-                Return Nothing
-            End Try
+            Dim tokens = SqlToken.TryTokenize(sql)
+            If tokens Is Nothing Then Return Nothing
             Dim depth = 0, start = -1
             For i = 0 To tokens.Count - 1
                 If tokens(i).IsSymbol("(") Then depth += 1
@@ -370,12 +350,8 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Private Function OrderByOf(sql As String) As String
             If String.IsNullOrEmpty(sql) Then Return Nothing
-            Dim tokens As List(Of SqlToken)
-            Try
-                tokens = SqlToken.Tokenize(sql)
-            Catch ex As Exception
-                Return Nothing
-            End Try
+            Dim tokens = SqlToken.TryTokenize(sql)
+            If tokens Is Nothing Then Return Nothing
             Dim depth = 0
             For i = 0 To tokens.Count - 2
                 If tokens(i).IsSymbol("(") Then depth += 1

@@ -27,12 +27,8 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>FROM / JOIN Crono$View [alias] becomes FROM (definition) AS alias.</summary>
         Private Function ExpandViews(text As String) As String
-            Dim tokens As List(Of SqlToken)
-            Try
-                tokens = SqlToken.Tokenize(text)
-            Catch ex As SyntaxErrorException
-                Return text
-            End Try
+            Dim tokens = SqlToken.TryTokenize(text)
+            If tokens Is Nothing Then Return text
             Dim sb As New System.Text.StringBuilder
             Dim pos = 0
             For i = 0 To tokens.Count - 2
@@ -58,12 +54,8 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>[x] as "x"; SELECT [DISTINCT] TOP n ... as SELECT ... LIMIT n.</summary>
         Private Function ToAnsi(text As String) As String
-            Dim tokens As List(Of SqlToken)
-            Try
-                tokens = SqlToken.Tokenize(text)
-            Catch ex As SyntaxErrorException
-                Return text
-            End Try
+            Dim tokens = SqlToken.TryTokenize(text)
+            If tokens Is Nothing Then Return text
             Dim sb As New System.Text.StringBuilder
             Dim pos = 0
             Dim limit As String = Nothing

@@ -48,6 +48,15 @@ Namespace Global.Sydadex.Sql
             Return Text
         End Function
 
+        ''' <summary>The tokens of a text, or Nothing for unfinished text (an open string or bracket).</summary>
+        Public Shared Function TryTokenize(text As String) As List(Of SqlToken)
+            Try
+                Return Tokenize(text)
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Function
+
         ''' <summary>
         ''' Splits a script into tokens. Comments are dropped; a line holding only GO becomes a
         ''' batch separator. An unclosed string, bracket or comment is a syntax error.
