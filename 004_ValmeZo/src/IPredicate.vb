@@ -6,6 +6,7 @@ Public Interface IQueryPredicate
     Inherits IQueryPredicateBase
     Property LeftPart As Sql.IExpression
     Property LeftPartPredicates As IEnumerable(Of IQueryPredicateBase)
+    Property [Operator] As Sql.OperatorType
     Property Expressions As IEnumerable(Of Sql.IExpression)
 End Interface
 

@@ -104,7 +104,7 @@ Public Class Predicate
     ''' For a predefined predicate the getter reports Nothing, but the setter still stores the
     ''' value, so the stored operator comes back if the predicate stops being predefined.
     ''' </summary>
-    Public Property [Operator] As OperatorType
+    Public Property [Operator] As OperatorType Implements IQueryPredicate.Operator
         Get
             If EsPredicadoPredefinido() Then
                 Return Nothing
