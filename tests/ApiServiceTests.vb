@@ -107,6 +107,7 @@ Public Class ApiServiceTests
         Dim client = Fixture.Client
         Assert.Equal("Cortazar", CStr(client.GetAuthor("2").Name))
         Assert.Equal("Rayuela", CStr(client.GetBook("2", "20").Title))
+        Assert.Null(client.GetAuthor("2", New With {.AuthorName = "Borges"}))
     End Sub
 
     <Fact>
