@@ -77,6 +77,12 @@ Public Class LogTableTests
         Dim sql = New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL
         Assert.Contains("PROCEDURE etl.LoadOrders", sql)
         Assert.Contains("FROM etl.Orders", sql)
+
+        p.Entornos.Duplicar(environment)
+        p.Entornos.Last().Variables = {New Replacement("$(Schema)", "stage")}.ToList
+        p.EntornoActivo = p.Entornos.Last()
+        deployed = Assert.Single(New DeployProceduresAction(p, New Workflow(WorkflowType.Paquete) With {.ProcedureName = "stage.LoadOrders"}).SubActions)
+        Assert.Contains("FROM stage.Orders", New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL)
     End Sub
 
 End Class
