@@ -48,7 +48,7 @@ Public Class EtlEnvironments
             ' new.
             Dim ev = New EntornoActivoCambiadoEventArgs(_EntornoActivo, value)
             _EntornoActivo = value
-            ' The files were parsed with the variables of the environment that was active.
+            ' The files were parsed, and the engine context built, on the environment that was active.
             Proyecto?.Forget()
             ' Raised even when the same value is set again.
             RaiseCollectionChanged() 'esto hace que se recompruebe el reset

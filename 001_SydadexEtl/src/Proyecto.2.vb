@@ -161,9 +161,11 @@ Partial Public Class Proyecto
     End Property
 
     ''' <summary>
-    ''' Drops the statements parsed from every file, so the next read parses the files again.
+    ''' Drops the statements parsed from every file and the engine context, so the next read
+    ''' parses the files again and builds the context on the active environment.
     ''' </summary>
     Public Sub Forget() Implements IDataModel.Forget
+        _EngineContext = Nothing
         For Each f In SydadexFiles
             f.ClearInstructions()
         Next
