@@ -12,13 +12,11 @@ Public Class DeployTests
     Inherits OdbcDatabaseTests
     Implements IDisposable
 
-    Private ReadOnly Folders As New List(Of DirectoryInfo)
-    Private ReadOnly Opened As New List(Of Proyecto)
+    Private ReadOnly Projects As New TestProjects
 
     ''' <summary>A new project on the data source, its scripts those given (the blank project's go).</summary>
     Private Function NewProject(ds As IDataSource, scripts As Dictionary(Of String, String)) As Proyecto
-        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "deploy-" & Guid.NewGuid().ToString("N")))
-        Folders.Add(dir)
+        Dim dir = Projects.NewFolder()
         Proyecto.CreateProject(dir, ds, copyDemoProject:=False)
         For Each f In dir.GetFiles("*.sql", SearchOption.AllDirectories).Where(Function(x) x.Name <> "Strategies.sql")
             f.Delete()
@@ -26,23 +24,13 @@ Public Class DeployTests
         For Each s In scripts
             File.WriteAllText(Path.Combine(dir.FullName, s.Key), s.Value)
         Next
-        Dim p = Proyecto.Read(dir)
-        Opened.Add(p)
+        Dim p = Projects.Open(dir)
         p.EntornoActivo = p.Entornos.First()
         Return p
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each p In Opened
-            p.ClearResources()
-            p.FileWatcher.Dispose()
-        Next
-        For Each folder In Folders
-            Try
-                folder.Delete(True)
-            Catch ex As IOException
-            End Try
-        Next
+        Projects.Dispose()
     End Sub
 
     <Fact>
@@ -70,6 +58,26 @@ Public Class DeployTests
         Dim sql = New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL
         Assert.Contains("PROCEDURE [dwh].[LoadOrders]", sql)
         Assert.Contains("SELECT 1 AS One", sql)
+    End Sub
+
+    <Fact>
+    Public Sub FlowDeployReplacesTheActiveEnvironmentsVariables()
+        Dim p = NewProject(New DatasourceSqlServer With {.Server = "localhost", .DatabaseName = "Deploy"}, New Dictionary(Of String, String) From {
+            {"Procedures/LoadOrders.sql", "CREATE PROCEDURE $(Schema).LoadOrders AS" & vbLf & "SELECT Id FROM $(Schema).Orders;"}})
+        Dim environment = p.Entornos.First()
+        environment.Variables.Add(New Replacement("$(Schema)", "etl"))
+        p.EntornoActivo = environment
+
+        Dim deployed = Assert.Single(New DeployProceduresAction(p, New Workflow(WorkflowType.Paquete) With {.ProcedureName = "etl.LoadOrders"}).SubActions)
+        Dim sql = New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL
+        Assert.Contains("PROCEDURE etl.LoadOrders", sql)
+        Assert.Contains("FROM etl.Orders", sql)
+
+        p.Entornos.Duplicar(environment)
+        p.Entornos.Last().Variables = {New Replacement("$(Schema)", "stage")}.ToList
+        p.EntornoActivo = p.Entornos.Last()
+        deployed = Assert.Single(New DeployProceduresAction(p, New Workflow(WorkflowType.Paquete) With {.ProcedureName = "stage.LoadOrders"}).SubActions)
+        Assert.Contains("FROM stage.Orders", New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL)
     End Sub
 
 End Class

@@ -3,6 +3,7 @@ Imports ValmeZo
 Imports ValmeZo.Language
 Imports Sydadex.Sql
 
+<Collection("Calendas address")>
 Public Class EngineJobsTests
     Implements IDisposable
 

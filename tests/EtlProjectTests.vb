@@ -10,46 +10,10 @@ Imports Sydadex.Etl
 Public Class EtlProjectTests
     Implements IDisposable
 
-    Private ReadOnly Folders As New List(Of DirectoryInfo)
-    Private ReadOnly Opened As New List(Of Proyecto)
+    Private ReadOnly Projects As New TestProjects
 
-    Private Function NewFolder() As DirectoryInfo
-        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "etl-" & Guid.NewGuid().ToString("N")))
-        Folders.Add(dir)
-        Return dir
-    End Function
-
-    ''' <summary>The project of the folder, opened as the program opens it.</summary>
-    Private Function Open(dir As DirectoryInfo) As Proyecto
-        Dim p = Proyecto.Read(dir)
-        Opened.Add(p)
-        Return p
-    End Function
-
-    ''' <summary>The default project, created in a new folder (with some files more) and opened from it.</summary>
-    Private Function DefaultProject(Optional extraFiles As Dictionary(Of String, String) = Nothing) As Proyecto
-        Dim dir = NewFolder()
-        Proyecto.CreateProject(dir, Nothing, copyDemoProject:=True)
-        For Each f In If(extraFiles, New Dictionary(Of String, String))
-            Dim target = Path.Combine(dir.FullName, f.Key)
-            Directory.CreateDirectory(Path.GetDirectoryName(target))
-            File.WriteAllText(target, f.Value)
-        Next
-        Return Open(dir)
-    End Function
-
-    ''' <summary>Each open project watches its file: the watchers go with the folders.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each p In Opened
-            p.ClearResources()
-            p.FileWatcher.Dispose()
-        Next
-        For Each folder As DirectoryInfo In Folders
-            Try
-                folder.Delete(True)
-            Catch ex As IOException
-            End Try
-        Next
+        Projects.Dispose()
     End Sub
 
 
@@ -88,13 +52,13 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub CreateProjectWritesTheTemplateAndOpensAgain()
-        Dim dir = NewFolder()
+        Dim dir = Projects.NewFolder()
         Proyecto.CreateProject(dir, Nothing, copyDemoProject:=False)
         Assert.True(Proyecto.ExisteProyectoEn(dir))
         Assert.True(File.Exists(Path.Combine(dir.FullName, "Tables", "audit.Logs.sql")))
         Assert.True(File.Exists(Path.Combine(dir.FullName, "Jobs", "Load.job")))
 
-        Dim opened = Open(dir)
+        Dim opened = Projects.Open(dir)
         Assert.Equal("Procedures\Strategies.sql", opened.StrategiesFileName)
         Assert.True(opened.StrategiesFile.Exists)
         Assert.Equal("InsertDate", opened.EtlOptions.InsertedDateColumnName)
@@ -102,7 +66,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub OpenedProjectListsTablesViewsProceduresLoadsAndFiles()
-        Dim p = DefaultProject(New Dictionary(Of String, String) From {{"Procedures/dwh.LoadCustomers.sql", CustomersFile}})
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {{"Procedures/dwh.LoadCustomers.sql", CustomersFile}})
 
         Assert.Equal({"[audit].[LogStatements]", "[audit].[Logs]", "[dwh].[DimDates]"},
                      p.Tablas.Select(Function(t) t.Name).OrderBy(Function(n) n, StringComparer.OrdinalIgnoreCase))
@@ -133,7 +97,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub TranspileAppliesTheLoadKindOfTheSchemaRule()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim sql = String.Join(vbLf, p.Transpile(
             "CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf &
             "LOAD INTO dwh.Customers KEY (Id) SELECT Id, Name FROM staging.Customers;", True, Nothing))
@@ -146,7 +110,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub DeployProjectSendsSchemasThenTablesThenProceduresAndCanBeRunAgain()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim sent = SentSql(New DeployProjectAction(p), p.EngineContext).ToList
 
         Dim tables = sent.FindAll(Function(s) s.Contains("CREATE TABLE"))
@@ -162,7 +126,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub DeployFlowSendsTheProcedureAndTheOnesItCallsFirst()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim load = p.BuscarProcedimiento("[dwh].[Load]")
         Dim sent = SentSql(New DeployProceduresAction(load), p.EngineContext).ToList
 
@@ -174,7 +138,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub WorkflowFileNamingATableIsReadAndItsFlowDeployed()
-        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
             {"Jobs/Dates.fw", "WORKFLOW ((WORKFLOW TYPE ExecuteTable TABLE 'dwh.DimDates')) NAME 'Dates'"}})
         Dim wf = Assert.Single(p.JobsDirectory.Combine("Dates.fw").TryGetWorkflows)
         Assert.Equal("[dwh].[DimDates]", Assert.Single(wf.WorkflowItems).Table.FullName)
@@ -186,7 +150,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub TableCommandsBuildTheirSql()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim table = p.BuscarTabla("[dwh].[DimDates]").MainIdentifier
         Assert.Equal("SELECT * FROM [dwh].[DimDates]", table.SelectAllSql)
         Assert.Equal(table.SelectAllSql, ExtensionesDeIForeignKey.SelectAllSql(table, Nothing))
@@ -204,7 +168,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub EnvironmentsAreSavedWithTheProjectAndReadBack()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim test = p.Entornos.NuevoEntorno(New Entorno With {
             .Name = "Test",
             .Datasource = New DatasourceSqlServer With {.Server = "testserver", .DatabaseName = "SydadexTest"},
@@ -216,7 +180,7 @@ Public Class EtlProjectTests
         Assert.Contains(p.ActiveReplacements, Function(r) r.Key = "ConnectionDatabaseName" AndAlso r.Value = "SydadexTest")
         p.TrySave()
 
-        Dim again = Open(p.Carpeta)
+        Dim again = Projects.Open(p.Carpeta)
         Assert.Equal(2, again.Entornos.Count)
         Dim read = again.Entornos.Single(Function(e) e.IsDefault)
         Assert.Equal("Test", read.Name)
@@ -238,25 +202,25 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub FilesAreExcludedIncludedAndDeleted()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim dimDates = p.SydadexFiles.Single(Function(f) f.FileInfo.Name = "dwh.DimDates.sql")
         dimDates.Exclude()
         Assert.Null(p.BuscarTabla("[dwh].[DimDates]"))
-        Assert.Null(Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
+        Assert.Null(Projects.Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
 
         Dim included = p.IncludeFile(dimDates.FileInfo)
         Assert.False(included.IsExcluded)
-        Assert.NotNull(Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
+        Assert.NotNull(Projects.Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
 
         included.Delete()
         Assert.False(File.Exists(included.FileInfo.FullName))
         Assert.Null(p.BuscarTabla("[dwh].[DimDates]"))
-        Assert.Null(Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
+        Assert.Null(Projects.Open(p.Carpeta).BuscarTabla("[dwh].[DimDates]"))
     End Sub
 
     <Fact>
     Public Sub JobFileIsReadAndListsItsActions()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim jobFile = Assert.Single(p.JobFiles)
         Dim job = Assert.IsType(Of JobAction)(jobFile.TrySydadexDeserialize(Of EngineAction))
         Assert.Equal("Load", job.Name)
@@ -266,7 +230,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub SyntaxErrorIsReportedWithItsFile()
-        Dim p = DefaultProject(New Dictionary(Of String, String) From {{"Tables/dwh.Broken.sql", "CREATE TABLE dwh.Broken (Id int,"}})
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {{"Tables/dwh.Broken.sql", "CREATE TABLE dwh.Broken (Id int,"}})
         Dim broken = p.SydadexFiles.Single(Function(f) f.FileInfo.Name = "dwh.Broken.sql")
         Assert.Empty(broken.Instrucciones)
         Assert.True(broken.HasErrors)
@@ -278,7 +242,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub IfNotExistsStrategyMakesTheLoadCreateItsTable()
-        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
             {"Procedures/Strategies.sql", "IF SCHEMA dwh LOAD MERGE;" & vbLf & "IF NOT EXISTS dwh CREATE TABLE;"}})
         Dim sql = String.Join(vbLf, p.Transpile(
             "CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf &
@@ -289,7 +253,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub ReferencedTableIsDeployedBeforeTheTableReferencingIt()
-        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
             {"Tables/dwh.Customers.sql", "CREATE TABLE dwh.Customers (Id int PRIMARY KEY, RegionId int REFERENCES dwh.Regions (Id));"},
             {"Tables/dwh.Regions.sql", "CREATE TABLE dwh.Regions (Id int PRIMARY KEY);"}})
         Dim sent = SentSql(New DeployProjectAction(p), p.EngineContext).ToList
@@ -300,9 +264,9 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub ExcludedFileIsNotDeployed()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         p.SydadexFiles.Single(Function(f) f.FileInfo.Name = "dwh.DimDates.sql").Exclude()
-        Dim again = Open(p.Carpeta)
+        Dim again = Projects.Open(p.Carpeta)
         Dim sent = SentSql(New DeployProjectAction(again), again.EngineContext).ToList
         Assert.DoesNotContain(sent, Function(s) s.Contains("CREATE TABLE dwh.DimDates ("))
         Assert.Contains(sent, Function(s) s.Contains("CREATE TABLE audit.Logs ("))
@@ -310,7 +274,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub ExecuteFromHereRunsTheWorkflowCallsFromTheChosenProcedureOn()
-        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
             {"Procedures/dwh.Main.sql", "CREATE PROCEDURE dwh.Main AS" & vbLf & "BEGIN" & vbLf & "EXECUTE dbo.Initialization;" & vbLf &
                                         "EXECUTE dwh.LoadCustomers;" & vbLf & "EXECUTE [dwh].[Load];" & vbLf & "END"},
             {"Procedures/dwh.LoadCustomers.sql", CustomersFile}})
@@ -324,7 +288,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub ExecuteFromHereInAWorkflowRunsATableNodeAsItsLoad()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim dates As New Workflow(WorkflowType.ExecuteTable) With {.Table = "dwh.DimDates".ToIdentifier}
         Dim load As New Workflow(WorkflowType.Paquete) With {.Procedure = "dwh.Load".ToIdentifier}
         ' The command of a workflow node: that node and the siblings after it, in one unnamed call.
@@ -339,7 +303,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub LoadHistoryAndGanttReportsAreSavedWithTheProjectAndReadTheRunsOfTheName()
-        Dim p = DefaultProject()
+        Dim p = Projects.DefaultProject()
         Dim gantt = "WORKFLOW Load".LastLogGanttSql
         ' The columns the program's Gantt report options name.
         For Each column In {"Id", "ParentId", "Description", "StartDate", "EndDate", "MessageError"}
@@ -361,7 +325,7 @@ Public Class EtlProjectTests
                      New EtlReport With {.Name = "Load", .SydadexSql = gantt, .VisualizationMode = EtlReportVisualizationMode.Gantt,
                                          .VisualizationOptions = New GanttEtlOptions With {.IdColumn = "Id", .ParentIdColumn = "ParentId", .NameColumn = "Description"}}}
         p.TrySave()
-        Dim read = Open(p.Carpeta).Reports.ToList
+        Dim read = Projects.Open(p.Carpeta).Reports.ToList
         Assert.Equal(2, read.Count)
         Assert.Equal("[dwh].[Load]".LastLogsSql, read(0).SydadexSql)
         Assert.Equal(EtlReportVisualizationMode.OnlyTable, read(0).VisualizationMode)
@@ -376,7 +340,7 @@ Public Class EtlProjectTests
             .Name = "Sales",
             .Tables = New List(Of ITable) From {New CommonTable With {.TableName = "dwh.DimDates", .TableAlias = "d"}},
             .Items = New List(Of IBusinessItem) From {New CommonBusinessItem With {.Name = "Year", .Definition = "d.[Year]".ToExpression}}}
-        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
             {"Catalogs/Sales.metadata", catalog.SydadexSerialize},
             {"Catalogs/Broken.metadata", "CATALOG (TABLES ("}})
         p.CheckTablesUsedByCatalogs()
@@ -396,7 +360,7 @@ Public Class EtlProjectTests
 
     <Fact>
     Public Sub SourcesListNamesTheTablesFromOutsideTheProjectWithTheFilesReadingThem()
-        Dim p = DefaultProject(New Dictionary(Of String, String) From {
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
             {"Procedures/dwh.Orders.sql", "CREATE PROCEDURE dwh.Orders AS" & vbLf &
                                           "SELECT o.Id, d.[Year] FROM erp.Orders o JOIN dwh.DimDates d ON d.DateKey = o.DateKey;" & vbLf &
                                           "SELECT * FROM staging.Customers;"},

@@ -1,30 +1,10 @@
-Imports System.IO
 Imports ValmeZo
 Imports Sydadex.Sql
-Imports Sydadex.Etl
 
 ''' <summary>
-''' The engine's log table rows (written with the SQL builders) and the deploy of a flow with the
-''' active environment's variables.
+''' The engine's log table rows, written with the SQL builders.
 ''' </summary>
 Public Class LogTableTests
-    Implements IDisposable
-
-    Private ReadOnly Folders As New List(Of DirectoryInfo)
-    Private ReadOnly Opened As New List(Of Proyecto)
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        For Each p In Opened
-            p.ClearResources()
-            p.FileWatcher.Dispose()
-        Next
-        For Each folder In Folders
-            Try
-                folder.Delete(True)
-            Catch ex As IOException
-            End Try
-        Next
-    End Sub
 
     Private Shared Function TSql(request As CronoSqlExecutionRequest) As String
         Dim sql = Text.RegularExpressions.Regex.Replace(request.SQL, "'[0-9T:. -]+'", "'date'")
@@ -59,30 +39,6 @@ Public Class LogTableTests
         ' The run failed (no driver), so the end row takes the error too.
         Assert.StartsWith("UPDATE [logtests].[Log] SET [EndDate] = 'date', [RowsCount] = 3, [MessageError] = 'ERROR: ", TSql([end]))
         Assert.EndsWith("' WHERE [Id] = 7", TSql([end]))
-    End Sub
-
-    <Fact>
-    Public Sub FlowDeployReplacesTheActiveEnvironmentsVariables()
-        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "logtable-" & Guid.NewGuid().ToString("N")))
-        Folders.Add(dir)
-        Proyecto.CreateProject(dir, New DatasourceSqlServer With {.Server = "localhost", .DatabaseName = "Deploy"}, copyDemoProject:=False)
-        File.WriteAllText(Path.Combine(dir.FullName, "Procedures", "LoadOrders.sql"), "CREATE PROCEDURE $(Schema).LoadOrders AS" & vbLf & "SELECT Id FROM $(Schema).Orders;")
-        Dim p = Proyecto.Read(dir)
-        Opened.Add(p)
-        Dim environment = p.Entornos.First()
-        environment.Variables.Add(New Replacement("$(Schema)", "etl"))
-        p.EntornoActivo = environment
-
-        Dim deployed = Assert.Single(New DeployProceduresAction(p, New Workflow(WorkflowType.Paquete) With {.ProcedureName = "etl.LoadOrders"}).SubActions)
-        Dim sql = New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL
-        Assert.Contains("PROCEDURE etl.LoadOrders", sql)
-        Assert.Contains("FROM etl.Orders", sql)
-
-        p.Entornos.Duplicar(environment)
-        p.Entornos.Last().Variables = {New Replacement("$(Schema)", "stage")}.ToList
-        p.EntornoActivo = p.Entornos.Last()
-        deployed = Assert.Single(New DeployProceduresAction(p, New Workflow(WorkflowType.Paquete) With {.ProcedureName = "stage.LoadOrders"}).SubActions)
-        Assert.Contains("FROM stage.Orders", New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL)
     End Sub
 
 End Class

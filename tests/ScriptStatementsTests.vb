@@ -11,47 +11,19 @@ Imports Sydadex.Etl
 Public Class ScriptStatementsTests
     Implements IDisposable
 
-    Private ReadOnly Folders As New List(Of DirectoryInfo)
-    Private ReadOnly Opened As New List(Of Proyecto)
+    Private ReadOnly Projects As New TestProjects
 
     Private Shared Function Unreachable() As DatasourceGeneric
         Return New DatasourceGeneric With {.Name = "unreachable", .ConnectionString = "Driver={No such driver}", .Dialect = SqlDialect.SqlServer2000}
     End Function
 
-    Private Function NewFolder() As DirectoryInfo
-        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "stm-" & Guid.NewGuid().ToString("N")))
-        Folders.Add(dir)
-        Return dir
-    End Function
-
-    ''' <summary>The default project with some files more, opened from its folder.</summary>
-    Private Function Project(Optional extraFiles As Dictionary(Of String, String) = Nothing) As Proyecto
-        Dim dir = NewFolder()
-        Proyecto.CreateProject(dir, Nothing, copyDemoProject:=True)
-        For Each f In If(extraFiles, New Dictionary(Of String, String))
-            File.WriteAllText(Path.Combine(dir.FullName, f.Key), f.Value)
-        Next
-        Dim p = Proyecto.Read(dir)
-        Opened.Add(p)
-        Return p
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each p In Opened
-            p.ClearResources()
-            p.FileWatcher.Dispose()
-        Next
-        For Each folder In Folders
-            Try
-                folder.Delete(True)
-            Catch ex As IOException
-            End Try
-        Next
+        Projects.Dispose()
     End Sub
 
     <Fact>
     Public Sub BackupSendsTheTextBetweenTheBackquotes()
-        Dim dir = NewFolder()
+        Dim dir = Projects.NewFolder()
         Dim backup As New BackupDatabaseAction(New BackupAction With {.Connection = Unreachable(), .OutDirectory = dir, .ZipFiles = False}, "Ventas")
         Assert.ThrowsAny(Of Exception)(Sub() Unreachable().NewEngineContext().Execute(backup))
         Dim bak = BackupDatabaseAction.GetFilename(dir, "Ventas", Date.Today, "bak").FullName
@@ -82,14 +54,14 @@ Public Class ScriptStatementsTests
 
     <Fact>
     Public Sub LoggerMakesNoTSql()
-        Dim p = Project()
+        Dim p = Projects.DefaultProject()
         Assert.Equal({"SELECT 1"}, p.Transpile("LOGGER audit.Logs;" & vbLf & "SELECT 1;", True, Nothing))
         Assert.Equal({"SELECT 1"}, p.Transpile("STRATEGY Daily;" & vbLf & "SELECT 1;", True, Nothing))
     End Sub
 
     <Fact>
     Public Sub LoadsThatCannotBeWrittenAsTSqlAreErrorsOfTheirFile()
-        Dim p = Project(New Dictionary(Of String, String) From {
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
             {"Procedures/dwh.LoadCustomers.sql", "CREATE PROCEDURE AS" & vbLf & "LOAD MERGE INTO dwh.Customers KEY (Id) FROM staging.Customers;"},
             {"Procedures/dwh.LoadRegions.sql", "CREATE PROCEDURE AS" & vbLf & "LOAD INSERT INTO dwh.Regions CREATE TABLE VALUES (1, 'Norte');"}})
         For Each fileName In {"dwh.LoadCustomers.sql", "dwh.LoadRegions.sql"}

@@ -62,8 +62,9 @@ End Class
 ''' <summary>
 ''' Values that SDL, expressions and service errors kept: actions read back from their own SDL,
 ''' pages with route parameters, files and headers, log mails, script commands, console help and
-''' the Calendas token check.
+''' the Calendas token check (in one collection with EngineJobsTests, which sets the Calendas address too).
 ''' </summary>
+<Collection("Calendas address")>
 Public Class SdlAndExpressionTests
     Implements IClassFixture(Of SdlAndExpressionSite)
     Implements IDisposable
