@@ -8,4 +8,8 @@ Public Class Logger
         MyBase.New(file, i)
     End Sub
 
+    Public Overrides Function GetInstructionType() As String
+        Return "Logger"
+    End Function
+
 End Class
