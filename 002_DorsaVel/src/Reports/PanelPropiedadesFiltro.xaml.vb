@@ -156,7 +156,7 @@ Partial Public Class PanelPropiedadesFiltro
                 Dim diasEnSeleccion = ViewModel.SelectedValues.Count
 
                 ' NotInList is never folded into a Between, because it excludes the listed days.
-                If totalDias = diasEnSeleccion AndAlso ViewModel.Operator <> OperatorType.NotInList Then
+                If totalDias = diasEnSeleccion AndAlso Not {OperatorType.NotInList, OperatorType.DontExistInList, OperatorType.NotBelonsTo}.Contains(ViewModel.Operator) Then
                     'Obtimizo la selección de valores
                     ViewModel.Operator = OperatorType.Between
                     ViewModel.SelectedValues = {d1, d2}
@@ -444,7 +444,7 @@ Partial Public Class PanelPropiedadesFiltro
             ElseIf view = PredicateEditView.Subquery Then
                 ' In subquery view NotIn maps to NotExists. Any other operator that is not already
                 ' Exists or NotExists becomes Exists.
-                If [Operator] = OperatorType.NotIn Then
+                If {OperatorType.NotIn, OperatorType.DontExistInList, OperatorType.NotBelonsTo}.Contains([Operator]) Then
                     [Operator] = OperatorType.NotExists
                 ElseIf Not {OperatorType.Exists, OperatorType.NotExists}.Contains([Operator]) Then
                     [Operator] = OperatorType.Exists
