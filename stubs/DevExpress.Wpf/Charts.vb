@@ -41,33 +41,21 @@ Namespace DevExpress.Xpf.Charts
     Inherits TitleBase
   End Class
 
-  ''' <summary>The range of an axis: explicit MinValue/MaxValue or the data's extent.</summary>
+  ''' <summary>The range of an axis: explicit MinValue/MaxValue.</summary>
   Public Class Range
     Inherits DependencyObject
-    Public Shared ReadOnly AlwaysShowZeroLevelProperty As DependencyProperty = Reg("AlwaysShowZeroLevel", GetType(Boolean), GetType(Range), True)
     Public Property MinValue As Object
     Public Property MaxValue As Object
     Public Property StartSideMargin As Double = Double.NaN
     Public Property EndSideMargin As Double = Double.NaN
-    Public Property AlwaysShowZeroLevel As Boolean
-      Get
-        Return GetValue(AlwaysShowZeroLevelProperty)
-      End Get
-      Set(value As Boolean)
-        SetValue(AlwaysShowZeroLevelProperty, value)
-      End Set
-    End Property
-    ''' <summary>The data extent, set by the chart from the series' values.</summary>
-    Public Property DataMin As Object
-    Public Property DataMax As Object
     Public ReadOnly Property ActualMinValue As Object
       Get
-        Return If(MinValue, DataMin)
+        Return MinValue
       End Get
     End Property
     Public ReadOnly Property ActualMaxValue As Object
       Get
-        Return If(MaxValue, DataMax)
+        Return MaxValue
       End Get
     End Property
     Public Sub SetMinMaxValues(min As Object, max As Object)

@@ -92,8 +92,6 @@ Namespace DevExpress.Xpf.Core
 
     Public Event TabHiding As EventHandler(Of TabControlTabHidingEventArgs)
     Public Event TabRemoving As EventHandler(Of TabControlTabRemovingEventArgs)
-    Public Event TabRemoved As EventHandler
-    Public Event TabAdded As EventHandler
     Public Shadows Event SelectionChanged As EventHandler(Of TabControlSelectionChangedEventArgs)
 
     Public Property View As TabControlViewBase
@@ -118,7 +116,6 @@ Namespace DevExpress.Xpf.Core
       Dim item As New DXTabItem()
       Items.Add(item)
       SelectedItem = item
-      RaiseEvent TabAdded(Me, EventArgs.Empty)
       Return item
     End Function
 
@@ -138,7 +135,6 @@ Namespace DevExpress.Xpf.Core
       Else
         Return False
       End If
-      RaiseEvent TabRemoved(Me, EventArgs.Empty)
       Return True
     End Function
   End Class

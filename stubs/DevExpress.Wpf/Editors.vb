@@ -254,9 +254,6 @@ Namespace DevExpress.Xpf.Editors
     Public Sub ShowPopup()
       IsDropDownOpen = True
     End Sub
-    Public Sub ClosePopup()
-      IsDropDownOpen = False
-    End Sub
 
     Private Shared Sub OnEditValueChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
       Dim c = DirectCast(d, ComboBoxEdit)

@@ -138,7 +138,6 @@ Namespace MindFusion.Diagramming.Wpf
   ''' <summary>The diagram: a canvas of nodes and links, with zoom (percent), scroll position and selection.</summary>
   Public Class Diagram
     Inherits Canvas
-    Public Event NodeClicked As EventHandler(Of NodeEventArgs)
     Public Event NodeDoubleClicked As EventHandler(Of NodeEventArgs)
     Public Event SelectionChanged As EventHandler
 
@@ -219,7 +218,6 @@ Namespace MindFusion.Diagramming.Wpf
       Else
         SelectedItems.Clear()
         SelectedItems.Add(node)
-        RaiseEvent NodeClicked(Me, New NodeEventArgs(node))
       End If
     End Sub
 
