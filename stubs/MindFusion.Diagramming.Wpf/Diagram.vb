@@ -97,15 +97,11 @@ Namespace MindFusion.Diagramming.Wpf
     Public Property HeadStroke As Brush
     Public Property Dynamic As Boolean
     Public Property RetainForm As Boolean
-    Public ReadOnly Property ControlPoints As New List(Of Point)
     Public Property StartPoint As Point
     Public Property EndPoint As Point
     Friend Sub UpdatePoints()
       If Origin IsNot Nothing Then StartPoint = Origin.GetCenter()
       If Destination IsNot Nothing Then EndPoint = Destination.GetCenter()
-      ControlPoints.Clear()
-      ControlPoints.Add(StartPoint)
-      ControlPoints.Add(EndPoint)
       Line?.SetValue(System.Windows.Shapes.Line.X1Property, StartPoint.X)
       Line?.SetValue(System.Windows.Shapes.Line.Y1Property, StartPoint.Y)
       Line?.SetValue(System.Windows.Shapes.Line.X2Property, EndPoint.X)
