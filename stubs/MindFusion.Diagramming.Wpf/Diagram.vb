@@ -97,15 +97,11 @@ Namespace MindFusion.Diagramming.Wpf
     Public Property HeadStroke As Brush
     Public Property Dynamic As Boolean
     Public Property RetainForm As Boolean
-    Public ReadOnly Property ControlPoints As New List(Of Point)
     Public Property StartPoint As Point
     Public Property EndPoint As Point
     Friend Sub UpdatePoints()
       If Origin IsNot Nothing Then StartPoint = Origin.GetCenter()
       If Destination IsNot Nothing Then EndPoint = Destination.GetCenter()
-      ControlPoints.Clear()
-      ControlPoints.Add(StartPoint)
-      ControlPoints.Add(EndPoint)
       Line?.SetValue(System.Windows.Shapes.Line.X1Property, StartPoint.X)
       Line?.SetValue(System.Windows.Shapes.Line.Y1Property, StartPoint.Y)
       Line?.SetValue(System.Windows.Shapes.Line.X2Property, EndPoint.X)
@@ -138,7 +134,6 @@ Namespace MindFusion.Diagramming.Wpf
   ''' <summary>The diagram: a canvas of nodes and links, with zoom (percent), scroll position and selection.</summary>
   Public Class Diagram
     Inherits Canvas
-    Public Event NodeClicked As EventHandler(Of NodeEventArgs)
     Public Event NodeDoubleClicked As EventHandler(Of NodeEventArgs)
     Public Event SelectionChanged As EventHandler
 
@@ -219,7 +214,6 @@ Namespace MindFusion.Diagramming.Wpf
       Else
         SelectedItems.Clear()
         SelectedItems.Add(node)
-        RaiseEvent NodeClicked(Me, New NodeEventArgs(node))
       End If
     End Sub
 
