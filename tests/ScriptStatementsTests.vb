@@ -97,6 +97,15 @@ Public Class OdbcScriptStatementsTests
     End Sub
 
     <Fact>
+    Public Sub AScriptWithALoggerRunsItsOtherStatements()
+        Dim name = NewTable()
+        Dim script As New ExecuteTelviZoCodeAction("LOGGER audit.Logs;" & vbLf & $"INSERT INTO odbc_script.{name} (id, codigo) VALUES (1, 'a');", "Script", Nothing)
+        Engine().Execute(script)
+        Assert.Equal(ActionStatus.Correct, script.Status)
+        Assert.Equal(1L, Convert.ToInt64(Scalar($"SELECT count(*) FROM odbc_script.{name}")))
+    End Sub
+
+    <Fact>
     Public Sub ExecuteFileRunsAScriptWithAYamlHeader()
         Dim name = NewTable()
         Dim file = New FileInfo(Path.Combine(Path.GetTempPath(), $"{name}.sql"))

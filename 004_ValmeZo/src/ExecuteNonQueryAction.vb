@@ -18,6 +18,8 @@ Public Class ExecuteNonQueryAction : Inherits EngineAction
         Dim cnx = Connection.IfIsNull(engine.Connection)
         ' Only the local cnx is replaced by the clone. The Connection property is left unchanged.
         If Sentence.Type = InstructionType.CreateDatabase Then cnx = cnx.CloneWithoutDefaultDatabase()
+        ' LOGGER name and STRATEGY name make no T-SQL: nothing is sent.
+        If Sentence.Type = InstructionType.Logger OrElse Sentence.Type = InstructionType.Strategy Then Return
         Dim req = New SydadexSqlExecutionRequest(Sentence, engine)
         Me.ExecuteNonQuery(cnx, req, engine)
     End Sub
