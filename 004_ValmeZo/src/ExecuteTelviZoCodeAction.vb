@@ -49,6 +49,9 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
                 Dim eq = a.Cast(Of ChartAction)
                 Tables.Add(eq.Table)
                 ChartActions.Add(eq)
+            ElseIf TypeOf a Is GridAction Then
+                ' A GRID statement's rows are shown as a query's are.
+                Tables.Add(a.Cast(Of GridAction).Table)
             End If
         Next
     End Sub
