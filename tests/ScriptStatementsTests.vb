@@ -48,8 +48,9 @@ Public Class ScriptStatementsTests
         Dim action As New DeployCatalogTableAction(table)
         Assert.ThrowsAny(Of Exception)(Sub() Unreachable().NewEngineContext().Execute(action))
         Dim request = Assert.Single(action.SydadexSqlRequests)
-        Assert.Equal(action.SydadexSqlCode.Trim, request.SQL)
-        Assert.StartsWith("CREATE OR ALTER TABLE dwh.Clientes(", request.SQL)
+        Assert.Equal("IF OBJECT_ID(N'[dwh].[Clientes]', N'U') IS NULL" & vbLf & "CREATE TABLE dwh.Clientes(" & vbLf &
+                     "  Id int IDENTITY(1,1) NOT NULL PRIMARY KEY," & vbLf & "  Nombre nvarchar(50)" & vbLf & ")" & vbLf & vbLf &
+                     "IF COL_LENGTH(N'[dwh].[Clientes]', N'Nombre') IS NULL ALTER TABLE dwh.Clientes ADD Nombre nvarchar(50)", request.SQL.Replace(vbCrLf, vbLf))
     End Sub
 
     <Fact>
@@ -119,6 +120,25 @@ Public Class OdbcScriptStatementsTests
         End Try
         Assert.Equal(ActionStatus.Correct, action.Status)
         Assert.Equal(2L, Convert.ToInt64(Scalar($"SELECT count(*) FROM odbc_script.{name}")))
+    End Sub
+
+    <Fact>
+    Public Sub CatalogTableDeployCreatesTheTableThenAddsTheColumnsItLacks()
+        Scalar("CREATE SCHEMA IF NOT EXISTS odbc_script; SELECT 1")
+        Dim name = "c" & Guid.NewGuid().ToString("N").Substring(0, 12)
+        Dim table As New CommonTable("odbc_script", name) With {.PkColumns = {"Id"}}
+        Dim columns As New List(Of CommonTableColumn) From {
+            New CommonTableColumn With {.Name = "Id", .DataType = "int", .IsIdentity = True, .Table = table},
+            New CommonTableColumn With {.Name = "Nombre", .DataType = "varchar(50)", .IsNullable = True, .Table = table}}
+        For Each extra In {Nothing, New CommonTableColumn With {.Name = "Ciudad", .DataType = "varchar(50)", .IsNullable = True, .Table = table}}
+            If extra IsNot Nothing Then columns.Add(extra)
+            table.TableColumns = columns.ToArray
+            Dim action As New DeployCatalogTableAction(table)
+            Engine().Execute(action)
+            Assert.Equal(ActionStatus.Correct, action.Status)
+        Next
+        Assert.Equal("id integer nombre character varying ciudad character varying", CStr(Scalar("SELECT string_agg(column_name || ' ' || data_type, ' ' ORDER BY ordinal_position) FROM information_schema.columns " &
+                                                                                                 $"WHERE table_schema = 'odbc_script' AND table_name = '{name}'")))
     End Sub
 
 End Class
