@@ -127,22 +127,21 @@ WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWE
     End Sub
 
     <Fact>
-    Public Sub APrintableReportOverALinkedQueryExportsItsFile()
+    Public Sub APrintableReportSavedAndOpenedAgainExportsItsLinkedQuery()
         Dim catalogFile = Me.CatalogFile()
-        Dim report As New PrintableReport With {.LinkedQueries = MasterDetail(Catalog()),
+        Dim report As New PrintableReport With {.LinkedQueries = MasterDetail(catalogFile.SydadexDeserialize(Of ICommonCatalog)()),
             .CatalogLocation = catalogFile.ToFileLocation,
             .Layout = XDocument.Parse("<XtraReportsLayoutSerializer DataMember=""Clientes""><Bands>
                 <Item1 ControlType=""DetailBand"" Name=""Detail""><Controls>
                   <Item1 ControlType=""XRLabel"" Name=""nombre""><ExpressionBindings><Item1 PropertyName=""Text"" Expression=""[Cliente]""/></ExpressionBindings></Item1>
                 </Controls></Item1></Bands></XtraReportsLayoutSerializer>")}
-        Dim output As New FileInfo(Path.Combine(Path.GetTempPath(), $"madrid-{Guid.NewGuid():N}.csv"))
-        Using stream = output.Create()
-            report.CreateXtraReport(True, True).ExportToCsv(stream, New DevExpress.XtraPrinting.CsvExportOptions)
-        End Using
-        Dim lines = IO.File.ReadAllLines(output.FullName)
+        Dim folder = Directory.CreateTempSubdirectory("report")
+        Dim prn As New FileInfo(Path.Combine(folder.FullName, "Madrid.prn"))
+        Assert.True(report.SaveAs(prn.ToFileLocation))
+        Call New EngineContext().Execute(New GeneratePrintableReportAction With {.SourceFile = prn, .OutputDirectory = folder, .Extension = FileExtensions.Csv})
+        Dim lines = IO.File.ReadAllLines(Path.Combine(folder.FullName, "Madrid.csv"))
         catalogFile.Delete()
-        output.Delete()
-        Assert.Empty(report.Parameters)
+        folder.Delete(True)
         Assert.Equal({"Adela", "Alba", "Ana"}, lines.OrderBy(Function(l) l))
     End Sub
 

@@ -35,7 +35,8 @@ Partial Public Module ExtensionesDeType
 
     ''' <summary>
     ''' The type that gives the keyword and the properties: the type itself when it has SDL, else
-    ''' its nearest base class with SDL, else the first of its interfaces with SDL.
+    ''' its nearest base class with SDL, else of its interfaces with SDL the one that inherits the
+    ''' others (a linked query is written as one, not as the query it also is), else the first.
     ''' </summary>
     <Extension>
     Public Function SerializationType(t As Type) As Type
@@ -45,7 +46,8 @@ Partial Public Module ExtensionesDeType
             If b.HasSdl Then Return b
             b = b.BaseType
         End While
-        Return t.GetInterfaces.FirstOrDefault(Function(i) i.HasSdl)
+        Dim withSdl = t.GetInterfaces.Where(Function(i) i.HasSdl).ToList
+        Return If(withSdl.FirstOrDefault(Function(i) withSdl.All(Function(o) o.IsAssignableFrom(i))), withSdl.FirstOrDefault)
     End Function
 
     <Extension>
