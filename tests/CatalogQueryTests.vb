@@ -85,6 +85,7 @@ WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWE
         query.Predicates.Predicados.AddPredicate(items("DesdeFebrero"))
         query.Columns.First.OrderByPosition = 1
         query.FinalFilter = New ExpressionFilterable("[Importe] >= 5".ToExpression)
+        query.TopFilter = New TopFilter With {.IsEnabled = True, .Limit = 2}
         Dim file As New FileInfo(Path.Combine(Path.GetTempPath(), $"query-{Guid.NewGuid():N}.sdl"))
         file.SaveObject(Of Query)(query)
         Dim read = file.SydadexDeserialize(Of Query)()

@@ -8,4 +8,5 @@ Public Interface IQuery
     ''' </summary>
     <Sql.NoSerialize> ReadOnly Property ParameterDependent As IParameterDependent
     Property FinalFilter As Sql.IExpression
+    Property TopFilter As TopFilter
 End Interface

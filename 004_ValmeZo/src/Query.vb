@@ -41,7 +41,7 @@ Public Class Query
 
     Public Property FinalFilterName As String
 
-    Public Property TopFilter As TopFilter
+    Public Property TopFilter As TopFilter Implements IQuery.TopFilter
 
     Public ReadOnly Property IsUsingTopFilter As Boolean
         Get

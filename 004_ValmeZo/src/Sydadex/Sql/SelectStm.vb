@@ -101,6 +101,8 @@ Namespace Global.Sydadex.Sql
             If last.IsSymbol("*") Then Return Nothing
             If item.Count >= 3 AndAlso item(1).IsSymbol("=") AndAlso item(0).IsName Then Return Identifier.Unbracket(item(0).Text)
             If last.Kind = SqlTokenKind.String AndAlso item.Count >= 2 Then Return ScriptParser.Unquote(last.Text)
+            ' [Name]|[guid]: the item's name.
+            If last.IsName AndAlso item.Count >= 3 AndAlso item(item.Count - 2).IsSymbol("|") Then Return Identifier.Unbracket(item(item.Count - 3).Text)
             If last.IsName Then Return Identifier.Unbracket(last.Text)
             Return Nothing
         End Function
@@ -193,7 +195,7 @@ Namespace Global.Sydadex.Sql
                         Dim exprTokens = item
                         If item.Count >= 3 AndAlso item(1).IsSymbol("=") AndAlso item(0).IsName Then
                             exprTokens = item.Skip(2).ToList
-                        ElseIf name IsNot Nothing AndAlso item.Count >= 2 Then
+                        ElseIf name IsNot Nothing AndAlso item.Count >= 2 AndAlso Not item(item.Count - 2).IsSymbol("|") Then
                             ' expression [AS] alias
                             exprTokens = item.Take(item.Count - If(item(item.Count - 2).IsWord("AS"), 2, 1)).ToList
                             If exprTokens.Count = 0 OrElse exprTokens.Last.IsSymbol(".") Then exprTokens = item
