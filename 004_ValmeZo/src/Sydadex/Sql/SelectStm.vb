@@ -77,7 +77,7 @@ Namespace Global.Sydadex.Sql
                     If clause = "WHERE" AndAlso whereEnd < 0 Then whereEnd = tk.Start
                     clause = tk.Upper
                     If clause = "WHERE" Then whereStart = If(i + 1 < tokens.Count, tokens(i + 1).Start, text.Length)
-                    If clause = "FROM" AndAlso i + 1 < tokens.Count AndAlso tokens(i + 1).IsWord("DATABASE") Then r.CatalogName = If(i + 2 < tokens.Count AndAlso tokens(i + 2).IsName AndAlso Not tokens(i + 2).IsWord("WHERE", "ORDER", "GROUP"), Identifier.Unbracket(tokens(i + 2).Text), "")
+                    If clause = "FROM" AndAlso i + 1 < tokens.Count AndAlso tokens(i + 1).IsWord("DATABASE") Then r.CatalogName = If(i + 2 < tokens.Count AndAlso tokens(i + 2).IsName AndAlso Not tokens(i + 2).IsWord("WHERE", "GROUP", "ORDER", "UNION", "HAVING", "OPTION", "EXCEPT", "INTERSECT", "QUALIFY"), Identifier.Unbracket(tokens(i + 2).Text), "")
                     If clause <> "FROM" AndAlso clause <> "WHERE" AndAlso clause <> "INTO" Then Exit While
                 ElseIf clause = "SELECT" Then
                     If depth = 0 AndAlso tk.IsSymbol(",") Then
