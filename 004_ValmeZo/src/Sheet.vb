@@ -173,6 +173,8 @@ Partial Public Class Sheet
 	Public Function NuevoPanel() As DataPanel
 		Dim p As New DataPanel(Me)
 		_Paneles.Add(p)
+		' The panel is also placed in the layout, which is what the sheet's file keeps of its panels.
+		_Layout.Items = _Layout.Items.ConcatOne(New Layout With {.Orientation = LayoutOrientation.Terminal, .DataPanel = p}).ToList
 		Return p
 	End Function
 
