@@ -19,7 +19,7 @@ Namespace Global.Sydadex.Sql
         Friend Function Adapt(text As String, context As Object) As String
             If String.IsNullOrEmpty(text) Then Return text
             Dim variables = TryCast(context, ISharedContext)?.ParseOptions?.Variables
-            If variables IsNot Nothing Then text = New ExpressionDictionary(variables.Where(Function(v) v IsNot Nothing).Select(Function(v) New KeyValuePair(Of String, IExpression)(v.Name, v.Expression))).ApplyValues(text)
+            If variables IsNot Nothing Then text = New ExpressionDictionary(variables.Where(Function(v) v IsNot Nothing).Select(Function(v) New KeyValuePair(Of String, IExpression)(v.Name, v.Expression))).ApplyValues(text, DialectOf(context))
             text = ExpandViews(text)
             If DialectOf(context) = SqlDialect.Ansi Then text = ToAnsi(text)
             Return text
