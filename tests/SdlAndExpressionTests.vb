@@ -24,17 +24,7 @@ Public Class SdlAndExpressionSite
     Public ReadOnly Client As HttpClient
 
     Public Sub New()
-        Dim db = Path.Combine(Root.FullName, "rivers.db")
-        Using conn As New OdbcConnection("Driver=SQLite3;Database=" & db)
-            conn.Open()
-            Using cmd As New OdbcCommand("CREATE TABLE rivers (Name varchar(20), Km integer); INSERT INTO rivers VALUES ('Ebro', 930); INSERT INTO rivers VALUES ('Tajo', 1007);", conn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-        Dim catalog As New CommonCatalog With {.DataSource = New DatasourceGeneric With {.Name = "rivers", .ConnectionString = "Driver=SQLite3;Database=" & db, .Dialect = SqlDialect.Ansi}, .Dialect = SqlDialect.Ansi}
-        Dim catalogFile = Path.Combine(Root.FullName, "rivers.catalog")
-        File.WriteAllText(catalogFile, catalog.SydadexSerialize)
-        File.WriteAllText(Path.Combine(Site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}CatalogFile='{catalogFile}'{vbLf}---{vbLf}")
+        WebLayerFixture.WriteCatalog(Root, Site, "rivers", "CREATE TABLE rivers (Name varchar(20), Km integer); INSERT INTO rivers VALUES ('Ebro', 930); INSERT INTO rivers VALUES ('Tajo', 1007);")
         File.WriteAllText(Path.Combine(Site.FullName, "river.cxml"), "---" & vbLf & "route='river/{name}.html'" & vbLf & "---" & vbLf &
             "<div><SET river=""(SELECT Name FROM rivers WHERE Name = @name)""><TABLE Data=""@river""/></SET></div>")
         File.WriteAllText(Path.Combine(Site.FullName, "index.cxml"),

@@ -26,17 +26,7 @@ Public Class WebLayerFixture
     Public ReadOnly Client As HttpClient
 
     Public Sub New()
-        Dim db = Path.Combine(Root.FullName, "fruits.db")
-        Using conn As New OdbcConnection("Driver=SQLite3;Database=" & db)
-            conn.Open()
-            Using cmd As New OdbcCommand("CREATE TABLE fruits (Name varchar(20), Qty integer); INSERT INTO fruits VALUES ('apple', 3); INSERT INTO fruits VALUES ('pear', 5);", conn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-        Dim catalog As New CommonCatalog With {.DataSource = New DatasourceGeneric With {.Name = "fruits", .ConnectionString = "Driver=SQLite3;Database=" & db, .Dialect = SqlDialect.Ansi}, .Dialect = SqlDialect.Ansi}
-        Dim catalogFile = Path.Combine(Root.FullName, "fruits.catalog")
-        File.WriteAllText(catalogFile, catalog.SydadexSerialize)
-        File.WriteAllText(Path.Combine(Site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}CatalogFile='{catalogFile}'{vbLf}---{vbLf}")
+        WriteCatalog(Root, Site, "fruits", "CREATE TABLE fruits (Name varchar(20), Qty integer); INSERT INTO fruits VALUES ('apple', 3); INSERT INTO fruits VALUES ('pear', 5);")
         File.WriteAllText(Path.Combine(Site.FullName, "fruits.cxml"),
             "<div><SET fruits=""(SELECT Name, Qty FROM fruits ORDER BY Name)"">" &
             "<TABLE Data=""@fruits""/><ul><FOR_EACH Data=""@fruits""><li><TEXT_NODE Text=""@Name""/></li></FOR_EACH></ul></SET>" &
@@ -48,6 +38,24 @@ Public Class WebLayerFixture
         keys.Keys.Add(JsonWebKeyConverter.ConvertFromSymmetricSecurityKey(Key))
         Host = WebHost.Start(Site, New LocalIssuer(IssuerName, keys))
         Client = New HttpClient With {.BaseAddress = New Uri(Host.Urls.First)}
+    End Sub
+
+    ''' <summary>
+    ''' The SQLite database of the name (made with the SQL given), read through ODBC, and its catalog file, which
+    ''' the site's directory.config names: the catalog of the site's pages.
+    ''' </summary>
+    Public Shared Sub WriteCatalog(root As DirectoryInfo, site As DirectoryInfo, name As String, createSql As String)
+        Dim db = Path.Combine(root.FullName, name & ".db")
+        Using conn As New OdbcConnection("Driver=SQLite3;Database=" & db)
+            conn.Open()
+            Using cmd As New OdbcCommand(createSql, conn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim catalog As New CommonCatalog With {.DataSource = New DatasourceGeneric With {.Name = name, .ConnectionString = "Driver=SQLite3;Database=" & db, .Dialect = SqlDialect.Ansi}, .Dialect = SqlDialect.Ansi}
+        Dim catalogFile = Path.Combine(root.FullName, name & ".catalog")
+        File.WriteAllText(catalogFile, catalog.SydadexSerialize)
+        File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}CatalogFile='{catalogFile}'{vbLf}---{vbLf}")
     End Sub
 
     ''' <summary>A token of the issuer for the user, signed with key.</summary>
