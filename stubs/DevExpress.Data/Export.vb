@@ -25,7 +25,6 @@ Namespace DevExpress.XtraPrinting
     End Sub
     Public Property TextExportMode As TextExportMode
     Public Property SheetName As String = "Sheet1"
-    Public Property ShowGridLines As Boolean = True
   End Class
 
   Public Class XlsxExportOptionsEx

@@ -54,7 +54,6 @@ Namespace DevExpress.Mvvm
     Dropped
   End Enum
   Public Enum NotificationTemplate
-    LongText
     ShortHeaderAndLongText
   End Enum
 

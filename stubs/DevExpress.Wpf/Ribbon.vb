@@ -6,7 +6,6 @@ Imports DevExpress.Xpf.Core.Native
 Namespace DevExpress.Xpf.Ribbon
 
   Public Enum RibbonStyle
-    Office2007
     Office2010
     Office2019
   End Enum

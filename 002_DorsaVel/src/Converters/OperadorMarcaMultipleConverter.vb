@@ -3,7 +3,7 @@ Imports ValmeZo
 
 Namespace Converters
 ''' <summary>
-''' True when the operator picks several values at once (in, not in), so the value list of a filter
+''' True when the operator picks several values at once (a list operator), so the value list of a filter
 ''' shows check boxes.
 ''' </summary>
 Public Class OperadorMarcaMultipleConverter
@@ -12,7 +12,7 @@ Public Class OperadorMarcaMultipleConverter
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         If Not TypeOf value Is OperatorType Then Return False
         Dim o = CType(value, OperatorType)
-        Return o = OperatorType.in OrElse o = OperatorType.not_in
+        Return o.EsLista
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack

@@ -155,7 +155,7 @@ Namespace Reports
         End Sub
 
         Private Function OperadorMarcaMultiple(o As OperatorType) As Boolean
-            Return o = OperatorType.in Or o = OperatorType.not_in
+            Return o.EsLista
         End Function
 
 #End Region
@@ -211,9 +211,9 @@ Namespace Reports
                 Dim major As Date = ValoresSeleccionados.Max
                 ' Dates form an unbroken run when the span in days plus one equals their count,
                 ' e.g. the 3rd to the 5th with three dates gives 2 + 1 = 3; they then collapse to
-                ' between with only the two ends. This relies on each date appearing once. not_in
-                ' is left alone.
-                If (major.Subtract(minor).Days + 1) = ValoresSeleccionados.Count AndAlso Not [Operator] = OperatorType.not_in Then
+                ' between with only the two ends. This relies on each date appearing once. not_in,
+                ' DontExistInList and NotBelonsTo are left alone, because they exclude the days.
+                If (major.Subtract(minor).Days + 1) = ValoresSeleccionados.Count AndAlso Not {OperatorType.not_in, OperatorType.DontExistInList, OperatorType.NotBelonsTo}.Contains([Operator]) Then
                     [Operator] = OperatorType.between
                     ValoresSeleccionados = {minor, major}
                     Exit Sub
