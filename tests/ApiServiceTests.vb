@@ -120,6 +120,12 @@ Public Class ApiServiceTests
     End Sub
 
     <Fact>
+    Public Sub PostWithoutTheIdentityInsertsTheRow()
+        Assert.Equal("POST executed.", Fixture.Api.Post("authors", New With {.Name = "Hudson"}, New AuthenticatedUser With {.Username = "ana"}))
+        Assert.Equal(1L, CLng(Fixture.Scalar("SELECT COUNT(*) FROM authors WHERE Name = 'Hudson' AND Id IS NOT NULL")))
+    End Sub
+
+    <Fact>
     Public Sub PutUpdatesTheRow()
         Dim client = Fixture.Client
         Dim author = client.GetAuthor("3")

@@ -69,7 +69,7 @@ Public Class ReleaseServices
         Environment.SetEnvironmentVariable(name, value)
     End Sub
 
-    Private Shared Function FreePort() As Integer
+    Friend Shared Function FreePort() As Integer
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port = DirectCast(listener.LocalEndpoint, IPEndPoint).Port

@@ -1,53 +1,10 @@
-Imports System.Data.Odbc
 Imports System.IO
 Imports System.Net
-Imports System.Net.Http
-Imports System.Net.Sockets
 Imports Amazon.S3.Model
 Imports DralaZa
-Imports Microsoft.AspNetCore.Builder
-Imports Microsoft.IdentityModel.Tokens
 Imports Sydadex.Sql
 Imports ValmeZo
 Imports ValmeZo.Language
-
-''' <summary>
-''' The web host of the README (WebHost.vb) over a site whose pages take a route parameter, list
-''' files, read a file header and render markdown; its catalog is a SQLite database read through ODBC.
-''' </summary>
-Public Class SdlAndExpressionSite
-    Implements IDisposable
-
-    Public ReadOnly Root As DirectoryInfo = Directory.CreateTempSubdirectory("sydadex-sdl-web")
-    Public ReadOnly Site As DirectoryInfo = Root.CreateSubdirectory("site")
-    Public ReadOnly Host As WebApplication
-    Public ReadOnly Client As HttpClient
-
-    Public Sub New()
-        WebLayerFixture.WriteCatalog(Root, Site, "rivers", "CREATE TABLE rivers (Name varchar(20), Km integer); INSERT INTO rivers VALUES ('Ebro', 930); INSERT INTO rivers VALUES ('Tajo', 1007);")
-        File.WriteAllText(Path.Combine(Site.FullName, "river.cxml"), "---" & vbLf & "route='river/{name}.html'" & vbLf & "---" & vbLf &
-            "<div><SET river=""(SELECT Name FROM rivers WHERE Name = @name)""><TABLE Data=""@river""/></SET></div>")
-        File.WriteAllText(Path.Combine(Site.FullName, "index.cxml"),
-            "<div><ul><FOR_EACH_FILE Path=""'" & Site.FullName & "'"" Pattern=""'*.md'""><li><TEXT_NODE Text=""@Filename""/></li></FOR_EACH_FILE></ul>" &
-            "<SET_YAML Path=""'" & Path.Combine(Site.FullName, "river.cxml") & "'"" Variables=""'route'""><p><TEXT_NODE Text=""@route""/></p></SET_YAML></div>")
-        File.WriteAllText(Path.Combine(Site.FullName, "notes.md"), "# Notes" & vbLf & vbLf & "Written in markdown." & vbLf)
-        Host = WebHost.Start(Site, New LocalIssuer("http://127.0.0.1/issuer", New JsonWebKeySet))
-        Client = New HttpClient With {.BaseAddress = New Uri(Host.Urls.First)}
-    End Sub
-
-    ''' <summary>The page at the path: its status and text.</summary>
-    Public Function GetPage(path As String) As (Status As HttpStatusCode, Text As String)
-        Dim response = Client.GetAsync(path).Result
-        Return (response.StatusCode, response.Content.ReadAsStringAsync.Result)
-    End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Client.Dispose()
-        Host.StopAsync().Wait()
-        Root.Delete(True)
-    End Sub
-
-End Class
 
 ''' <summary>
 ''' Values that SDL, expressions and service errors kept: actions read back from their own SDL,
@@ -56,13 +13,13 @@ End Class
 ''' </summary>
 <Collection("Calendas address")>
 Public Class SdlAndExpressionTests
-    Implements IClassFixture(Of SdlAndExpressionSite)
+    Implements IClassFixture(Of WebLayerFixture)
     Implements IDisposable
 
-    Private ReadOnly Web As SdlAndExpressionSite
+    Private ReadOnly Web As WebLayerFixture
     Private ReadOnly Work As DirectoryInfo = Directory.CreateTempSubdirectory("sdl-expression-")
 
-    Public Sub New(web As SdlAndExpressionSite)
+    Public Sub New(web As WebLayerFixture)
         Me.Web = web
     End Sub
 
@@ -112,13 +69,17 @@ Public Class SdlAndExpressionTests
 
     ' ---- 2. texts for Ansi sources ----
 
-    <Fact>
-    Public Sub APageWithARouteParameterQueriesTheOdbcCatalog()
-        Dim page = Web.GetPage("river/Tajo.html")
+    <Theory>
+    <InlineData("Tajo", "Tajo")>
+    <InlineData("Rio-Tinto", "Rio-Tinto")>
+    <InlineData("D%27Artagnan", "D'Artagnan")>
+    <InlineData("select", "select")>
+    Public Sub APageWithARouteParameterQueriesTheOdbcCatalog(segment As String, name As String)
+        Dim page = Web.GetPage($"river/{segment}.html")
 
         Assert.True(page.Status = HttpStatusCode.OK, page.Text)
         Dim rows = XDocument.Parse(page.Text).Descendants("table").Single.Elements("tr").Select(Function(tr) tr.Elements("td").Select(Function(td) td.Value).ToArray).ToList
-        Assert.Equal({New String() {"Tajo"}}, rows)
+        Assert.Equal({New String() {name}}, rows)
     End Sub
 
     ' ---- 3. plain texts as text constants ----
@@ -132,6 +93,22 @@ Public Class SdlAndExpressionTests
         Dim mail = Assert.Single(DirectCast(job, JobAction).FinalAction.AllActions.OfType(Of SendLogMailAction))
         Assert.Equal(ActionStatus.Correct, mail.Status)
         Assert.Contains(Literals.EmailNotSendedParenthesesBecauseIsTesting, engine.Log)
+    End Sub
+
+    <Fact>
+    Public Sub APrintableReportMailsItsFileUnderItsPlainSubject()
+        Dim prn = NewFile("Sales.prn", New PrintableReport With {.Layout = XDocument.Parse("<XtraReportsLayoutSerializer/>")}.FileContent)
+        Dim report As New GeneratePrintableReportAction With {.SourceFile = prn, .OutputDirectory = Work, .Extension = FileExtensions.Txt,
+            .SendMail = True, .Subject = "Sales report (May)", .Content = "May's sales, attached.", .ToAdresses = {"boss@example.com"}}
+        Call New EngineContext().Execute(report)
+
+        Assert.Equal(ActionStatus.Correct, report.Status)
+        Using mail = Assert.Single(report.AllActions.OfType(Of SendMailAction)).SentMessage
+            Assert.Equal("Sales report (May)", mail.Subject)
+            Assert.Equal("May's sales, attached.", mail.Body)
+            Assert.Equal("Sales.txt", Assert.Single(mail.Attachments).Name)
+        End Using
+        Assert.True(IO.File.Exists(Path.Combine(Work.FullName, "Sales.txt")))
     End Sub
 
     <Fact>
@@ -178,7 +155,7 @@ Public Class SdlAndExpressionTests
     Public Sub ABadCalendasTokenRaisesInvalidCalendasTokenException()
         ' EngineJobsTests points Calendas at nothing once; this server is used from here on.
         Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(GetType(EngineJobsTests).TypeHandle)
-        Dim port = FreePort()
+        Dim port = ReleaseServices.FreePort()
         Dim listener As New HttpListener
         listener.Prefixes.Add($"http://127.0.0.1:{port}/")
         listener.Start()
@@ -203,14 +180,6 @@ Public Class SdlAndExpressionTests
             listener.Close()
         End Try
     End Sub
-
-    Private Shared Function FreePort() As Integer
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Return port
-    End Function
 
 End Class
 

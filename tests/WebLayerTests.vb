@@ -12,8 +12,9 @@ Imports Sydadex.Sql
 Imports ValmeZo
 
 ''' <summary>
-''' The web host of the README (WebHost.vb) on 127.0.0.1, over a site of two CML pages whose data is a
-''' SQLite database read through ODBC (unixODBC and the SQLite3 driver, libsqliteodbc) and a catalog.
+''' The web host of the README (WebHost.vb) on 127.0.0.1, over a site of CML pages (one takes a route
+''' parameter, one lists files and reads a file header) and a markdown page, whose data is a SQLite
+''' database read through ODBC (unixODBC and the SQLite3 driver, libsqliteodbc) and a catalog.
 ''' </summary>
 Public Class WebLayerFixture
     Implements IDisposable
@@ -26,13 +27,20 @@ Public Class WebLayerFixture
     Public ReadOnly Client As HttpClient
 
     Public Sub New()
-        WriteCatalog(Root, Site, "fruits", "CREATE TABLE fruits (Name varchar(20), Qty integer); INSERT INTO fruits VALUES ('apple', 3); INSERT INTO fruits VALUES ('pear', 5);")
+        WriteCatalog(Root, Site, "site", "CREATE TABLE fruits (Name varchar(20), Qty integer); INSERT INTO fruits VALUES ('apple', 3); INSERT INTO fruits VALUES ('pear', 5);" &
+            "CREATE TABLE rivers (Name varchar(20), Km integer); INSERT INTO rivers VALUES ('Ebro', 930), ('Tajo', 1007), ('Rio-Tinto', 100), ('D''Artagnan', 1), ('select', 2);")
         File.WriteAllText(Path.Combine(Site.FullName, "fruits.cxml"),
             "<div><SET fruits=""(SELECT Name, Qty FROM fruits ORDER BY Name)"">" &
             "<TABLE Data=""@fruits""/><ul><FOR_EACH Data=""@fruits""><li><TEXT_NODE Text=""@Name""/></li></FOR_EACH></ul></SET>" &
             "<IF Condition=""@CurrentUser = '?'""><p>Hello, guest</p></IF><IF Condition=""1 = 0""><p>never</p></IF>" &
             "<a href=""about.html"">About</a></div>")
-        File.WriteAllText(Path.Combine(Site.FullName, "about.cxml"), "<div><h1>About</h1><a href=""fruits.html"">Fruits</a></div>")
+        File.WriteAllText(Path.Combine(Site.FullName, "about.cxml"), "<div><h1>About</h1><p><TEXT_NODE Text=""@Crono$RouteDirectory""/></p><a href=""fruits.html"">Fruits</a></div>")
+        File.WriteAllText(Path.Combine(Site.FullName, "river.cxml"), "---" & vbLf & "route='river/{name}.html'" & vbLf & "---" & vbLf &
+            "<div><SET river=""(SELECT Name FROM rivers WHERE Name = @name)""><TABLE Data=""@river""/></SET></div>")
+        File.WriteAllText(Path.Combine(Site.FullName, "index.cxml"),
+            "<div><ul><FOR_EACH_FILE Path=""'" & Site.FullName & "'"" Pattern=""'*.md'""><li><TEXT_NODE Text=""@Filename""/></li></FOR_EACH_FILE></ul>" &
+            "<SET_YAML Path=""'" & Path.Combine(Site.FullName, "river.cxml") & "'"" Variables=""'route'""><p><TEXT_NODE Text=""@route""/></p></SET_YAML></div>")
+        File.WriteAllText(Path.Combine(Site.FullName, "notes.md"), "# Notes" & vbLf & vbLf & "Written in markdown." & vbLf)
 
         Dim keys As New JsonWebKeySet
         keys.Keys.Add(JsonWebKeyConverter.ConvertFromSymmetricSecurityKey(Key))
@@ -57,6 +65,12 @@ Public Class WebLayerFixture
         File.WriteAllText(catalogFile, catalog.SydadexSerialize)
         File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}CatalogFile='{catalogFile}'{vbLf}---{vbLf}")
     End Sub
+
+    ''' <summary>The page at the path: its status and text.</summary>
+    Public Function GetPage(path As String) As (Status As HttpStatusCode, Text As String)
+        Dim response = Client.GetAsync(path).Result
+        Return (response.StatusCode, response.Content.ReadAsStringAsync.Result)
+    End Function
 
     ''' <summary>A token of the issuer for the user, signed with key.</summary>
     Public Function Token(signingKey As SecurityKey) As String
@@ -140,7 +154,7 @@ Public Class WebLayerTests
         Dim fruits = XDocument.Load(Path.Combine(output.FullName, "fruits.html"))
         Assert.Equal(2, fruits.Descendants("table").Single.Elements("tr").Count)
         Assert.Equal("about.html", fruits.Descendants("a").Single.Attribute("href").Value)
-        Assert.True(File.Exists(Path.Combine(output.FullName, "about.html")))
+        Assert.Equal(Web.Site.FullName, XDocument.Load(Path.Combine(output.FullName, "about.html")).Descendants("p").Single.Value)
         Assert.True(File.Exists(Path.Combine(output.FullName, "GenerationInfo.html")))
     End Sub
 

@@ -103,7 +103,7 @@ Public Class GeneratePrintableReportAction
         Yield New TaskAction(AddressOf GenerateReport, Language.Literals.GenerateReport)
 
         If SendMail Then
-            Yield New Common.SendMailAction With {.ToAddresses = Me.ToAdresses, .Subject = Me.Subject.ToExpression, .Content = Me.Content.ToExpression, .Attachments = {OutputFile}}
+            Yield New Common.SendMailAction With {.ToAddresses = Me.ToAdresses, .Subject = Me.Subject.ToExpression(Of String)(), .Content = Me.Content.ToExpression(Of String)(), .Attachments = {OutputFile}}
         End If
     End Function
 End Class

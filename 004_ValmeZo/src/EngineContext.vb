@@ -298,7 +298,7 @@ Public Class EngineContext
         Dim d = New ExpressionDictionary
         If source IsNot Nothing Then
             For Each key In source.Keys
-                d.AddOrUpdate(key, source(key).ToExpression)
+                d.AddOrUpdate(key, source(key).ToExpression(Of String)())
             Next
         End If
 

@@ -164,8 +164,8 @@ Public Module ExtensionesDeTable
     <Extension()>
     Function InsertSentence(table As ITable, dic As StringDictionary(Of Object)) As String
         Dim sb As New StringBuilder
-        ' There is no column list, so the values are matched to table columns by position and the
-        ' dictionary order must follow the table's column order.
+        ' Each value names its column, which the statement's column list takes, so the dictionary
+        ' may leave out columns (an identity) and follow any order.
         Dim cols = dic.Select(Function(item) $"{item.ValueSql} {item.Key.EncorchetaSiToca}")
         Return $"INSERT INTO {table.TableName} SELECT {cols.JoinComma};"
     End Function

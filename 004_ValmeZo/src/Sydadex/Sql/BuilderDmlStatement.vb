@@ -2,7 +2,7 @@ Namespace Global.Sydadex.Sql
     ''' <summary>
     ''' The statements the SQL builders write. UPDATE t SELECT value #key, value column ... sets the
     ''' columns of the rows whose #-marked key columns hold those values; MERGE t NO_ALTER SELECT ...
-    ''' inserts the row when the table lacks its keys and leaves an existing one as it is; INSERT t
+    ''' inserts the row when the table lacks its keys and leaves an existing one as it is; INSERT [INTO] t
     ''' SELECT value column, ... fills the named columns (INSERT INTO t for Ansi sources).
     ''' </summary>
     Friend Class BuilderDmlStatement
@@ -10,7 +10,7 @@ Namespace Global.Sydadex.Sql
 
         Protected Overrides Function TranspileText(text As String, context As Object) As String
             Dim tokens = SqlToken.Tokenize(text)
-            Dim into = If(SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi, " INTO", "")
+            Dim into = If(SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi AndAlso Not tokens(1).IsWord("INTO"), " INTO", "")
             Dim sel = tokens.FindIndex(Function(tk) tk.IsWord("SELECT"))
             ' INSERT t (columns) ..., INSERT t VALUES and INSERT t SELECT ... FROM fill the columns in order.
             Dim positional = Type = InstructionType.Insert AndAlso (sel < 2 OrElse tokens.Take(sel).Any(Function(tk) tk.IsSymbol("(")) OrElse tokens.Any(Function(tk) tk.IsWord("FROM")))

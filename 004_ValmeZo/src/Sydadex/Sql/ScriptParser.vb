@@ -387,8 +387,8 @@ Namespace Global.Sydadex.Sql
                 If IsWordAt(0, "INTO", "FROM") Then P += 1
             End If
             Dim id = ReadIdentifier()
-            ' The builders' forms (UPDATE t SELECT, MERGE t NO_ALTER, INSERT t) get their own T-SQL.
-            Dim builderForm = (type = InstructionType.Update AndAlso IsWordAt(0, "SELECT")) OrElse (type = InstructionType.Merge AndAlso IsWordAt(0, "NO_ALTER")) OrElse (type = InstructionType.Insert AndAlso nameAt = 1)
+            ' The builders' forms (UPDATE t SELECT, MERGE t NO_ALTER, INSERT t, INSERT INTO t SELECT) get their own T-SQL.
+            Dim builderForm = (type = InstructionType.Update AndAlso IsWordAt(0, "SELECT")) OrElse (type = InstructionType.Merge AndAlso IsWordAt(0, "NO_ALTER")) OrElse (type = InstructionType.Insert AndAlso (nameAt = 1 OrElse IsWordAt(0, "SELECT")))
             P = first
             Dim n = ParseSimple(type, If(builderForm, New BuilderDmlStatement, Nothing), firstWord)
             ' UPDATE c ... FROM dbo.Clientes c: the target is an alias, as its reference says.

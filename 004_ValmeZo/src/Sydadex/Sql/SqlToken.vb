@@ -111,7 +111,7 @@ Namespace Global.Sydadex.Sql
                 ElseIf c = "@"c OrElse ((c = "#"c OrElse c = "$"c) AndAlso i + 1 < n AndAlso IsWordChar(text(i + 1))) Then
                     Dim s = i
                     i += 1
-                    While i < n AndAlso (IsWordChar(text(i)) OrElse text(i) = "@"c OrElse text(i) = "#"c) : i += 1 : End While
+                    While i < n AndAlso (IsWordChar(text(i)) OrElse text(i) = "@"c OrElse text(i) = "#"c OrElse text(i) = "$"c) : i += 1 : End While
                     list.Add(New SqlToken With {.Kind = If(c = "@"c, SqlTokenKind.Variable, SqlTokenKind.Word), .Text = text.Substring(s, i - s), .Start = s})
                 ElseIf Char.IsDigit(c) OrElse (c = "."c AndAlso i + 1 < n AndAlso Char.IsDigit(text(i + 1))) Then
                     Dim s = i
