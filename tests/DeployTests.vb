@@ -8,23 +8,24 @@ Imports Sydadex.Etl
 ''' engine on the active environment, and a flow's deploy.
 ''' </summary>
 <Collection("ODBC database")>
-Public Class DeployTests
+Partial Public Class DeployTests
     Inherits OdbcDatabaseTests
     Implements IDisposable
 
     Private ReadOnly Projects As New TestProjects
 
-    ''' <summary>A new project on the data source, its scripts those given (the blank project's go).</summary>
-    Private Function NewProject(ds As IDataSource, scripts As Dictionary(Of String, String)) As Proyecto
+    ''' <summary>A new project on the data source, its scripts those given (the blank project's go, its strategies file too when asked).</summary>
+    Private Function NewProject(ds As IDataSource, scripts As Dictionary(Of String, String), Optional strategies As Boolean = True) As Proyecto
         Dim dir = Projects.NewFolder()
         Proyecto.CreateProject(dir, ds, copyDemoProject:=False)
-        For Each f In dir.GetFiles("*.sql", SearchOption.AllDirectories).Where(Function(x) x.Name <> "Strategies.sql")
+        For Each f In dir.GetFiles("*.sql", SearchOption.AllDirectories).Where(Function(x) x.Name <> "Strategies.sql" OrElse Not strategies)
             f.Delete()
         Next
         For Each s In scripts
             File.WriteAllText(Path.Combine(dir.FullName, s.Key), s.Value)
         Next
         Dim p = Projects.Open(dir)
+        If Not strategies Then p.StrategiesFileName = Nothing
         p.EntornoActivo = p.Entornos.First()
         Return p
     End Function

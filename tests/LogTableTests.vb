@@ -29,7 +29,9 @@ Public Class LogTableTests
         Assert.ThrowsAny(Of Exception)(Sub() Call New EngineContext().Execute(action))
         Assert.Null(action.DbLogId)
         Dim start = CronoSqlExecutionRequest.AllRequests.Last(Function(r) r.CronoSql.Contains("[logtests]"))
-        Assert.Equal("INSERT [logtests].[Log] ([StartDate], [Description]) SELECT 'date', 'SELECT 1' SELECT SCOPE_IDENTITY()", TSql(start))
+        ' The insert and SELECT SCOPE_IDENTITY() reach the connection as one command, so they share a scope.
+        Assert.Equal(Assert.Single(start.CronoSql.Transpile()), start.SQL)
+        Assert.Equal("INSERT [logtests].[Log] ([StartDate], [Description]) SELECT 'date', 'SELECT 1' SELECT SCOPE_IDENTITY();", TSql(start))
 
         ' The id SCOPE_IDENTITY gives the start row (LogStart stores it in the action).
         action.DbLogId = 7

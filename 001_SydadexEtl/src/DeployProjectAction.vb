@@ -18,7 +18,7 @@ Public Class DeployProjectAction
     ''' </summary>
     Private Function InstructionsOf(f As IO.FileInfo) As List(Of Sql.IInstruccion)
         Try
-            Return Project.GetInstructions(f.ReadAllText, True).ToList
+            Return Project.GetInstructions(f.ReadAllText.RemoveYamlHeader, True).ToList
         Catch ex As Sql.SyntaxErrorException
             Throw New Sql.SyntaxErrorException($"{Project.Carpeta.RutaRelativa(f)}: {ex.Message}")
         End Try

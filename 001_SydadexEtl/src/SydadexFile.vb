@@ -123,11 +123,11 @@ Public Class SydadexFile
                 Me.ActualizarWatcher()
                 Try
                     Dim sf = Me.Project?.StrategiesFile
-                    ' Other files are parsed against the project's strategies file, with
+                    ' Other files are parsed against the project's strategies file, if any, with
                     ' RootReplacement passed to the header step and the active environment's
                     ' variables replaced, as in Proyecto.GetInstructions. A strategy file is parsed
                     ' on its own, so it is never applied to itself.
-                    If Not IsStrategyFile And sf IsNot Nothing Then
+                    If Not IsStrategyFile And Project IsNot Nothing Then
                         Dim r = RootReplacement(FileInfo)
                         Dim i = FileInfo.RemoveYamlHeader(
                             {r}.SkipNulls).ApplyReplacements(Project.EntornoActivo?.Variables).ToInstructions(sf)

@@ -474,7 +474,7 @@ Namespace Global.Sydadex.Sql
         Private Function ParseCreate() As ScriptNode
             Dim first = P
             Dim k = 1
-            If IsWordAt(k, "OR") AndAlso IsWordAt(k + 1, "ALTER") Then k += 2
+            If IsWordAt(k, "OR") AndAlso IsWordAt(k + 1, "ALTER", "REPLACE") Then k += 2
             Dim kind = If(Tok(k)?.Upper, "")
             Select Case kind
                 Case "PROCEDURE", "PROC"
@@ -561,7 +561,7 @@ Namespace Global.Sydadex.Sql
                 If tk.Kind = SqlTokenKind.BatchSeparator Then Exit While
                 If tk.IsWord("CREATE") Then
                     Dim k = 1
-                    If IsWordAt(k, "OR") AndAlso IsWordAt(k + 1, "ALTER") Then k += 2
+                    If IsWordAt(k, "OR") AndAlso IsWordAt(k + 1, "ALTER", "REPLACE") Then k += 2
                     If IsWordAt(k, "PROCEDURE", "PROC", "FUNCTION", "VIEW", "TRIGGER", "SCHEMA", "DATABASE") Then Exit While
                 End If
                 If tk.IsWord("END", "ELSE") Then Throw Fail(tk.Text)
