@@ -155,7 +155,6 @@ WHERE [Pais] = 'España' AND [Ciudad] IN ('Madrid', 'Sevilla') AND [Fecha] BETWE
         byCity.ExcuteAsync()
         Dim pivot = byCity.DataTableActivo
         Dim clients = sheet.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas]")
-        byCity.Consulta.Columns.Single(Function(c) c.Alias = "Importe").IsFilteringWhenSelected = False
         byCity.RowsSeleccionadas = byCity.DataTable.Rows.Cast(Of DataRow).Where(Function(r) CStr(r("Ciudad")) = "Sevilla").ToList
         clients.ExcuteAsync()
         file.Delete()

@@ -5,10 +5,10 @@ Public Class FilasSeleccionadas
     Friend DataRowsIniciales As List(Of DataRow)
 
     ''' <summary>
-    ''' The rows selected in the result of the query, read through all its columns.
+    ''' The rows selected in the result of the query, read through the columns that can filter.
     ''' </summary>
     Public Sub New(query As Query, rows As IEnumerable(Of DataRow))
-        Me.New(query.Columns.Cast(Of QueryColumn).ToList, rows)
+        Me.New(query.Columns.Cast(Of QueryColumn).Where(Function(c) c.AllowFiltering).ToList, rows)
     End Sub
 
     Public Sub New(columns As List(Of QueryColumn), rows As IEnumerable(Of DataRow))

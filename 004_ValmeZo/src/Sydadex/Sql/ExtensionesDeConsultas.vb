@@ -128,6 +128,7 @@ Namespace Global.Sydadex.Sql
         ''' business item is replaced by its definition, the tables the definitions read are joined
         ''' from the central table along the joins of the catalog, the conditions of those tables
         ''' join the WHERE, and when some column aggregates, the other columns become the GROUP BY.
+        ''' Without ALL (SELECT ALL) each combination of the columns comes once (DISTINCT).
         ''' </summary>
         <Extension>
         Public Function TranspileCatalogQuery(query As ISydadexConsulta, cat As ICommonCatalog) As String
@@ -183,7 +184,7 @@ Namespace Global.Sydadex.Sql
             Dim sb As New Text.StringBuilder
             Dim top = If(query.IsTop, $" TOP ({query.TopLimit}){If(query.IsPercent, " PERCENT", "")}", "")
             sb.Append("SELECT")
-            If query.IsSelectDistinct Then sb.Append(" DISTINCT")
+            If Not query.IsSelectAll Then sb.Append(" DISTINCT")
             If Not wrapped Then sb.Append(top)
             sb.AppendLine()
             sb.AppendLine(vbTab & String.Join("," & vbCrLf & vbTab, columns))

@@ -145,7 +145,7 @@ Namespace Global.Sydadex.Sql
         ''' <summary>
         ''' The name of the first column of the SELECT whose expression does not read: a syntax
         ''' error, or (with a catalog) a name that is no item of the catalog nor a column of its
-        ''' tables. Nothing when every column reads.
+        ''' tables (of a calculated column: nor another column of the SELECT). Nothing when every column reads.
         ''' </summary>
         <Extension>
         Public Function ColumnNameWithError(sydadexSql As String, catalog As ICatalog, Optional context As Object = Nothing) As String
@@ -153,13 +153,14 @@ Namespace Global.Sydadex.Sql
             If stm Is Nothing Then Return Nothing
             For Each c In stm.Columns
                 If c.Expression Is Nothing Then Return c.Alias
-                ' A calculated column names the columns of the result, not the catalog.
-                If catalog Is Nothing OrElse c.IsCalculated Then Continue For
+                If catalog Is Nothing Then Continue For
                 Dim n = ExtensionesDeIExpression.NodeOf(c.Expression)
                 n.Catalog = catalog
                 For Each nameParts In NamesIn(n)
                     Dim one = New ExpressionNode With {.Kind = ExpressionNode.NodeKind.Name, .Parts = nameParts, .Catalog = catalog}
-                    If one.BusinessItem Is Nothing AndAlso one.TableColumns.Count = 0 Then Return c.Alias
+                    ' A calculated column names items of the catalog or the other columns of the result.
+                    Dim otherColumn = c.IsCalculated AndAlso stm.Columns.Any(Function(o) o.Alias <> c.Alias AndAlso String.Equals(o.Alias, nameParts.Last, StringComparison.OrdinalIgnoreCase))
+                    If one.BusinessItem Is Nothing AndAlso (c.IsCalculated OrElse one.TableColumns.Count = 0) AndAlso Not otherColumn Then Return c.Alias
                 Next
             Next
             Return Nothing

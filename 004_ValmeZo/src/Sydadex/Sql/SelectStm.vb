@@ -16,7 +16,7 @@ Namespace Global.Sydadex.Sql
 
 #Region "Parts"
         Private Class SelectParts
-            Public Distinct, Top, Percent As Boolean
+            Public Distinct, All, Top, Percent As Boolean
             Public TopLimit As Integer
             Public Items As New List(Of List(Of SqlToken))
             Public CatalogName As String
@@ -40,7 +40,7 @@ Namespace Global.Sydadex.Sql
             If selectAt < 0 Then _Parts = r : Return r
             Dim i = selectAt + 1
             While i < tokens.Count AndAlso tokens(i).IsWord("DISTINCT", "ALL")
-                If tokens(i).IsWord("DISTINCT") Then r.Distinct = True
+                If tokens(i).IsWord("DISTINCT") Then r.Distinct = True Else r.All = True
                 i += 1
             End While
             If i < tokens.Count AndAlso tokens(i).IsWord("TOP") Then
@@ -219,7 +219,7 @@ Namespace Global.Sydadex.Sql
 
         Public ReadOnly Property IsSelectAll As Boolean Implements ISydadexConsulta.IsSelectAll
             Get
-                Return Parts.Items.Any(Function(item) item.Count > 0 AndAlso item.Last.IsSymbol("*"))
+                Return Parts.All
             End Get
         End Property
 

@@ -3,7 +3,8 @@ Namespace Global.Sydadex.Sql
     ''' <summary>
     ''' Last touches of the T-SQL of a statement for where it runs: the variables of the parse
     ''' options written as their values, the metadata views (Crono$Tables ...) read as their
-    ''' definitions, and for Ansi sources "x" instead of [x] and LIMIT n instead of TOP n.
+    ''' definitions, for Ansi sources "x" instead of [x] and LIMIT n instead of TOP n, and for
+    ''' the others 1 / 0 instead of TRUE / FALSE.
     ''' </summary>
     Friend Module SqlTextAdapter
 
@@ -21,8 +22,19 @@ Namespace Global.Sydadex.Sql
             Dim variables = TryCast(context, ISharedContext)?.ParseOptions?.Variables
             If variables IsNot Nothing Then text = New ExpressionDictionary(variables.Where(Function(v) v IsNot Nothing).Select(Function(v) New KeyValuePair(Of String, IExpression)(v.Name, v.Expression))).ApplyValues(text, DialectOf(context))
             text = ExpandViews(text)
-            If DialectOf(context) = SqlDialect.Ansi Then text = ToAnsi(text)
+            If DialectOf(context) = SqlDialect.Ansi Then text = ToAnsi(text) Else text = BooleansAsBits(text)
             Return text
+        End Function
+
+        ''' <summary>TRUE and FALSE as 1 and 0, the Boolean values T-SQL takes.</summary>
+        Private Function BooleansAsBits(text As String) As String
+            Dim tokens = SqlToken.TryTokenize(text)
+            If tokens Is Nothing Then Return text
+            Dim sb As New System.Text.StringBuilder(text)
+            For Each tk In tokens.Where(Function(t) t.IsWord("TRUE", "FALSE")).Reverse
+                sb.Remove(tk.Start, tk.Length).Insert(tk.Start, If(tk.IsWord("TRUE"), "1", "0"))
+            Next
+            Return sb.ToString
         End Function
 
         ''' <summary>FROM / JOIN Crono$View [alias] becomes FROM (definition) AS alias.</summary>

@@ -1,11 +1,11 @@
 Namespace Global.Sydadex.Sql
     ''' <summary>
     ''' How the predicates of a set are joined; the name is written in the SQL as the joining
-    ''' keyword. Y is the Spanish name of And. Ninguna (no union chosen) joins as And, the
-    ''' default of a set of predicates, so its value writes And.
+    ''' keyword. Y is the Spanish name of And. And is the default value (0), so a set whose union
+    ''' is reset to Nothing joins as And; Ninguna (no union chosen) joins as And too.
     ''' </summary>
     Public Enum TiposUnionFiltros
-        [And] = 1
+        [And]
         Ninguna = [And]
         [Or]
     End Enum
