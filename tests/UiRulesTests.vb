@@ -32,10 +32,12 @@ Public Class UiRulesTests
     <Fact>
     Public Sub EachListedFilterOperatorIsReadBackAsItselfAndKeepsItsSql()
         Dim sqlOf = Function(op As OperatorType)
-                        Dim pred = CType(Predicate.CreatePredicate("[Amount] = 1".ToExpression(Nothing)), Predicate)
+                        Dim pred = CType(Predicate.CreatePredicate("[Amount] IN (1, 2, 3)".ToExpression(Nothing)), Predicate)
                         pred.Operator = op
                         Return pred.SydadexSql
                     End Function
+        ' A list operator keeps every value of the list (the filter screens give it check boxes).
+        Assert.Contains("3", sqlOf(OperatorType.ContainInList))
         For Each t In {("Mayor", OperatorType.Mayor, OperatorType.Greater), ("MayorEqual", OperatorType.MayorEqual, OperatorType.GreaterEqual),
                        ("Min", OperatorType.Min, OperatorType.Less), ("ExistInList", OperatorType.ExistInList, OperatorType.ContainInList),
                        ("BelonsTo", OperatorType.BelonsTo, OperatorType.ContainInList), ("DontExistInList", OperatorType.DontExistInList, OperatorType.NotContainInList),
