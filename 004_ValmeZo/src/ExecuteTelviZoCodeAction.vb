@@ -9,6 +9,11 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
 
     Property StrategyFile As FileInfo
 
+    ''' <summary>
+    ''' The folder of the file the code was read from: a job's relative paths are taken from it.
+    ''' </summary>
+    Private ReadOnly Folder As DirectoryInfo
+
     Sub New(code As String, queryName As String, strategyFile As FileInfo)
         Me.Code = code
         Me.QueryName = queryName
@@ -19,6 +24,7 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
         ' The file name becomes the query name, and the YAML header is removed before the text is
         ' parsed.
         Me.New(ExtensionesParaParser.RemoveYamlHeader(ReadAllText(file)), file.Name, strategyFile)
+        Folder = file.Directory
     End Sub
 
     Public ReadOnly _Tables As New ObservableCollection(Of DataTable)
@@ -58,7 +64,7 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
 
     Protected Overrides Function CreateActions() As IEnumerable(Of EngineAction)
         ' A job's text is one engine action in SDL (JOB (...) NAME 'Load'): it runs as that action.
-        Dim job = Code.TrySydadexDeserialize(Of EngineAction)
+        Dim job = [Try](Function() Code.SydadexDeserialize(Of EngineAction)(Folder))
         If job IsNot Nothing Then Return {job}
         ' Each parsed statement becomes one sub-action, in source order.
         Return Code.ToInstructions(StrategyFile).Select(Function(stm) stm.ConvertTo(Of EngineAction)).ToList
