@@ -39,9 +39,10 @@ Public Class BulkOdbcTableAction
         CleanTableAcion.Execute(Me.TargetTableName, Me.BulkAction.CleanMode, target, engine)
 
         If Me.BulkAction.SkipEmptyTables Then
-            ' Replacements are applied only to the name used for counting rows.
+            ' Replacements are applied only to the name used for counting rows; a SELECT is counted
+            ' as a derived table.
             Dim myTempTable = Me.SourceTableName.ApplyReplacements(engine)
-            Dim sourceRowCount = Me.SourceConnection.GetRowsCount(myTempTable)
+            Dim sourceRowCount = Me.SourceConnection.GetRowsCount(If(myTempTable.IsValidSelect, $"({myTempTable}) t", myTempTable))
             If sourceRowCount = 0 Then
                 Me.Logger.WriteLine(String.Format(Language.Literals.TheTableParameterBetweenQuotesNotHaveRecordsBulkIsOmited, Me.SourceTableName))
                 Return

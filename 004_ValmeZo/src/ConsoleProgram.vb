@@ -17,13 +17,13 @@ Public MustInherit Class ConsoleProgram
     Public Property Arguments As IEnumerable(Of String)
 
     ''' <summary>
-    ''' Returns 1 only when Execute throws. An update is attempted even after a failure, except in
-    ''' development builds.
+    ''' Returns Execute's exit code, or 1 when it throws. An update is attempted even after a failure,
+    ''' except in development builds.
     ''' </summary>
     Public Function ExecuteAndTryUpdate(args As IEnumerable(Of String)) As Integer
         Dim result = 0
         Try
-            Execute(args)
+            result = Execute(args)
         Catch ex As Exception
             result = 1
         Finally
@@ -75,15 +75,15 @@ Public MustInherit Class ConsoleProgram
     End Function
 
     Public Function ExecuteMethod(method As MethodInfo, args As IEnumerable(Of String)) As Integer
-        'Si no hay suficientes argumentos, llena los que falten con nulls AL FINAL
-        Dim argsToAdd = (method.GetParameters.Count - args.EmptyIfNull.Count).Range(0).Select(Function(i) New With {i, .s = CStr(Nothing)}).Select(Function(a) a.s)
-        args = args.Concat(argsToAdd)
+        'Si no hay suficientes argumentos, llena los que falten con sus valores por defecto AL FINAL
+        Dim argsToAdd = (method.GetParameters.Count - args.EmptyIfNull.Count).Range(0).Select(Function(i) Missing.Value)
+        Dim values = args.Cast(Of Object).Concat(argsToAdd)
 
         Dim result = 0
 
         Try
-            ' Padded parameters receive Nothing, not their declared optional defaults.
-            method.Invoke(Me, args.ToArray)
+            ' Padded parameters receive their declared optional defaults.
+            method.Invoke(Me, values.ToArray)
         Catch ex As Exception
             ConsoleOutput.WriteLineError(ex.EfectiveMessage)
             result = 1

@@ -1671,10 +1671,12 @@ Public NotInheritable Class SdlSerializer
         Dim isAddress = TypeOf value Is String AndAlso New GenericPathString(CStr(value)).Protocol IsNot Nothing
         For Each c In candidates
             For pass As Integer = 0 To 1
-                ' Constructors taking a plain value (text, file...) before those taking objects.
+                ' Constructors taking a plain value (text, file...) before those taking objects, and
+                ' among these the one taking exactly this kind of object (GridAction from a GridStatement).
                 For Each ctor In c.GetConstructors.Where(Function(x) x.GetParameters.Length = 1 OrElse
                                                              (x.GetParameters.Length > 1 AndAlso x.GetParameters.Skip(1).All(Function(p) p.IsOptional))).
-                                                   OrderBy(Function(x) If(isAddress AndAlso x.GetParameters(0).ParameterType Is GetType(GenericPathString), -1, If(IsScalar(x.GetParameters(0).ParameterType), 0, 1)))
+                                                   OrderBy(Function(x) If(isAddress AndAlso x.GetParameters(0).ParameterType Is GetType(GenericPathString), -1, If(IsScalar(x.GetParameters(0).ParameterType), 0, 1))).
+                                                   ThenBy(Function(x) If(x.GetParameters(0).ParameterType Is value.GetType, 0, 1))
                     Dim pt = ctor.GetParameters(0).ParameterType
                     Dim arg As Object = Nothing
                     If pass = 0 Then
