@@ -10,6 +10,7 @@ Public Class BufferingMiddleware
     End Sub
 
     Public Async Function Invoke(context As HttpContext) As Task
+        Dim body = context.Response.Body
         Using response = New IO.MemoryStream()
 
             ' Downstream output goes to memory, so the full response exists before it is saved.
@@ -19,6 +20,11 @@ Public Class BufferingMiddleware
             ' Runs after the awaited call, once the response has been fully written.
             Dim httpResponse = context.Response.ToHttpResponseMessage
             context.Save(httpResponse)
+
+            ' The buffered output then goes to the client.
+            context.Response.Body = body
+            response.Position = 0
+            Await response.CopyToAsync(body)
 
         End Using
 

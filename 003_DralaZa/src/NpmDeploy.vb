@@ -34,7 +34,7 @@ Public Class NpmCopyResultAction : Inherits DeployAction
         For Each f In Me.SourceDirectory.GetFiles
             If f.Name = "index.html" AndAlso Me.CleanBodyConfig Then
                 ' This requires index.html to parse as XML.
-                Dim x = f.ReadAllText.ToXml
+                Dim x = f.ReadAllText.ToXml.RemoveEmptyDocumentTypeDeclaration
                 x.Root.GetChild("body").RemoveAttributes()
                 Me.TargetDirectory.Combine(f.Name).WriteText(x.ToString)
             Else

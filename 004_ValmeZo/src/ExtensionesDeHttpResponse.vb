@@ -8,7 +8,7 @@ Imports System.Web
 
 Public Module ExtensionesDeHttpResponse
     ''' <summary>
-    ''' Copies status, content type, Location or the X-CronoWebException marker, content disposition
+    ''' Copies status, content type, Location or the X-SydadexWebException marker, content disposition
     ''' and body into the ASP.NET Core response.
     ''' </summary>
     <Extension>
@@ -55,9 +55,9 @@ Public Module ExtensionesDeHttpResponse
         ' A missing Location header becomes Nothing; both relative and absolute values are
         ' accepted.
         rslt.Headers.Location = If(response.Headers.Location.Count = 0, Nothing, New Uri(response.Headers.Location.ToString, UriKind.RelativeOrAbsolute))
-        If response.Headers.ContainsKey("X-CronoWebException") Then
+        If response.Headers.ContainsKey("X-SydadexWebException") Then
             ' Single throws if the header holds more than one value.
-            rslt.Headers.Add("X-CronoWebException", response.Headers("X-CronoWebException").Single.ToString)
+            rslt.Headers.Add("X-SydadexWebException", response.Headers("X-SydadexWebException").Single.ToString)
         End If
         Return rslt
     End Function
