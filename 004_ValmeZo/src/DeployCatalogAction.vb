@@ -26,7 +26,7 @@ Public Class DeployCatalogAction
       Next
     Next
     For Each t In tables
-      For Each fk In t.ForeignKeys.EmptyIfNull
+      For Each fk In t.ForeignKeysToAdd(Me.DataSource)
         Yield New DeployCatalogForeignKeyAction(t, fk)
       Next
     Next

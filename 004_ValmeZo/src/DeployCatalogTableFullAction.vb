@@ -22,7 +22,7 @@ Public Class DeployCatalogTableFullAction
       End If
     Else
       Yield New DeployCatalogTableAction(Me.Table)
-      For Each fk In Me.Table.ForeignKeys.EmptyIfNull
+      For Each fk In Me.Table.ForeignKeysToAdd(Me.DataSource)
         Yield New DeployCatalogForeignKeyAction(Me.Table, fk)
       Next
       For Each columnName In Me.Table.ColumnsToDelete(Me.DataSource)

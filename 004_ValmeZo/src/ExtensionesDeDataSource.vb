@@ -183,7 +183,8 @@ Public Module ExtensionesDeDataSource
                     For Each row As DataRow In schemaTable.Rows
                         Dim column As New DataColumn(DirectCast(row("ColumnName"), String), DirectCast(row("DataType"), Type))
                         column.AllowDBNull = DirectCast(row("AllowDBNull"), Boolean)
-                        column.AutoIncrement = DirectCast(row("IsIdentity"), Boolean)
+                        ' IsAutoIncrement is in the schema of every provider (ODBC has no IsIdentity).
+                        column.AutoIncrement = DirectCast(row("IsAutoIncrement"), Boolean)
                         dt.Columns.Add(column)
                     Next
                     Return dt

@@ -239,6 +239,21 @@ Public Module ExtensionesDeTable
                      Where(Function(c) Not table.ContainsColumn(c))
     End Function
 
+    ''' <summary>
+    ''' The keys of the table's definition that the data source does not have yet (Ansi sources
+    ''' have no ADD IF NOT EXISTS CONSTRAINT); every key when they cannot be read.
+    ''' </summary>
+    <Extension()>
+    Function ForeignKeysToAdd(table As CommonTable, ds As IDataSource) As IEnumerable(Of IForeignKey)
+        Dim existing As IEnumerable(Of String) = {}
+        Try
+            Dim tableIdentifier = table.TableName.ToIdentifier
+            If ds.ExistsTable(tableIdentifier) Then existing = ds.GetTableInfo(tableIdentifier).ForeignKeys.Select(Function(fk) fk.ForeignKeyName).ToList
+        Catch ex As Exception
+        End Try
+        Return table.ForeignKeys.EmptyIfNull.Where(Function(fk) Not existing.Contains(fk.Name, StringComparer.OrdinalIgnoreCase))
+    End Function
+
 #End Region
 
 #Region "Queries para modificar la DB como commandText (en lugar de objetos)"

@@ -24,8 +24,10 @@ Namespace Global.Sydadex.Sql
         End Function
 
         Protected Overrides Function TranspileText(text As String, context As Object) As String
-            ' Ansi sources (PostgreSQL, MariaDB, SQLite) read IF NOT EXISTS as written.
-            If Not IfNotExists OrElse SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi Then Return text
+            ' Ansi sources (PostgreSQL, MariaDB, SQLite) read IF NOT EXISTS as written, but for a
+            ' constraint: they get ADD CONSTRAINT.
+            If Not IfNotExists Then Return text
+            If SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi Then Return If(ObjectKind = "CONSTRAINT", Regex.Replace(text, "\bADD\s+IF\s+NOT\s+EXISTS\s+", "ADD ", RegexOptions.IgnoreCase), text)
             Select Case ObjectKind
                 Case "SCHEMA"
                     ' CREATE SCHEMA must be alone in its batch, hence EXEC.
