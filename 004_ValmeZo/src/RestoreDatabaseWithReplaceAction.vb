@@ -101,6 +101,9 @@ Public Class RestoreSource
     Public Property Directory As DirectoryInfo
     Public Property Path As PathString
 
+    Public Sub New()
+    End Sub
+
     Public Sub New(dir As DirectoryInfo)
         Directory = dir
     End Sub

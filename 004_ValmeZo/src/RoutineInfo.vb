@@ -42,7 +42,7 @@ Public Class RoutineInfo
     End Function
 
     Public Function IsSystemRoutine() As Boolean
-        Return SchemaName = "dbo" AndAlso RoutineName.StartsWith("sp_", "fn")
+        Return SchemaName = "dbo" AndAlso RoutineName.StartsWith({"sp_", "fn"})
     End Function
 
     Public ReadOnly Property FullName As String
