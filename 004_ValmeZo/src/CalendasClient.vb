@@ -50,16 +50,18 @@ Partial Public Class CalendasClient
     End Function
 
     Public Overrides Function [Get](Of T)(path As String) As T
+        ' A raw call gives the answer itself, not a body read into one.
+        If GetType(T) Is GetType(HttpResponseMessage) Then Return CType(CObj(GetUrl(path).HttpGetResponse(AuthorizationHeader)), T)
         Return GetUrl(path).DownloadJson(Of T)(AuthorizationHeader)
     End Function
 
     Public Overrides Function [Delete](Of T)(path As String) As T
-        Dim txt = GetUrl(path).HttpDelete(Nothing)
+        Dim txt = GetUrl(path).HttpDelete(AuthorizationHeader)
         Return txt.JsonDeserialize(Of T)
     End Function
 
     Public Overrides Function [Post](Of T1, T2)(path As String, Optional obj As T1 = Nothing) As T2
-        Dim txt = GetUrl(path).HttpPost(obj?.JsonSerialize, MimeType.Json, Nothing)
+        Dim txt = GetUrl(path).HttpPost(obj?.JsonSerialize, MimeType.Json, AuthorizationHeader)
         Return txt.JsonDeserialize(Of T2)
     End Function
 

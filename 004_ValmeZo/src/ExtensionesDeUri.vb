@@ -738,13 +738,15 @@ Public Module ExtensionesDeUri
 #Region "HTTP"
 
     ''' <summary>
-    ''' The client for the address: the shared one, or one that sends the credentials the
-    ''' configuration has for its host (Globals.CredentialsProvider).
+    ''' The client for the address: one that goes through the proxy of the settings (the
+    ''' WebRequest.DefaultWebProxy NetworkProxy.ConfigureProxy sets, which HttpClient does not
+    ''' read by itself) and sends the credentials the configuration has for its host
+    ''' (Globals.CredentialsProvider).
     ''' </summary>
     Private Function ClientFor(uri As Uri) As HttpClient
         Dim credential = Globals.CredentialsFor(uri)
-        If credential Is Nothing Then Return Client
-        Return New HttpClient(New HttpClientHandler With {.Credentials = credential, .PreAuthenticate = True}, disposeHandler:=True)
+        Dim proxy = Net.WebRequest.DefaultWebProxy
+        Return New HttpClient(New HttpClientHandler With {.Credentials = credential, .PreAuthenticate = True, .Proxy = proxy, .UseProxy = proxy IsNot Nothing}, disposeHandler:=True)
     End Function
 
     Private Function Send(uri As Uri, method As HttpMethod, content As HttpContent, authHeader As String, msTimeout As Integer) As HttpResponseMessage
@@ -770,6 +772,14 @@ Public Module ExtensionesDeUri
     <Extension()>
     Public Function HttpGet(uri As Uri, Optional authHeader As String = Nothing) As String
         Return SendForText(uri, HttpMethod.Get, Nothing, authHeader, 0)
+    End Function
+
+    ''' <summary>
+    ''' The answer itself, whatever its status.
+    ''' </summary>
+    <Extension()>
+    Public Function HttpGetResponse(uri As Uri, Optional authHeader As String = Nothing) As HttpResponseMessage
+        Return Send(uri, HttpMethod.Get, Nothing, authHeader, 0)
     End Function
 
     <Extension()>

@@ -37,13 +37,13 @@ Public MustInherit Class SydadexDirectories
     End Property
 
     ''' <summary>
-    ''' The directory of the configuration files: the one of the machine settings, or else the
-    ''' default one.
+    ''' The directory of the configuration files: the one of the machine settings when they say to
+    ''' use it, or else the default one.
     ''' </summary>
     Public Shared ReadOnly Property ConfigurationDirectory As DirectoryInfo
         Get
             Dim custom = Config.Machine?.ConfigurationDirectory
-            If custom IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(custom.FullName) Then Return Existing(custom)
+            If Config.Machine?.UseMachineConfiguration AndAlso custom IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(custom.FullName) Then Return Existing(custom)
             Return DefaultConfigurationDirectory
         End Get
     End Property

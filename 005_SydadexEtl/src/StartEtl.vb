@@ -1,5 +1,9 @@
 Imports DorsaVel
 
+' Its product gives the ETL program its own user-settings file (Files.CurrentAppConfiguration),
+' apart from the common configuration's.
+<Assembly: AssemblySydadexProduct(SydadexProducts.TelviZo)>
+
 Module StartEtl
 	
 	''' <summary>
