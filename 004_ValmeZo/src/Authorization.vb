@@ -18,6 +18,13 @@ Public Class Authorization
         Me.Access = access
     End Sub
 
+    ''' <summary>
+    ''' The rule as ToString writes it in headers: "user access" ("ana R").
+    ''' </summary>
+    Public Sub New(text As String)
+        Me.New(text.Substring(0, text.LastIndexOf(" "c)), [Enum].Parse(Of AccessType)(text.Substring(text.LastIndexOf(" "c) + 1)))
+    End Sub
+
     Public Overrides Function ToString() As String
         Return $"{UserName} {Access}"
     End Function

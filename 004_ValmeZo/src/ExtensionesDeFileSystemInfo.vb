@@ -39,7 +39,7 @@ Public Module ExtensionesDeFileSystemInfo
         ' property the result is the default of T.
         For Each dic As ExpressionDictionary In AllHeaders(fi)
             If dic.ContainsKey(propertyName) Then
-                Return dic.Item(propertyName).ConvertTo(Of T)
+                Return dic.GetItem(Of T)(propertyName)
             End If
         Next
         Return Nothing

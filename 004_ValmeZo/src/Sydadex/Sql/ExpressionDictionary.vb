@@ -50,7 +50,10 @@ Namespace Global.Sydadex.Sql
         Public Function GetItem(Of T)(key As String, Optional localizator As Object = Nothing) As T
             Dim exp = Find(key)
             If exp Is Nothing Then Return Nothing
-            Return ExtensionesDeIExpression.ConvertValue(Of T)(ExtensionesDeIExpression.EvaluateExpression(exp, Me, Nothing, Nothing, 0))
+            Dim value = ExtensionesDeIExpression.ConvertValue(Of T)(ExtensionesDeIExpression.EvaluateExpression(exp, Me, Nothing, Nothing, 0))
+            ' Relative paths of a header (a Template) are relative to the folder that holds it, its localizator.
+            If TypeOf value Is IBaseDirectory AndAlso localizator IsNot Nothing Then DirectCast(value, IBaseDirectory).BaseDirectory = New GenericPathString(CStr(localizator))
+            Return value
         End Function
 
         ''' <summary>The value of the variable converted to the type; its default when it is missing.</summary>

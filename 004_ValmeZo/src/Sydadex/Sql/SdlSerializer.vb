@@ -1623,8 +1623,8 @@ Public NotInheritable Class SdlSerializer
         If itemType IsNot Nothing AndAlso TypeOf value Is IEnumerable AndAlso Not TypeOf value Is String Then
             Return MakeList(target, itemType, DirectCast(value, IEnumerable).Cast(Of Object).ToList)
         End If
-        ' One text where a list of texts is expected: the list of that one text.
-        If itemType Is GetType(String) AndAlso text IsNot Nothing Then Return MakeList(target, itemType, New List(Of Object) From {text})
+        ' One text where a list is expected: the list of that one text (as an item: "ana R" for rules of access).
+        If itemType IsNot Nothing AndAlso text IsNot Nothing Then Return MakeList(target, itemType, New List(Of Object) From {text})
 
         ' A dictionary of expressions (the header of a file) gives an object of the class with those properties.
         If TypeOf value Is ExpressionDictionary AndAlso target.IsClass AndAlso Not target.IsAbstract AndAlso target.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
