@@ -50,8 +50,8 @@ Public Class TableStatementInfo
 	End Function
 
 	''' <summary>
-	''' Identity schema column first, then the declared columns, all tied to one TableInfo. Empty
-	''' when the statement is not an IEtlStatement.
+	''' Identity schema column first, then the declared columns, all tied to one TableInfo; a
+	''' CREATE TABLE gives the columns it declares.
 	''' </summary>
 	ReadOnly Iterator Property Columns As IEnumerable(Of ICommonTableColumn) Implements ITableModel.Columns
 		Get
@@ -72,19 +72,24 @@ Public Class TableStatementInfo
 						.Table = table
 						}
 				Next
+			ElseIf TypeOf Me.Instruccion Is ICreateTable Then
+				Dim table = New Common.TableInfo(Me.MainIdentifier)
+				For Each col In CType(Me.Instruccion, ICreateTable).Columns
+					Yield New ColumnInfo(col, True) With {.Table = table}
+				Next
 			End If
 		End Get
 	End Property
 
 	''' <summary>
-	''' One join for each column whose foreign key names a referenced table. Other columns are
-	''' skipped.
+	''' One join for each column (of the load, or of the CREATE TABLE) whose foreign key names a
+	''' referenced table. Other columns are skipped.
 	''' </summary>
 	ReadOnly Iterator Property Joins As IEnumerable(Of IJoinModel) Implements ITableModel.Joins
 		Get
-			If TypeOf Me.Instruccion Is IEtlStatement Then
+			If TypeOf Me.Instruccion Is IEtlStatement OrElse TypeOf Me.Instruccion Is ICreateTable Then
 				Dim etl = TryCast(Me.Instruccion, IEtlStatement)
-				For Each col In etl.Columns
+				For Each col In If(etl?.Columns, CType(Me.Instruccion, ICreateTable).Columns)
 					Dim fk = col.ForeignKey
 					Dim refTable = fk?.ReferencedTable
 					If refTable IsNot Nothing Then

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' A bulk table read whole from a table of a data source.
 ''' </summary>
+<Sql.SDL("NAME TABLE")>
 Public Class NameTableModel
     Inherits TableModel
 

@@ -2,6 +2,7 @@
 ''' A bulk table read from a query of a catalog (the source is a catalog definition). The query's
 ''' Catalog is set from the source before it is read.
 ''' </summary>
+<Sql.SDL("QUERY TABLE")>
 Public Class QueryTableModel
     Inherits TableModel
 

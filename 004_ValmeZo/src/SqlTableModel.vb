@@ -1,6 +1,7 @@
 ''' <summary>
 ''' A bulk table read from a Sydadex SQL query on a data source.
 ''' </summary>
+<Sql.SDL("SQL TABLE")>
 Public Class SqlTableModel
     Inherits TableModel
 
