@@ -135,8 +135,10 @@ Public Class SydadexFile
                     Else
                         _Instrucciones = FileInstructions.AllInstructions
                     End If
-                    ' Each statement's location names this file, so it can be opened from there.
-                    _Instrucciones.ForEach(Sub(ins) If ins.Location IsNot Nothing Then ins.Location.File = FileInfo)
+                    ' Each statement's location names this file and counts its lines from the file's top
+                    ' (the YAML header's lines too), so it can be opened from there.
+                    Dim t = IO.File.ReadAllText(FileInfo.FullName), h = t.Substring(0, t.Length - t.RemoveYamlHeader.Length).Count(Function(c) c = vbLf)
+                    _Instrucciones.ForEach(Sub(ins) If ins.Location IsNot Nothing Then ins.Location.File = FileInfo : ins.Location.LineNumber += h : ins.Location.EndLine += h)
                     Excepcion = Nothing
                 Catch ex As Exception
                     Excepcion = ex

@@ -14,11 +14,11 @@ Public Class SqlTableModel
     End Property
 
     ''' <summary>
-    ''' The query with the engine's replacements applied.
+    ''' The query with the engine's replacements applied, transpiled for the engine's (the source's) dialect.
     ''' </summary>
     Public Overrides Function SourceSql(engine As EngineContext) As String
         If engine Is Nothing Then Return SydadexSql
-        Return SydadexSql.ApplyReplacements(engine)
+        Return SydadexSql.ApplyReplacements(engine).Transpile(engine).Single
     End Function
 
 End Class
