@@ -20,6 +20,7 @@ Namespace View
             ConstructorNodos = Function(col)
                                    Return New NodeTableColumnModel(col, table, p)
                                End Function
+            Comandos = {ClearKeyCommand}
         End Sub
 
         ''' <summary>
