@@ -186,10 +186,9 @@ Partial Public Class PanelReportProperties
             If Not CheckExistColumn(GanttOptions.EndDateColumn, ValmeZo.Language.Literals.EndDate) Then Return False
         End If
 
-        ' Graph, Map and Gauge share GraphOptions. Modes not listed leave VisualizationOptions as
-        ' loaded.
+        ' The graphs (bars, areas, lines), Map and Gauge share GraphOptions.
         Select Case VisualizationMode
-            Case EtlReportVisualizationMode.Bars,
+            Case EtlReportVisualizationMode.Bars, EtlReportVisualizationMode.Areas, EtlReportVisualizationMode.Lines,
                 EtlReportVisualizationMode.Map,
                 EtlReportVisualizationMode.Gauge
                 VisualizationOptions = GraphOptions
