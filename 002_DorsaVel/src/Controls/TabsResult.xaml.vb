@@ -25,7 +25,7 @@ Namespace Controls
             DependencyProperty.Register("ShowTabs", GetType(Boolean), GetType(TabsResult))
 
         Public Shared ReadOnly DisplayShowLogCommandProperty As DependencyProperty =
-            DependencyProperty.Register("DisplayShowLogCommand", GetType(Boolean), GetType(TabsResult), New FrameworkPropertyMetadata(True))
+            DependencyProperty.Register("DisplayShowLogCommand", GetType(Boolean), GetType(TabsResult), New FrameworkPropertyMetadata(True, AddressOf OnDisplayShowLogCommandChanged))
 
         Public Shared ReadOnly SQLProperty As DependencyProperty =
             DependencyProperty.Register("SQL", GetType(String), GetType(TabsResult))

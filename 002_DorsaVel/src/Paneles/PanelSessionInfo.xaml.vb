@@ -33,6 +33,7 @@ Namespace Paneles
             MyBase.New(Literals.SessionInformation)
 
             Me.InitializeComponent()
+            Me.treeView.NodoPadre = New NodeSessionInformationRoot(Me)
             Me.StartSize = New Size(770, 670)
 
             Me.DataContext = New Clon(Me)
