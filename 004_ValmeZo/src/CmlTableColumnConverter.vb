@@ -47,7 +47,7 @@ Public Class CmlTableColumnConverter
         If Me.Value IsNot Nothing Then
             cellValue = Me.Value.Evaluate(Of Object)(engine)
             Dim strFormat As String = Nothing
-            If Format IsNot Nothing Then strFormat = Format.Evaluate(engine).DisplayFormat()
+            If Format IsNot Nothing Then strFormat = Format.Evaluate(engine)?.DisplayFormat()
 
             ' With no format, or an empty one, the default string format of the value's
             ' runtime type is used. A Nothing value keeps a Nothing format.

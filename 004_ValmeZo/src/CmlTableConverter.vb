@@ -69,7 +69,7 @@ Public Class CmlTableConverter
         If dt Is Nothing AndAlso databaseCatalog IsNot Nothing AndAlso QueryElement.IsQueryElement(Element) Then
             Dim query = New QueryElement(Element, columns, databaseCatalog)
             Dim [select] = query.SydadexSqlSelect(engine)
-            dt = CType([select].ToExpression(databaseCatalog).Evaluate(engine), DataTable)
+            dt = CType($"({[select]})".ToExpression(databaseCatalog).Evaluate(engine), DataTable)
         End If
         Return dt
     End Function

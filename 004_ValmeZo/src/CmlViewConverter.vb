@@ -43,7 +43,8 @@ Public Class CmlViewConverter
     Private Function VariableNames() As IEnumerable(Of String)
         If DependsOn IsNot Nothing Then
             ' Entries that yield no variable name are dropped, and repeated names are kept once.
-            Return DependsOn.Evaluate(New EngineContext).Cast(Of Object).Select(Function(expr) CType(expr, IExpression)).Select(Function(expr) expr.ExtractVariableName()).SkipNulls().Distinct()
+            Dim node = ExtensionesDeIExpression.NodeOf(DependsOn)
+            Return If(node.Kind = ExpressionNode.NodeKind.List, node.Args, New List(Of ExpressionNode) From {node}).Select(Function(expr) expr.ExtractVariableName()).SkipNulls().Distinct()
         Else
             Return {}
         End If

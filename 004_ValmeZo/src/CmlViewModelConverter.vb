@@ -109,7 +109,8 @@ Public Class CmlViewModelConverter
 
     Private Function VariableNames() As IEnumerable(Of String)
         If Variables IsNot Nothing Then
-            Return Variables.Evaluate(New EngineContext).Cast(Of Object).Select(Function(expr) CType(expr, IExpression)).Select(Function(expr) expr.ExtractVariableName()).SkipNulls().Distinct()
+            Dim node = ExtensionesDeIExpression.NodeOf(Variables)
+            Return If(node.Kind = ExpressionNode.NodeKind.List, node.Args, New List(Of ExpressionNode) From {node}).Select(Function(expr) expr.ExtractVariableName()).SkipNulls().Distinct()
         Else
             Return {}
         End If

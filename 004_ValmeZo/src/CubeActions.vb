@@ -130,7 +130,7 @@ Public Class CreateCubeDataBaseTableAction
 
     Private Function LocalBulkAction(jobEngine As EngineContext) As EngineAction
 
-        Dim q As ISydadexConsulta = AtomicQuery.SydadexSql.ToSydadexConsulta
+        Dim q As ISydadexConsulta = Cube.SourceCatalog.TranspileSingle(AtomicQuery.SydadexSql).ToSydadexConsulta
 
         ' This path writes through the engine connection, while the server path writes through
         ' the cube connection.

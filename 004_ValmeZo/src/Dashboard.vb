@@ -545,7 +545,7 @@ Partial Public Class Dashboard
     ''' </summary>
     Friend UserBusinessItemsContainer As New UserBusinessItem With {.Name = Language.Literals.UserItems, .Guid = "UserBusinessItemsFolder"}
 
-    Property UserBusinessItems As IEnumerable(Of UserBusinessItem)
+    Property UserBusinessItems As IEnumerable(Of UserBusinessItem) Implements IDashboard.UserBusinessItems
         Get
             Return UserBusinessItemsContainer.Items
         End Get

@@ -26,6 +26,7 @@ Public Interface IDashboard
     Property Cube As Cube
     Property Reports As IEnumerable(Of IReportBase)
     Property Parameters As IEnumerable(Of Parameter)
+    Property UserBusinessItems As IEnumerable(Of UserBusinessItem)
     Property ConnectionMode As ConnectionMode
     Property CustomConnection As IDataSource
     Property ShowCatalog As Boolean

@@ -46,7 +46,7 @@ Imports Sydadex.Sql
 	End Sub
 #End Region
 	Public Property Authorizations As IEnumerable(Of IAuthorization) Implements IAuthorizable.Authorizations
-	Public Property Catalog As ICatalog Implements ICatalogChild.Catalog
+	<NoSerialize> Public Property Catalog As ICatalog Implements ICatalogChild.Catalog
 	Public Property Items As IEnumerable(Of IBusinessItem) Implements IContainer(Of IBusinessItem).Items
 	Public Property Definition As IExpression Implements IFormula.Definition
 	Public Property Format As IFormat Implements IFormatable.Format

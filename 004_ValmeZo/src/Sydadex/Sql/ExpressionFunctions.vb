@@ -4,7 +4,7 @@ Namespace Global.Sydadex.Sql
     ''' <summary>
     ''' The functions expressions may call: the usual SQL ones (IIF, ISNULL, COALESCE, CONCAT,
     ''' UPPER, LEN, LEFT, SUBSTRING, REPLACE, DATEADD, DATEDIFF, YEAR, GETDATE, CAST, ROUND ...),
-    ''' NAMEOF(x) (the name written), FILE(path), DIRECTORY(path) and LIST(...).
+    ''' NAMEOF(x) (the name written), VALUEOF(x) (its value), FILE(path), DIRECTORY(path) and LIST(...).
     ''' </summary>
     Friend Module ExpressionFunctions
 
@@ -99,6 +99,7 @@ Namespace Global.Sydadex.Sql
                     If x.Kind = ExpressionNode.NodeKind.Variable Then Return x.Name.TrimStart("@"c)
                     If x.Kind = ExpressionNode.NodeKind.Function AndAlso x.Args.Count > 0 Then Return $"{x.Op}({String.Join(": ", x.Args.Select(Function(y) Invoke(New ExpressionNode With {.Kind = ExpressionNode.NodeKind.Function, .Op = "NAMEOF", .Args = New List(Of ExpressionNode) From {y}}, dic, q, row, depth + 1)))})"
                     Return x.SydadexSql
+                Case "VALUEOF" : Return ev(0)
                 Case "IIF", "IF"
                     Return If(ExpressionNode.ToBool(ev(0)), ev(1), ev(2))
                 Case "ISNULL", "IFNULL", "NVL", "COALESCE"

@@ -1,0 +1,91 @@
+Imports System.Collections.Specialized
+Imports System.Data
+Imports System.IO
+Imports System.Net.Http
+Imports Sydadex.Sql
+Imports ValmeZo
+
+''' <summary>
+''' Dashboards, cubes and site pages over the catalog of the catalog query tests (PostgreSQL schema
+''' catalog_q), tried as their users run them: a user item saved with its dashboard, the load of a
+''' cube's table, and a FILTER around a TABLE of catalog columns.
+''' </summary>
+<Collection("ODBC database")>
+Public Class DashboardProbeTests
+    Inherits OdbcDatabaseTests
+
+    ''' <summary>The catalog of the catalog query tests, saved in its file.</summary>
+    Private MustInherit Class Catalogs
+        Inherits CatalogQueryTests
+        Shared Function SavedCatalog() As FileInfo
+            Return CatalogFile()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub AUserItemIsSavedWithItsDashboardAndItsPanelRunsWhenOpenedAgain()
+        Dim catalogFile = Catalogs.SavedCatalog()
+        Dim dashboard As New Dashboard(catalogFile)
+        dashboard.AddUserBusinessItem(New UserBusinessItem With {.Name = "Doble", .Definition = "[Importe] * 2".ToExpression(dashboard.Catalogo)})
+        dashboard.NewReport().Sheets.First.NuevoPanel("SELECT [Ciudad], [Doble] FROM DATABASE [Ventas] WHERE [Pais] = 'Francia'")
+        Dim file As New FileInfo(Path.ChangeExtension(catalogFile.FullName, ".rep"))
+        Assert.True(dashboard.SaveAs(file.ToFileLocation))
+        Dim text = IO.File.ReadAllText(file.FullName)
+        Dim panel = New ReportDefinition(file.ToFileLocation).ReadDocument().AllPanels.Single()
+        panel.ExcuteAsync()
+        file.Delete()
+        catalogFile.Delete()
+        ' The item is written without a copy of the catalog (and its connection).
+        Assert.DoesNotContain("CONNECTION STRING", text)
+        Assert.Equal({"Lyon|200.00"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+    End Sub
+
+    <Fact>
+    Public Sub ACubeTableIsMadeFromTheRowsOfItsQueryReadThroughTheSourceCatalog()
+        Dim catalogFile = Catalogs.SavedCatalog()
+        Dim cube As New Cube With {.SourceCatalogLocation = catalogFile.ToFileLocation}
+        Dim items = cube.SourceCatalog.AllBusinessItems.ToDictionary(Function(b) b.Name)
+        cube.CubeItems.AddRange({New CubeItem(items("Ciudad")), New CubeItem(items("Cantidad"))})
+        Dim load As New CreateCubeDataBaseTableAction(cube, cube.AtomicQueries.Single)
+        ' The rows go on by SqlBulkCopy, to the SQL Server of the cube: here the CREATE TABLE is sent.
+        Assert.ThrowsAny(Of Exception)(Sub() Engine().Execute(load))
+        catalogFile.Delete()
+        Assert.Matches("CREATE TABLE ""Ventas_\w+"".""Q1"" \(\s*""Ciudad"" nvarchar\(50\)[^,]*,\s*""Cantidad"" bigint NULL\s*\)", load.SQL)
+    End Sub
+
+    <Fact>
+    Public Sub AFilterAroundATableOfCatalogColumnsShowsTheRowsOfItsCondition()
+        Dim catalogFile = Catalogs.SavedCatalog()
+        Dim site = Directory.CreateTempSubdirectory("sydadex-filter")
+        IO.File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}CatalogFile='{catalogFile.FullName}'{vbLf}---{vbLf}")
+        IO.File.WriteAllText(Path.Combine(site.FullName, "sevilla.cxml"), "<div><FILTER Expression=""[Ciudad] = 'Sevilla'""><TABLE>" &
+            "<TABLE_COLUMN Expression=""[Cliente]"" OrderByPosition=""1""/><TABLE_COLUMN Expression=""[Importe]""/></TABLE></FILTER></div>")
+        Dim page = New SiteRouter(site).GetResponse(New ServerRequest(New Uri("http://127.0.0.1/sevilla.html"), New AuthenticatedUser))
+        Dim rows = XElement.Parse(page.Content.ReadAsStringAsync.Result).Descendants("tr").Skip(1).Select(Function(tr) String.Join("|", tr.Elements("td").Select(Function(td) td.Value))).ToList
+        site.Delete(True)
+        catalogFile.Delete()
+        Assert.Equal({"Amparo|12.00", "Andrés|15.00", "Luis|60.00"}, rows)
+    End Sub
+
+End Class
+
+''' <summary>A page of a VIEW MODEL whose VIEW the page posts its variables to, through the router.</summary>
+Public Class ViewModelPageTests
+
+    <Fact>
+    Public Sub AViewIsRenderedAloneForTheVariablesPostedToIt()
+        Dim site = Directory.CreateTempSubdirectory("sydadex-viewmodel")
+        File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}---{vbLf}")
+        File.WriteAllText(Path.Combine(site.FullName, "calc.cxml"), "<div><VIEW_MODEL Variables=""(@n)""><input data-bind=""value: n""/>" &
+            "<VIEW Id=""doble"" DependsOn=""(@n)""><p><TEXT_NODE Text=""@n * 2""/></p></VIEW></VIEW_MODEL></div>")
+        Dim router As New SiteRouter(site)
+        Dim page = router.GetResponse(New ServerRequest(New Uri("http://127.0.0.1/calc.html"), New AuthenticatedUser)).Content.ReadAsStringAsync.Result
+        Dim posted As New NameValueCollection From {{"json", "{""n"": 21}"}}
+        Dim view = router.GetResponse(New ServerRequest(New Uri("http://127.0.0.1/calc.html?id=doble"), posted, HttpMethod.Post, New AuthenticatedUser))
+        site.Delete(True)
+        Assert.Contains("this.doble = asyncComputed(", page)
+        Assert.Contains("data: {json: ko.toJSON({n: this.n})}", page)
+        Assert.Equal("<p>42</p>", view.Content.ReadAsStringAsync.Result.Trim)
+    End Sub
+
+End Class
