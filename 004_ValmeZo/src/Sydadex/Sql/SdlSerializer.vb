@@ -259,11 +259,12 @@ Public NotInheritable Class SdlSerializer
 
     ''' <summary>
     ''' The text of a value; with useCustom False, a CustomSerializer of its own type is not used
-    ''' (the default Serialize of such a serializer calls this).
+    ''' (the default Serialize of such a serializer calls this). Its clauses are enclosed, as the
+    ''' text stands where a value goes.
     ''' </summary>
     Public Shared Function SerializeValue(value As Object, declaredType As Type, useCustom As Boolean) As String
         Dim w As New Writer
-        Return w.Write(value, If(declaredType, GetType(Object)), 0, useCustom, True)
+        Return w.Write(value, If(declaredType, GetType(Object)), 0, useCustom, False)
     End Function
 
     Private Shared Function OneLine(text As String) As String
