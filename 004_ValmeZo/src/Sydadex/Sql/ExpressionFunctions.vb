@@ -4,7 +4,8 @@ Namespace Global.Sydadex.Sql
     ''' <summary>
     ''' The functions expressions may call: the usual SQL ones (IIF, ISNULL, COALESCE, CONCAT,
     ''' UPPER, LEN, LEFT, SUBSTRING, REPLACE, DATEADD, DATEDIFF, YEAR, GETDATE, CAST, ROUND ...),
-    ''' NAMEOF(x) (the name written), VALUEOF(x) (its value), FILE(path), DIRECTORY(path) and LIST(...).
+    ''' NAMEOF(x) (the name written), VALUEOF(x) (its value), FILE(path), DIRECTORY(path) and LIST(...),
+    ''' and the functions of reports, written as their forms (Forms).
     ''' </summary>
     Friend Module ExpressionFunctions
 
@@ -76,7 +77,7 @@ Namespace Global.Sydadex.Sql
             Dim p = t.IndexOf("("c)
             If p > 0 Then t = t.Substring(0, p).Trim
             Select Case t
-                Case "int", "smallint", "tinyint" : Return CInt(Math.Truncate(Num(v)))
+                Case "int", "integer", "smallint", "tinyint" : Return CInt(Math.Truncate(Num(v)))
                 Case "bigint" : Return CLng(Math.Truncate(Num(v)))
                 Case "decimal", "numeric", "money", "smallmoney" : Return CDec(Num(v))
                 Case "float", "real" : Return Num(v)
@@ -85,6 +86,32 @@ Namespace Global.Sydadex.Sql
                 Case "datetime", "datetime2", "smalldatetime", "datetimeoffset" : Return DateOf(v)
                 Case Else : Return ExpressionNode.ToText(v)
             End Select
+        End Function
+
+        ''' <summary>
+        ''' The functions of reports and filters (name/arguments), as the operators every database
+        ''' knows write them: so they are evaluated, and so they reach SQL. IF(condition) is its truth.
+        ''' </summary>
+        Private ReadOnly Forms As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+            {"ADDITION/2", "{0} + {1}"}, {"SUBSTRACTION/2", "{0} - {1}"}, {"DIVIDE/2", "1.0 * {0} / NULLIF({1}, 0)"},
+            {"PCT/2", "1.0 * ({0} - {1}) / NULLIF({1}, 0)"}, {"PCTVARIANCE/2", "1.0 * ({0} - {1}) / NULLIF({1}, 0)"},
+            {"ZEROIFNULL/1", "COALESCE({0}, 0)"}, {"IF/1", "CASE WHEN {0} THEN TRUE ELSE FALSE END"}, {"IIF/1", "CASE WHEN {0} THEN TRUE ELSE FALSE END"}}
+
+        ''' <summary>The expression with the functions of Forms written as their forms (itself when it has none).</summary>
+        Friend Function WithForms(n As ExpressionNode) As ExpressionNode
+            If n Is Nothing Then Return Nothing
+            Dim args = n.Args.Select(AddressOf WithForms).ToList
+            Dim form As String = Nothing
+            If n.Kind = ExpressionNode.NodeKind.Function AndAlso Forms.TryGetValue($"{n.Op}/{args.Count}", form) Then Return ExpressionParser.Parse("(" & String.Format(form, args.Select(Function(x) $"({x.SydadexSql})").ToArray) & ")")
+            If args.SequenceEqual(n.Args) Then Return n
+            Return New ExpressionNode With {.Kind = n.Kind, .Op = n.Op, .Name = n.Name, .Parts = n.Parts, .Constant = n.Constant, .QueryText = n.QueryText, .Catalog = n.Catalog, .Args = args}
+        End Function
+
+        ''' <summary>The text with the functions of Forms written as their forms (as it is when it has none or does not parse).</summary>
+        Friend Function WithForms(sql As String) As String
+            Dim n = TryCast(sql.TryToExpression, ExpressionNode)
+            Dim w = WithForms(n)
+            Return If(w Is n, sql, w.SydadexSql)
         End Function
 
         Public Function Invoke(node As ExpressionNode, dic As ExpressionDictionary, q As Func(Of ISydadexConsulta, DataTable), row As DataRow, depth As Integer) As Object
@@ -101,6 +128,7 @@ Namespace Global.Sydadex.Sql
                     Return x.SydadexSql
                 Case "VALUEOF" : Return ev(0)
                 Case "IIF", "IF"
+                    If a.Count = 1 Then Return ExpressionNode.ToBool(ev(0))
                     Return If(ExpressionNode.ToBool(ev(0)), ev(1), ev(2))
                 Case "ISNULL", "IFNULL", "NVL", "COALESCE"
                     For i = 0 To a.Count - 1
@@ -171,6 +199,7 @@ Namespace Global.Sydadex.Sql
                 Case "POWER" : Return Math.Pow(Num(ev(0)), Num(ev(1)))
                 Case "SQRT" : Return Math.Sqrt(Num(ev(0)))
                 Case "SIGN" : Return Math.Sign(Num(ev(0)))
+                Case "ISNUMERIC" : Return If(Double.TryParse(ExpressionNode.ToText(ev(0)), NumberStyles.Float, CultureInfo.InvariantCulture, Nothing), 1, 0)
                 Case "NEWID" : Return Guid.NewGuid.ToString
                 Case "FILE" : Return New IO.FileInfo(ExpressionNode.ToText(ev(0)))
                 Case "DIRECTORY" : Return New IO.DirectoryInfo(ExpressionNode.ToText(ev(0)))
@@ -181,13 +210,14 @@ Namespace Global.Sydadex.Sql
                         SelectMany(Function(v) If(TypeOf v Is IEnumerable AndAlso Not TypeOf v Is String, DirectCast(v, IEnumerable).Cast(Of Object), {v})).
                         Where(Function(v) Not ExpressionNode.IsNull(v)).ToList
                     Select Case name
-                        Case "COUNT" : Return values.Count
+                        Case "COUNT" : Return If(node.Name = "DISTINCT", values.Distinct.Count, values.Count)
                         Case "SUM" : Return values.Sum(Function(v) Num(v))
                         Case "AVG" : Return If(values.Count = 0, Nothing, CObj(values.Average(Function(v) Num(v))))
                         Case "MIN" : Return values.OrderBy(Function(v) v, Comparer(Of Object).Create(AddressOf ExpressionNode.Compare)).FirstOrDefault
                         Case Else : Return values.OrderBy(Function(v) v, Comparer(Of Object).Create(AddressOf ExpressionNode.Compare)).LastOrDefault
                     End Select
                 Case Else
+                    If Forms.ContainsKey($"{name}/{a.Count}") Then Return WithForms(node).Evaluate(dic, q, row, depth + 1)
                     Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {node.Op}()")
             End Select
         End Function

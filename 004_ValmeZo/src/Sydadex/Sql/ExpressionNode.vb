@@ -25,7 +25,7 @@ Namespace Global.Sydadex.Sql
         Public Property Kind As NodeKind
         ''' <summary>Operator (=, +, AND, LIKE, IN, BETWEEN, IS NULL, NOT ...) or function name.</summary>
         Public Property Op As String
-        ''' <summary>Variable name, or the guid of a name written [Name]|[guid].</summary>
+        ''' <summary>Variable name, the guid of a name written [Name]|[guid], or DISTINCT of COUNT(DISTINCT x).</summary>
         Public Property Name As String
         Public Property Parts As List(Of String)
         Public Property Constant As Object
@@ -114,7 +114,7 @@ Namespace Global.Sydadex.Sql
                     If Op.Equals("CAST", StringComparison.OrdinalIgnoreCase) AndAlso Args.Count = 2 AndAlso Args(1).Kind = NodeKind.Constant Then
                         Return $"{Op}({Args(0).SydadexSql} AS {Args(1).Constant})"
                     End If
-                    Return $"{Op}({String.Join(", ", Args.Select(Function(a) a.SydadexSql))})"
+                    Return $"{Op}({If(Name = "DISTINCT", "DISTINCT ", "")}{String.Join(", ", Args.Select(Function(a) a.SydadexSql))})"
                 Case NodeKind.Case
                     Dim sb As New System.Text.StringBuilder("CASE")
                     Dim i = 0

@@ -3,14 +3,14 @@ Namespace Global.Sydadex.Sql
     ''' <summary>
     ''' Reads an expression: OR, AND, NOT, comparisons (=, &lt;&gt;, !=, &lt;, &gt;, &lt;=, &gt;=,
     ''' [NOT] LIKE, [NOT] IN, [NOT] BETWEEN, IS [NOT] NULL), + - &amp; ||, * / %, unary - and ~,
-    ''' literals ('text', N'text', numbers, TRUE, FALSE, NULL), @variables, dotted names, function
+    ''' literals ('text', N'text', numbers, TRUE, FALSE, YES, NO, NULL), @variables, dotted names, function
     ''' calls, CASE, EXISTS (SELECT ...), (SELECT ...) and lists (a, b, c).
     ''' </summary>
     Friend Class ExpressionParser
 
         Private Shared ReadOnly Reserved As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
             "AND", "OR", "NOT", "LIKE", "IN", "BETWEEN", "IS", "NULL", "TRUE", "FALSE", "CASE", "WHEN", "THEN",
-            "ELSE", "END", "EXISTS", "SELECT", "FROM", "WHERE", "AS", "THAT", "CONTAINS"}
+            "ELSE", "END", "EXISTS", "SELECT", "FROM", "WHERE", "AS", "THAT", "CONTAINS", "YES", "NO"}
 
         Friend Shared Function IsReserved(word As String) As Boolean
             Return Reserved.Contains(word)
@@ -262,8 +262,8 @@ Namespace Global.Sydadex.Sql
                     If tk.Kind = SqlTokenKind.Word Then
                         Select Case tk.Upper
                             Case "NULL" : P += 1 : Return ExpressionNode.FromValue(Nothing)
-                            Case "TRUE" : P += 1 : Return ExpressionNode.FromValue(True)
-                            Case "FALSE" : P += 1 : Return ExpressionNode.FromValue(False)
+                            Case "TRUE", "YES" : P += 1 : Return ExpressionNode.FromValue(True)
+                            Case "FALSE", "NO" : P += 1 : Return ExpressionNode.FromValue(False)
                             Case "CASE" : Return ParseCase()
                             Case "IS"
                                 ' IS [NOT] IN (SELECT ...): the rows of the sub-query.
@@ -305,7 +305,7 @@ Namespace Global.Sydadex.Sql
                             If Tok() Is Nothing Then Throw Fail(")")
                             fn.Args.Add(ExpressionNode.FromValue(Source.Substring(typeStart, Tok().Start - typeStart).Trim))
                         ElseIf Not IsSym(0, ")") Then
-                            If IsWord(0, "DISTINCT") Then P += 1
+                            If IsWord(0, "DISTINCT") Then P += 1 : fn.Name = "DISTINCT"
                             fn.Args.Add(ParseOr())
                             While IsSym(0, ",")
                                 P += 1

@@ -146,12 +146,12 @@ Namespace Global.Sydadex.Sql
             For Each col In query.Columns.EmptyIfNull
                 Dim [alias] = $"[{If(col.Alias, "").Replace("]", "]]")}]"
                 If col.IsCalculated Then
-                    outer.Add($"{col.Expression.SydadexSqlWithoutGuids} AS {[alias]}")
+                    outer.Add($"{ExpressionFunctions.WithForms(col.Expression.SydadexSqlWithoutGuids)} AS {[alias]}")
                     anyCalculated = True
                     Continue For
                 End If
                 If Not String.IsNullOrEmpty(col.Alias) Then outer.Add([alias])
-                Dim sql = ExpandBusinessItems(items, col.Expression?.SydadexSql, New HashSet(Of ICommonBusinessItem))
+                Dim sql = ExpandBusinessItems(items, ExpressionFunctions.WithForms(col.Expression?.SydadexSql), New HashSet(Of ICommonBusinessItem))
                 If String.IsNullOrWhiteSpace(sql) Then Continue For
                 texts.Add(sql)
                 Dim aggregated = IsAggregated(sql)
@@ -162,7 +162,7 @@ Namespace Global.Sydadex.Sql
             If columns.Count = 0 Then columns.Add("*")
 
             Dim conditions As New List(Of String)
-            Dim where = ExpandBusinessItems(items, query.Predicates?.SydadexSql, New HashSet(Of ICommonBusinessItem))
+            Dim where = ExpandBusinessItems(items, ExpressionFunctions.WithForms(query.Predicates?.SydadexSql), New HashSet(Of ICommonBusinessItem))
             If Not String.IsNullOrWhiteSpace(where) Then conditions.Add(where) : texts.Add(where)
             Dim qualify = ClauseOf(query.SydadexSql, "QUALIFY", "ORDER")
             Dim wrapped = anyCalculated OrElse qualify IsNot Nothing
