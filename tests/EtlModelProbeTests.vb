@@ -4,8 +4,8 @@ Imports Sydadex.Sql
 Imports Sydadex.Etl
 
 ''' <summary>
-''' The data behind the ETL program's designers: the project's data model diagram and the bulk
-''' importation job the data model designer writes.
+''' The ETL program's jobs on a project made from the default template: the data behind its designers (the data
+''' model diagram, the bulk importation job), a job run from its file, and where a statement of a file opens.
 ''' </summary>
 Public Class EtlModelProbeTests
     Implements IDisposable
@@ -47,6 +47,44 @@ Public Class EtlModelProbeTests
         Assert.Equal("Id", Assert.Single(orders.Columns).Name)
         Assert.Equal("SELECT Id FROM sales.Orders", Assert.IsType(Of SqlTableModel)(read.Tables(1)).SydadexSql)
         Assert.Same(read.Sources.Single, read.GetSource(read.Tables(1)))
+    End Sub
+
+    <Fact>
+    Public Sub JobRunFromItsFileTakesRelativePathsFromTheJobsFolder()
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
+            {"Jobs/Main.job", "JOB (EXECUTE JOB (FILE 'Load.job')) NAME 'Main'"}})
+        ' The "Execute this job" command of the job's node, on a source no driver opens: the run
+        ' stops at the first statement it sends, which it records.
+        Dim run As New ExecuteTelviZoCodeAction(p.JobsDirectory.Combine("Main.job"), Nothing)
+        Dim context = p.EngineContext
+        context.Connection = New DatasourceGeneric With {.ConnectionString = "Driver={No such driver}"}
+        Assert.ThrowsAny(Of Exception)(Sub() context.Execute(run))
+        Assert.Equal("EXECUTE dwh.Load", Assert.Single(run.AllSydadexSqlRequests).SQL)
+    End Sub
+
+    <Fact>
+    Public Sub StatementLinesCountTheYamlHeaderOfTheFile()
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
+            {"Tables/dwh.Lines.sql", "---" & vbLf & "Description: lines" & vbLf & "---" & vbLf & "-- a table" & vbLf & "CREATE TABLE dwh.Lines (Id int);"}})
+        Dim table = p.SydadexFiles.Single(Function(f) f.FilePath.EndsWith("dwh.Lines.sql")).Buscar("dwh.Lines")
+        Assert.Equal(5, table.Location.LineNumber)
+    End Sub
+
+End Class
+
+''' <summary>A bulk table read from a Sydadex SQL query on the PostgreSQL source.</summary>
+<Collection("ODBC database")>
+Public Class EtlModelOdbcTests
+    Inherits OdbcDatabaseTests
+
+    <Fact>
+    Public Sub SqlTableReadsItsColumnsAndRowsThroughTheSourcesDialect()
+        Dim table As New SqlTableModel With {.SourceName = "odbc", .TargetTableName = "Top", .SydadexSql = "SELECT TOP 2 [nombre] FROM odbc_jobs.clientes ORDER BY id"}
+        Dim bulk As New BulkAction With {.Sources = {Source()}, .TargetConnection = Source(), .Tables = New List(Of TableModel) From {table}}
+        table.UpdateColumnsFromSource(bulk)
+        Assert.Equal({"nombre"}, table.Columns.Select(Function(c) c.Name))
+        Dim dt = table.ReadData(bulk.GetDataSource(table), bulk.GetEngineContext(table))
+        Assert.Equal({"Ana", "Luis"}, dt.Rows.Cast(Of System.Data.DataRow).Select(Function(r) CStr(r(0))))
     End Sub
 
 End Class

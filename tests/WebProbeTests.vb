@@ -1,3 +1,4 @@
+Imports System.Collections.Specialized
 Imports System.IO
 Imports System.Net
 Imports System.Net.Http
@@ -50,6 +51,27 @@ Public Class WebProbeTests
         Dim user = Function(name As String) New AuthenticatedUser(SydadexAuthenticationMode.Sydadex, name, Nothing)
         Assert.Equal(HttpStatusCode.OK, GetPage("private", "Auth=('ana R')", "<div>secret</div>", user("ana")).StatusCode)
         Assert.Equal(HttpStatusCode.Unauthorized, GetPage("private", "Auth=('ana R')", "<div>secret</div>", user("bob")).StatusCode)
+    End Sub
+
+End Class
+
+''' <summary>A page of a VIEW MODEL whose VIEW the page posts its variables to, through the router.</summary>
+Public Class ViewModelPageTests
+
+    <Fact>
+    Public Sub AViewIsRenderedAloneForTheVariablesPostedToIt()
+        Dim site = Directory.CreateTempSubdirectory("sydadex-viewmodel")
+        File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}---{vbLf}")
+        File.WriteAllText(Path.Combine(site.FullName, "calc.cxml"), "<div><VIEW_MODEL Variables=""(@n)""><input data-bind=""value: n""/>" &
+            "<VIEW Id=""doble"" DependsOn=""(@n)""><p><TEXT_NODE Text=""@n * 2""/></p></VIEW></VIEW_MODEL></div>")
+        Dim router As New SiteRouter(site)
+        Dim page = router.GetResponse(New ServerRequest(New Uri("http://127.0.0.1/calc.html"), New AuthenticatedUser)).Content.ReadAsStringAsync.Result
+        Dim posted As New NameValueCollection From {{"json", "{""n"": 21}"}}
+        Dim view = router.GetResponse(New ServerRequest(New Uri("http://127.0.0.1/calc.html?id=doble"), posted, HttpMethod.Post, New AuthenticatedUser))
+        site.Delete(True)
+        Assert.Contains("this.doble = asyncComputed(", page)
+        Assert.Contains("data: {json: ko.toJSON({n: this.n})}", page)
+        Assert.Equal("<p>42</p>", view.Content.ReadAsStringAsync.Result.Trim)
     End Sub
 
 End Class
