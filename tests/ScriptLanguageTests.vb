@@ -28,8 +28,9 @@ Public Class ScriptLanguageTests
     End Sub
 
     <Fact>
-    Public Sub AKeywordAfterADotIsPartOfAName()
+    Public Sub AKeywordAfterADotOrAFunctionIfIsPartOfTheStatement()
         Assert.Single("EXECUTE dwh.Load;".ToInstructions().ToList())
+        Assert.Single("SELECT Name FROM dwh.Clients WHERE if(Active = 1) = NO AND if(Id > 2) = YES;".ToInstructions().ToList())
         Assert.Single("SELECT l.Update FROM staging.Logs l;".ToInstructions().ToList())
         Assert.Single("CREATE PROCEDURE dwh.Returns AS SELECT 1;".ToInstructions().ToList())
     End Sub
