@@ -188,7 +188,7 @@ Partial Public Class PanelColumnGeneralModule
     Private Sub UpdateExpression()
         Try
             Dim iexp As IExpression = CreateExpression()
-            Expression = New ExpressionFilterable(iexp)
+            Expression = If(iexp Is Nothing, Nothing, New ExpressionFilterable(iexp))
         Catch ex As Exception
             Expression = Nothing
         End Try
