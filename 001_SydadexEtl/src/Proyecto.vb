@@ -756,12 +756,14 @@ Partial Public Class Proyecto
     End Property
 
     ''' <summary>
-    ''' Suspends the project-file watcher so this save is not reported as an outside change;
-    ''' OnAfterSave turns it back on. Exclusions whose file no longer exists under Carpeta are
+    ''' Suspends the project-file watchers (the project's own, and that of the file's entry among
+    ''' the project's files) so this save is not reported as a change, which would save again;
+    ''' OnAfterSave turns them back on. Exclusions whose file no longer exists under Carpeta are
     ''' dropped before the content is written. Iterating a copy lets the loop remove entries.
     ''' </summary>
     Private Sub OnBeforeSave() Implements ISaveable.OnBeforeSave
         FileWatcher.Desactivate()
+        _ProjectFiles?.FirstOrDefault(Function(f) f.FileInfo.IsSameFile(ArchivoProyecto))?.FileWatcher.Desactivate()
         For Each deletedFile In ExcludedFiles.ToList
             If Not Carpeta.Combine(deletedFile).Exists Then
                 ExcludedFiles.Remove(deletedFile)
@@ -772,6 +774,7 @@ Partial Public Class Proyecto
 
     Public Sub OnAfterSave() Implements ISaveable.OnAfterSave
         FileWatcher.Activate()
+        _ProjectFiles?.FirstOrDefault(Function(f) f.FileInfo.IsSameFile(ArchivoProyecto))?.FileWatcher.Activate()
     End Sub
 
 End Class
