@@ -9,10 +9,10 @@ Imports ValmeZo
 ''' by a component of its template (RootComponent), a component included from a template named by a
 ''' path relative to the page, and a page whose header (Auth) grants it to one user.
 ''' </summary>
-Public Class WebProbeTests
+Public Class SitePagesTests
     Implements IDisposable
 
-    Private ReadOnly Site As DirectoryInfo = Directory.CreateTempSubdirectory("sydadex-webprobe")
+    Private ReadOnly Site As DirectoryInfo = Directory.CreateTempSubdirectory("sydadex-pages")
 
     Public Sub New()
         File.WriteAllText(Path.Combine(Site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}---{vbLf}")

@@ -8,7 +8,7 @@ Imports ValmeZo.Language
 ''' script's GRID statement, the command-line tool's optional arguments and exit code, and a bulk
 ''' ODBC load that skips an empty SELECT.
 ''' </summary>
-Public Class EngineProbeTests
+Public Class EngineToolsTests
 
     <Fact>
     Public Sub AGridStatementShowsTheColumnsAndPanelItDeclares()
@@ -37,7 +37,7 @@ Public Class EngineProbeTests
 End Class
 
 <Collection("ODBC database")>
-Public Class EngineProbeOdbcTests
+Public Class EngineToolsOdbcTests
     Inherits OdbcDatabaseTests
 
     <Fact>

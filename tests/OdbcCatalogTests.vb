@@ -7,7 +7,7 @@ Imports ValmeZo
 ''' of business items, and the catalog deploy of a table with a foreign key, run twice.
 ''' </summary>
 <Collection("ODBC database")>
-Public Class CatalogProbeTests
+Public Class OdbcCatalogTests
     Inherits OdbcDatabaseTests
 
     ''' <summary>The catalog of the catalog query tests.</summary>

@@ -7,7 +7,7 @@ Imports Sydadex.Etl
 ''' The ETL program's jobs on a project made from the default template: the data behind its designers (the data
 ''' model diagram, the bulk importation job), a job run from its file, and where a statement of a file opens.
 ''' </summary>
-Public Class EtlModelProbeTests
+Public Class EtlModelTests
     Implements IDisposable
 
     Private ReadOnly Projects As New TestProjects

@@ -4,12 +4,12 @@ Imports Sydadex.Etl
 ''' The project's files watched as the program watches them (outside tests): the switch that turns
 ''' the watchers on is process-wide, so these run alone, after the other tests.
 ''' </summary>
-<CollectionDefinition(CommentSweepModelTests.Watchers, DisableParallelization:=True)>
+<CollectionDefinition(WatchedProjectTests.Watchers, DisableParallelization:=True)>
 Public Class WatchedProjectCollection
 End Class
 
-<Collection(CommentSweepModelTests.Watchers)>
-Public Class CommentSweepModelTests
+<Collection(WatchedProjectTests.Watchers)>
+Public Class WatchedProjectTests
     Implements IDisposable
 
     Public Const Watchers As String = "Watched project files"

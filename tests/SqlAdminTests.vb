@@ -7,7 +7,7 @@ Imports ValmeZo
 ''' a restore job read back from its SDL, and the routines of a dbo schema.
 ''' </summary>
 <Collection("ODBC database")>
-Public Class AdminProbeTests
+Public Class SqlAdminTests
     Inherits OdbcDatabaseTests
 
     <Fact>

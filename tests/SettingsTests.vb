@@ -8,7 +8,7 @@ Imports ValmeZo
 ''' time: the Calendas address is a setting of the process).
 ''' </summary>
 <Collection("Calendas address")>
-Public Class SettingsProbeTests
+Public Class CalendasClientTests
 
     <Fact>
     Public Sub ASignedInCalendasClientSendsItsAuthorizationWithEveryVerbAndARawCallGivesTheAnswer()

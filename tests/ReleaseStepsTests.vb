@@ -9,7 +9,7 @@ Imports Git = LibGit2Sharp
 ''' Release jobs tried as their user runs them: the response buffering middleware in a request, and
 ''' the npm build job read from its SDL.
 ''' </summary>
-Public Class ReleaseProbeTests
+Public Class ReleaseStepsTests
 
     <Fact>
     Public Sub BufferingMiddlewareKeepsTheResponseAndSendsItOn()
