@@ -167,8 +167,10 @@ Namespace Global.Sydadex.Sql
                     Return ParseSelect()
                 Case "WITH"
                     WithBody = Nothing
+                    Dim first = P
                     Dim n = ParseSimple(InstructionType.Select)
                     Select Case WithBody
+                        Case "SELECT" : P = first : n = ParseSimple(InstructionType.Select, New SelectStm)
                         Case "INSERT" : n.Type = InstructionType.Insert
                         Case "UPDATE" : n.Type = InstructionType.Update
                         Case "DELETE" : n.Type = InstructionType.Delete
@@ -420,6 +422,8 @@ Namespace Global.Sydadex.Sql
             Loop
             P += 1
             If (isTry AndAlso IsWordAt(0, "TRY")) OrElse (isCatch AndAlso IsWordAt(0, "CATCH")) Then P += 1
+            ' BEGIN TRY ... END TRY BEGIN CATCH ... END CATCH: one statement, as T-SQL wants it.
+            If isTry AndAlso IsWordAt(0, "BEGIN") AndAlso IsWordAt(1, "CATCH") Then node.AddChild(ParseBlock())
             NodeFor(InstructionType.Blocks, first, P, node)
             SkipSemicolon()
             Return node
