@@ -806,8 +806,8 @@ Partial Public Module ExtensionesDeDataTable
             Dim values As New List(Of String)
             For Each col As DataColumn In row.Table.DataColumns
                 Dim item = row.ToCSV(col)
-                ' A value is quoted only when it contains the separator.
-                If item.Contains(separator) Then item = item.EntrecomillaDoble
+                ' A value is quoted only when it contains the separator; its own quotes are doubled.
+                If item.Contains(separator) Then item = item.Replace("""", """""").EntrecomillaDoble
                 values.Add(item)
             Next
             sb.AppendLine(values.Join(separator))
@@ -826,9 +826,8 @@ Partial Public Module ExtensionesDeDataTable
         If dataType Is GetType(Double) Then Return row.GetItem(Of Double)(col).ToNeutralFormat
         If dataType Is GetType(Decimal) Then Return row.GetItem(Of Decimal)(col).ToNeutralFormat
         If dataType Is GetType(Integer) Then Return row.GetItem(Of Integer)(col).ToString
-        If dataType Is GetType(Date) Then Return row.GetItem(Of Date)(col).ToIsoFormat
-        ' Any column type not listed above, such as Boolean or Long, throws here.
-        Throw New NotImplementedException
+        If dataType Is GetType(Date) Then Return If(row.GetItem(Of Date)(col).IsDateWithTime, row.GetItem(Of Date)(col).ToIsoFormatWithTime, row.GetItem(Of Date)(col).ToIsoFormat)
+        Return Convert.ToString(row(col), Globalization.CultureInfo.InvariantCulture)
     End Function
 
 #Region "Rows, columns and aggregates"
