@@ -219,7 +219,8 @@ Public Module ExtensionesDeDataSource
 
         If ds.Dialect IsNot Nothing Then Return ds.Dialect
 
-        Return SqlDialect.Anything
+        ' Any other source without a dialect: not known to be SQL Server.
+        Return SqlDialect.NotDefined
     End Function
 
 

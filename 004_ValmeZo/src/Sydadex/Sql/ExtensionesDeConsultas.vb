@@ -128,7 +128,8 @@ Namespace Global.Sydadex.Sql
         ''' business item is replaced by its definition, the tables the definitions read are joined
         ''' from the central table along the joins of the catalog, the conditions of those tables
         ''' join the WHERE, and when some column aggregates, the other columns become the GROUP BY.
-        ''' Without ALL (SELECT ALL) each combination of the columns comes once (DISTINCT).
+        ''' Without ALL (SELECT ALL) each combination of the columns comes once (DISTINCT) when the
+        ''' ORDER BY names only columns of the SELECT.
         ''' </summary>
         <Extension>
         Public Function TranspileCatalogQuery(query As ISydadexConsulta, cat As ICommonCatalog) As String
@@ -160,6 +161,7 @@ Namespace Global.Sydadex.Sql
                 columns.Add(If(String.IsNullOrEmpty(col.Alias), sql, $"{sql} AS [{col.Alias.Replace("]", "]]")}]"))
             Next
             If columns.Count = 0 Then columns.Add("*")
+            Dim selected = texts.ToList
 
             Dim conditions As New List(Of String)
             Dim where = ExpandBusinessItems(items, ExpressionFunctions.WithForms(query.Predicates?.SydadexSql), New HashSet(Of ICommonBusinessItem))
@@ -184,7 +186,7 @@ Namespace Global.Sydadex.Sql
             Dim sb As New Text.StringBuilder
             Dim top = If(query.IsTop, $" TOP ({query.TopLimit}){If(query.IsPercent, " PERCENT", "")}", "")
             sb.Append("SELECT")
-            If Not query.IsSelectAll Then sb.Append(" DISTINCT")
+            If query.IsSelectDistinct OrElse (Not query.IsSelectAll AndAlso OrdersBySelected(orderBy, selected, query)) Then sb.Append(" DISTINCT")
             If Not wrapped Then sb.Append(top)
             sb.AppendLine()
             sb.AppendLine(vbTab & String.Join("," & vbCrLf & vbTab, columns))
@@ -344,6 +346,29 @@ Namespace Global.Sydadex.Sql
                 End If
             Next
             Return If(start < 0, Nothing, sql.Substring(start).Trim)
+        End Function
+
+        ''' <summary>
+        ''' True when each item of the ORDER BY (ASC / DESC aside) is a column of the SELECT, by its
+        ''' text or its alias, as a DISTINCT query needs.
+        ''' </summary>
+        Private Function OrdersBySelected(orderBy As String, selected As List(Of String), query As ISydadexConsulta) As Boolean
+            If String.IsNullOrWhiteSpace(orderBy) Then Return True
+            Dim tokens = SqlToken.TryTokenize(orderBy)
+            If tokens Is Nothing Then Return False
+            Dim items As New List(Of List(Of SqlToken)) From {New List(Of SqlToken)}
+            Dim depth = 0
+            For Each tk In tokens.Skip(2)
+                If tk.IsSymbol("(") Then depth += 1
+                If tk.IsSymbol(")") Then depth -= 1
+                If depth = 0 AndAlso tk.IsSymbol(",") Then items.Add(New List(Of SqlToken)) Else items.Last.Add(tk)
+            Next
+            Dim compact = Function(t As IEnumerable(Of SqlToken)) String.Concat(t.Select(Function(x) x.Text))
+            Return items.All(Function(item)
+                                 If item.Count > 1 AndAlso item.Last.IsWord("ASC", "DESC") Then item.RemoveAt(item.Count - 1)
+                                 If item.Count = 1 AndAlso query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, Identifier.Unbracket(item(0).Text), StringComparison.OrdinalIgnoreCase)) Then Return True
+                                 Return selected.Any(Function(s) String.Equals(compact(SqlToken.TryTokenize(s).EmptyIfNull), compact(item), StringComparison.OrdinalIgnoreCase))
+                             End Function)
         End Function
 
         ''' <summary>

@@ -14,11 +14,12 @@ Namespace Global.Sydadex.Sql
 
         Protected Overrides Function TranspileText(text As String, context As Object) As String
             ' T-SQL needs a name: a nameless index is named after its table and columns.
-            If Main Is Nothing AndAlso TableName IsNot Nothing Then text = Regex.Replace(text, "\bINDEX\s+(?=ON\b)", $"INDEX [IX_{TableName.Name}_{String.Join("_", IndexColumns)}] ", RegexOptions.IgnoreCase)
+            Dim name = If(Main?.Name, $"IX_{TableName?.Name}_{String.Join("_", IndexColumns)}")
+            If Main Is Nothing AndAlso TableName IsNot Nothing Then text = Regex.Replace(text, "\bINDEX\s+(IF\s+NOT\s+EXISTS\s+)?(?=ON\b)", $"INDEX $1[{name}] ", RegexOptions.IgnoreCase)
             ' Ansi sources (PostgreSQL, MariaDB, SQLite) read IF NOT EXISTS as written.
             If Not IfNotExists OrElse SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi Then Return text
             text = Regex.Replace(text, "\bINDEX\s+IF\s+NOT\s+EXISTS\s+", "INDEX ", RegexOptions.IgnoreCase)
-            Return $"IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'{Main.Name.Replace("'", "''")}' AND object_id = OBJECT_ID(N'{TableName.FullName.Replace("'", "''")}'))" & vbCrLf & text
+            Return $"IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'{name.Replace("'", "''")}' AND object_id = OBJECT_ID(N'{TableName.FullName.Replace("'", "''")}'))" & vbCrLf & text
         End Function
     End Class
 End Namespace

@@ -4,7 +4,7 @@ Namespace Global.Sydadex.Sql
     ''' Last touches of the T-SQL of a statement for where it runs: the variables of the parse
     ''' options written as their values, the metadata views (Crono$Tables ...) read as their
     ''' definitions, for Ansi sources "x" instead of [x] and LIMIT n instead of TOP n, and for
-    ''' the others 1 / 0 instead of TRUE / FALSE.
+    ''' SQL Server's dialects 1 / 0 instead of TRUE / FALSE.
     ''' </summary>
     Friend Module SqlTextAdapter
 
@@ -22,7 +22,7 @@ Namespace Global.Sydadex.Sql
             Dim variables = TryCast(context, ISharedContext)?.ParseOptions?.Variables
             If variables IsNot Nothing Then text = New ExpressionDictionary(variables.Where(Function(v) v IsNot Nothing).Select(Function(v) New KeyValuePair(Of String, IExpression)(v.Name, v.Expression))).ApplyValues(text, DialectOf(context))
             text = ExpandViews(text)
-            If DialectOf(context) = SqlDialect.Ansi Then text = ToAnsi(text) Else text = BooleansAsBits(text)
+            If DialectOf(context) = SqlDialect.Ansi Then text = ToAnsi(text) Else If DialectOf(context) <> SqlDialect.NotDefined Then text = BooleansAsBits(text)
             Return text
         End Function
 
