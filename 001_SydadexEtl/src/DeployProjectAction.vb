@@ -14,12 +14,14 @@ Public Class DeployProjectAction
     End Sub
 
     ''' <summary>
-    ''' The instructions of one deploy file; a syntax error names the file it is in.
+    ''' The instructions of one deploy file; a syntax error names the file it is in and the line from the file's top.
     ''' </summary>
     Private Function InstructionsOf(f As IO.FileInfo) As List(Of Sql.IInstruccion)
+        Dim t = f.ReadAllText, h = t.Substring(0, t.Length - t.RemoveYamlHeader.Length).Count(Function(c) c = vbLf)
         Try
-            Return Project.GetInstructions(f.ReadAllText.RemoveYamlHeader, True).ToList
+            Return Project.GetInstructions(t.RemoveYamlHeader, True).ToList
         Catch ex As Sql.SyntaxErrorException
+            If ex.Location IsNot Nothing Then ex.Location.LineNumber += h : ex.Location.EndLine += h
             Throw New Sql.SyntaxErrorException($"{Project.Carpeta.RutaRelativa(f)}: {ex.Message}")
         End Try
     End Function

@@ -121,7 +121,11 @@ Public Class SydadexFile
                 ' later is parsed on the next read.
                 If Not ExistsNow(FileInfo) Then Return {}
                 Me.ActualizarWatcher()
+                Dim h = 0
                 Try
+                    ' Each statement's location, and a parse error's, names this file and counts its lines from the
+                    ' file's top (the YAML header's lines too), so it can be opened from there.
+                    Dim t = IO.File.ReadAllText(FileInfo.FullName) : h = t.Substring(0, t.Length - t.RemoveYamlHeader.Length).Count(Function(c) c = vbLf)
                     Dim sf = Me.Project?.StrategiesFile
                     ' Other files are parsed against the project's strategies file, if any, with
                     ' RootReplacement passed to the header step and the active environment's
@@ -135,12 +139,11 @@ Public Class SydadexFile
                     Else
                         _Instrucciones = FileInstructions.AllInstructions
                     End If
-                    ' Each statement's location names this file and counts its lines from the file's top
-                    ' (the YAML header's lines too), so it can be opened from there.
-                    Dim t = IO.File.ReadAllText(FileInfo.FullName), h = t.Substring(0, t.Length - t.RemoveYamlHeader.Length).Count(Function(c) c = vbLf)
                     _Instrucciones.ForEach(Sub(ins) If ins.Location IsNot Nothing Then ins.Location.File = FileInfo : ins.Location.LineNumber += h : ins.Location.EndLine += h)
                     Excepcion = Nothing
                 Catch ex As Exception
+                    Dim l = TryCast(ex, SyntaxErrorException)?.Location
+                    If l IsNot Nothing Then l.LineNumber += h : l.EndLine += h
                     Excepcion = ex
                     _Instrucciones = {}
                 End Try

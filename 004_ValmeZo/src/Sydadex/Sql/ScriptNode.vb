@@ -129,10 +129,10 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>Hook for the kinds whose own words change in T-SQL.</summary>
         Protected Overridable Function TranspileText(text As String, context As Object) As String
-            ' CREATE OR ALTER / OR REPLACE VIEW name [AS] SELECT: each dialect's own words, AS before the SELECT.
+            ' CREATE OR ALTER / OR REPLACE VIEW name [AS] SELECT / WITH c AS (...) SELECT: each dialect's own words, AS before the query.
             If Type = InstructionType.CreateView AndAlso Main IsNot Nothing AndAlso Regex.IsMatch(text, "^CREATE\s+OR\s+(ALTER|REPLACE)\s", RegexOptions.IgnoreCase) Then
                 Dim nameEnd = Main.Location.Start + Main.Location.Length - Start
-                If Regex.IsMatch(text.Substring(nameEnd), "^\s*SELECT\b", RegexOptions.IgnoreCase) Then text = text.Insert(nameEnd, " AS")
+                If Regex.IsMatch(text.Substring(nameEnd), "^\s*(SELECT\b|WITH\s+[^\s(]+\s*(\(|AS\s*\())", RegexOptions.IgnoreCase) Then text = text.Insert(nameEnd, " AS")
                 text = Regex.Replace(text, "^CREATE\s+OR\s+(ALTER|REPLACE)\s", If(SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi, "CREATE OR REPLACE ", "CREATE OR ALTER "), RegexOptions.IgnoreCase)
             End If
             Return text

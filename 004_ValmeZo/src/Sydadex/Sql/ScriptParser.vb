@@ -232,11 +232,13 @@ Namespace Global.Sydadex.Sql
             If prev IsNot Nothing AndAlso ((u = "ROLLBACK" AndAlso prev.IsWord("WITH")) OrElse (u = "ALTER" AndAlso prev.IsWord("OR"))) Then Return False
             ' CREATE TABLE IF NOT EXISTS, DROP TABLE IF EXISTS, ADD IF NOT EXISTS ...
             If u = "IF" AndAlso prev IsNot Nothing AndAlso prev.IsWord("TABLE", "INDEX", "SCHEMA", "DATABASE", "ADD", "VIEW", "PROCEDURE", "PROC", "FUNCTION", "SEQUENCE", "TYPE", "TRIGGER", "CONSTRAINT", "COLUMN") Then Return False
-            ' WHERE if(condition) = NO, SELECT if(...): the function IF inside an expression.
-            If u = "IF" AndAlso nxt IsNot Nothing AndAlso nxt.IsSymbol("(") AndAlso prev IsNot Nothing AndAlso (prev.IsWord("SELECT", "WHERE", "AND", "OR", "NOT", "ON", "HAVING", "WHEN", "THEN") OrElse prev.IsSymbol("(") OrElse prev.IsSymbol("=")) Then Return False
+            ' WHERE if(condition) = NO, SELECT if(...): the function IF inside an expression (SET ... ON ends its statement).
+            If u = "IF" AndAlso nxt IsNot Nothing AndAlso nxt.IsSymbol("(") AndAlso prev IsNot Nothing AndAlso (prev.IsWord("SELECT", "WHERE", "AND", "OR", "NOT", "HAVING", "WHEN", "THEN") OrElse (prev.IsWord("ON") AndAlso first <> "SET" AndAlso first <> "ALTER") OrElse prev.IsSymbol("(") OrElse prev.IsSymbol("=")) Then Return False
             If first = "MERGE" Then Return u = "CREATE" OrElse u = "LOAD"
             Select Case u
                 Case "WITH"
+                    ' A view's own WITH (AS WITH c AS (...) SELECT, WITH SCHEMABINDING) goes with the view.
+                    If allowance > 0 AndAlso first = "VIEW" Then Return False
                     ' A common table expression, not a table hint (WITH (NOLOCK)) or an option.
                     Return nxt IsNot Nothing AndAlso nxt.IsName AndAlso i + 2 < T.Count AndAlso (T(i + 2).IsWord("AS") OrElse T(i + 2).IsSymbol("("))
                 Case "ALTER", "DROP"

@@ -73,13 +73,13 @@ Namespace Global.Sydadex.Sql
                     While i < n AndAlso text(i) <> vbLf : i += 1 : End While
                 ElseIf c = "/"c AndAlso i + 1 < n AndAlso text(i + 1) = "*"c Then
                     Dim e = text.IndexOf("*/", i + 2, StringComparison.Ordinal)
-                    If e < 0 Then Throw New Global.Crono.Sql.SyntaxErrorException(ValmeZo.Language.Literals.ThereIsASyntaxError & " /* " & New Location(text, i, 2).ToString)
+                    If e < 0 Then Throw New Global.Crono.Sql.SyntaxErrorException(ValmeZo.Language.Literals.ThereIsASyntaxError & " /*", New Location(text, i, 2))
                     i = e + 2
                 ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso i + 1 < n AndAlso text(i + 1) = "'"c) Then
                     Dim s = i
                     i = If(c = "'"c, i + 1, i + 2)
                     Do
-                        If i >= n Then Throw New Global.Crono.Sql.SyntaxErrorException(ValmeZo.Language.Literals.ThereIsASyntaxError & " ' " & New Location(text, s, 1).ToString)
+                        If i >= n Then Throw New Global.Crono.Sql.SyntaxErrorException(ValmeZo.Language.Literals.ThereIsASyntaxError & " '", New Location(text, s, 1))
                         If text(i) = "'"c Then
                             If i + 1 < n AndAlso text(i + 1) = "'"c Then
                                 i += 2
@@ -96,7 +96,7 @@ Namespace Global.Sydadex.Sql
                     Dim s = i
                     i += 1
                     Do
-                        If i >= n Then Throw New Global.Crono.Sql.SyntaxErrorException(ValmeZo.Language.Literals.ThereIsASyntaxError & " " & c & " " & New Location(text, s, 1).ToString)
+                        If i >= n Then Throw New Global.Crono.Sql.SyntaxErrorException(ValmeZo.Language.Literals.ThereIsASyntaxError & " " & c, New Location(text, s, 1))
                         If text(i) = close Then
                             If i + 1 < n AndAlso text(i + 1) = close Then
                                 i += 2
