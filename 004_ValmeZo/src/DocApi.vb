@@ -37,7 +37,8 @@ Public Class ApiData
                 Dim bi As Sql.IBusinessItem = column.Expression?.BusinessItem
                 ' Only keys present in dic whose business item is a column of mainTable are
                 ' copied. Everything else is dropped.
-                If dic.ContainsKey(key) AndAlso bi.IsColumnFrom(mainTable) Then
+                ' An AutoIncrement column with no value is left out, so the source gives its id.
+                If dic.ContainsKey(key) AndAlso bi.IsColumnFrom(mainTable) AndAlso Not (dic(key) Is Nothing AndAlso column.IsDataAutoIncrement) Then
                     ' Keeps only the last dot-separated segment, with brackets respected, so a
                     ' qualified column name is stored under its bare column name.
                     Dim colname As String = bi.Definition.ColumnName.DividePorPuntosConsiderandoCorchetes.Last
@@ -78,6 +79,16 @@ Public Class ApiData
             Return col.IsNullable
         End If
         Return (Me.Expression?.BusinessItem Is Nothing)
+    End Function
+
+    ''' <summary>
+    ''' Whether the source gives the value of a new row: an identity column of the catalog, or a
+    ''' column the source's schema marks AutoIncrement.
+    ''' </summary>
+    Public Function IsDataAutoIncrement() As Boolean
+        If If(Me.TableColumn?.IsIdentity, False) Then Return True
+        Dim bi As ICommonBusinessItem = Me.Expression?.BusinessItem
+        Return bi IsNot Nothing AndAlso [Try](Function() bi.Catalog.Cast(Of ICommonCatalog).GetSchema(bi.QueryLov).Columns(0).AutoIncrement, False)
     End Function
 
     Public Function TableColumn() As ICommonTableColumn

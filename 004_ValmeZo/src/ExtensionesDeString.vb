@@ -2074,7 +2074,7 @@ Public Module ExtensionesDeString
 
     <Extension()>
     Public Function FreeSqlToSydadexSql(sql As String) As String
-        Return $"SQL `{sql}`"
+        Return $"SQL `{sql.Replace("`", "``")}`"
     End Function
 
     <Extension>

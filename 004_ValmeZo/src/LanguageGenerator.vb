@@ -41,8 +41,9 @@ Public MustInherit Class LanguageGenerator
         If Not data.IsDirectory Then
             Dim Type = GetDataType(Data)
             Dim TypeName = GetLanguageType(Type)
-            ' Only value types are wrapped, since classes already accept null.
-            If data.IsDataNullable AndAlso Not type.IsClass Then Return Nullable(TypeName)
+            ' Only value types are wrapped, since classes already accept null. An AutoIncrement
+            ' column is nullable too, so a new row can leave it to the source.
+            If (data.IsDataNullable OrElse data.IsDataAutoIncrement) AndAlso Not type.IsClass Then Return Nullable(TypeName)
             Return TypeName
         End If
         ' A referenced entity name wins over the name generated from the data itself.

@@ -454,8 +454,9 @@ Public Class RouteString
                 Return Nothing
             End If
             If s.Param IsNot Nothing Then
-                ' A repeated parameter name keeps the value from its later segment.
-                res.AddOrUpdate(s.Param, s.GetParamValue(segment))
+                ' A repeated parameter name keeps the value from its later segment. The value is
+                ' decoded as a path segment is ("Rio%20Tinto" gives "Rio Tinto").
+                res.AddOrUpdate(s.Param, Uri.UnescapeDataString(s.GetParamValue(segment)))
             End If
             pos += 1
         Next

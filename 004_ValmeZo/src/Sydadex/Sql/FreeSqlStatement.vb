@@ -1,7 +1,7 @@
 Namespace Global.Sydadex.Sql
     ''' <summary>
-    ''' SQL `free text` (FreeSqlToSydadexSql): its T-SQL is the text between the backquotes, as it
-    ''' is.
+    ''' SQL `free text` (FreeSqlToSydadexSql): its T-SQL is the text between the backquotes, a
+    ''' doubled backquote standing for one.
     ''' </summary>
     Public Class FreeSqlStatement
         Inherits ScriptNode
@@ -9,7 +9,7 @@ Namespace Global.Sydadex.Sql
         Public Overrides Function Transpile(context As Object) As IEnumerable(Of String)
             Dim t = Text
             Dim open = t.IndexOf("`"c)
-            Return {t.Substring(open + 1, t.LastIndexOf("`"c) - open - 1)}
+            Return {t.Substring(open + 1, t.LastIndexOf("`"c) - open - 1).Replace("``", "`")}
         End Function
     End Class
 End Namespace
