@@ -93,6 +93,7 @@ Namespace Global.Sydadex.Sql
         ''' knows write them: so they are evaluated, and so they reach SQL. IF(condition) is its truth.
         ''' </summary>
         Private ReadOnly Forms As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+            {"COUNTDISTINCT/2", "COUNT(DISTINCT {0})"},
             {"ADDITION/2", "{0} + {1}"}, {"SUBSTRACTION/2", "{0} - {1}"}, {"DIVIDE/2", "1.0 * {0} / NULLIF({1}, 0)"},
             {"PCT/2", "1.0 * ({0} - {1}) / NULLIF({1}, 0)"}, {"PCTVARIANCE/2", "1.0 * ({0} - {1}) / NULLIF({1}, 0)"},
             {"ZEROIFNULL/1", "COALESCE({0}, 0)"}, {"IF/1", "CASE WHEN {0} THEN TRUE ELSE FALSE END"}, {"IIF/1", "CASE WHEN {0} THEN TRUE ELSE FALSE END"}}

@@ -154,6 +154,8 @@ Namespace Global.Sydadex.Sql
                 Dim sql = ExpandBusinessItems(items, ExpressionFunctions.WithForms(col.Expression?.SydadexSql), New HashSet(Of ICommonBusinessItem))
                 If String.IsNullOrWhiteSpace(sql) Then Continue For
                 texts.Add(sql)
+                ' The tables of an argument its form leaves out join too: countdistinct(a, b) counts a over b's FROM.
+                texts.Add(ExpandBusinessItems(items, col.Expression.SydadexSql, New HashSet(Of ICommonBusinessItem)))
                 Dim aggregated = IsAggregated(sql)
                 anyAggregate = anyAggregate OrElse aggregated
                 If Not aggregated AndAlso AliasesIn(sql).Any Then groupBy.Add(sql)
@@ -195,7 +197,7 @@ Namespace Global.Sydadex.Sql
                 Dim names = query.Columns.EmptyIfNull.Select(Function(c) c.Alias).Where(Function(a) Not String.IsNullOrEmpty(a)).ToList
                 Dim calculatedSelect = $"SELECT {String.Join(", ", outer.Select(Function(c) BracketAliases(c, names)))} FROM ({sb}) AS [Q]"
                 sb.Clear.AppendLine($"SELECT{top} * FROM ({calculatedSelect}) AS [F]")
-                If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify), names))
+                If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExpressionFunctions.WithForms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If
             If Not String.IsNullOrWhiteSpace(orderBy) Then sb.AppendLine(orderBy)
             Return sb.ToString

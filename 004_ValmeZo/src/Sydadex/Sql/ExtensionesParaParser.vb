@@ -145,7 +145,7 @@ Namespace Global.Sydadex.Sql
         ''' <summary>
         ''' The name of the first column of the SELECT whose expression does not read: a syntax
         ''' error, or (with a catalog) a name that is no item of the catalog nor a column of its
-        ''' tables (of a calculated column: nor another column of the SELECT). Nothing when every column reads.
+        ''' tables (of a calculated column: no other column of the SELECT). Nothing when every column reads.
         ''' </summary>
         <Extension>
         Public Function ColumnNameWithError(sydadexSql As String, catalog As ICatalog, Optional context As Object = Nothing) As String
@@ -158,9 +158,9 @@ Namespace Global.Sydadex.Sql
                 n.Catalog = catalog
                 For Each nameParts In NamesIn(n)
                     Dim one = New ExpressionNode With {.Kind = ExpressionNode.NodeKind.Name, .Parts = nameParts, .Catalog = catalog}
-                    ' A calculated column names items of the catalog or the other columns of the result.
+                    ' A calculated column reads the other columns of the result, not the items of the catalog no column holds.
                     Dim otherColumn = c.IsCalculated AndAlso stm.Columns.Any(Function(o) o.Alias <> c.Alias AndAlso String.Equals(o.Alias, nameParts.Last, StringComparison.OrdinalIgnoreCase))
-                    If one.BusinessItem Is Nothing AndAlso (c.IsCalculated OrElse one.TableColumns.Count = 0) AndAlso Not otherColumn Then Return c.Alias
+                    If (c.IsCalculated OrElse (one.BusinessItem Is Nothing AndAlso one.TableColumns.Count = 0)) AndAlso Not otherColumn Then Return c.Alias
                 Next
             Next
             Return Nothing

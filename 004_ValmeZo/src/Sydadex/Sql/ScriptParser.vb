@@ -232,8 +232,8 @@ Namespace Global.Sydadex.Sql
             If prev IsNot Nothing AndAlso ((u = "ROLLBACK" AndAlso prev.IsWord("WITH")) OrElse (u = "ALTER" AndAlso prev.IsWord("OR"))) Then Return False
             ' CREATE TABLE IF NOT EXISTS, DROP TABLE IF EXISTS, ADD IF NOT EXISTS ...
             If u = "IF" AndAlso prev IsNot Nothing AndAlso prev.IsWord("TABLE", "INDEX", "SCHEMA", "DATABASE", "ADD", "VIEW", "PROCEDURE", "PROC", "FUNCTION", "SEQUENCE", "TYPE", "TRIGGER", "CONSTRAINT", "COLUMN") Then Return False
-            ' WHERE if(condition) = NO, SELECT if(...): the function IF inside an expression.
-            If u = "IF" AndAlso nxt IsNot Nothing AndAlso nxt.IsSymbol("(") AndAlso prev IsNot Nothing AndAlso (prev.IsWord("SELECT", "WHERE", "AND", "OR", "NOT", "ON", "HAVING", "WHEN", "THEN") OrElse prev.IsSymbol("(") OrElse prev.IsSymbol("=")) Then Return False
+            ' WHERE if(condition) = NO, QUALIFY if(...) = NO, SELECT if(...), CALCULATE if(...): the function IF inside an expression.
+            If u = "IF" AndAlso nxt IsNot Nothing AndAlso nxt.IsSymbol("(") AndAlso prev IsNot Nothing AndAlso (prev.IsWord("SELECT", "WHERE", "QUALIFY", "CALCULATE", "AND", "OR", "NOT", "ON", "HAVING", "WHEN", "THEN") OrElse prev.IsSymbol("(") OrElse prev.IsSymbol("=")) Then Return False
             If first = "MERGE" Then Return u = "CREATE" OrElse u = "LOAD"
             Select Case u
                 Case "WITH"
