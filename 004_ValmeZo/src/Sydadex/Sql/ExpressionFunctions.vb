@@ -91,18 +91,35 @@ Namespace Global.Sydadex.Sql
         ''' <summary>
         ''' The functions of reports and filters (name/arguments), as the operators every database
         ''' knows write them: so they are evaluated, and so they reach SQL. IF(condition) is its truth.
+        ''' Those of calculated columns over the rows of the result (pct(x), rank(ORDER BY x) ...) are
+        ''' window functions (OVER), which only the database answers.
         ''' </summary>
         Private ReadOnly Forms As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
             {"ADDITION/2", "{0} + {1}"}, {"SUBSTRACTION/2", "{0} - {1}"}, {"DIVIDE/2", "1.0 * {0} / NULLIF({1}, 0)"},
             {"PCT/2", "1.0 * ({0} - {1}) / NULLIF({1}, 0)"}, {"PCTVARIANCE/2", "1.0 * ({0} - {1}) / NULLIF({1}, 0)"},
-            {"ZEROIFNULL/1", "COALESCE({0}, 0)"}, {"IF/1", "CASE WHEN {0} THEN TRUE ELSE FALSE END"}, {"IIF/1", "CASE WHEN {0} THEN TRUE ELSE FALSE END"}}
+            {"ZEROIFNULL/1", "COALESCE({0}, 0)"}, {"IF/1", "CASE WHEN {0} THEN TRUE ELSE FALSE END"}, {"IIF/1", "CASE WHEN {0} THEN TRUE ELSE FALSE END"},
+            {"PCT/1", "1.0 * {0} / NULLIF(SUM({0}) OVER (), 0)"}, {"MARGIN/2", "1.0 * ({0} - {1}) / NULLIF({0}, 0)"},
+            {"RANK/0 ORDER BY", "RANK() OVER ({0})"}, {"PCTRANK/0 ORDER BY", "PERCENT_RANK() OVER ({0})"},
+            {"QUANTILE/1 ORDER BY", "NTILE({0}) OVER ({1})"}, {"PERCENTILE/0 ORDER BY", "NTILE(100) OVER ({0})"},
+            {"ABC/1", "CASE {0} WHEN 1 THEN 'A' WHEN 2 THEN 'B' WHEN 3 THEN 'C' END"},
+            {"RUNNINGSUM/1 ORDER BY", "SUM({0}) OVER ({1} ROWS UNBOUNDED PRECEDING)"},
+            {"RUNNINGPCT/1 ORDER BY", "1.0 * SUM({0}) OVER ({1} ROWS UNBOUNDED PRECEDING) / NULLIF(SUM({0}) OVER (), 0)"}}
+
+        ''' <summary>
+        ''' The key of a call in Forms: name/count of arguments, and ORDER BY when its last argument
+        ''' is one (f(x ORDER BY y) is F/1 ORDER BY, its order the last of the form's arguments).
+        ''' </summary>
+        Private Function FormKey(name As String, args As List(Of ExpressionNode)) As String
+            Dim ordered = args.Count > 0 AndAlso args.Last.Op = "ORDER BY"
+            Return $"{name}/{args.Count + If(ordered, -1, 0)}{If(ordered, " ORDER BY", "")}"
+        End Function
 
         ''' <summary>The expression with the functions of Forms written as their forms (itself when it has none).</summary>
         Friend Function WithForms(n As ExpressionNode) As ExpressionNode
             If n Is Nothing Then Return Nothing
             Dim args = n.Args.Select(AddressOf WithForms).ToList
             Dim form As String = Nothing
-            If n.Kind = ExpressionNode.NodeKind.Function AndAlso Forms.TryGetValue($"{n.Op}/{args.Count}", form) Then Return ExpressionParser.Parse("(" & String.Format(form, args.Select(Function(x) $"({x.SydadexSql})").ToArray) & ")")
+            If n.Kind = ExpressionNode.NodeKind.Function AndAlso Forms.TryGetValue(FormKey(n.Op, args), form) Then Return ExpressionParser.Parse("(" & String.Format(form, args.Select(Function(x) If(x.Op = "ORDER BY", x.SydadexSql, $"({x.SydadexSql})")).ToArray) & ")")
             If args.SequenceEqual(n.Args) Then Return n
             Return New ExpressionNode With {.Kind = n.Kind, .Op = n.Op, .Name = n.Name, .Parts = n.Parts, .Constant = n.Constant, .QueryText = n.QueryText, .Catalog = n.Catalog, .Args = args}
         End Function
@@ -217,7 +234,7 @@ Namespace Global.Sydadex.Sql
                         Case Else : Return values.OrderBy(Function(v) v, Comparer(Of Object).Create(AddressOf ExpressionNode.Compare)).LastOrDefault
                     End Select
                 Case Else
-                    If Forms.ContainsKey($"{name}/{a.Count}") Then Return WithForms(node).Evaluate(dic, q, row, depth + 1)
+                    If Forms.ContainsKey(FormKey(name, a)) Then Return WithForms(node).Evaluate(dic, q, row, depth + 1)
                     Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {node.Op}()")
             End Select
         End Function

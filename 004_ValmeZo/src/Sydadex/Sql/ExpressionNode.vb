@@ -30,7 +30,7 @@ Namespace Global.Sydadex.Sql
         Public Property Parts As List(Of String)
         Public Property Constant As Object
         Public Property Args As New List(Of ExpressionNode)
-        ''' <summary>Text of a sub-query.</summary>
+        ''' <summary>Text of a sub-query, or the window of a function (f(x) OVER (window)).</summary>
         Public Property QueryText As String
 
         Public Shared Function FromValue(value As Object) As ExpressionNode
@@ -109,12 +109,15 @@ Namespace Global.Sydadex.Sql
                 Case NodeKind.Query
                     Return $"({QueryText})"
                 Case NodeKind.List
+                    If Op = "ORDER BY" Then Return $"ORDER BY {String.Join(", ", Args.Select(Function(a) a.SydadexSql))}"
                     Return $"({String.Join(", ", Args.Select(Function(a) a.SydadexSql))})"
                 Case NodeKind.Function
                     If Op.Equals("CAST", StringComparison.OrdinalIgnoreCase) AndAlso Args.Count = 2 AndAlso Args(1).Kind = NodeKind.Constant Then
                         Return $"{Op}({Args(0).SydadexSql} AS {Args(1).Constant})"
                     End If
-                    Return $"{Op}({If(Name = "DISTINCT", "DISTINCT ", "")}{String.Join(", ", Args.Select(Function(a) a.SydadexSql))})"
+                    ' The ORDER BY of f(x ORDER BY y) follows the arguments without a comma.
+                    Dim argsText = String.Concat(Args.Select(Function(a, i) If(i = 0, "", If(a.Op = "ORDER BY", " ", ", ")) & a.SydadexSql))
+                    Return $"{Op}({If(Name = "DISTINCT", "DISTINCT ", "")}{argsText}){If(QueryText Is Nothing, "", $" OVER ({QueryText})")}"
                 Case NodeKind.Case
                     Dim sb As New System.Text.StringBuilder("CASE")
                     Dim i = 0
@@ -137,6 +140,8 @@ Namespace Global.Sydadex.Sql
                             Return $"NOT {Wrap(Args(0), 3)}"
                         Case "EXISTS", "IS IN", "IS NOT IN"
                             Return $"{Op} {Args(0).SydadexSql}"
+                        Case "DESC"
+                            Return $"{Args(0).SydadexSql} DESC"
                         Case Else
                             Return $"{Op}{Wrap(Args(0), 7)}"
                     End Select

@@ -4,7 +4,8 @@ Namespace Global.Sydadex.Sql
     ''' Reads an expression: OR, AND, NOT, comparisons (=, &lt;&gt;, !=, &lt;, &gt;, &lt;=, &gt;=,
     ''' [NOT] LIKE, [NOT] IN, [NOT] BETWEEN, IS [NOT] NULL), + - &amp; ||, * / %, unary - and ~,
     ''' literals ('text', N'text', numbers, TRUE, FALSE, YES, NO, NULL), @variables, dotted names, function
-    ''' calls, CASE, EXISTS (SELECT ...), (SELECT ...) and lists (a, b, c).
+    ''' calls (f(x ORDER BY y DESC), f(...) OVER (window)), CASE, EXISTS (SELECT ...), (SELECT ...) and
+    ''' lists (a, b, c).
     ''' </summary>
     Friend Class ExpressionParser
 
@@ -306,13 +307,17 @@ Namespace Global.Sydadex.Sql
                             fn.Args.Add(ExpressionNode.FromValue(Source.Substring(typeStart, Tok().Start - typeStart).Trim))
                         ElseIf Not IsSym(0, ")") Then
                             If IsWord(0, "DISTINCT") Then P += 1 : fn.Name = "DISTINCT"
-                            fn.Args.Add(ParseOr())
+                            If Not IsOrderBy() Then fn.Args.Add(ParseOr())
                             While IsSym(0, ",")
                                 P += 1
                                 fn.Args.Add(ParseOr())
                             End While
+                            ' f(x ORDER BY y DESC): the order is the last argument.
+                            If IsOrderBy() Then fn.Args.Add(ParseOrderBy())
                         End If
                         ExpectSym(")")
+                        ' f(...) OVER (window): the window is kept as written.
+                        If IsWord(0, "OVER") AndAlso IsSym(1, "(") Then P += 1 : fn.QueryText = ParseSubquery().QueryText
                         ' EXPRESSION_LIST (a, b): the SDL of a list of values read as a list.
                         If fn.Op.Equals("EXPRESSION_LIST", StringComparison.OrdinalIgnoreCase) Then Return New ExpressionNode With {.Kind = ExpressionNode.NodeKind.List, .Args = fn.Args}
                         Return fn
@@ -324,6 +329,27 @@ Namespace Global.Sydadex.Sql
                 Case Else
                     Throw Fail(tk.Text)
             End Select
+        End Function
+
+        Private Function IsOrderBy() As Boolean
+            Return IsWord(0, "ORDER") AndAlso IsWord(1, "BY")
+        End Function
+
+        ''' <summary>ORDER BY x [ASC|DESC], ...: the list of its items, DESC x for one in descending order.</summary>
+        Private Function ParseOrderBy() As ExpressionNode
+            P += 2
+            Dim node As New ExpressionNode With {.Kind = ExpressionNode.NodeKind.List, .Op = "ORDER BY"}
+            Do
+                Dim item = ParseOr()
+                If IsWord(0, "DESC") Then
+                    P += 1 : item = Un("DESC", item)
+                ElseIf IsWord(0, "ASC") Then
+                    P += 1
+                End If
+                node.Args.Add(item)
+                If Not IsSym(0, ",") Then Return node
+                P += 1
+            Loop
         End Function
 
         Private Function ParseCase() As ExpressionNode
