@@ -78,7 +78,7 @@ Public Module ExtensionesDeSydadexXml
 
     ''' <summary>
     ''' The expression an attribute text stands for. Plain words, names and paths of HTML
-    ''' attributes ("container", "page.html", "/css/site.css", "#top") and texts that are no
+    ''' attributes ("container", "page.html", "/css/site.css", "#top", "river/C%C3%A1diz.html") and texts that are no
     ''' valid expression are taken as literals; "'text'", "@variable", numbers, TRUE/FALSE/NULL,
     ''' function calls and queries are expressions.
     ''' </summary>
@@ -91,7 +91,7 @@ Public Module ExtensionesDeSydadexXml
         End Try
     End Function
 
-    Private ReadOnly PlainText As New Text.RegularExpressions.Regex("^(?!(?i:true|false|null)$)[#/.]?[A-Za-z_][\w\-./#:]*$")
+    Private ReadOnly PlainText As New Text.RegularExpressions.Regex("^(?!(?i:true|false|null)$)[#/.]?[A-Za-z_][\w\-./#:%]*$")
 
     Private Function IsPlainText(value As String) As Boolean
         Return PlainText.IsMatch(value.Trim)

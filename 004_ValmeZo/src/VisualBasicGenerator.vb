@@ -197,7 +197,7 @@ Public Class VisualBasicGenerator
 			nameType = "String"
 		End If
 
-		If dt.DirectoryKind = ApiDirectoryKind.ObjectArray Then
+		If dt.DirectoryKind = ApiDirectoryKind.ObjectArray AndAlso met = HttpMethod.Get Then
 			nameType = ArrayType(nameType)
 		End If
 
