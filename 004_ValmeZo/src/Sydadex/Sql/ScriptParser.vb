@@ -136,6 +136,7 @@ Namespace Global.Sydadex.Sql
                     If IsWordAt(1, "PROCEDURE", "PROC") Then Return ParseRoutine(InstructionType.CreateProcedure, 2)
                     If IsWordAt(1, "FUNCTION") Then Return ParseRoutine(InstructionType.CreateFunction, 2)
                     If IsWordAt(1, "TRIGGER") Then Return ParseRoutine(InstructionType.Triggers, 2)
+                    If IsWordAt(1, "VIEW") Then Return ParseSimple(InstructionType.Alter, Nothing, "VIEW")
                     If IsWordAt(1, "INDEX") Then
                         Dim n = ParseSimple(InstructionType.Alter)
                         If n.Text.ToUpperInvariant.Contains("REBUILD") Then n.Type = InstructionType.RebuildIndexes
@@ -224,8 +225,8 @@ Namespace Global.Sydadex.Sql
             Dim nxt = If(i + 1 < T.Count, T(i + 1), Nothing)
             ' dwh.Load, l.Update: a name after a dot is a part of a name.
             If prev IsNot Nothing AndAlso prev.IsSymbol(".") Then Return False
-            ' ON DELETE CASCADE, AFTER INSERT, UPDATE, UNION ALL SELECT, GRANT EXECUTE ...: clauses.
-            If prev IsNot Nothing AndAlso {"INSERT", "UPDATE", "DELETE"}.Contains(u) AndAlso prev.IsWord("ON", "FOR", "AFTER", "OF", "GRANT", "DENY", "REVOKE") Then Return False
+            ' ON DELETE CASCADE, AFTER INSERT, UPDATE, UNION ALL SELECT, GRANT EXECUTE ...: clauses (SET ... ON ends its statement).
+            If prev IsNot Nothing AndAlso {"INSERT", "UPDATE", "DELETE"}.Contains(u) AndAlso (prev.IsWord("FOR", "AFTER", "OF", "GRANT", "DENY", "REVOKE") OrElse (prev.IsWord("ON") AndAlso first <> "SET")) Then Return False
             If prev IsNot Nothing AndAlso {"SELECT", "EXEC", "EXECUTE"}.Contains(u) AndAlso prev.IsWord("UNION", "ALL", "EXCEPT", "INTERSECT", "FOR", "GRANT", "DENY", "REVOKE") Then Return False
             If prev IsNot Nothing AndAlso prev.IsSymbol(",") AndAlso u <> "SELECT" Then Return False
             ' ... WITH ROLLBACK IMMEDIATE, CREATE OR ALTER ...: the same statement.
@@ -242,10 +243,13 @@ Namespace Global.Sydadex.Sql
                     ' A common table expression, not a table hint (WITH (NOLOCK)) or an option.
                     Return nxt IsNot Nothing AndAlso nxt.IsName AndAlso i + 2 < T.Count AndAlso (T(i + 2).IsWord("AS") OrElse T(i + 2).IsSymbol("("))
                 Case "ALTER", "DROP"
-                    Return nxt IsNot Nothing AndAlso ObjectKinds.Contains(nxt.Text) AndAlso first <> "ALTER"
+                    Return nxt IsNot Nothing AndAlso ObjectKinds.Contains(nxt.Text) AndAlso (first <> "ALTER" OrElse nxt.IsWord("TABLE", "VIEW", "PROCEDURE", "PROC", "FUNCTION", "DATABASE", "SCHEMA", "SEQUENCE", "TRIGGER"))
                 Case "SET"
                     If allowance > 0 AndAlso first = "UPDATE" Then allowance -= 1 : Return False
                     Return nxt IsNot Nothing AndAlso (nxt.Kind = SqlTokenKind.Variable OrElse SetOptions.Contains(nxt.Text))
+                Case "FETCH"
+                    ' OFFSET n ROWS FETCH NEXT n ROWS ONLY, FETCH FIRST n ROWS ONLY: a clause of the query.
+                    Return Not (prev.IsWord("ROW", "ROWS") OrElse (i + 3 < T.Count AndAlso (T(i + 2).IsWord("ROW", "ROWS") OrElse T(i + 3).IsWord("ROW", "ROWS"))))
                 Case "OPEN", "CLOSE"
                     Return nxt Is Nothing OrElse Not nxt.IsSymbol("(")
                 Case "SELECT", "EXEC", "EXECUTE"
@@ -265,7 +269,7 @@ Namespace Global.Sydadex.Sql
         ''' <summary>Index of the token after the statement that begins at from.</summary>
         Private Function FindEnd(from As Integer, first As String) As Integer
             Dim depth = 0, caseDepth = 0
-            Dim allowance = If(first = "UPDATE" OrElse first = "INSERT" OrElse first = "LOAD" OrElse first = "VIEW" OrElse first = "WITH" OrElse first = "QUERY", 1, 0)
+            Dim allowance = If(first = "UPDATE" OrElse first = "INSERT" OrElse first = "LOAD" OrElse first = "VIEW" OrElse first = "WITH" OrElse (first = "QUERY" AndAlso T(from).IsWord("WITH")), 1, 0)
             Dim i = from
             While i < T.Count
                 Dim tk = T(i)
@@ -285,6 +289,8 @@ Namespace Global.Sydadex.Sql
                         i += 1
                         Continue While
                     End If
+                    ' INSERT ... VALUES (...): a SELECT after it is a statement of its own.
+                    If first = "INSERT" AndAlso tk.IsWord("VALUES") Then allowance = 0
                     If tk.IsWord("CASE") Then
                         caseDepth += 1
                     ElseIf tk.IsWord("END") AndAlso caseDepth > 0 Then
