@@ -278,7 +278,7 @@ Public Class Query
             Dim colSql = col.SydadexSql()
 
             If Not col.Alias.IsNullOrEmpty() Or showBundledColumns Then
-                colSql &= $" AS [{col.AliasInterno}]"
+                colSql &= $" AS [{col.AliasInterno.Replace("]", "]]")}]"
             End If
             If showBundledColumns Then
                 colSql &= $" {col.ActualBundle().SydadexSql()}"

@@ -143,11 +143,13 @@ Namespace Global.Sydadex.Sql
             ' Calculated columns and the final filter (QUALIFY) read the columns of the result by
             ' their aliases: the query then reads them from the SELECT of the catalog's tables.
             Dim outer As New List(Of String)
+            Dim calculated As New List(Of String)
             Dim anyCalculated = False
             For Each col In query.Columns.EmptyIfNull
                 Dim [alias] = $"[{If(col.Alias, "").Replace("]", "]]")}]"
                 If col.IsCalculated Then
-                    outer.Add($"{ExpressionFunctions.WithForms(col.Expression.SydadexSqlWithoutGuids)} AS {[alias]}")
+                    calculated.Add($"{ExpressionFunctions.WithForms(col.Expression.SydadexSqlWithoutGuids)} AS {[alias]}")
+                    outer.Add([alias])
                     anyCalculated = True
                     Continue For
                 End If
@@ -169,7 +171,8 @@ Namespace Global.Sydadex.Sql
             Dim where = ExpandBusinessItems(items, ExpressionFunctions.WithForms(query.Predicates?.SydadexSql), New HashSet(Of ICommonBusinessItem))
             If Not String.IsNullOrWhiteSpace(where) Then conditions.Add(where) : texts.Add(where)
             Dim qualify = ClauseOf(query.SydadexSql, "QUALIFY", "ORDER")
-            Dim wrapped = anyCalculated OrElse qualify IsNot Nothing
+            Dim topWindow = TopWindowOf(query.SydadexSql)
+            Dim wrapped = anyCalculated OrElse qualify IsNot Nothing OrElse topWindow IsNot Nothing
             Dim orderBy = OrderByOf(query.SydadexSql)
             If wrapped Then
                 orderBy = ExtensionesDeCatalogo.RemoveGuids(Nothing, orderBy)
@@ -186,7 +189,7 @@ Namespace Global.Sydadex.Sql
             Next
 
             Dim sb As New Text.StringBuilder
-            Dim top = If(query.IsTop, $" TOP ({query.TopLimit}){If(query.IsPercent, " PERCENT", "")}", "")
+            Dim top = If(query.IsTop AndAlso topWindow Is Nothing, $" TOP ({query.TopLimit}){If(query.IsPercent, " PERCENT", "")}", "")
             sb.Append("SELECT")
             If query.IsSelectDistinct OrElse (Not query.IsSelectAll AndAlso OrdersBySelected(orderBy, selected, query)) Then sb.Append(" DISTINCT")
             If Not wrapped Then sb.Append(top)
@@ -197,7 +200,14 @@ Namespace Global.Sydadex.Sql
             If anyAggregate AndAlso groupBy.Count > 0 Then sb.AppendLine("GROUP BY " & String.Join(", ", groupBy.Distinct))
             If wrapped Then
                 Dim names = query.Columns.EmptyIfNull.Select(Function(c) c.Alias).Where(Function(a) Not String.IsNullOrEmpty(a)).ToList
-                Dim calculatedSelect = $"SELECT {String.Join(", ", outer.Select(Function(c) BracketAliases(c, names)))} FROM ({sb}) AS [Q]"
+                ' Each calculated column is read over the columns before it, calculated ones too.
+                Dim calculatedFrom = sb.ToString
+                For Each c In calculated
+                    calculatedFrom = $"SELECT [Q].*, {BracketAliases(c, names)} FROM ({calculatedFrom}) AS [Q]"
+                Next
+                ' TOP n OVER (window): the first n rows of each partition, in the window's order.
+                If topWindow IsNot Nothing Then calculatedFrom = $"SELECT [Q].*, ROW_NUMBER() OVER ({BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, topWindow), names)}) AS [Q_Top] FROM ({calculatedFrom}) AS [Q]"
+                Dim calculatedSelect = $"SELECT {String.Join(", ", outer)} FROM ({calculatedFrom}) AS [Q]{If(topWindow Is Nothing, "", $" WHERE [Q_Top] <= {query.TopLimit}")}"
                 sb.Clear.AppendLine($"SELECT{top} * FROM ({calculatedSelect}) AS [F]")
                 If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExpressionFunctions.WithForms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If
@@ -371,6 +381,26 @@ Namespace Global.Sydadex.Sql
                                  If item.Count = 1 AndAlso query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, Identifier.Unbracket(item(0).Text), StringComparison.OrdinalIgnoreCase)) Then Return True
                                  Return selected.Any(Function(s) String.Equals(compact(SqlToken.TryTokenize(s).EmptyIfNull), compact(item), StringComparison.OrdinalIgnoreCase))
                              End Function)
+        End Function
+
+        ''' <summary>
+        ''' The window of TOP n [PERCENT] OVER (window) of the main SELECT of a text, or Nothing.
+        ''' </summary>
+        Private Function TopWindowOf(sql As String) As String
+            Dim tokens = SqlToken.TryTokenize(sql)
+            If tokens Is Nothing Then Return Nothing
+            Dim i = tokens.FindIndex(Function(t) t.IsWord("TOP"))
+            If i < 1 OrElse Not tokens(i - 1).IsWord("SELECT", "DISTINCT", "ALL") Then Return Nothing
+            i += If(i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("("), 4, 2)
+            If i < tokens.Count AndAlso tokens(i).IsWord("PERCENT") Then i += 1
+            If i + 1 >= tokens.Count OrElse Not tokens(i).IsWord("OVER") OrElse Not tokens(i + 1).IsSymbol("(") Then Return Nothing
+            Dim depth = 0
+            For k = i + 1 To tokens.Count - 1
+                If tokens(k).IsSymbol("(") Then depth += 1
+                If tokens(k).IsSymbol(")") Then depth -= 1
+                If depth = 0 Then Return sql.Substring(tokens(i + 1).End, tokens(k).Start - tokens(i + 1).End)
+            Next
+            Return Nothing
         End Function
 
         ''' <summary>

@@ -41,9 +41,8 @@ Namespace Global.Sydadex.Sql
         Friend Shared Function Unbracket(p As String) As String
             If p Is Nothing Then Return String.Empty
             p = p.Trim
-            If p.Length >= 2 AndAlso ((p.StartsWith("[") AndAlso p.EndsWith("]")) OrElse (p.StartsWith("""") AndAlso p.EndsWith(""""))) Then
-                Return p.Substring(1, p.Length - 2)
-            End If
+            If p.Length >= 2 AndAlso p.StartsWith("[") AndAlso p.EndsWith("]") Then Return p.Substring(1, p.Length - 2).Replace("]]", "]")
+            If p.Length >= 2 AndAlso p.StartsWith("""") AndAlso p.EndsWith("""") Then Return p.Substring(1, p.Length - 2).Replace("""""", """")
             Return p
         End Function
 

@@ -59,6 +59,16 @@ Namespace Global.Sydadex.Sql
                     i += 1
                 End If
                 If i < tokens.Count AndAlso tokens(i).IsWord("PERCENT") Then r.Percent = True : i += 1
+                ' TOP n OVER (PARTITION BY g ORDER BY o): the window is no column.
+                If i + 1 < tokens.Count AndAlso tokens(i).IsWord("OVER") AndAlso tokens(i + 1).IsSymbol("(") Then
+                    i += 1
+                    Dim d = 0
+                    Do
+                        If tokens(i).IsSymbol("(") Then d += 1
+                        If tokens(i).IsSymbol(")") Then d -= 1
+                        i += 1
+                    Loop While d > 0 AndAlso i < tokens.Count
+                End If
                 If i < tokens.Count AndAlso tokens(i).IsWord("WITH") Then i += 2
             End If
             Dim cur As New List(Of SqlToken)
