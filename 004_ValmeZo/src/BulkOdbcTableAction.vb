@@ -40,8 +40,9 @@ Public Class BulkOdbcTableAction
 
         If Me.BulkAction.SkipEmptyTables Then
             ' Replacements are applied only to the name used for counting rows; a SELECT is counted
-            ' as a derived table.
+            ' as a derived table, with the parameters' values as the load reads it.
             Dim myTempTable = Me.SourceTableName.ApplyReplacements(engine)
+            If myTempTable.IsValidSelect AndAlso Not params.IsNullOrEmpty Then myTempTable = myTempTable.CronoDeserialize(Of ICronoConsulta)().ApplyVariables(params, Dialect)
             Dim sourceRowCount = Me.SourceConnection.GetRowsCount(If(myTempTable.IsValidSelect, $"({myTempTable}) t", myTempTable))
             If sourceRowCount = 0 Then
                 Me.Logger.WriteLine(String.Format(Language.Literals.TheTableParameterBetweenQuotesNotHaveRecordsBulkIsOmited, Me.SourceTableName))

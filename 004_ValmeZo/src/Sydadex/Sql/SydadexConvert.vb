@@ -47,7 +47,7 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' Literal SQL del valor: NULL, N'texto' con las comillas dobladas ('texto' en Ansi), fechas ISO 8601,
-        ''' 1/0 para booleanos, números en formato invariante y 0x... para binarios.
+        ''' 1/0 para booleanos (TRUE/FALSE en Ansi), números en formato invariante y 0x... para binarios.
         ''' </summary>
         Public Shared Function ToSQL(value As Object, Optional dialect As SqlDialect = SqlDialect.Anything) As String
             If value Is Nothing OrElse TypeOf value Is DBNull Then Return "NULL"
@@ -61,7 +61,7 @@ Namespace Global.Sydadex.Sql
                 Case TypeOf value Is TimeSpan
                     Return $"'{DirectCast(value, TimeSpan).ToString("c", CultureInfo.InvariantCulture)}'"
                 Case TypeOf value Is Boolean
-                    Return If(CBool(value), "1", "0")
+                    Return If(dialect = SqlDialect.Ansi, If(CBool(value), "TRUE", "FALSE"), If(CBool(value), "1", "0"))
                 Case TypeOf value Is Byte()
                     Return "0x" & Convert.ToHexString(DirectCast(value, Byte()))
                 Case TypeOf value Is [Enum]
