@@ -45,7 +45,7 @@ Public Class CatalogQueryTests
     End Function
 
     ''' <summary>The catalog as the catalog editor builds it, initialized.</summary>
-    Protected Shared Function Catalog() As CommonCatalog
+    Friend Shared Function Catalog() As CommonCatalog
         Assert.True(Schema.Value)
         Dim cat As New CommonCatalog With {
             .Name = "Ventas", .DataSource = Source(), .Dialect = SqlDialect.Ansi, .LocalAuthenticationMode = SydadexAuthenticationMode.None,

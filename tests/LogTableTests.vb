@@ -28,7 +28,7 @@ Public Class LogTableTests
 
         Assert.ThrowsAny(Of Exception)(Sub() Call New EngineContext().Execute(action))
         Assert.Null(action.DbLogId)
-        Dim start = CronoSqlExecutionRequest.AllRequests.Last(Function(r) r.CronoSql.Contains("[logtests]"))
+        Dim start = CronoSqlExecutionRequest.AllRequests.Last(Function(r) r.CronoSql IsNot Nothing AndAlso r.CronoSql.Contains("[logtests]"))
         ' The insert and SELECT SCOPE_IDENTITY() reach the connection as one command, so they share a scope.
         Assert.Equal(Assert.Single(start.CronoSql.Transpile()), start.SQL)
         Assert.Equal("INSERT [logtests].[Log] ([StartDate], [Description]) SELECT 'date', 'SELECT 1' SELECT SCOPE_IDENTITY();", TSql(start))
@@ -37,7 +37,7 @@ Public Class LogTableTests
         action.DbLogId = 7
         action.RowCount = 3
         Assert.ThrowsAny(Of Exception)(Sub() log.LogEnd(action))
-        Dim [end] = CronoSqlExecutionRequest.AllRequests.Last(Function(r) r.CronoSql.Contains("[logtests]"))
+        Dim [end] = CronoSqlExecutionRequest.AllRequests.Last(Function(r) r.CronoSql IsNot Nothing AndAlso r.CronoSql.Contains("[logtests]"))
         ' The run failed (no driver), so the end row takes the error too.
         Assert.StartsWith("UPDATE [logtests].[Log] SET [EndDate] = 'date', [RowsCount] = 3, [MessageError] = 'ERROR: ", TSql([end]))
         Assert.EndsWith("' WHERE [Id] = 7", TSql([end]))

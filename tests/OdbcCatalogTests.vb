@@ -10,17 +10,10 @@ Imports ValmeZo
 Public Class OdbcCatalogTests
     Inherits OdbcDatabaseTests
 
-    ''' <summary>The catalog of the catalog query tests.</summary>
-    Private MustInherit Class Catalogs
-        Inherits CatalogQueryTests
-        Shared Function Ventas() As CommonCatalog
-            Return Catalog()
-        End Function
-    End Class
 
     <Fact>
     Public Sub BusinessItemsOfAnOdbcCatalogTakeTheTypeOfTheirColumn()
-        Dim items = Catalogs.Ventas().AllBusinessItems.ToDictionary(Function(bi) bi.Name)
+        Dim items = CatalogQueryTests.Catalog().AllBusinessItems.ToDictionary(Function(bi) bi.Name)
         Assert.Equal(GetType(Decimal), items("Importe").GetDataType)
         Assert.Equal(GetType(Date), items("Fecha").GetDataType)
     End Sub

@@ -11,12 +11,6 @@ Imports ValmeZo
 Public Class ReportCommandsTests
     Inherits OdbcDatabaseTests
 
-    Private MustInherit Class Catalogs
-        Inherits CatalogQueryTests
-        Shared Function Ventas() As CommonCatalog
-            Return Catalog()
-        End Function
-    End Class
 
     Private Shared Function Rows(cat As ICommonCatalog, sql As String) As IEnumerable(Of String)
         Return cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext)).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray))
@@ -24,7 +18,7 @@ Public Class ReportCommandsTests
 
     <Fact>
     Public Sub CountDistinctOfADimensionCountsItOverTheTablesOfTheMeasure()
-        Dim cat = Catalogs.Ventas()
+        Dim cat = CatalogQueryTests.Catalog()
         Dim items = cat.AllBusinessItems.ToDictionary(Function(bi) bi.Name)
         Dim query As New Query(cat)
         query.Columns.AddColumna(items("Pais"))
@@ -41,7 +35,7 @@ Public Class ReportCommandsTests
 
     <Fact>
     Public Sub AnInvertedPredicateRunsInTheFinalFilterAndInACalculatedColumn()
-        Dim cat = Catalogs.Ventas()
+        Dim cat = CatalogQueryTests.Catalog()
         Dim query As New Query(cat, "SELECT [Ciudad], [Importe] AS [Total], CALCULATE if([Total] > 50) AS [Grande] FROM DATABASE [Ventas]")
         query.FinalFilter = New ExpressionFilterable("if([Total] > 50) = NO".ToExpression(Nothing))
         Assert.Equal({"Madrid|42.00|0"}, Rows(cat, query.SydadexSql))
@@ -52,7 +46,7 @@ Public Class ReportCommandsTests
 
     <Fact>
     Public Sub ACalculatedColumnNamingAnItemNoColumnHoldsIsDisabled()
-        Dim cat = Catalogs.Ventas()
+        Dim cat = CatalogQueryTests.Catalog()
         Dim query As New Query(cat, "SELECT [Ciudad], [Importe] AS [Total], CALCULATE [Total] * 2 AS [Doble], CALCULATE [Cantidad] * 2 AS [Mal] FROM DATABASE [Ventas]")
         query.DisableColumnsWithErrors()
         Assert.Equal({"Ciudad", "Total", "Doble"}, query.Columns.Where(Function(c) c.IsEnabled).Select(Function(c) c.Alias))

@@ -11,12 +11,6 @@ Imports ValmeZo
 Public Class ReportDesignerProbeTests
     Inherits OdbcDatabaseTests
 
-    Private MustInherit Class Catalogs
-        Inherits CatalogQueryTests
-        Shared Function Ventas() As CommonCatalog
-            Return Catalog()
-        End Function
-    End Class
 
     Private Shared Function Rows(cat As ICommonCatalog, query As Query) As IEnumerable(Of String)
         Return cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows.Cast(Of DataRow).
@@ -38,7 +32,7 @@ Public Class ReportDesignerProbeTests
 
     <Fact>
     Public Sub ARankingOrderedByTheColumnOfThePercentageOfTheTotalRuns()
-        Dim cat = Catalogs.Ventas()
+        Dim cat = CatalogQueryTests.Catalog()
         Dim query = QueryWith(cat, "pct([Importe])")
         Dim c = query.NewColumn
         c.AutomaticAlias = True
@@ -51,7 +45,7 @@ Public Class ReportDesignerProbeTests
 
     <Fact>
     Public Sub AColumnNamedAfterARenamedColumnWithABlankKeepsItsName()
-        Dim cat = Catalogs.Ventas()
+        Dim cat = CatalogQueryTests.Catalog()
         Dim query = QueryWith(cat, "[Importe] * 2")
         Assert.NotEmpty(Rows(cat, query))
         query.Columns.Single(Function(c) c.Alias = "Importe").Alias = "Total ventas"
@@ -63,7 +57,7 @@ Public Class ReportDesignerProbeTests
 
     <Fact>
     Public Sub TheTopFilterGivesTheFirstRowsOfEachGroupInItsOrder()
-        Dim cat = Catalogs.Ventas()
+        Dim cat = CatalogQueryTests.Catalog()
         Dim items = cat.AllBusinessItems.ToDictionary(Function(bi) bi.Name)
         Dim query As New Query(cat)
         For Each itemName In {"Ciudad", "Cliente", "Importe"}

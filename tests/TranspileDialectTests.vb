@@ -10,19 +10,12 @@ Imports ValmeZo
 Public Class TranspileDialectTests
     Inherits OdbcDatabaseTests
 
-    ''' <summary>The catalog of the catalog query tests.</summary>
-    Private MustInherit Class Catalogs
-        Inherits CatalogQueryTests
-        Shared Function Ventas() As CommonCatalog
-            Return Catalog()
-        End Function
-    End Class
 
     <Theory>
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC", "Sevilla Madrid Lyon")>
     <InlineData("SELECT [Cliente] FROM DATABASE [Ventas] ORDER BY [Ciudad], [Cliente]", "Eva Adela Alba Ana Amparo Andrés Luis")>
     Public Sub ACatalogQueryIsDistinctOnlyWhenItOrdersByItsOwnColumns(sql As String, expected As String)
-        Dim cat = Catalogs.Ventas()
+        Dim cat = CatalogQueryTests.Catalog()
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
         Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub

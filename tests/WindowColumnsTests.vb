@@ -13,12 +13,6 @@ Imports ValmeZo
 Public Class WindowColumnsTests
     Inherits OdbcDatabaseTests
 
-    Private MustInherit Class Catalogs
-        Inherits CatalogQueryTests
-        Shared Function Ventas() As CommonCatalog
-            Return Catalog()
-        End Function
-    End Class
 
     <Theory>
     <InlineData("pct([Importe])", "1.0 * [Importe] / NULLIF(SUM([Importe]) OVER (), 0) AS [pct(Importe)]",
@@ -38,7 +32,7 @@ Public Class WindowColumnsTests
     <InlineData("margin([Importe], [IdCliente])", "1.0 * ([Importe] - [IdCliente]) / NULLIF([Importe], 0) AS [Margin]",
                 "1.0 * (SUM(p.importe) - c.id) / SUM(p.importe)")>
     Public Sub AColumnOfACommandIsNamedWrittenAsTSqlAndGivesWhatItsWindowFunctionGivesOnTheDatabase(formula As String, tsql As String, window As String)
-        Dim cat = Catalogs.Ventas()
+        Dim cat = CatalogQueryTests.Catalog()
         Dim items = cat.AllBusinessItems.ToDictionary(Function(bi) bi.Name)
         Dim query As New Query(cat)
         query.Columns.AddColumna(items("Cliente"))
