@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports System.IO
 Imports Sydadex.Sql
 Imports ValmeZo
@@ -101,24 +100,6 @@ Public Class BuildersTests
         Dim columns = grid.DevExpressChartJson.GetProperty("columns")
         Assert.Equal("shortdate", columns(0).GetProperty("format").GetProperty("type").GetString())
         Assert.Equal("dd.MM.yyyy", columns(1).GetProperty("format").GetProperty("type").GetString())
-    End Sub
-
-    <Fact>
-    Public Sub TheLanguageSettingIsSavedAndReadBack()
-        Dim file = Files.CommonConfiguration
-        Dim before = If(file.Exists, IO.File.ReadAllBytes(file.FullName), Nothing)
-        Dim culture = CultureInfo.CurrentUICulture
-        Try
-            Config.Common.Language = Languages.Spanish
-            Config.Common.Save()
-            Config.Reload()
-            Assert.Equal(Languages.Spanish, Config.Common.Language)
-            Assert.Equal(Languages.French, New CultureInfo("fr-FR").Language)
-        Finally
-            If before IsNot Nothing Then IO.File.WriteAllBytes(file.FullName, before) Else IO.File.Delete(file.FullName)
-            Config.Reload()
-            CultureInfo.CurrentUICulture = culture
-        End Try
     End Sub
 
 End Class

@@ -523,6 +523,24 @@ Public Class EngineJobsTests
     End Sub
 
     <Fact>
+    Public Sub TheLanguageSettingIsSavedAndReadBack()
+        Dim file = Files.CommonConfiguration
+        Dim before = If(file.Exists, IO.File.ReadAllBytes(file.FullName), Nothing)
+        Dim culture = Globalization.CultureInfo.CurrentUICulture
+        Try
+            Config.Common.Language = Languages.Spanish
+            Config.Common.Save()
+            Config.Reload()
+            Assert.Equal(Languages.Spanish, Config.Common.Language)
+            Assert.Equal(Languages.French, New Globalization.CultureInfo("fr-FR").Language)
+        Finally
+            If before IsNot Nothing Then IO.File.WriteAllBytes(file.FullName, before) Else IO.File.Delete(file.FullName)
+            Config.Reload()
+            Globalization.CultureInfo.CurrentUICulture = culture
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CommonConfigurationIsSavedAndReadBack()
         KeepingFile(Files.CommonConfiguration,
             Sub()
