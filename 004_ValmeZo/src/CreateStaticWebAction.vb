@@ -104,7 +104,8 @@ Public Class CreateStaticWebAction
     Private Sub CreateDocument(item As QueueItem, engine As EngineContext, logger As Logger)
         Dim url = item.Uri
         Dim copyName = ConversionDictionary(url.ToString)
-        Dim file = OutputDirectory.Combine(copyName.TrimStart("/"c))
+        ' The file takes the decoded name a static server looks for (city/Cádiz.html for city/C%C3%A1diz.html).
+        Dim file = OutputDirectory.Combine(System.Uri.UnescapeDataString(copyName).TrimStart("/"c))
         file.Directory.CreateIfNotExists
         logger.WriteLine(String.Format(Language.Literals.GeneratingParameterBetweenQuotes, url))
         Dim request As New ServerRequest(url, User)

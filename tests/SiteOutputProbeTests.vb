@@ -1,0 +1,36 @@
+Imports System.IO
+Imports Sydadex.Sql
+Imports ValmeZo
+
+''' <summary>What the program writes for a site and a markdown text: the static copy of a site, the HTML of a markdown file.</summary>
+Public Class SiteOutputProbeTests
+
+    ''' <summary>A route page is written under the decoded name a static server reads for the encoded link.</summary>
+    <Fact>
+    Public Sub ARoutePageIsWrittenUnderItsDecodedName()
+        Dim root = Directory.CreateTempSubdirectory("sydadex-staticprobe")
+        Dim site = root.CreateSubdirectory("site")
+        File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}---{vbLf}")
+        File.WriteAllText(Path.Combine(site.FullName, "index.cxml"), "<div><a href=""city/C%C3%A1diz.html"">Cádiz</a><a href=""city/Rio%20Tinto.html"">Rio Tinto</a></div>")
+        File.WriteAllText(Path.Combine(site.FullName, "city.cxml"), $"---{vbLf}route='city/{{name}}.html'{vbLf}---{vbLf}<p><TEXT_NODE Text=""@name""/></p>")
+        Dim output = root.CreateSubdirectory("out")
+        Call New CreateStaticWebAction With {.Site = site, .OutputDirectory = output}.Invoke(New EngineContext)
+        Dim pages = {"Cádiz", "Rio Tinto"}.Select(Function(n) File.ReadAllText(Path.Combine(output.FullName, "city", n & ".html"))).ToList
+        root.Delete(True)
+        Assert.Equal({"<p>Cádiz</p>", "<p>Rio Tinto</p>"}, pages)
+    End Sub
+
+    ''' <summary>A table block of a markdown file (the rows of its query, as a pipe table) becomes an HTML table.</summary>
+    <Fact>
+    Public Sub ATableBlockOfMarkdownBecomesAnHtmlTable()
+        Dim folder = Directory.CreateTempSubdirectory("sydadex-mdprobe")
+        Dim engine As New EngineContext With {.Connection = New DatasourceGeneric With {.ConnectionString = $"Driver={{SQLite3}};Database={Path.Combine(folder.FullName, "md.db")}"}}
+        engine.MarkdownOptions = New MarkdownOptions
+        Dim output = New FileInfo(Path.Combine(folder.FullName, "notes.html"))
+        engine.Execute(New NiceMarkdownTransformAction("# Cities" & vbLf & vbLf & "```table" & vbLf & "SELECT 'Cádiz' AS city, 1 AS n" & vbLf & "```" & vbLf, output))
+        Dim table = XDocument.Load(output.FullName).Descendants("table").Single
+        folder.Delete(True)
+        Assert.Equal({"city", "n", "Cádiz", "1"}, table.Descendants.Where(Function(e) e.Name = "th" OrElse e.Name = "td").Select(Function(e) e.Value))
+    End Sub
+
+End Class
