@@ -150,7 +150,7 @@ Public Class OdbcExportTests
     <Fact>
     Public Sub CsvActionWritesTheQueryRows()
         Dim file = Path.Combine(Path.GetTempPath(), $"clientes-{Guid.NewGuid():N}.csv")
-        Dim action As New CsvAction With {.FileName = file, .Separator = ";"c,
+        Dim action As New CsvAction With {.FileName = New FileInfo(file), .Separator = ";"c,
             .Query = CType("SELECT id, nombre FROM odbc_jobs.clientes ORDER BY id".ToInstruction, IQueryStatement)}
         Engine().Execute(action)
         Dim lines = IO.File.ReadAllLines(file).Where(Function(l) l.Length > 0).ToList

@@ -98,7 +98,7 @@ Partial Public Class ApiService
             Return Table.DeleteRowByItsPrimaryKeySentence(Predicate)
         ElseIf Method = HttpMethod.Put Then
             Dim Values = req.BodyDictionary
-            Dim Dic = Data.DecodeDictionary(Values, Table)
+            Dim Dic = Data.DecodeDictionary(Values, Table, True)
             Return Table.UpdateRowByItsPrimaryKeySentence(Dic, Predicate)
         ElseIf Method = HttpMethod.Post Then
             Dim Values = req.BodyDictionary

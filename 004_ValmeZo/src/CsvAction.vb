@@ -11,7 +11,7 @@ Public Class CsvAction
     ''' The default separator is a comma. The statement constructor overrides it.
     ''' </summary>
     Public Property Separator As Char = ","c
-    Public Property FileName As String
+    Public Property FileName As FileInfo
     Public Property Query As IQueryStatement
 
     Sub New()
@@ -19,14 +19,14 @@ Public Class CsvAction
 
     Public Sub New(csv As CsvStatement)
         Me.Separator = csv.Separator
-        Me.FileName = csv.File
+        Me.FileName = csv.File.ToFileInfo
         Me.Query = csv.Query
     End Sub
 
     Public Overrides Sub Invoke(engine As EngineContext)
         ' The whole result set is loaded into memory and converted before anything is written to
         ' the file.
-        Dim file = FileName.ToFileInfo
+        Dim file = FileName
         Dim dt = GetDataTable(engine)
         file.WriteText(dt.ToCSV(Separator))
         ' The logged row count is the number of data rows, excluding any header line.

@@ -29,7 +29,7 @@ Public Class ApiData
         Return predicateText.ToExpression.ApplyVariables(variables)
     End Function
 
-    Public Function DecodeDictionary(dic As ObjectDictionary, mainTable As Sql.ITable) As ObjectDictionary
+    Public Function DecodeDictionary(dic As ObjectDictionary, mainTable As Sql.ITable, Optional isUpdate As Boolean = False) As ObjectDictionary
         Dim retval As New ObjectDictionary
         If dic IsNot Nothing Then
             For Each column In Me.Columns
@@ -37,8 +37,9 @@ Public Class ApiData
                 Dim bi As Sql.IBusinessItem = column.Expression?.BusinessItem
                 ' Only keys present in dic whose business item is a column of mainTable are
                 ' copied. Everything else is dropped.
-                ' An AutoIncrement column with no value is left out, so the source gives its id.
-                If dic.ContainsKey(key) AndAlso bi.IsColumnFrom(mainTable) AndAlso Not (dic(key) Is Nothing AndAlso column.IsDataAutoIncrement) Then
+                ' An AutoIncrement column with no value is left out, so the source gives its id; an
+                ' update never sets it (the predicate finds the row).
+                If dic.ContainsKey(key) AndAlso bi.IsColumnFrom(mainTable) AndAlso Not ((isUpdate OrElse dic(key) Is Nothing) AndAlso column.IsDataAutoIncrement) Then
                     ' Keeps only the last dot-separated segment, with brackets respected, so a
                     ' qualified column name is stored under its bare column name.
                     Dim colname As String = bi.Definition.ColumnName.DividePorPuntosConsiderandoCorchetes.Last

@@ -1,0 +1,47 @@
+Imports System.IO
+Imports ValmeZo
+
+''' <summary>Faults a new user meets with the web API and the jobs, each through the program's own code.</summary>
+Public Class ApiJobsProbeTests
+    Implements IClassFixture(Of ApiServiceFixture)
+
+    Private ReadOnly Fixture As ApiServiceFixture
+
+    Public Sub New(fixture As ApiServiceFixture)
+        Me.Fixture = fixture
+    End Sub
+
+    ''' <summary>
+    ''' The generated client's UpdateAuthor after GetAuthor leaves the catalog's identity column out of the SET
+    ''' (SQL Server and PostgreSQL refuse to update it); the resource's predicate finds the row.
+    ''' </summary>
+    <Fact>
+    Public Sub PutLeavesTheIdentityOutOfTheUpdate()
+        Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
+        Dim client = Fixture.Client
+        Dim author = client.GetAuthor("2")
+        author.Name = "Julio Cortazar"
+        Assert.Equal("PUT executed.", CStr(client.UpdateAuthor("2", author)))
+        Assert.Matches("^UPDATE authors\s+SET\s+Name='Julio Cortazar'\s+WHERE\s+\[Id\] = 2\s*$", Fixture.Api.ExecutedQueries.Last)
+        Assert.Equal("Julio Cortazar", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 2")))
+    End Sub
+
+End Class
+
+<Collection("ODBC database")>
+Public Class JobsProbeTests
+    Inherits OdbcDatabaseTests
+
+    ''' <summary>A CSV export of a job run from its file writes its relative FILE NAME in the job's folder.</summary>
+    <Fact>
+    Public Sub CsvOfAJobWritesInTheJobsFolder()
+        Dim folder = Directory.CreateTempSubdirectory("csv-job")
+        File.WriteAllText(Path.Combine(folder.FullName, "Export.job"), "CSV FILE NAME 'clientes.csv' QUERY 'SELECT nombre FROM odbc_jobs.clientes ORDER BY id'")
+        Dim run As New ExecuteTelviZoCodeAction(New FileInfo(Path.Combine(folder.FullName, "Export.job")), Nothing)
+        Engine().Execute(run)
+        Dim lines = File.ReadAllLines(Path.Combine(folder.FullName, "clientes.csv"))
+        folder.Delete(True)
+        Assert.Contains("Eva", lines.Last)
+    End Sub
+
+End Class
