@@ -19,11 +19,7 @@ Public Class DeployCatalogForeignKeyAction
     Dim list As New List(Of String)
     list.Add($"ALTER TABLE {Me.Table.TableName}")
     list.Add($"ADD IF NOT EXISTS CONSTRAINT {Me.ForeignKey.Name.AddBrackets}")
-    ' When the local and referenced column lists are the same text, the FOREIGN KEY column list is
-    ' left out.
-    If columnNames <> referencedColumnNames Then
-      list.Add($"FOREIGN KEY ({columnNames})")
-    End If
+    list.Add($"FOREIGN KEY ({columnNames})")
     list.Add($"REFERENCES {Me.ForeignKey.ReferencedTableName}({referencedColumnNames})")
     If Me.ForeignKey.HasDeleteRule Then
       list.Add($"ON DELETE {Me.ForeignKey.DeleteRule}")
