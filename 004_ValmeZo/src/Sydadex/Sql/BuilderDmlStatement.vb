@@ -16,7 +16,7 @@ Namespace Global.Sydadex.Sql
             Dim positional = Type = InstructionType.Insert AndAlso (sel < 2 OrElse tokens.Take(sel).Any(Function(tk) tk.IsSymbol("(")) OrElse tokens.Any(Function(tk) tk.IsWord("FROM")))
             If positional Then Return text.Insert(tokens(0).End, into)
             Dim target = text.Substring(tokens(1).Start, tokens(If(Type = InstructionType.Merge, sel - 1, sel)).Start - tokens(1).Start).Trim
-            ' The items of the SELECT list: value and column, # before the column marking a key.
+            ' The items of the SELECT list: value [AS] column, # before the column marking a key.
             Dim values As New List(Of String), columns As New List(Of String), keys As New List(Of Integer)
             Dim first = sel + 1, depth = 0
             For i = sel + 1 To tokens.Count
@@ -26,7 +26,7 @@ Namespace Global.Sydadex.Sql
                 If tk IsNot Nothing AndAlso (depth > 0 OrElse Not (tk.IsSymbol(",") OrElse tk.Kind = SqlTokenKind.Semicolon)) Then Continue For
                 Dim name = tokens(i - 1)
                 Dim marked = tokens(i - 2).IsSymbol("#")
-                Dim valueEnd = If(marked, tokens(i - 2).Start, name.Start)
+                Dim valueEnd = If(marked OrElse tokens(i - 2).IsWord("AS"), tokens(i - 2).Start, name.Start)
                 If marked OrElse name.Text.StartsWith("#") Then keys.Add(columns.Count)
                 columns.Add(Identifier.Bracket(Identifier.Unbracket(name.Text.TrimStart("#"c))))
                 values.Add(text.Substring(tokens(first).Start, valueEnd - tokens(first).Start).Trim)

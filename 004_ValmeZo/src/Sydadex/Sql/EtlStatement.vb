@@ -148,6 +148,17 @@ Namespace Global.Sydadex.Sql
             Dim endDate = $"'{If(options Is Nothing, New Date(2100, 1, 1), options.DefaultEndDate):yyyy-MM-dd}'"
 
             If AddCreateTable Then result.Add(CreateTargetSql(options, insertCol, updateCol, deleteCol, startCol, endCol))
+            ' A source WITH c AS (...) SELECT ...: T-SQL takes no WITH in a derived table, so the common
+            ' table expressions go before each statement of the load and the SELECT stands for the source.
+            Dim cte As String = Nothing, loadFirst = result.Count, depth = 0
+            Dim tokens = SqlToken.Tokenize(src)
+            If tokens.Count > 0 AndAlso tokens(0).IsWord("WITH") Then
+                For Each tk In tokens
+                    If tk.IsSymbol("(") Then depth += 1
+                    If tk.IsSymbol(")") Then depth -= 1
+                    If depth = 0 AndAlso tk.IsWord("SELECT") Then cte = src.Substring(0, tk.Start) : src = src.Substring(tk.Start) : Exit For
+                Next
+            End If
 
             If IsValues Then
                 result.Add($"INSERT INTO {t} {src}")
@@ -186,6 +197,7 @@ Namespace Global.Sydadex.Sql
                                $"SELECT {String.Join(", ", cols.Select(Function(c) "s." & B(c)))}, {now}, {endDate} FROM ({src}) AS s " &
                                $"WHERE NOT EXISTS (SELECT 1 FROM {t} AS t WHERE {KeyJoin()} AND t.{B(endCol)} = {endDate})")
             End Select
+            If cte IsNot Nothing Then result = result.Select(Function(x, i) If(i < loadFirst, x, cte & x)).ToList
             Return result
         End Function
 
