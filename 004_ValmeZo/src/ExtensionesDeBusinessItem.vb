@@ -5,7 +5,7 @@ Imports Sydadex.Sql
 Public Module ExtensionesDeBusinessItem
 
     Private ReadOnly AllLanguages As IEnumerable(Of Languages) = [Enum].GetValues(GetType(Languages)).ToList(Of Languages)
-    Friend DiccionarioDeTipos As New Dictionary(Of String, Type)
+    Friend DiccionarioDeTipos As New ConcurrentDictionary(Of String, Type)
     ''' <summary>
     ''' Shared by every item in the process and keyed by the generated query text, so items with
     ''' identical queries share one table.
@@ -67,7 +67,7 @@ Public Module ExtensionesDeBusinessItem
                     Return DiccionarioDeTipos(sqlQuery)
                 Else
                     Dim sch As DataTable = objeto.Catalog.Cast(Of ICommonCatalog).GetSchema(sqlQuery)
-                    DiccionarioDeTipos.Add(sqlQuery, sch.Columns(SpecialColumnNames.Item.DescriptionAttribute).DataType)
+                    DiccionarioDeTipos.TryAdd(sqlQuery, sch.Columns(SpecialColumnNames.Item.DescriptionAttribute).DataType)
                     Return sch.Columns(0).DataType
                 End If
             Catch ex As System.Exception
