@@ -19,6 +19,26 @@ Public Class ApiClientRouteTests
         Web = fixture
     End Sub
 
+    ''' <summary>A SQLite database of authors in root (Id AUTOINCREMENT) and the file of a catalog named catalogName over it, with an authors resource (GET, POST).</summary>
+    Friend Shared Function AuthorsCatalogFile(root As DirectoryInfo, catalogName As String) As FileInfo
+        Dim connection = "Driver=SQLite3;Database=" & Path.Combine(root.FullName, "library.db")
+        Using conn As New OdbcConnection(connection), cmd As New OdbcCommand("CREATE TABLE authors (Id INTEGER PRIMARY KEY AUTOINCREMENT, Name varchar(50))", conn)
+            conn.Open() : cmd.ExecuteNonQuery()
+        End Using
+        Dim item = Function(name As String, definition As String) CType(New CommonBusinessItem With {.Name = name, .Guid = name.Replace(" ", ""), .Definition = definition.ToExpression}, IBusinessItem)
+        Dim data = Function(name As String) CType(New ApiData With {.Name = name, .Expression = $"[Author {name}]".ToExpression}, IApiData)
+        Dim catalog As New CommonCatalog With {
+            .Name = catalogName, .Dialect = SqlDialect.Ansi, .DataSource = New DatasourceGeneric With {.ConnectionString = connection, .Dialect = SqlDialect.Ansi},
+            .Tables = New List(Of ITable) From {New CommonTable With {.TableName = "authors", .PkColumns = {"Id"}, .TableColumns = {
+                New CommonTableColumn With {.Name = "Id", .DataType = "int", .IsPk = True}, New CommonTableColumn With {.Name = "Name", .DataType = "varchar(50)"}}}},
+            .Items = {New CommonBusinessItem With {.Name = "Authors", .Items = {item("Author Id", "authors.Id"), item("Author Name", "authors.Name")}}},
+            .ApiResourceRoot = New ApiResource With {.Path = "", .Items = {New ApiResource With {.Path = "authors", .AllowGET = True, .AllowPOST = True, .Table = "authors",
+                .Data = New ApiData With {.Name = "Authors", .DirectoryKind = ApiDirectoryKind.ObjectArray, .EntityName = "Author", .Items = {data("Id"), data("Name")}}}}}}
+        Dim catalogFile = Path.Combine(root.FullName, "library.catalog")
+        File.WriteAllText(catalogFile, catalog.SydadexSerialize)
+        Return New FileInfo(catalogFile)
+    End Function
+
     Private Shared Function SentWith(text As String) As String
         Dim sql = CronoSqlExecutionRequest.AllRequests.Last(Function(r) r.SQL IsNot Nothing AndAlso r.SQL.Contains(text)).SQL
         Return Regex.Replace(Regex.Replace(sql, "'[0-9T:. -]+'", "'date'"), "\s+", " ").Trim
@@ -52,22 +72,7 @@ Public Class ApiClientRouteTests
     ''' </summary>
     <Fact>
     Public Sub ANewRowOfTheGeneratedClientsGetsTheIdOfTheSource()
-        Dim connection = "Driver=SQLite3;Database=" & Path.Combine(Web.Root.FullName, "library.db")
-        Using conn As New OdbcConnection(connection), cmd As New OdbcCommand("CREATE TABLE authors (Id INTEGER PRIMARY KEY AUTOINCREMENT, Name varchar(50))", conn)
-            conn.Open() : cmd.ExecuteNonQuery()
-        End Using
-        Dim item = Function(name As String, definition As String) CType(New CommonBusinessItem With {.Name = name, .Guid = name.Replace(" ", ""), .Definition = definition.ToExpression}, IBusinessItem)
-        Dim data = Function(name As String) CType(New ApiData With {.Name = name, .Expression = $"[Author {name}]".ToExpression}, IApiData)
-        Dim catalog As New CommonCatalog With {
-            .Name = "library", .Dialect = SqlDialect.Ansi, .DataSource = New DatasourceGeneric With {.ConnectionString = connection, .Dialect = SqlDialect.Ansi},
-            .Tables = New List(Of ITable) From {New CommonTable With {.TableName = "authors", .PkColumns = {"Id"}, .TableColumns = {
-                New CommonTableColumn With {.Name = "Id", .DataType = "int", .IsPk = True}, New CommonTableColumn With {.Name = "Name", .DataType = "varchar(50)"}}}},
-            .Items = {New CommonBusinessItem With {.Name = "Authors", .Items = {item("Author Id", "authors.Id"), item("Author Name", "authors.Name")}}},
-            .ApiResourceRoot = New ApiResource With {.Path = "", .Items = {New ApiResource With {.Path = "authors", .AllowPOST = True, .Table = "authors",
-                .Data = New ApiData With {.Name = "Authors", .DirectoryKind = ApiDirectoryKind.ObjectArray, .EntityName = "Author", .Items = {data("Id"), data("Name")}}}}}}
-        Dim catalogFile = Path.Combine(Web.Root.FullName, "library.catalog")
-        File.WriteAllText(catalogFile, catalog.SydadexSerialize)
-        Dim api As New ApiService(New CatalogFile(New FileInfo(catalogFile)).Catalog)
+        Dim api As New ApiService(New CatalogFile(AuthorsCatalogFile(Web.Root, "library")).Catalog)
 
         Assert.Contains("Property Id As Int32?", api.GenerateClientCode(GeneratorLanguages.VisualBasic))
         Assert.Contains("Id: number | null", api.GenerateClientCode(GeneratorLanguages.TypeScript))
@@ -75,7 +80,7 @@ Public Class ApiClientRouteTests
             Assert.Equal("POST executed.", api.Post("authors", New With {.Id = CType(Nothing, Integer?), .Name = author}, New AuthenticatedUser With {.Username = "ana"}))
             Assert.DoesNotContain("Id", api.ExecutedQueries.Last)
         Next
-        Assert.Equal("1 Borges, 2 Cortazar", catalog.DataSource.ExecuteScalar(Of String)("SELECT group_concat(Id || ' ' || Name, ', ') FROM authors"))
+        Assert.Equal("1 Borges, 2 Cortazar", api.Catalog.DataSource.ExecuteScalar(Of String)("SELECT group_concat(Id || ' ' || Name, ', ') FROM authors"))
     End Sub
 
     ''' <summary>A route value reaches the page decoded, as a path segment is.</summary>

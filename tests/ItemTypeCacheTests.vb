@@ -17,18 +17,7 @@ Public Class ItemTypeCacheTests
     <Fact>
     Public Sub ClientsGeneratedAtOnceAllGetTheTypeOfTheColumn()
         Dim root = Directory.CreateTempSubdirectory("sydadex-typecache")
-        Dim connection = "Driver=SQLite3;Database=" & Path.Combine(root.FullName, "shop.db")
-        Using conn As New OdbcConnection(connection), cmd As New OdbcCommand("CREATE TABLE items (Id INTEGER PRIMARY KEY AUTOINCREMENT, Name varchar(50))", conn)
-            conn.Open() : cmd.ExecuteNonQuery()
-        End Using
-        Dim catalog As New CommonCatalog With {
-            .Name = "shop" & Guid.NewGuid.ToString("N"), .Dialect = SqlDialect.Ansi, .DataSource = New DatasourceGeneric With {.ConnectionString = connection, .Dialect = SqlDialect.Ansi},
-            .Tables = New List(Of ITable) From {New CommonTable With {.TableName = "items", .PkColumns = {"Id"}, .TableColumns = {New CommonTableColumn With {.Name = "Id", .DataType = "int", .IsPk = True}}}},
-            .Items = {New CommonBusinessItem With {.Name = "Item Id", .Guid = "ItemId", .Definition = "items.Id".ToExpression}},
-            .ApiResourceRoot = New ApiResource With {.Path = "", .Items = {New ApiResource With {.Path = "items", .AllowGET = True, .Table = "items",
-                .Data = New ApiData With {.Name = "Items", .DirectoryKind = ApiDirectoryKind.ObjectArray, .EntityName = "Item", .Items = {New ApiData With {.Name = "Id", .Expression = "[Item Id]".ToExpression}}}}}}}
-        Dim catalogFile As New FileInfo(Path.Combine(root.FullName, "shop.catalog"))
-        File.WriteAllText(catalogFile.FullName, catalog.SydadexSerialize)
+        Dim catalogFile = ApiClientRouteTests.AuthorsCatalogFile(root, "library" & Guid.NewGuid.ToString("N"))
 
         Dim codes = Enumerable.Range(0, 8).AsParallel.WithDegreeOfParallelism(8).
             Select(Function(i) New ApiService(New CatalogFile(catalogFile).Catalog).GenerateClientCode(GeneratorLanguages.VisualBasic)).ToList
