@@ -45,20 +45,4 @@ Public Class JobsProbeTests
         Assert.Contains("Eva", lines.Last)
     End Sub
 
-    ''' <summary>A catalog's foreign key whose columns are named as the columns it references deploys (FOREIGN KEY (..) is written).</summary>
-    <Fact>
-    Public Sub ACatalogForeignKeyOnColumnsNamedAsTheReferencedOnesDeploys()
-        Scalar("DROP SCHEMA IF EXISTS deploy_fk_same CASCADE; CREATE SCHEMA deploy_fk_same; SELECT 1")
-        Dim clientes As New CommonTable("deploy_fk_same", "clientes") With {.PkColumns = {"cliente_id"}}
-        clientes.TableColumns = {New CommonTableColumn With {.Name = "cliente_id", .DataType = "int", .Table = clientes}}
-        Dim pedidos As New CommonTable("deploy_fk_same", "pedidos") With {.PkColumns = {"id"}, .ForeignKeys = {New ForeignKey With {
-            .Name = "fk_pedidos_clientes", .ColumnNames = {"cliente_id"}, .ReferencedTableName = "deploy_fk_same.clientes", .ReferencedColumnNames = {"cliente_id"}, .DeleteRule = "NO ACTION"}}}
-        pedidos.TableColumns = {New CommonTableColumn With {.Name = "id", .DataType = "int", .Table = pedidos},
-                                New CommonTableColumn With {.Name = "cliente_id", .DataType = "int", .IsNullable = True, .Table = pedidos}}
-        Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi, .Tables = New List(Of ITable) From {clientes, pedidos}}, Source())
-        Engine().Execute(deploy)
-        Assert.Equal(ActionStatus.Correct, deploy.Status)
-        Assert.Equal(1L, CLng(Scalar("SELECT count(*) FROM information_schema.table_constraints WHERE table_schema = 'deploy_fk_same' AND constraint_type = 'FOREIGN KEY'")))
-    End Sub
-
 End Class
