@@ -15,9 +15,11 @@ Namespace Global.Sydadex.Sql
         Protected Overrides Function TranspileText(text As String, context As Object) As String
             ' T-SQL needs a name: a nameless index is named after its table and columns.
             Dim name = If(Main?.Name, $"IX_{TableName?.Name}_{String.Join("_", IndexColumns)}")
-            If Main Is Nothing AndAlso TableName IsNot Nothing Then text = Regex.Replace(text, "\bINDEX\s+(IF\s+NOT\s+EXISTS\s+)?(?=ON\b)", $"INDEX $1[{name}] ", RegexOptions.IgnoreCase)
-            ' Ansi sources (PostgreSQL, MariaDB, SQLite) read IF NOT EXISTS as written.
-            If Not IfNotExists OrElse SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi Then Return text
+            ' A source without dialect gets the name as Ansi's do ("x"), since it does not read [x] as such.
+            Dim d = SqlTextAdapter.DialectOf(context)
+            If Main Is Nothing AndAlso TableName IsNot Nothing Then text = Regex.Replace(text, "\bINDEX\s+(IF\s+NOT\s+EXISTS\s+)?(?=ON\b)", Function(m) $"INDEX {m.Groups(1).Value}{If(d = SqlDialect.NotDefined, $"""{name}""", $"[{name}]")} ", RegexOptions.IgnoreCase)
+            ' Ansi sources (PostgreSQL, MariaDB, SQLite) and those without dialect read IF NOT EXISTS as written.
+            If Not IfNotExists OrElse d = SqlDialect.Ansi OrElse d = SqlDialect.NotDefined Then Return text
             text = Regex.Replace(text, "\bINDEX\s+IF\s+NOT\s+EXISTS\s+", "INDEX ", RegexOptions.IgnoreCase)
             Return $"IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'{name.Replace("'", "''")}' AND object_id = OBJECT_ID(N'{TableName.FullName.Replace("'", "''")}'))" & vbCrLf & text
         End Function

@@ -254,7 +254,8 @@ Namespace Global.Sydadex.Sql
                     Return nxt Is Nothing OrElse Not nxt.IsSymbol("(")
                 Case "SELECT", "EXEC", "EXECUTE"
                     If allowance > 0 AndAlso (first = "INSERT" OrElse first = "UPDATE" OrElse first = "LOAD" OrElse first = "VIEW" OrElse first = "WITH" OrElse first = "QUERY") Then allowance -= 1 : Return False
-                    If u = "SELECT" AndAlso prev IsNot Nothing AndAlso prev.IsSymbol("(") Then Return False
+                    ' CREATE TABLE t AS SELECT: the table's query, as a view's.
+                    If u = "SELECT" AndAlso prev IsNot Nothing AndAlso (prev.IsSymbol("(") OrElse (first = "TABLE" AndAlso prev.IsWord("AS"))) Then Return False
                     Return True
                 Case "INSERT", "UPDATE", "DELETE", "MERGE"
                     If allowance > 0 AndAlso first = "WITH" Then allowance -= 1 : Return False
@@ -448,6 +449,7 @@ Namespace Global.Sydadex.Sql
             node.AddChild(ParseStatement())
             If withElse AndAlso IsWordAt(0, "ELSE") Then
                 P += 1
+                If Tok() Is Nothing Then Throw Fail("ELSE")
                 node.AddChild(ParseStatement())
             End If
             Return NodeFor(InstructionType.ControlFlow, first, P, node)
@@ -638,13 +640,17 @@ Namespace Global.Sydadex.Sql
             If Not IsWordAt(0, "ON") Then node.Main = ReadIdentifier()
             Expect("ON")
             node.TableName = ReadIdentifier()
-            If node.TableName IsNot Nothing Then node.References.Add(node.TableName)
+            If node.TableName Is Nothing Then Throw Fail("ON")
+            node.References.Add(node.TableName)
             If Tok() IsNot Nothing AndAlso Tok().IsSymbol("(") Then
                 Dim open = P
                 SkipParens()
                 For Each part In SplitTopLevel(open + 1, P - 1)
                     If part.Count > 0 Then node.IndexColumns.Add(Identifier.Unbracket(part(0).Text))
                 Next
+            ElseIf node.Main Is Nothing Then
+                ' A nameless index is named after its columns.
+                Throw Fail("(")
             End If
             P = first
             Return ParseSimple(InstructionType.CreateIndex, node, "INDEX")
