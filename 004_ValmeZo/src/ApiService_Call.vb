@@ -54,6 +54,7 @@ Partial Public Class ApiService
         Dim Path = req.Path
         Dim Verb = req.Method
         Dim Query = EvaluateSql(req)
+        If Query = "" Then Return $"{Verb.ToString.ToUpper} executed."
         ' Logged before running, so a failing statement still appears in ExecutedQueries.
         ExecutedQueries.Add(Query)
         Try
@@ -99,6 +100,8 @@ Partial Public Class ApiService
         ElseIf Method = HttpMethod.Put Then
             Dim Values = req.BodyDictionary
             Dim Dic = Data.DecodeDictionary(Values, Table, True)
+            ' With no column left to set (a body of only the identity) nothing is sent.
+            If Dic.Count = 0 Then Return ""
             Return Table.UpdateRowByItsPrimaryKeySentence(Dic, Predicate)
         ElseIf Method = HttpMethod.Post Then
             Dim Values = req.BodyDictionary
