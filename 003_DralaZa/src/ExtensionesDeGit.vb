@@ -10,7 +10,7 @@ Public Module ExtensionesDeGit
     ''' </summary>
     <Extension()>
     Public Sub ApplyAndPushGitTag(dir As IO.DirectoryInfo, tagName As String, credentials As IGitHubToken)
-        Using git As New GitDirectory(dir.GitDirectory)
+        Using git As New GitDirectory(If(dir.GitDirectory, dir))
             git.ApplyAndPushGitTag(tagName, credentials.ToGitHubToken)
         End Using
     End Sub
@@ -20,7 +20,7 @@ Public Module ExtensionesDeGit
     ''' </summary>
     <Extension()>
     Public Sub StageAll(dir As IO.DirectoryInfo)
-        Using git As New GitDirectory(dir.GitDirectory)
+        Using git As New GitDirectory(If(dir.GitDirectory, dir))
             git.StageAll()
         End Using
     End Sub
@@ -30,7 +30,7 @@ Public Module ExtensionesDeGit
     ''' </summary>
     <Extension()>
     Public Sub Commit(dir As IO.DirectoryInfo, message As String)
-        Using git As New GitDirectory(dir.GitDirectory)
+        Using git As New GitDirectory(If(dir.GitDirectory, dir))
             git.Commit(message)
         End Using
     End Sub

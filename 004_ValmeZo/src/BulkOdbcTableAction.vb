@@ -40,10 +40,10 @@ Public Class BulkOdbcTableAction
 
         If Me.BulkAction.SkipEmptyTables Then
             ' Replacements are applied only to the name used for counting rows; a SELECT is counted
-            ' as a derived table, with the parameters' values as the load reads it.
+            ' as a derived table (without its closing semicolon), with the parameters' values as the load reads it.
             Dim myTempTable = Me.SourceTableName.ApplyReplacements(engine)
             If myTempTable.IsValidSelect AndAlso Not params.IsNullOrEmpty Then myTempTable = myTempTable.CronoDeserialize(Of ICronoConsulta)().ApplyVariables(params, Dialect)
-            Dim sourceRowCount = Me.SourceConnection.GetRowsCount(If(myTempTable.IsValidSelect, $"({myTempTable}) t", myTempTable))
+            Dim sourceRowCount = Me.SourceConnection.GetRowsCount(If(myTempTable.IsValidSelect, $"({myTempTable.TrimEnd.TrimEnd(";"c)}) t", myTempTable))
             If sourceRowCount = 0 Then
                 Me.Logger.WriteLine(String.Format(Language.Literals.TheTableParameterBetweenQuotesNotHaveRecordsBulkIsOmited, Me.SourceTableName))
                 Return

@@ -17,9 +17,9 @@ Public Class CsvAction
     Sub New()
     End Sub
 
-    Public Sub New(csv As CsvStatement)
+    Public Sub New(csv As CsvStatement, Optional folder As DirectoryInfo = Nothing)
         Me.Separator = csv.Separator
-        Me.FileName = csv.File.ToFileInfo
+        Me.FileName = csv.File.ToFileInfo(New GenericPathString(folder))
         Me.Query = csv.Query
     End Sub
 
