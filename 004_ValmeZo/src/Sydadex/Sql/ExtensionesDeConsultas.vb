@@ -205,9 +205,11 @@ Namespace Global.Sydadex.Sql
                 For Each c In calculated
                     calculatedFrom = $"SELECT [Q].*, {BracketAliases(c, names)} FROM ({calculatedFrom}) AS [Q]"
                 Next
-                ' TOP n OVER (window): the first n rows of each partition, in the window's order.
-                If topWindow IsNot Nothing Then calculatedFrom = $"SELECT [Q].*, ROW_NUMBER() OVER ({BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, topWindow), names)}) AS [Q_Top] FROM ({calculatedFrom}) AS [Q]"
-                Dim calculatedSelect = $"SELECT {String.Join(", ", outer)} FROM ({calculatedFrom}) AS [Q]{If(topWindow Is Nothing, "", $" WHERE [Q_Top] <= {query.TopLimit}")}"
+                ' TOP n OVER (window): the first n rows of each partition, in the window's order; with PERCENT, the
+                ' first n percent of the partition's [Q_Rows] rows, rounded up as TOP n PERCENT: ([Q_Top] - 1) * 100 < n * [Q_Rows].
+                Dim window = BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, topWindow), names)
+                If topWindow IsNot Nothing Then calculatedFrom = $"SELECT [Q].*, ROW_NUMBER() OVER ({window}) AS [Q_Top]{If(query.IsPercent, $", COUNT(*) OVER ({window} ROWS BETWEEN UNBOUNDED PRECEDING AND UNBOUNDED FOLLOWING) AS [Q_Rows]", "")} FROM ({calculatedFrom}) AS [Q]"
+                Dim calculatedSelect = $"SELECT {String.Join(", ", outer)} FROM ({calculatedFrom}) AS [Q]{If(topWindow Is Nothing, "", If(query.IsPercent, $" WHERE ([Q_Top] - 1) * 100 < {query.TopLimit} * [Q_Rows]", $" WHERE [Q_Top] <= {query.TopLimit}"))}"
                 sb.Clear.AppendLine($"SELECT{top} * FROM ({calculatedSelect}) AS [F]")
                 If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExpressionFunctions.WithForms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If

@@ -214,7 +214,8 @@ Namespace Global.Sydadex.Sql
                         Dim calculated = exprTokens.Count > 1 AndAlso exprTokens.First.IsWord("CALCULATE")
                         If calculated Then exprTokens = exprTokens.Skip(1).ToList
                         Dim exprText = text.Substring(exprTokens.First.Start, exprTokens.Last.End - exprTokens.First.Start)
-                        Dim exp = exprText.TryToExpression(Catalog)
+                        ' A calculated column that does not parse is the language's syntax error.
+                        Dim exp = If(calculated, exprText.ToExpression(Catalog), exprText.TryToExpression(Catalog))
                         Return CType(New SelectColumn With {.Alias = If(name, exprText), .Expression = exp, .IsCalculated = calculated}, ISydadexColumn)
                     End Function).ToList
             End Get
