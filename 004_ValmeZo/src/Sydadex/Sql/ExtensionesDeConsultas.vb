@@ -127,7 +127,7 @@ Namespace Global.Sydadex.Sql
         ''' The target SQL of a query over a catalog (SELECT ... FROM DATABASE catalog): each
         ''' business item is replaced by its definition, the tables the definitions read are joined
         ''' from the central table along the joins of the catalog, the conditions of those tables
-        ''' join the WHERE, and when some column aggregates, the other columns become the GROUP BY.
+        ''' join the WHERE, and when some column or the ORDER BY aggregates, the other columns become the GROUP BY.
         ''' Without ALL (SELECT ALL) each combination of the columns comes once (DISTINCT) when the
         ''' ORDER BY names only columns of the SELECT.
         ''' </summary>
@@ -174,12 +174,16 @@ Namespace Global.Sydadex.Sql
             Dim topWindow = TopWindowOf(query.SydadexSql)
             Dim wrapped = anyCalculated OrElse qualify IsNot Nothing OrElse topWindow IsNot Nothing
             Dim orderBy = OrderByOf(query.SydadexSql)
-            If wrapped Then
+            ' An ORDER BY of items the outer SELECT lacks orders the catalog's rows, by their number [Q_Order].
+            Dim ordersInner = wrapped AndAlso Not OrdersBySelected(orderBy, New List(Of String), query)
+            If wrapped AndAlso Not ordersInner Then
                 orderBy = ExtensionesDeCatalogo.RemoveGuids(Nothing, orderBy)
             Else
                 orderBy = ExpandBusinessItems(items, orderBy, New HashSet(Of ICommonBusinessItem))
                 If Not String.IsNullOrWhiteSpace(orderBy) Then texts.Add(orderBy)
+                anyAggregate = anyAggregate OrElse IsAggregated(orderBy)
             End If
+            If ordersInner Then columns.Add($"ROW_NUMBER() OVER ({orderBy}) AS [Q_Order]") : outer.Add("[Q_Order]") : orderBy = "ORDER BY [Q_Order]"
 
             ' Tables are found by the aliases the expanded texts qualify their columns with.
             Dim aliases = texts.SelectMany(Function(t) AliasesIn(t)).Distinct(StringComparer.OrdinalIgnoreCase).ToList
@@ -208,7 +212,7 @@ Namespace Global.Sydadex.Sql
                 ' TOP n OVER (window): the first n rows of each partition, in the window's order.
                 If topWindow IsNot Nothing Then calculatedFrom = $"SELECT [Q].*, ROW_NUMBER() OVER ({BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, topWindow), names)}) AS [Q_Top] FROM ({calculatedFrom}) AS [Q]"
                 Dim calculatedSelect = $"SELECT {String.Join(", ", outer)} FROM ({calculatedFrom}) AS [Q]{If(topWindow Is Nothing, "", $" WHERE [Q_Top] <= {query.TopLimit}")}"
-                sb.Clear.AppendLine($"SELECT{top} * FROM ({calculatedSelect}) AS [F]")
+                sb.Clear.AppendLine($"SELECT{top} {If(ordersInner, String.Join(", ", outer.SkipLast(1)), "*")} FROM ({calculatedSelect}) AS [F]")
                 If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExpressionFunctions.WithForms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If
             If Not String.IsNullOrWhiteSpace(orderBy) Then sb.AppendLine(orderBy)
@@ -362,7 +366,7 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' True when each item of the ORDER BY (ASC / DESC aside) is a column of the SELECT, by its
-        ''' text or its alias, as a DISTINCT query needs.
+        ''' text, its alias or its position, as a DISTINCT query needs.
         ''' </summary>
         Private Function OrdersBySelected(orderBy As String, selected As List(Of String), query As ISydadexConsulta) As Boolean
             If String.IsNullOrWhiteSpace(orderBy) Then Return True
@@ -378,6 +382,7 @@ Namespace Global.Sydadex.Sql
             Dim compact = Function(t As IEnumerable(Of SqlToken)) String.Concat(t.Select(Function(x) x.Text))
             Return items.All(Function(item)
                                  If item.Count > 1 AndAlso item.Last.IsWord("ASC", "DESC") Then item.RemoveAt(item.Count - 1)
+                                 If item.Count = 1 AndAlso item(0).Kind = SqlTokenKind.Number AndAlso Val(item(0).Text) >= 1 AndAlso Val(item(0).Text) <= query.Columns.EmptyIfNull.Count Then Return True
                                  If item.Count = 1 AndAlso query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, Identifier.Unbracket(item(0).Text), StringComparison.OrdinalIgnoreCase)) Then Return True
                                  Return selected.Any(Function(s) String.Equals(compact(SqlToken.TryTokenize(s).EmptyIfNull), compact(item), StringComparison.OrdinalIgnoreCase))
                              End Function)

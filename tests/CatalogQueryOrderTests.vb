@@ -1,0 +1,24 @@
+Imports System.Data
+Imports ValmeZo
+
+''' <summary>
+''' The ORDER BY of catalog queries run on the PostgreSQL test database through ODBC: positions keep the query
+''' DISTINCT, a measure that is not a column groups the query, and with a calculated column an item that is not
+''' a column orders the rows as it does without one.
+''' </summary>
+<Collection("ODBC database")>
+Public Class CatalogQueryOrderTests
+    Inherits OdbcDatabaseTests
+
+    <Theory>
+    <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY 1", "Lyon Madrid Sevilla")>
+    <InlineData("SELECT [Ciudad], [Pais] FROM DATABASE [Ventas] ORDER BY 2 DESC, 1", "Lyon Madrid Sevilla")>
+    <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Importe] DESC", "Lyon Sevilla Madrid")>
+    <InlineData("SELECT [Ciudad], [Importe], CALCULATE [Importe] * 2 AS [Doble] FROM DATABASE [Ventas] ORDER BY [Cantidad]", "Sevilla Lyon Madrid")>
+    Public Sub ACatalogQueryOrdersByPositionsMeasuresAndItemsOutsideItsColumns(sql As String, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
+        Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+    End Sub
+
+End Class
