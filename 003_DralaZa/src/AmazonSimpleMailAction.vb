@@ -61,7 +61,7 @@ Public Class AmazonSimpleMailAction
         If RemoteServicesSettings.AmazonServiceUrl IsNot Nothing Then config.ServiceURL = RemoteServicesSettings.AmazonServiceUrl
         Using client As New AmazonSimpleEmailServiceClient(Me.Key.AccessKey, Me.Key.SecretKey, config)
             Dim request As New SendEmailRequest With {
-                .Source = $"{from.DisplayName} <{Me.FromMail}>",
+                .Source = New MailAddress(Me.FromMail, from.DisplayName).ToString,
                 .Destination = New Destination With {
                     .ToAddresses = Me.Message.To.EmptyIfNull.Select(Function(m) m.Address).ToList.NullIfEmpty,
                     .BccAddresses = Me.Message.Bcc.EmptyIfNull.Select(Function(m) m.Address).ToList.NullIfEmpty,
