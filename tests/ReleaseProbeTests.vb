@@ -2,10 +2,13 @@ Imports System.IO
 Imports System.Net.Mail
 Imports DralaZa
 Imports ValmeZo
+Imports ValmeZo.Language
 Imports Sydadex.Sql
+Imports Git = LibGit2Sharp
 
 ''' <summary>
-''' Release actions tried as a user runs them: a mail whose sender name needs quoting.
+''' Release actions tried as a user runs them: a mail whose sender name needs quoting, and a git
+''' tag pushed from a repository without an origin.
 ''' </summary>
 <Collection("Release services")>
 Public Class ReleaseProbeTests
@@ -27,6 +30,21 @@ Public Class ReleaseProbeTests
 
         Call New EngineContext With {.AmazonKey = Services.Key}.Execute(mail)
         Assert.Null(mail.Exception)
+    End Sub
+
+    <Fact>
+    Public Sub GitTagWithoutOriginSaysTheRemoteIsMissing()
+        Dim folder = Directory.CreateTempSubdirectory("tag-no-origin")
+        Using repo As New Git.Repository(Git.Repository.Init(folder.FullName))
+            File.WriteAllText(Path.Combine(folder.FullName, "version.txt"), "1.4.0")
+            Git.Commands.Stage(repo, "*")
+            Dim who As New Git.Signature("release", "release@example.com", DateTimeOffset.Now)
+            repo.Commit("first", who, who, New Git.CommitOptions)
+        End Using
+
+        Dim ex = Assert.Throws(Of SydadexException)(Sub() folder.ApplyAndPushGitTag("v1.4.0", New GitHubToken))
+        Assert.Equal(String.Format(Literals.BranchNotFoundColonParameter, "origin"), ex.Message)
+        folder.Delete(True)
     End Sub
 
 End Class

@@ -159,6 +159,7 @@ Public Class GitDirectory
     ''' <remarks></remarks>
     Public Sub PushTag(tag As Tag, credentials As GitHubToken)
         Dim remote = Repository.Network.Remotes(DefaultRemoteName)
+        If remote Is Nothing Then Throw New SydadexException(String.Format(Literals.BranchNotFoundColonParameter, DefaultRemoteName))
         Repository.Network.Push(remote, tag.CanonicalName, credentials.PushOptions())
     End Sub
 
