@@ -14,8 +14,8 @@ Public Class RunAction
 
     Public Property File As FileInfo
 
-    Sub New(runStm As RunStatement)
-        File = runStm.FileName.ToFileInfo
+    Sub New(runStm As RunStatement, Optional folder As DirectoryInfo = Nothing)
+        File = runStm.FileName.ToFileInfo(New GenericPathString(folder))
     End Sub
 
     Public Sub New()
