@@ -3,7 +3,7 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Job files run from another folder, on the database of the ODBC tests: a script's RUN statement reads the job
-''' file named relative to the script.
+''' file named relative to the script, and EXECUTE FILE runs a script's CSV and ACTION statements as a script does.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class JobFilesProbeTests
@@ -19,6 +19,18 @@ Public Class JobFilesProbeTests
         eng.Execute(New ExecuteTelviZoCodeAction(New FileInfo(Path.Combine(folder.FullName, "Job.sql"))))
         folder.Delete(True)
         Assert.Contains("from the inner job", eng.Log)
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteFileRunsTheCsvAndActionStatementsOfAScript()
+        Dim folder = Directory.CreateTempSubdirectory("execute-file")
+        File.WriteAllText(Path.Combine(folder.FullName, "Export.sql"), "ACTION EXECUTE SQL (CODE ('SELECT 1'));" & vbLf & "CSV 'cities.csv' SELECT ciudad FROM odbc_jobs.clientes ORDER BY id;")
+        Dim action As New ExecuteFileAction With {.Name = New FileInfo(Path.Combine(folder.FullName, "Export.sql"))}
+        Engine().Execute(action)
+        Dim csv = File.ReadAllText(Path.Combine(folder.FullName, "cities.csv"))
+        folder.Delete(True)
+        Assert.Equal(ActionStatus.Correct, action.Status)
+        Assert.Contains("Sevilla", csv)
     End Sub
 
 End Class

@@ -18,9 +18,8 @@ Public Class ExecuteFileAction : Inherits EngineAction
         Else
             ' A missing .job file also lands here, because IsJob needs the file to exist.
             If Not Name.Exists Then Throw New FileNotFoundException(Name.ToString)
-            ' The YAML header is removed before the text is parsed, as ExecuteTelviZoCodeAction does.
-            Dim code = ExtensionesParaParser.RemoveYamlHeader(Name.ReadAllText).ToInstructions
-            Call (New ExecuteSqlCodeAction With {.Code = code}).Execute(engine)
+            ' The file runs as a script: without its YAML header, its CSV, RUN and ACTION statements as their actions.
+            Call New ExecuteTelviZoCodeAction(Name).Execute(engine)
         End If
     End Sub
 
