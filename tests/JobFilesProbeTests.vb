@@ -1,9 +1,12 @@
 Imports System.IO
+Imports Sydadex.Sql
 Imports ValmeZo
+Imports ValmeZo.Language
 
 ''' <summary>
 ''' Job files run from another folder, on the database of the ODBC tests: a script's RUN statement reads the job
-''' file named relative to the script, and EXECUTE FILE runs a script's CSV and ACTION statements as a script does.
+''' file named relative to the script, EXECUTE FILE runs a script's CSV and ACTION statements as a script does, and
+''' a CSV statement without its file or its query says what it lacks.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class JobFilesProbeTests
@@ -31,6 +34,19 @@ Public Class JobFilesProbeTests
         folder.Delete(True)
         Assert.Equal(ActionStatus.Correct, action.Status)
         Assert.Contains("Sevilla", csv)
+    End Sub
+
+    <Theory>
+    <InlineData("CSV SELECT ciudad FROM odbc_jobs.clientes;", "TheDestinationFileOutputMustBeDefined")>
+    <InlineData("CSV 'cities.csv';", "NullQueryParameterExceptionMessage")>
+    Public Sub ACsvStatementWithoutItsFileOrQuerySaysWhatItLacks(job As String, message As String)
+        Dim folder = Directory.CreateTempSubdirectory("csv-missing")
+        File.WriteAllText(Path.Combine(folder.FullName, "Job.sql"), job)
+        Dim run As New ExecuteTelviZoCodeAction(New FileInfo(Path.Combine(folder.FullName, "Job.sql")))
+        Dim ex = Record.Exception(Sub() Engine().Execute(run))
+        folder.Delete(True)
+        Assert.IsType(Of SydadexException)(ex)
+        Assert.Equal(Literals.ResourceManager.GetString(message), ex.Message)
     End Sub
 
 End Class

@@ -27,6 +27,8 @@ Public Class CsvAction
         ' The whole result set is loaded into memory and converted before anything is written to
         ' the file.
         Dim file = FileName
+        If file Is Nothing Then Throw New SydadexException(Language.Literals.TheDestinationFileOutputMustBeDefined)
+        If Query Is Nothing Then Throw New SydadexException(Language.Literals.NullQueryParameterExceptionMessage)
         Dim dt = GetDataTable(engine)
         file.WriteText(dt.ToCSV(Separator))
         ' The logged row count is the number of data rows, excluding any header line.
