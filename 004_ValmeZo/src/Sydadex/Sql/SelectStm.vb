@@ -214,16 +214,17 @@ Namespace Global.Sydadex.Sql
                         Dim calculated = exprTokens.Count > 1 AndAlso exprTokens.First.IsWord("CALCULATE")
                         If calculated Then exprTokens = exprTokens.Skip(1).ToList
                         Dim exprText = text.Substring(exprTokens.First.Start, exprTokens.Last.End - exprTokens.First.Start)
-                        ' A calculated column that does not parse is the language's syntax error.
-                        Dim exp = If(calculated, exprText.ToExpression(Catalog), exprText.TryToExpression(Catalog))
+                        ' A column of a catalog query or a calculated one that does not parse is the language's syntax error.
+                        Dim exp = If(calculated OrElse CatalogName IsNot Nothing, exprText.ToExpression(Catalog), exprText.TryToExpression(Catalog))
                         Return CType(New SelectColumn With {.Alias = If(name, exprText), .Expression = exp, .IsCalculated = calculated}, ISydadexColumn)
                     End Function).ToList
             End Get
         End Property
 
-        ''' <summary>The WHERE condition, or Nothing.</summary>
+        ''' <summary>The WHERE condition, or Nothing; that of a catalog query that does not parse is a syntax error.</summary>
         Public ReadOnly Property Predicates As IExpression Implements ISydadexConsulta.Predicates
             Get
+                If CatalogName IsNot Nothing Then Return Parts.Where?.ToExpression(Catalog)
                 Return Parts.Where?.TryToExpression(Catalog)
             End Get
         End Property
