@@ -1,9 +1,10 @@
+Imports System.Data
 Imports Sydadex.Sql
 Imports ValmeZo
 
 ''' <summary>
 ''' Catalog queries of the catalog query tests on the ODBC source, as a user types them: mistakes in
-''' an ordinary column or in the WHERE.
+''' an ordinary column or in the WHERE, and a WHERE of the query editor.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class CatalogProbeTests
@@ -16,5 +17,15 @@ Public Class CatalogProbeTests
         Dim cat = CatalogQueryTests.Catalog()
         Assert.ThrowsAny(Of Sydadex.Sql.SyntaxErrorException)(Function() New Query(cat, sql))
         Assert.ThrowsAny(Of Sydadex.Sql.SyntaxErrorException)(Function() cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext)))
+    End Sub
+
+    <Theory>
+    <InlineData("[Ciudad] IS NOT NULL AND [Ciudad] <> 'Madrid'", "Amparo|Andrés|Eva|Luis")>
+    <InlineData("[Ciudad] IS NULL OR [Cliente] = 'Eva'", "Eva")>
+    Public Sub AQueryReadWithANullCheckWritesItsItem(where As String, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, $"SELECT [Cliente] FROM DATABASE [Ventas] WHERE {where}")
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext))
+        Assert.Equal(expected, String.Join("|", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0)).Order))
     End Sub
 End Class

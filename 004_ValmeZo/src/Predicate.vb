@@ -261,11 +261,9 @@ Public Class Predicate
     Public Overrides Function SydadexSql() As String
 
         Dim valor As String
-        ' Null checks pass the pattern only the single value, without the left side.
-        ' SingleOrDefault throws if there is more than one expression.
+        ' Null checks take no value: the pattern gets the left side only.
         If {OperatorType.EsNulo, OperatorType.NoEsNulo}.Contains(Me.Operator) Then
-            ' ¿La salida es sólo el operador?
-            valor = String.Format(Me.Operator.Pattern, Me.ValoresEnSql.SingleOrDefault)
+            valor = String.Format(Me.Operator.Pattern, MyBase.SydadexSql())
         ElseIf Me.Value Is Nothing Then
             ' With no left value, "***" is emitted in place of the condition.
             valor = "***"
