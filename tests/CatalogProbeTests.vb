@@ -4,7 +4,8 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Catalog queries of the catalog query tests on the ODBC source, as a user types them: mistakes in
-''' an ordinary column or in the WHERE, and a WHERE of the query editor.
+''' an ordinary column or in the WHERE, and a WHERE of the query editor
+''' (null checks, contains / starts with / ends with).
 ''' </summary>
 <Collection("ODBC database")>
 Public Class CatalogProbeTests
@@ -22,7 +23,10 @@ Public Class CatalogProbeTests
     <Theory>
     <InlineData("[Ciudad] IS NOT NULL AND [Ciudad] <> 'Madrid'", "Amparo|Andrés|Eva|Luis")>
     <InlineData("[Ciudad] IS NULL OR [Cliente] = 'Eva'", "Eva")>
-    Public Sub AQueryReadWithANullCheckWritesItsItem(where As String, expected As String)
+    <InlineData("[Ciudad] CONTAINS ('adri')", "Adela|Alba|Ana")>
+    <InlineData("[Cliente] NOT STARTS WITH ('A')", "Eva|Luis")>
+    <InlineData("[Ciudad] ENDS WITH ('lla') AND [Cliente] <> 'Luis'", "Amparo|Andrés")>
+    Public Sub AQueryReadWithANullCheckOrATextOperatorRunsIt(where As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Dim query As New Query(cat, $"SELECT [Cliente] FROM DATABASE [Ventas] WHERE {where}")
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext))

@@ -106,6 +106,9 @@ Namespace Global.Sydadex.Sql
             {"RUNNINGSUM/1 ORDER BY", "SUM({0}) OVER ({1} ROWS UNBOUNDED PRECEDING)"},
             {"RUNNINGPCT/1 ORDER BY", "1.0 * SUM({0}) OVER ({1} ROWS UNBOUNDED PRECEDING) / NULLIF(SUM({0}) OVER (), 0)"}}
 
+        Private ReadOnly LikeForms As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+            {"CONTAINS", "CONCAT('%', {0}, '%')"}, {"STARTS WITH", "CONCAT({0}, '%')"}, {"ENDS WITH", "CONCAT('%', {0})"}}
+
         ''' <summary>
         ''' The key of a call in Forms: name/count of arguments, and ORDER BY when its last argument
         ''' is one (f(x ORDER BY y) is F/1 ORDER BY, its order the last of the form's arguments).
@@ -121,6 +124,11 @@ Namespace Global.Sydadex.Sql
             Dim args = n.Args.Select(AddressOf WithForms).ToList
             Dim form As String = Nothing
             If n.Kind = ExpressionNode.NodeKind.Function AndAlso Forms.TryGetValue(FormKey(n.Op, args), form) Then Return ExpressionParser.Parse("(" & String.Format(form, args.Select(Function(x) If(x.Op = "ORDER BY", x.SydadexSql, $"({x.SydadexSql})")).ToArray) & ")")
+            ' x [NOT] CONTAINS / STARTS WITH / ENDS WITH (v, ...) as every database writes it: x LIKE the value within % for any of the values.
+            If n.Kind = ExpressionNode.NodeKind.Binary AndAlso LikeForms.TryGetValue(n.Op.Replace("NOT ", ""), form) Then
+                Dim values = If(args(1).Kind = ExpressionNode.NodeKind.List, args(1).Args, New List(Of ExpressionNode) From {args(1)})
+                Return ExpressionParser.Parse($"{If(n.Op.StartsWith("NOT "), "NOT ", "")}({String.Join(" OR ", values.Select(Function(v) $"({args(0).SydadexSql}) LIKE {String.Format(form, v.SydadexSql)}"))})")
+            End If
             If args.SequenceEqual(n.Args) Then Return n
             Return New ExpressionNode With {.Kind = n.Kind, .Op = n.Op, .Name = n.Name, .Parts = n.Parts, .Constant = n.Constant, .QueryText = n.QueryText, .Catalog = n.Catalog, .Args = args}
         End Function
