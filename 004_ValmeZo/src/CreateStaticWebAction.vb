@@ -110,8 +110,9 @@ Public Class CreateStaticWebAction
         logger.WriteLine(String.Format(Language.Literals.GeneratingParameterBetweenQuotes, url))
         Dim request As New ServerRequest(url, User)
         Dim response = RouteServer.GetResponse(request)
-        ' A response that does not parse as XML aborts the run.
-        Dim xDocument = response.StringContent.TryToXml
+        ' A response that does not parse as XML aborts the run. An empty DOCTYPE subset ([]) would
+        ' put browsers in quirks mode, so it is dropped.
+        Dim xDocument = response.StringContent.TryToXml?.RemoveEmptyDocumentTypeDeclaration
         If xDocument IsNot Nothing Then
             If xDocument.IsHtml Then xDocument.Root.AddAttribute("data-query", url.ToString)
             For Each att In xDocument.UriAttributes
@@ -146,8 +147,8 @@ Public Class CreateStaticWebAction
 
     Private Function GetNormalizedUrl(url As Uri, targetUrl As String) As String
         ' A query-only or anchor-only link resolves against the current page path. Any other
-        ' relative link resolves against the page's directory.
-        If targetUrl.ToUri.IsSelfUri Then
+        ' relative link (a folder's "docs/" too) resolves against the page's directory.
+        If targetUrl.ToUri.IsSelfUri AndAlso Not targetUrl.Split("?"c, "#"c).First.Contains("/") Then
             Return "/" & url.GetAbsolutePath + targetUrl.ToUri.GetQueryAndAnchor
         Else
             Return "/" & (url.GetDirectory & "/").ToUri.CombineUrl(targetUrl).ToString.TrimStart("/"c)

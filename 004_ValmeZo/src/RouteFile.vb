@@ -176,9 +176,9 @@ Public Class RouteFile
                     rootComponentX = "DefaultMarkdownTemplate"
                 End If
             ElseIf handlerFile.IsHtml Then
-                ' Single throws unless the HTML without its YAML header parses to exactly one
-                ' top-level element.
-                res = handlerFile.ReadContentWithoutYamlFast.ToXElements.Single.ToCronoXml
+                ' The HTML without its YAML header must parse as a document (a DOCTYPE may lead it)
+                ' of one top-level element.
+                res = handlerFile.ReadContentWithoutYamlFast.ToXml.Root.ToCronoXml
             End If
 
             ' The handler's element becomes the only child of a root component element with no
