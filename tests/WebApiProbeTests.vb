@@ -42,3 +42,24 @@ Public Class WebApiProbeTests
     End Sub
 
 End Class
+
+''' <summary>Reads of the catalog API over its SQLite database read through ODBC.</summary>
+Public Class WebApiReadProbeTests
+    Implements IClassFixture(Of ApiServiceFixture)
+
+    Private ReadOnly Fixture As ApiServiceFixture
+
+    Public Sub New(fixture As ApiServiceFixture)
+        Me.Fixture = fixture
+    End Sub
+
+    ''' <summary>A TopFilter of a nested array (each author's Books, TOP 1) gives the top rows of each author, not one row in all.</summary>
+    <Fact>
+    Public Sub ATopOfANestedArrayIsTakenPerParentRow()
+        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource).Data
+        CType(authors.Items.Last, ApiData).TopFilter = New TopFilter With {.IsEnabled = True, .Limit = 1}
+        Dim books = CType(Fixture.Client.GetAuthors, IEnumerable(Of Object)).Select(Function(a) CType(a.Books, IEnumerable(Of Object)).Count)
+        Assert.Equal({1, 1, 1, 1}, books)
+    End Sub
+
+End Class
