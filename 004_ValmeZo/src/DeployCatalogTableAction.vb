@@ -17,14 +17,16 @@ Public Class DeployCatalogTableAction
     sb.AppendLine($"CREATE OR ALTER TABLE {Me.Table.TableName}(")
     Dim columns As IEnumerable(Of String) = (From c As ITableColumn In Me.Table.TableColumns Select CType(c, ICommonTableColumn)).
       Select(Function(c) Me.ColumnCode(c))
+    ' A key of several columns is one PRIMARY KEY clause after the columns.
+    If Me.Table.PrimaryKeyColumns.Count > 1 Then columns = columns.Append($"PRIMARY KEY ({Me.Table.PrimaryKeyColumns.Select(Function(c) c.Name.EncorchetaSiToca).JoinComma})")
     sb.AppendLine(columns.JoinCommaLines.Tabulado)
     sb.AppendLine(")")
     Return sb.ToString
   End Function
 
   Private Function ColumnCode(column As ICommonTableColumn) As String
-    ' Every column found in PrimaryKeyColumns gets its own PRIMARY KEY clause.
-    Dim isPK As Boolean = Me.Table.PrimaryKeyColumns.Contains(column)
+    ' The column of a one-column key gets its own PRIMARY KEY clause.
+    Dim isPK As Boolean = Me.Table.PrimaryKeyColumns.Contains(column) AndAlso Me.Table.PrimaryKeyColumns.Count = 1
     Dim list As New List(Of String)
     Dim col As String = column.Name.EncorchetaSiToca
     list.Add(col)
