@@ -128,13 +128,11 @@ Public Class SydadexFile
                     Dim t = IO.File.ReadAllText(FileInfo.FullName) : h = t.Substring(0, t.Length - t.RemoveYamlHeader.Length).Count(Function(c) c = vbLf)
                     Dim sf = Me.Project?.StrategiesFile
                     ' Other files are parsed against the project's strategies file, if any, with
-                    ' RootReplacement passed to the header step and the active environment's
-                    ' variables replaced, as in Proyecto.GetInstructions. A strategy file is parsed
-                    ' on its own, so it is never applied to itself.
+                    ' the active environment's variables replaced, as in Proyecto.GetInstructions
+                    ' (so a flow's deploy sends what the project's deploy sends). A strategy file is
+                    ' parsed on its own, so it is never applied to itself.
                     If Not IsStrategyFile And Project IsNot Nothing Then
-                        Dim r = RootReplacement(FileInfo)
-                        Dim i = FileInfo.RemoveYamlHeader(
-                            {r}.SkipNulls).ApplyReplacements(Project.EntornoActivo?.Variables).ToInstructions(sf)
+                        Dim i = FileInfo.RemoveYamlHeader().ApplyReplacements(Project.EntornoActivo?.Variables).ToInstructions(sf)
                         _Instrucciones = i.AllInstructions.ToList
                     Else
                         _Instrucciones = FileInstructions.AllInstructions
