@@ -209,15 +209,14 @@ Public Class VisualBasicGenerator
 			parameters.Add(String.Concat(r, $" As {tipo}"))
 		Next
 
-		Dim name As String = nameEntity
+		' GET, PUT and DELETE functions take the data's Name (UpdateAuthorByName); POST keeps the entity name.
+		Dim name As String = If(met = HttpMethod.Post, nameEntity, resource.Data.Name)
 		' e.g. HttpMethod.Post gives "POST", then "post", then "Post".
 		Dim peticion As String = met.ToString().ToLower().CapitalizeFirstLetter()
 		Dim body As List(Of String) = {resource.Pattern(met).EntrecomillaDoble()}.ToList()
 
 		If met = HttpMethod.Get Then
 			parameters.Add("Optional filter As Object = Nothing")
-			' GET functions take the data's Name; other methods keep the entity name.
-			name = resource.Data.Name
 
 			' The DirectoryKind name picks the base call, e.g. ObjectArray gives
 			' GetObjectArray(Of Customer).
