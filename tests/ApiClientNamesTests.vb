@@ -5,8 +5,19 @@ Imports Sydadex.Etl
 Imports Sydadex.Sql
 Imports ValmeZo
 
-''' <summary>The functions of the generated VB client, compiled here, over a SQLite database read through ODBC.</summary>
+''' <summary>The functions and types of the generated clients, the VB one compiled here, over a SQLite database read through ODBC.</summary>
 Public Class ApiClientNamesTests
+
+    ''' <summary>The CatalogUserApiService of the VB client generated for api and compiled here, for a user; the client must compile.</summary>
+    Private Shared Function Client(api As ApiService) As Object
+        Dim references = AppDomain.CurrentDomain.GetAssemblies.Where(Function(a) Not a.IsDynamic AndAlso a.Location <> "").Select(Function(a) MetadataReference.CreateFromFile(a.Location))
+        Dim compilation = VisualBasicCompilation.Create("NamesClient", {VisualBasicSyntaxTree.ParseText(api.GenerateClientCode(GeneratorLanguages.VisualBasic))}, references,
+            New VisualBasicCompilationOptions(OutputKind.DynamicallyLinkedLibrary, globalImports:={"System", "System.Collections.Generic", "ValmeZo", "Sydadex.Sql"}.Select(Function(n) GlobalImport.Parse(n))))
+        Using stream As New MemoryStream
+            Assert.Empty(compilation.Emit(stream).Diagnostics.Where(Function(d) d.Severity = DiagnosticSeverity.Error).Select(Function(d) d.GetMessage))
+            Return Activator.CreateInstance(Reflection.Assembly.Load(stream.ToArray).GetType("Sydadex.API.Library.CatalogUserApiService"), api, New AuthenticatedUser With {.Username = "ana"})
+        End Using
+    End Function
 
     ''' <summary>
     ''' Two resources of one entity that both allow PUT and DELETE (authors/:id and authors/byname/:name) give
@@ -20,27 +31,39 @@ Public Class ApiClientNamesTests
             .Data = New ApiData With {.Name = name, .DirectoryKind = ApiDirectoryKind.Object, .ReferencedEntityName = "Author", .Predicate = predicate.ToExpression}}, IApiResource)
         CType(CType(catalog.ApiResourceRoot, ApiResource).Items.Single, ApiResource).Items = {resource(":id#Number", "Author", "[Author Id] = @id"), resource("byname/:name", "AuthorByName", "[Author Name] = @name")}
         Dim api As New ApiService(catalog)
-        Dim references = AppDomain.CurrentDomain.GetAssemblies.Where(Function(a) Not a.IsDynamic AndAlso a.Location <> "").Select(Function(a) MetadataReference.CreateFromFile(a.Location))
-        Dim compilation = VisualBasicCompilation.Create("NamesClient", {VisualBasicSyntaxTree.ParseText(api.GenerateClientCode(GeneratorLanguages.VisualBasic))}, references,
-            New VisualBasicCompilationOptions(OutputKind.DynamicallyLinkedLibrary, globalImports:={"System", "System.Collections.Generic", "ValmeZo", "Sydadex.Sql"}.Select(Function(n) GlobalImport.Parse(n))))
-        Using stream As New MemoryStream
-            Assert.Empty(compilation.Emit(stream).Diagnostics.Where(Function(d) d.Severity = DiagnosticSeverity.Error).Select(Function(d) d.GetMessage))
-            Dim client = Reflection.Assembly.Load(stream.ToArray)
-            Dim service As Object = Activator.CreateInstance(client.GetType("Sydadex.API.Library.CatalogUserApiService"), api, New AuthenticatedUser With {.Username = "ana"})
-            For Each writer In {"Borges", "Cortazar", "Onetti"}
-                Dim author As Object = Activator.CreateInstance(client.GetType("Sydadex.API.Library.Author"))
-                author.Name = writer
-                service.InsertAuthor(author)
-            Next
-            Dim renamed = service.GetAuthorByName("Cortazar")
-            renamed.Name = "Julio Cortazar"
-            Assert.Equal("PUT executed.", CStr(service.UpdateAuthorByName("Cortazar", renamed)))
-            Assert.Equal("DELETE executed.", CStr(service.DeleteAuthorByName("Onetti")))
-            renamed = service.GetAuthor("1")
-            renamed.Name = "Jorge Luis Borges"
-            Assert.Equal("PUT executed.", CStr(service.UpdateAuthor("1", renamed)))
-        End Using
+        api.Catalog.DataSource.ExecuteNonQuery("INSERT INTO authors (Name) VALUES ('Borges'), ('Cortazar'), ('Onetti')", Nothing)
+        Dim service = Client(api)
+        Dim renamed = service.GetAuthorByName("Cortazar")
+        renamed.Name = "Julio Cortazar"
+        Assert.Equal("PUT executed.", CStr(service.UpdateAuthorByName("Cortazar", renamed)))
+        Assert.Equal("DELETE executed.", CStr(service.DeleteAuthorByName("Onetti")))
+        renamed = service.GetAuthor("1")
+        renamed.Name = "Jorge Luis Borges"
+        Assert.Equal("PUT executed.", CStr(service.UpdateAuthor("1", renamed)))
         Assert.Equal("1 Jorge Luis Borges, 2 Julio Cortazar", api.Catalog.DataSource.ExecuteScalar(Of String)("SELECT group_concat(Id || ' ' || Name, ', ') FROM authors"))
+        root.Delete(True)
+    End Sub
+
+    ''' <summary>
+    ''' An array of scalars (the names) and a dictionary (name to id) in an entity are typed as such in the
+    ''' TypeScript client, not ???, and read by the VB client, not taken for classes of their own.
+    ''' </summary>
+    <Fact>
+    Public Sub ArraysAndDictionariesOfAnEntityAreTypedInTheClients()
+        Dim root = Directory.CreateTempSubdirectory("sydadex-apikinds")
+        Dim catalog = New CatalogFile(ApiClientRouteTests.AuthorsCatalogFile(root, "library")).Catalog
+        Dim item = Function(name As String, definition As String) CType(New ApiData With {.Name = name, .Expression = definition.ToExpression(catalog)}, IApiData)
+        CType(catalog.ApiResourceRoot, ApiResource).Items = {New ApiResource With {.Path = "shelf", .AllowGET = True, .Table = "authors", .Data = New ApiData With {.Name = "Shelf", .DirectoryKind = ApiDirectoryKind.Object, .EntityName = "Shelf", .Items = {
+            New ApiData With {.Name = "Names", .DirectoryKind = ApiDirectoryKind.Array, .Items = {item("Name", "[Author Name]")}},
+            New ApiData With {.Name = "Ids", .DirectoryKind = ApiDirectoryKind.Dictionary, .Expression = "[Author Name]".ToExpression(catalog), .Items = {item("Id", "[Author Id]")}}}}}}
+        Dim api As New ApiService(catalog)
+        api.Catalog.DataSource.ExecuteNonQuery("INSERT INTO authors (Name) VALUES ('Borges'), ('Cortazar')", Nothing)
+        Dim typeScript = api.GenerateClientCode(GeneratorLanguages.TypeScript)
+        Assert.Contains("Names: Array<string>", typeScript)
+        Assert.Contains("Ids: Record<string, number | null>", typeScript)
+        Dim shelf = Client(api).GetShelf()
+        Assert.Equal({"Borges", "Cortazar"}, CType(shelf.Names, IEnumerable(Of String)))
+        Assert.Equal(2, shelf.Ids("Cortazar"))
         root.Delete(True)
     End Sub
 

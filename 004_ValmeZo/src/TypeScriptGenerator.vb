@@ -71,6 +71,10 @@ Partial Public Class TypeScriptGenerator
         Return $"{typeName} | null"
     End Function
 
+    Public Overrides Function DictionaryType(keyType As String, valueType As String) As String
+        Return $"Record<{keyType}, {valueType}>"
+    End Function
+
     Public Overrides Function ArrayType(typeName As String) As String
         Return $"Array<{typeName}>"
     End Function

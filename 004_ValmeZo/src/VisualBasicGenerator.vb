@@ -65,6 +65,8 @@ Public Class VisualBasicGenerator
 					' A scalar array is typed from its first item; First() throws when the
 					' directory has no items.
 					nt = GetTypeName(dt.ActualItems.First())
+				ElseIf dt.DirectoryKind = ApiDirectoryKind.Array OrElse dt.DirectoryKind = ApiDirectoryKind.Dictionary Then
+					nt = GetTypeName(dt)
 				Else
 					'Object arrays or simple reference to others entities
 					If dt.ReferencedEntityName Is Nothing = False Then
@@ -132,6 +134,10 @@ Public Class VisualBasicGenerator
 
 	Public Overrides Function ValidIdentifier(name As String) As String
 		Return name
+	End Function
+
+	Public Overrides Function DictionaryType(keyType As String, valueType As String) As String
+		Return $"Dictionary(Of {keyType}, {valueType})"
 	End Function
 
 	Public Overrides Function ArrayType(typeName As String) As String
