@@ -16,11 +16,11 @@ Public Class ForeignKey
     Public Property DeleteRule As String Implements IForeignKey.DeleteRule
 
     ''' <summary>
-    ''' Any value other than the exact text NO ACTION counts as a delete rule, including an empty or
-    ''' Nothing DeleteRule.
+    ''' Any value other than the exact text NO ACTION counts as a delete rule; an empty or Nothing
+    ''' DeleteRule is no rule.
     ''' </summary>
     Public Function HasDeleteRule() As Boolean
-        Return DeleteRule <> "NO ACTION"
+        Return DeleteRule <> "" AndAlso DeleteRule <> "NO ACTION"
     End Function
 
     Public Sub New()
