@@ -4,7 +4,7 @@ Imports Sydadex.Etl
 
 ''' <summary>
 ''' Deploys on an Ansi source (PostgreSQL through ODBC): a catalog's foreign key with or without a
-''' delete rule.
+''' delete rule, and a project's views in the order their queries need.
 ''' </summary>
 Partial Public Class DeployTests
 
@@ -23,6 +23,21 @@ Partial Public Class DeployTests
         Engine().Execute(deploy)
         Assert.Equal(ActionStatus.Correct, deploy.Status)
         Assert.Equal(expected, CStr(Scalar("SELECT delete_rule FROM information_schema.referential_constraints WHERE constraint_schema = 'deploy_rule'")))
+    End Sub
+
+    <Fact>
+    Public Sub AViewReadingAViewOfALaterFileDeploysAfterIt()
+        Scalar("DROP SCHEMA IF EXISTS deploy_order CASCADE; CREATE SCHEMA deploy_order; SELECT 1")
+        Dim p = NewProject(Source(), New Dictionary(Of String, String) From {
+            {"Tables/Regions.sql", "CREATE TABLE deploy_order.Regions (Id int PRIMARY KEY, Name varchar(50));"},
+            {"Procedures/A_RegionCount.sql", "CREATE VIEW deploy_order.RegionCount AS SELECT count(*) AS N FROM deploy_order.RegionNames;"},
+            {"Procedures/B_RegionNames.sql", "CREATE VIEW deploy_order.RegionNames AS SELECT Name FROM deploy_order.Regions;"}})
+
+        Dim deploy As New DeployProjectAction(p)
+        p.CreateEngineContext().Execute(deploy)
+
+        Assert.Equal(ActionStatus.Correct, deploy.Status)
+        Assert.Equal(2L, CLng(Scalar("SELECT count(*) FROM information_schema.views WHERE table_schema = 'deploy_order'")))
     End Sub
 
 End Class

@@ -20,13 +20,14 @@ Public Class DeployStepAction
         ' Takes only instructions of this step's type, in file order. ToList fixes the set
         ' when the actions are created.
         Dim instructions = Me.DeployProject.Instructions.Where(Function(i) i.Type = Me.InstructionType).ToList
-        If Me.InstructionType = Global.Sydadex.Sql.InstructionType.CreateTable Then instructions = ReferencedTablesFirst(instructions)
+        If Me.InstructionType = Global.Sydadex.Sql.InstructionType.CreateTable OrElse Me.InstructionType = Global.Sydadex.Sql.InstructionType.CreateView Then instructions = ReferencedTablesFirst(instructions)
         Return instructions.Select(Function(i) New ExecuteInstructionAction(i)).ToList
     End Function
 
     ''' <summary>
     ''' The tables in file order, but each after the tables of the deploy its foreign keys reference
-    ''' (a CREATE TABLE fails when a table it references does not exist yet).
+    ''' (a CREATE TABLE fails when a table it references does not exist yet); views likewise, each
+    ''' after the views of the deploy its query reads.
     ''' </summary>
     Private Shared Function ReferencedTablesFirst(tables As List(Of Sql.IInstruccion)) As List(Of Sql.IInstruccion)
         Dim ordered As New List(Of Sql.IInstruccion)
@@ -34,7 +35,7 @@ Public Class DeployStepAction
         Dim add As Action(Of Sql.IInstruccion) = Nothing
         add = Sub(t)
                   If Not visited.Add(t) Then Return
-                  For Each referenced As String In If(TryCast(t, Sql.ICreateTable)?.ForeignTables, Enumerable.Empty(Of String))
+                  For Each referenced As String In If(TryCast(t, Sql.ICreateTable)?.ForeignTables, t.Identifiers.Select(Function(i) i.FullName))
                       tables.Where(Function(r) r.MainIdentifier.EsIgualA(referenced)).ToList.ForEach(add)
                   Next
                   ordered.Add(t)
