@@ -12,7 +12,8 @@ Partial Public Module ExtensionesDeTiposOperador
     <Runtime.CompilerServices.Extension>
     Public Function EsLista(op As OperatorType) As Boolean
         Return op = OperatorType.In Or op = OperatorType.NotIn Or op = OperatorType.IgualMultiple Or
-            op = OperatorType.ExistInList Or op = OperatorType.BelonsTo Or op = OperatorType.DontExistInList Or op = OperatorType.NotBelonsTo
+            op = OperatorType.ExistInList Or op = OperatorType.BelonsTo Or op = OperatorType.DontExistInList Or op = OperatorType.NotBelonsTo Or
+            (op >= OperatorType.Contains And op <= OperatorType.NotEndsWith)
     End Function
 
 End Module

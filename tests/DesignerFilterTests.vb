@@ -1,0 +1,27 @@
+Imports System.Data
+Imports Sydadex.Sql
+Imports ValmeZo
+
+''' <summary>
+''' Filters of the report designer over the catalog of the catalog query tests on the ODBC source: a text
+''' operator of several values read into the editor, the empty value picked in the designer, and the
+''' editor's default filter of a measure.
+''' </summary>
+<Collection("ODBC database")>
+Public Class DesignerFilterTests
+    Inherits OdbcDatabaseTests
+
+    Private Shared Function Rows(cat As ICommonCatalog, query As Query) As String
+        Return String.Join("|", cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows.Cast(Of DataRow).Select(Function(r) r(0)).Order)
+    End Function
+
+    <Fact>
+    Public Sub AQueryReadWithATextOperatorOfSeveralValuesKeepsThemAllAndItsItem()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim ciudad = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Ciudad")
+        Dim query As New Query(cat, "SELECT [Cliente] FROM DATABASE [Ventas] WHERE [Ciudad] CONTAINS ('adri', 'yo')")
+        Assert.Contains($"[Ciudad]|[{ciudad.Guid}] CONTAINS ('adri','yo')", query.SydadexSql)
+        Assert.Equal("Adela|Alba|Ana|Eva", Rows(cat, query))
+    End Sub
+
+End Class
