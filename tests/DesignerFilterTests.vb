@@ -24,4 +24,18 @@ Public Class DesignerFilterTests
         Assert.Equal("Adela|Alba|Ana|Eva", Rows(cat, query))
     End Sub
 
+    <Theory>
+    <InlineData("Ciudad", OperatorType.NoEstaRelleno, "")>
+    <InlineData("IdCliente", OperatorType.IsNotNullNiEmpty, "Adela|Alba|Amparo|Ana|Andrés|Eva|Luis")>
+    Public Sub TheEmptyValuePickedInTheDesignerFiltersOnTheDatabase(itemName As String, op As OperatorType, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim items = cat.AllBusinessItems.ToDictionary(Function(bi) bi.Name)
+        Dim query As New Query(cat)
+        query.Columns.AddColumna(items("Cliente"))
+        Dim empty As New Predicate(New ObjetoFiltrado(items(itemName), {DBNull.Value}))
+        If op <> empty.Operator Then empty.Operator = op
+        query.Predicates.Predicados.Add(empty)
+        Assert.Equal(expected, Rows(cat, query))
+    End Sub
+
 End Class

@@ -85,6 +85,14 @@ Partial Public Module ExtensionesDeTiposOperador
             Case OperatorType.IsNull
                 Return "{0} IS NULL"
 
+            ' The empty value of the designer (DBNull): null or empty, written over the value as
+            ' text so it also reads on number and date items.
+            Case OperatorType.IsNullOrEmpty
+                Return "({0} IS NULL OR CONCAT({0}, '') = '')"
+
+            Case OperatorType.IsNotNullNiEmpty
+                Return "({0} IS NOT NULL AND CONCAT({0}, '') <> '')"
+
             ' The list form and the subquery form share one pattern because both put the values
             ' inside the parentheses.
             Case OperatorType.In, OperatorType.InSubquery, OperatorType.ExistInList, OperatorType.BelonsTo
