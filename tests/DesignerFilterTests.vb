@@ -38,4 +38,16 @@ Public Class DesignerFilterTests
         Assert.Equal(expected, Rows(cat, query))
     End Sub
 
+    <Fact>
+    Public Sub TheEditorsFilterOfAMeasureRunsInTheHaving()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim items = cat.AllBusinessItems.ToDictionary(Function(bi) bi.Name)
+        Dim query As New Query(cat)
+        query.Columns.AddColumna(items("Cliente"))
+        query.Predicates.Predicados.AddPredicate(items("Importe"))
+        query.Predicates.Predicados.AddPredicate(items("Madrileños"))
+        Assert.Equal("Adela|Alba|Ana", Rows(cat, query))
+        CType(query.Predicates.Predicados.First, Predicate).Expresiones.AsignarExpresiones({6.0})
+        Assert.Equal("Alba|Ana", Rows(cat, query))
+    End Sub
 End Class

@@ -170,6 +170,16 @@ Namespace Global.Sydadex.Sql
             Dim conditions As New List(Of String)
             Dim where = ExpandBusinessItems(items, ExpressionFunctions.WithForms(query.Predicates?.SydadexSql), New HashSet(Of ICommonBusinessItem))
             If Not String.IsNullOrWhiteSpace(where) Then conditions.Add(where) : texts.Add(where)
+            ' A condition that aggregates (a measure's, as the editor's default [Importe] > 0) is of the HAVING: each one joined by AND at the top.
+            Dim having As New List(Of String)
+            Dim whereNode = If(IsAggregated(where), where.TryToExpression, Nothing)
+            If whereNode IsNot Nothing AndAlso Not whereNode.IsMultiPredicateOr Then
+                conditions.Remove(where)
+                For Each part In whereNode.PredicateList.Select(Function(c) c.SydadexSql)
+                    If IsAggregated(part) Then having.Add(part) Else conditions.Add(part)
+                Next
+                anyAggregate = True
+            End If
             Dim qualify = ClauseOf(query.SydadexSql, "QUALIFY", "ORDER")
             Dim topWindow = TopWindowOf(query.SydadexSql)
             Dim wrapped = anyCalculated OrElse qualify IsNot Nothing OrElse topWindow IsNot Nothing
@@ -202,6 +212,7 @@ Namespace Global.Sydadex.Sql
             If tables.Count > 0 Then sb.Append(FromClause(cat, tables))
             If conditions.Count > 0 Then sb.AppendLine("WHERE " & String.Join(" AND ", conditions.Select(Function(c) $"({c})")))
             If anyAggregate AndAlso groupBy.Count > 0 Then sb.AppendLine("GROUP BY " & String.Join(", ", groupBy.Distinct))
+            If having.Count > 0 Then sb.AppendLine("HAVING " & String.Join(" AND ", having.Select(Function(c) $"({c})")))
             If wrapped Then
                 Dim names = query.Columns.EmptyIfNull.Select(Function(c) c.Alias).Where(Function(a) Not String.IsNullOrEmpty(a)).ToList
                 ' Each calculated column is read over the columns before it, calculated ones too.
