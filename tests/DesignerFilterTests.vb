@@ -1,0 +1,53 @@
+Imports System.Data
+Imports Sydadex.Sql
+Imports ValmeZo
+
+''' <summary>
+''' Filters of the report designer over the catalog of the catalog query tests on the ODBC source: a text
+''' operator of several values read into the editor, the empty value picked in the designer, and the
+''' editor's default filter of a measure.
+''' </summary>
+<Collection("ODBC database")>
+Public Class DesignerFilterTests
+    Inherits OdbcDatabaseTests
+
+    Private Shared Function Rows(cat As ICommonCatalog, query As Query) As String
+        Return String.Join("|", cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows.Cast(Of DataRow).Select(Function(r) r(0)).Order)
+    End Function
+
+    <Fact>
+    Public Sub AQueryReadWithATextOperatorOfSeveralValuesKeepsThemAllAndItsItem()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim ciudad = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Ciudad")
+        Dim query As New Query(cat, "SELECT [Cliente] FROM DATABASE [Ventas] WHERE [Ciudad] CONTAINS ('adri', 'yo')")
+        Assert.Contains($"[Ciudad]|[{ciudad.Guid}] CONTAINS ('adri','yo')", query.SydadexSql)
+        Assert.Equal("Adela|Alba|Ana|Eva", Rows(cat, query))
+    End Sub
+
+    <Theory>
+    <InlineData("Ciudad", OperatorType.NoEstaRelleno, "")>
+    <InlineData("IdCliente", OperatorType.IsNotNullNiEmpty, "Adela|Alba|Amparo|Ana|Andrés|Eva|Luis")>
+    Public Sub TheEmptyValuePickedInTheDesignerFiltersOnTheDatabase(itemName As String, op As OperatorType, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim items = cat.AllBusinessItems.ToDictionary(Function(bi) bi.Name)
+        Dim query As New Query(cat)
+        query.Columns.AddColumna(items("Cliente"))
+        Dim empty As New Predicate(New ObjetoFiltrado(items(itemName), {DBNull.Value}))
+        If op <> empty.Operator Then empty.Operator = op
+        query.Predicates.Predicados.Add(empty)
+        Assert.Equal(expected, Rows(cat, query))
+    End Sub
+
+    <Fact>
+    Public Sub TheEditorsFilterOfAMeasureRunsInTheHaving()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim items = cat.AllBusinessItems.ToDictionary(Function(bi) bi.Name)
+        Dim query As New Query(cat)
+        query.Columns.AddColumna(items("Cliente"))
+        query.Predicates.Predicados.AddPredicate(items("Importe"))
+        query.Predicates.Predicados.AddPredicate(items("Madrileños"))
+        Assert.Equal("Adela|Alba|Ana", Rows(cat, query))
+        CType(query.Predicates.Predicados.First, Predicate).Expresiones.AsignarExpresiones({6.0})
+        Assert.Equal("Alba|Ana", Rows(cat, query))
+    End Sub
+End Class
