@@ -66,8 +66,8 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
         ' A job's text is one engine action in SDL (JOB (...) NAME 'Load'): it runs as that action.
         Dim job = [Try](Function() Code.SydadexDeserialize(Of EngineAction)(Folder))
         If job IsNot Nothing Then Return {job}
-        ' Each parsed statement becomes one sub-action, in source order; a CSV statement writes in the job's folder, RUN reads from it.
-        Return Code.ToInstructions(StrategyFile).Select(Function(stm) If(TypeOf stm Is CsvStatement, New CsvAction(stm, Folder), If(TypeOf stm Is RunStatement, New RunAction(stm, Folder), stm.ConvertTo(Of EngineAction)))).ToList
+        ' Each parsed statement becomes one sub-action, in source order; a CSV statement writes in the job's folder, RUN and ACTION read their paths from it.
+        Return Code.ToInstructions(StrategyFile).Select(Function(stm) If(TypeOf stm Is CsvStatement, New CsvAction(stm, Folder), If(TypeOf stm Is RunStatement, New RunAction(stm, Folder), If(TypeOf stm Is ActionStatement, CType(stm, ActionStatement).Sdl.SydadexDeserialize(Of EngineAction)(Folder), stm.ConvertTo(Of EngineAction))))).ToList
     End Function
 
     Public Sub ChangeSydadexSql(newSydadexSql As String)
