@@ -20,4 +20,34 @@ Public Class EngineActionsProbeTests
         Assert.True(written)
     End Sub
 
+    <Theory>
+    <InlineData("(SELECT count(*) FROM odbc_jobs.clientes) = 3", True)>
+    <InlineData("(SELECT count(*) FROM odbc_jobs.clientes) > 5", False)>
+    <InlineData("'Eva' = (SELECT nombre FROM odbc_jobs.clientes WHERE id = 3)", True)>
+    Public Sub AnIfConditionComparesASubQueryByItsFirstCell(condition As String, met As Boolean)
+        Dim eng = Engine()
+        eng.Execute(($"JOB (IF (SHELL COMMAND (EXECUTABLE '/bin/echo' ARGUMENTS ('condition met'))) (CONDITION '{condition.Replace("'", "''")}')) NAME 'If'").SydadexDeserialize(Of EngineAction)())
+        Assert.Equal(met, eng.Log.Contains("condition met"))
+    End Sub
+
+    <Fact>
+    Public Sub ACmdActionOfAJobIsReadBackFromItsSdlAndRuns()
+        Dim cmd = New CmdAction(DirectCast("CMD sh -c 'echo one; echo two'".ToInstructions().Single(), CmdStatement))
+        Dim text = New JobAction With {.Name = "Cmd", .Actions = {cmd}}.SydadexSerialize()
+        Dim eng As New EngineContext
+        eng.Execute(text.SydadexDeserialize(Of EngineAction)())
+        Assert.Contains("two", eng.Log)
+    End Sub
+
+    <Fact>
+    Public Sub AMarkdownMailWithoutASenderIsSentWithTheServicesSender()
+        Dim folder = Directory.CreateTempSubdirectory("markdown-mail")
+        File.WriteAllText(Path.Combine(folder.FullName, "m.md"), "---" & vbLf & "Subject: Hi" & vbLf & "To: ana@example.com" & vbLf & "---" & vbLf & "# Report")
+        Dim mail = Assert.IsType(Of SendMarkdownMailAction)("SEND MARKDOWN MAIL FILE 'm.md'".SydadexDeserialize(Of EngineAction)(New GenericPathString(folder)))
+        Call New EngineContext().Execute(mail)
+        folder.Delete(True)
+        Assert.Equal("Hi", mail.SentMessage.Subject)
+        Assert.Null(mail.SentMessage.From)
+    End Sub
+
 End Class

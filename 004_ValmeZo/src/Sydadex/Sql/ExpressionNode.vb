@@ -283,6 +283,8 @@ Namespace Global.Sydadex.Sql
                 Return If(IsNull(a) OrElse IsNull(b), Nothing, CObj(False))
             End If
             Dim l = Args(0).Evaluate(dic, q, row, depth + 1)
+            ' A sub-query beside an operator stands for its first cell: (SELECT count(*) FROM t) = 3.
+            If TypeOf l Is DataTable Then l = DirectCast(l, DataTable).FirstCellOrDefault()
             Select Case opU
                 Case "IN", "NOT IN"
                     Dim values As IEnumerable(Of Object)
@@ -322,6 +324,7 @@ Namespace Global.Sydadex.Sql
                     Return If(opU = "BETWEEN", inside, Not inside)
             End Select
             Dim r2 = Args(1).Evaluate(dic, q, row, depth + 1)
+            If TypeOf r2 Is DataTable Then r2 = DirectCast(r2, DataTable).FirstCellOrDefault()
             Select Case opU
                 Case "=", "=="
                     If IsNull(l) OrElse IsNull(r2) Then Return Nothing
