@@ -10,6 +10,10 @@ Public Class CmdAction
 
     Public Property Arguments As IEnumerable(Of String)
 
+    ' Read from a job's SDL: CMD (FILE 'sh' ARGUMENTS ('-c', 'echo')).
+    Public Sub New()
+    End Sub
+
     Sub New(cmd As CmdStatement)
 
         ' The executable is resolved once, when the step is built, rather than each time the
