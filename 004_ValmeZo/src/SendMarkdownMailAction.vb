@@ -52,7 +52,9 @@ Public Class SendMarkdownMailAction
             .Body = Statics.MarkdownConverter.MarkDownTransform(body, AddressOf ResolveUri)
         }
         Dim from = Field(header, "From")
-        mensaje.From = If(from.IsNullOrEmptyOrSpaces, defaultFrom, ParseAddress(from))
+        ' Without a From in the header or the account, the mail service's own sender is used, as for SEND MAIL.
+        Dim sender = If(from.IsNullOrEmptyOrSpaces, defaultFrom, ParseAddress(from))
+        If sender IsNot Nothing Then mensaje.From = sender
         Addresses(Field(header, "To")).ForEach(Sub(a) mensaje.To.Add(a))
         Addresses(Field(header, "Cc")).ForEach(Sub(a) mensaje.CC.Add(a))
         Addresses(Field(header, "Bcc")).ForEach(Sub(a) mensaje.Bcc.Add(a))
