@@ -255,7 +255,8 @@ Public Module ExtensionesDeBusinessItem
                                      engine As EngineContext) As IFormat
         ' Precedence is an explicit format, then a "€" in the name (currency, 2 decimals),
         ' then a "%" in the name (percent, 1 decimal), then the data type, then a variable's
-        ' format, then whole numbers for indicators, and last the definition's default.
+        ' format, then whole numbers for indicators, and last the definition's default (the
+        ' item's own data type when the definition names the item itself, as c.ciudad names Ciudad).
         Return If(obj Is Nothing, Nothing,
            If(Not obj.Format.IsNullOrEmpty, obj.Format,
            If(obj.Name.Contains("€"), New CurrencyFormat(2),
@@ -265,7 +266,7 @@ Public Module ExtensionesDeBusinessItem
               obj.Definition.VariableExpression(engine).DefaultStringFormat(engine).ToFormat,
            If(obj.EsIndicador,
               New NumberFormat(0),
-              obj.Definition.DefaultStringFormat(engine).ToFormat
+              If(obj.Definition.BusinessItem Is obj, obj.GetDataType.DefaultStringFormat, obj.Definition.DefaultStringFormat(engine)).ToFormat
              )))))))
     End Function
     <Extension>
