@@ -12,13 +12,22 @@ Public Class DeployCatalogAction
 
   ''' <summary>
   ''' Steps run in this order: each table with its non-primary indexes, then every foreign key once
-  ''' all tables exist, then column drops, and views last.
+  ''' all tables exist, then column drops, and views last, each after the views its query reads.
   ''' </summary>
   Protected Overrides Iterator Function CreateActions() As IEnumerable(Of EngineAction)
     Dim cols As IEnumerable(Of CommonTable) = (From t As ITable In Me.Catalog.Tables Select CType(t, CommonTable)).OrderBy(Function(t) t.TableName)
-    ' Aliased tables and views get no table steps; everything is taken in table-name order.
+    ' Aliased tables and views get no table steps; everything is taken in table-name order, but each view
+    ' after the views of the catalog its query reads (a CREATE VIEW fails when a view it reads does not exist yet).
     Dim tables As IEnumerable(Of CommonTable) = cols.Where(Function(t) Not t.IsView And Not t.HasAlias)
-    Dim views As IEnumerable(Of CommonTable) = cols.Where(Function(t) t.IsView)
+    Dim views As New List(Of CommonTable), visited As New HashSet(Of CommonTable), add As Action(Of CommonTable) = Nothing
+    add = Sub(v)
+            If Not visited.Add(v) Then Return
+            For Each read In If(TryCast(v.SydadexSqlView, IStatement)?.Identifiers, New List(Of IIdentifier))
+              cols.Where(Function(r) r.IsView AndAlso r.TableName.EsIgualA(read.FullName)).ToList.ForEach(add)
+            Next
+            views.Add(v)
+          End Sub
+    cols.Where(Function(t) t.IsView).ToList.ForEach(add)
     For Each t In tables
       Yield New DeployCatalogTableAction(t)
       For Each i In t.Indexes.EmptyIfNull.Where(Function(idx) Not idx.IsPrimary)
