@@ -185,7 +185,7 @@ Namespace Global.Sydadex.Sql
                            "CASE WHEN t.TABLE_TYPE = 'VIEW' THEN 'VIEW' ELSE 'TABLE' END AS TableType, " &
                            "(SELECT MAX(c.CONSTRAINT_NAME) FROM INFORMATION_SCHEMA.TABLE_CONSTRAINTS c WHERE c.TABLE_SCHEMA = t.TABLE_SCHEMA " &
                            "AND c.TABLE_NAME = t.TABLE_NAME AND c.CONSTRAINT_TYPE = 'PRIMARY KEY') AS PrimaryKeyConstraintName " &
-                           "FROM INFORMATION_SCHEMA.TABLES t"
+                           "FROM INFORMATION_SCHEMA.TABLES t WHERE t.TABLE_SCHEMA NOT IN ('information_schema', 'pg_catalog')"
                 Case "columns"
                     Return "SELECT DB_NAME() AS DatabaseName, s.name AS SchemaName, o.name AS TableName, c.name AS ColumnName, " &
                            "CAST(CASE WHEN EXISTS (SELECT 1 FROM sys.index_columns ic JOIN sys.indexes i ON i.object_id = ic.object_id AND i.index_id = ic.index_id " &
