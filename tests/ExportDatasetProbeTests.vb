@@ -16,4 +16,14 @@ Public Class ExportDatasetProbeTests
         Assert.DoesNotContain(tables, Function(t) t.SchemaName = "information_schema" OrElse t.SchemaName = "pg_catalog")
     End Sub
 
+    <Fact>
+    Public Sub AChartOfAJobIsReadBackFromItsSdlAndRuns()
+        Dim chart = New ChartAction(DirectCast("CHART HEADER (TITLE 'Ciudades') SELECT ciudad, count(*) AS n FROM odbc_jobs.clientes GROUP BY ciudad".ToInstructions().Single(), ChartStatement))
+        Dim job = New JobAction With {.Name = "Chart", .Actions = {chart}}.SydadexSerialize().SydadexDeserialize(Of EngineAction)()
+        Engine().Execute(job)
+        Dim read = DirectCast(DirectCast(job, JobAction).Actions.Single, ChartAction)
+        Assert.Equal("Ciudades", read.Chart.Header.Title)
+        Assert.Equal(3, read.Chart.Data.Count)
+    End Sub
+
 End Class

@@ -16,6 +16,10 @@ Public Class ChartAction
     Property Argument As ChartArgumentElement
     Property Series As List(Of ChartSerieElement)
 
+    ' Read from a job's SDL: CHART (QUERY 'SELECT ...').
+    Public Sub New()
+    End Sub
+
     Sub New(stm As ChartStatement)
         Me.Query = stm.Query
 
