@@ -26,4 +26,14 @@ Public Class ExportDatasetProbeTests
         Assert.Equal(3, read.Chart.Data.Count)
     End Sub
 
+    <Fact>
+    Public Sub AnExportJobWhoseCatalogFileIsMissingStopsWithCatalogNotFound()
+        Dim query As New ExportQuery With {.Name = "Madrid", .CatalogGuid = "ventas-guid", .Query = New Query(CatalogQueryTests.Catalog(), "SELECT [Cliente] FROM DATABASE [Ventas]")}
+        Dim job As New ExportJobAction With {.OutputDirectory = Directory.CreateTempSubdirectory("export-job"), .Source = New ExportSource With {
+            .Catalogs = New List(Of FileInfo) From {New FileInfo(Path.Combine(Path.GetTempPath(), "no-such.catalog"))}, .Items = New List(Of IExportQueryBase) From {query}}}
+        Dim read = New JobAction With {.Name = "Export", .Actions = {job}}.SydadexSerialize().SydadexDeserialize(Of EngineAction)()
+        Dim ex = Assert.Throws(Of CatalogNotFoundException)(Sub() Call New EngineContext().Execute(read))
+        Assert.Contains("ventas-guid", ex.Message)
+    End Sub
+
 End Class

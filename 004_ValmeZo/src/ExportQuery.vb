@@ -19,6 +19,7 @@ Public Class ExportQuery
     Public Function Table(source As ExportSource) As DataTable
         Dim catalog = source.GetCatalogByGuid(CatalogGuid)
         If catalog IsNot Nothing Then Query.Catalog = catalog
+        If Query.Catalog Is Nothing Then Throw New CatalogNotFoundException(CatalogGuid)
         Dim dt = source.GetDataSource(Query.Catalog).ExecuteQuery(Query.Catalog.TranspileSingle(Query.SydadexSql), Name)
         dt.TableName = Name
         If dt.DataSet Is Nothing Then
