@@ -143,7 +143,7 @@ Namespace Global.Sydadex.Sql
         Public Function Invoke(node As ExpressionNode, dic As ExpressionDictionary, q As Func(Of ISydadexConsulta, DataTable), row As DataRow, depth As Integer) As Object
             Dim name = node.Op.ToUpperInvariant
             Dim a = node.Args
-            Dim ev As Func(Of Integer, Object) = Function(i) If(i < a.Count, a(i).Evaluate(dic, q, row, depth + 1), Nothing)
+            Dim ev As Func(Of Integer, Object) = Function(i) If(i < a.Count, a(i).EvaluateCell(dic, q, row, depth + 1), Nothing)
             Select Case name
                 Case "NAMEOF"
                     Dim x = a.FirstOrDefault

@@ -212,7 +212,7 @@ Namespace Global.Sydadex.Sql
                 Case NodeKind.Star
                     Return SelectAll.Value
                 Case NodeKind.List
-                    Return Args.Select(Function(a) a.Evaluate(dic, queryExecutor, row, depth + 1)).ToList
+                    Return Args.Select(Function(a) a.EvaluateCell(dic, queryExecutor, row, depth + 1)).ToList
                 Case NodeKind.Query
                     Return RunQuery(queryExecutor)
                 Case NodeKind.Case
@@ -226,6 +226,12 @@ Namespace Global.Sydadex.Sql
             End Select
         End Function
 
+        ''' <summary>The value of a part of an expression: a sub-query there stands for its first cell, (SELECT count(*) FROM t) = 3.</summary>
+        Friend Function EvaluateCell(dic As ExpressionDictionary, queryExecutor As Func(Of ISydadexConsulta, DataTable), row As DataRow, depth As Integer) As Object
+            Dim v = Evaluate(dic, queryExecutor, row, depth)
+            Return If(TypeOf v Is DataTable, DirectCast(v, DataTable).FirstCellOrDefault(), v)
+        End Function
+
         Friend Function RunQuery(queryExecutor As Func(Of ISydadexConsulta, DataTable)) As DataTable
             If queryExecutor Is Nothing Then Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} ({QueryText})")
             Dim q = TryCast(GetType(ISydadexConsulta).CreateFrom(QueryText, Nothing), ISydadexConsulta)
@@ -236,13 +242,13 @@ Namespace Global.Sydadex.Sql
             Dim i = 0
             Dim input As Object = Nothing
             Dim hasInput = Op = "CASE INPUT"
-            If hasInput Then input = Args(0).Evaluate(dic, q, row, depth + 1) : i = 1
+            If hasInput Then input = Args(0).EvaluateCell(dic, q, row, depth + 1) : i = 1
             While i + 1 < Args.Count
-                Dim w = Args(i).Evaluate(dic, q, row, depth + 1)
-                If If(hasInput, ValuesEqual(input, w), ToBool(w)) Then Return Args(i + 1).Evaluate(dic, q, row, depth + 1)
+                Dim w = Args(i).EvaluateCell(dic, q, row, depth + 1)
+                If If(hasInput, ValuesEqual(input, w), ToBool(w)) Then Return Args(i + 1).EvaluateCell(dic, q, row, depth + 1)
                 i += 2
             End While
-            Return If(i < Args.Count, Args(i).Evaluate(dic, q, row, depth + 1), Nothing)
+            Return If(i < Args.Count, Args(i).EvaluateCell(dic, q, row, depth + 1), Nothing)
         End Function
 
         Private Function EvaluateUnary(dic As ExpressionDictionary, q As Func(Of ISydadexConsulta, DataTable), row As DataRow, depth As Integer) As Object
@@ -254,7 +260,7 @@ Namespace Global.Sydadex.Sql
                     ' The rows of a catalog item: only a catalog query can answer it.
                     Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {SydadexSql()}")
                 Case Else
-                    Dim v = Args(0).Evaluate(dic, q, row, depth + 1)
+                    Dim v = Args(0).EvaluateCell(dic, q, row, depth + 1)
                     Select Case Op
                         Case "NOT" : Return If(IsNull(v), Nothing, CObj(Not ToBool(v)))
                         Case "IS NULL" : Return IsNull(v)
@@ -282,9 +288,7 @@ Namespace Global.Sydadex.Sql
                 If Not IsNull(b) AndAlso ToBool(b) Then Return True
                 Return If(IsNull(a) OrElse IsNull(b), Nothing, CObj(False))
             End If
-            Dim l = Args(0).Evaluate(dic, q, row, depth + 1)
-            ' A sub-query beside an operator stands for its first cell: (SELECT count(*) FROM t) = 3.
-            If TypeOf l Is DataTable Then l = DirectCast(l, DataTable).FirstCellOrDefault()
+            Dim l = Args(0).EvaluateCell(dic, q, row, depth + 1)
             Select Case opU
                 Case "IN", "NOT IN"
                     Dim values As IEnumerable(Of Object)
@@ -317,14 +321,13 @@ Namespace Global.Sydadex.Sql
                     ' Filters catalog items: only a catalog query can answer it.
                     Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {SydadexSql()}")
                 Case "BETWEEN", "NOT BETWEEN"
-                    Dim lo = Args(1).Evaluate(dic, q, row, depth + 1)
-                    Dim hi = Args(2).Evaluate(dic, q, row, depth + 1)
+                    Dim lo = Args(1).EvaluateCell(dic, q, row, depth + 1)
+                    Dim hi = Args(2).EvaluateCell(dic, q, row, depth + 1)
                     If IsNull(l) OrElse IsNull(lo) OrElse IsNull(hi) Then Return Nothing
                     Dim inside = Compare(l, lo) >= 0 AndAlso Compare(l, hi) <= 0
                     Return If(opU = "BETWEEN", inside, Not inside)
             End Select
-            Dim r2 = Args(1).Evaluate(dic, q, row, depth + 1)
-            If TypeOf r2 Is DataTable Then r2 = DirectCast(r2, DataTable).FirstCellOrDefault()
+            Dim r2 = Args(1).EvaluateCell(dic, q, row, depth + 1)
             Select Case opU
                 Case "=", "=="
                     If IsNull(l) OrElse IsNull(r2) Then Return Nothing

@@ -1,0 +1,29 @@
+Imports Sydadex.Sql
+Imports ValmeZo
+
+''' <summary>
+''' The language's own expressions as jobs evaluate them: the CONDITION of an IF action, with its sub-queries run on the
+''' database of the ODBC tests.
+''' </summary>
+<Collection("ODBC database")>
+Public Class EvaluatorProbeTests
+    Inherits OdbcDatabaseTests
+
+    Private Shared Function Met(condition As String) As Boolean
+        Dim eng = Engine()
+        eng.Execute(($"IF (SHELL COMMAND (EXECUTABLE '/bin/echo' ARGUMENTS ('condition met'))) CONDITION '{condition.Replace("'", "''")}'").SydadexDeserialize(Of EngineAction)())
+        Return eng.Log.Contains("condition met")
+    End Function
+
+    <Theory>
+    <InlineData("(SELECT ciudad FROM odbc_jobs.clientes WHERE id = 3) IS NULL")>
+    <InlineData("-(SELECT count(*) FROM odbc_jobs.clientes) = -3")>
+    <InlineData("CASE (SELECT count(*) FROM odbc_jobs.clientes) WHEN 3 THEN 1 ELSE 0 END = 1")>
+    <InlineData("UPPER((SELECT nombre FROM odbc_jobs.clientes WHERE id = 1)) = 'ANA'")>
+    <InlineData("2 BETWEEN (SELECT min(id) FROM odbc_jobs.clientes) AND 3")>
+    <InlineData("3 IN (1, (SELECT max(id) FROM odbc_jobs.clientes))")>
+    Public Sub ASubQueryInsideAnExpressionStandsForItsFirstCell(condition As String)
+        Assert.True(Met(condition))
+    End Sub
+
+End Class
