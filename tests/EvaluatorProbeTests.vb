@@ -26,4 +26,24 @@ Public Class EvaluatorProbeTests
         Assert.True(Met(condition))
     End Sub
 
+    <Theory>
+    <InlineData("DATEDIFF(hour, '2024-01-01 10:59', '2024-01-01 11:00') = 1")>
+    <InlineData("DATEDIFF(hour, '2024-01-01 10:30', '2024-01-01 10:00') = 0")>
+    <InlineData("DATEDIFF(second, '2024-01-01 10:59:59.9', '2024-01-01 11:00:00.1') = 1")>
+    <InlineData("SUBSTRING('abcdef', 0, 3) = 'ab'")>
+    <InlineData("REPLACE('abc', '', 'x') = 'abc'")>
+    <InlineData("CONVERT(decimal(10, 2), '1.5') = 1.5")>
+    <InlineData("ROUND((SELECT 1.005), 2) = 1.01")>
+    Public Sub AFunctionGivesWhatTheDatabaseGives(condition As String)
+        Assert.True(Met(condition))
+    End Sub
+
+    <Theory>
+    <InlineData("3 NOT IN (1, NULL)")>
+    <InlineData("NOT ('Lugo' IN (SELECT ciudad FROM odbc_jobs.clientes))")>
+    <InlineData("CASE NULL WHEN NULL THEN TRUE ELSE FALSE END")>
+    Public Sub AComparisonWithNullIsUnknown(condition As String)
+        Assert.False(Met(condition))
+    End Sub
+
 End Class

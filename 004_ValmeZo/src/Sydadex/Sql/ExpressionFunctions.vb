@@ -58,9 +58,9 @@ Namespace Global.Sydadex.Sql
                 Case "MONTH", "MM", "M" : Return (b.Year - a.Year) * 12 + b.Month - a.Month
                 Case "DAY", "DD", "D", "DAYOFYEAR", "DY", "Y" : Return CLng((b.Date - a.Date).TotalDays)
                 Case "WEEK", "WK", "WW" : Return CLng(Math.Floor((b.Date.AddDays(-CInt(b.DayOfWeek)) - a.Date.AddDays(-CInt(a.DayOfWeek))).TotalDays / 7))
-                Case "HOUR", "HH" : Return CLng(Math.Floor((b - a).TotalHours))
-                Case "MINUTE", "MI", "N" : Return CLng(Math.Floor((b - a).TotalMinutes))
-                Case "SECOND", "SS", "S" : Return CLng(Math.Floor((b - a).TotalSeconds))
+                Case "HOUR", "HH" : Return b.Ticks \ TimeSpan.TicksPerHour - a.Ticks \ TimeSpan.TicksPerHour
+                Case "MINUTE", "MI", "N" : Return b.Ticks \ TimeSpan.TicksPerMinute - a.Ticks \ TimeSpan.TicksPerMinute
+                Case "SECOND", "SS", "S" : Return b.Ticks \ TimeSpan.TicksPerSecond - a.Ticks \ TimeSpan.TicksPerSecond
                 Case Else : Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {part}")
             End Select
         End Function
@@ -184,12 +184,15 @@ Namespace Global.Sydadex.Sql
                     Return s.Substring(s.Length - n)
                 Case "SUBSTRING", "SUBSTR", "MID"
                     Dim s = ExpressionNode.ToText(ev(0))
-                    Dim start = Math.Max(1, CInt(Num(ev(1))))
-                    Dim len = If(a.Count > 2, CInt(Num(ev(2))), s.Length)
+                    Dim first = CInt(Num(ev(1)))
+                    Dim start = Math.Max(1, first)
+                    ' The length counts from the start written, before the text: SUBSTRING('abc', 0, 2) is 'a'.
+                    Dim len = If(a.Count > 2, CInt(Num(ev(2))) + first - start, s.Length)
                     If start > s.Length Then Return String.Empty
                     Return s.Substring(start - 1, Math.Max(0, Math.Min(len, s.Length - start + 1)))
                 Case "REPLACE"
-                    Return ExpressionNode.ToText(ev(0)).Replace(ExpressionNode.ToText(ev(1)), ExpressionNode.ToText(ev(2)), StringComparison.OrdinalIgnoreCase)
+                    Dim s = ExpressionNode.ToText(ev(0)), x = ExpressionNode.ToText(ev(1))
+                    Return If(x = "", s, s.Replace(x, ExpressionNode.ToText(ev(2)), StringComparison.OrdinalIgnoreCase))
                 Case "CHARINDEX"
                     Dim start = If(a.Count > 2, Math.Max(1, CInt(Num(ev(2)))), 1)
                     Dim s = ExpressionNode.ToText(ev(1))
@@ -217,9 +220,13 @@ Namespace Global.Sydadex.Sql
                     Dim d = DateOf(ev(0))
                     Return New Date(d.Year, d.Month, 1).AddMonths(1 + If(a.Count > 1, CInt(Num(ev(1))), 0)).AddDays(-1)
                 Case "CAST" : Return CastTo(ev(0), ExpressionNode.ToText(ev(1)))
-                Case "CONVERT" : Return CastTo(ev(1), If(a(0).Kind = ExpressionNode.NodeKind.Name, a(0).Parts.Last, ExpressionNode.ToText(ev(0))))
+                Case "CONVERT" : Return CastTo(ev(1), If(a(0).Kind = ExpressionNode.NodeKind.Name, a(0).Parts.Last, If(a(0).Kind = ExpressionNode.NodeKind.Function, a(0).Op, ExpressionNode.ToText(ev(0)))))
                 Case "ABS" : Return Math.Abs(Num(ev(0)))
-                Case "ROUND" : Return Math.Round(Num(ev(0)), If(a.Count > 1, CInt(Num(ev(1))), 0), MidpointRounding.AwayFromZero)
+                Case "ROUND"
+                    ' A decimal is rounded as a decimal: ROUND(1.005, 2) is 1.01.
+                    Dim v = ev(0)
+                    If TypeOf v Is Decimal Then Return Math.Round(CDec(v), If(a.Count > 1, CInt(Num(ev(1))), 0), MidpointRounding.AwayFromZero)
+                    Return Math.Round(Num(v), If(a.Count > 1, CInt(Num(ev(1))), 0), MidpointRounding.AwayFromZero)
                 Case "FLOOR" : Return Math.Floor(Num(ev(0)))
                 Case "CEILING", "CEIL" : Return Math.Ceiling(Num(ev(0)))
                 Case "POWER" : Return Math.Pow(Num(ev(0)), Num(ev(1)))

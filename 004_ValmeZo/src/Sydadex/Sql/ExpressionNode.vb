@@ -245,7 +245,7 @@ Namespace Global.Sydadex.Sql
             If hasInput Then input = Args(0).EvaluateCell(dic, q, row, depth + 1) : i = 1
             While i + 1 < Args.Count
                 Dim w = Args(i).EvaluateCell(dic, q, row, depth + 1)
-                If If(hasInput, ValuesEqual(input, w), ToBool(w)) Then Return Args(i + 1).EvaluateCell(dic, q, row, depth + 1)
+                If If(hasInput, Not IsNull(input) AndAlso ValuesEqual(input, w), ToBool(w)) Then Return Args(i + 1).EvaluateCell(dic, q, row, depth + 1)
                 i += 2
             End While
             Return If(i < Args.Count, Args(i).EvaluateCell(dic, q, row, depth + 1), Nothing)
@@ -301,6 +301,8 @@ Namespace Global.Sydadex.Sql
                     End If
                     If IsNull(l) Then Return Nothing
                     Dim found = values.Any(Function(v) ValuesEqual(l, v))
+                    ' Not found among values with a NULL is unknown, as in SQL: 3 NOT IN (1, NULL) is NULL.
+                    If Not found AndAlso values.Any(AddressOf IsNull) Then Return Nothing
                     Return If(opU = "IN", found, Not found)
                 Case "CONTAINS", "NOT CONTAINS", "STARTS WITH", "NOT STARTS WITH", "ENDS WITH", "NOT ENDS WITH"
                     ' True when the text meets any of the values.
