@@ -237,7 +237,7 @@ Public Class Predicate
     Private Property LeftPart As IExpression Implements IQueryPredicate.LeftPart
         Get
             If Value IsNot Nothing Then
-                Return ExtensionesGenerales.ObjectToSqlFormat(Value).ToExpression(Catalog)
+                Return Catalog.AddGuids(ExtensionesGenerales.ObjectToSqlFormat(Value)).ToExpression(Catalog)
             Else
                 Return Nothing
             End If

@@ -156,8 +156,10 @@ Namespace Global.Sydadex.Sql
                 If catalog Is Nothing Then Continue For
                 Dim n = ExtensionesDeIExpression.NodeOf(c.Expression)
                 n.Catalog = catalog
-                For Each nameParts In NamesIn(n)
-                    Dim one = New ExpressionNode With {.Kind = ExpressionNode.NodeKind.Name, .Parts = nameParts, .Catalog = catalog}
+                For Each named In NamesIn(n)
+                    Dim nameParts = named.Parts
+                    ' The guid ([Name]|[guid]) goes along, so a renamed item is still found.
+                    Dim one = New ExpressionNode With {.Kind = ExpressionNode.NodeKind.Name, .Parts = nameParts, .Name = named.Name, .Catalog = catalog}
                     ' A calculated column reads the other columns of the result, not the items of the catalog no column holds.
                     Dim otherColumn = c.IsCalculated AndAlso stm.Columns.Any(Function(o) o.Alias <> c.Alias AndAlso String.Equals(o.Alias, nameParts.Last, StringComparison.OrdinalIgnoreCase))
                     If (c.IsCalculated OrElse (one.BusinessItem Is Nothing AndAlso one.TableColumns.Count = 0)) AndAlso Not otherColumn Then Return c.Alias
@@ -166,8 +168,8 @@ Namespace Global.Sydadex.Sql
             Return Nothing
         End Function
 
-        Private Iterator Function NamesIn(n As ExpressionNode) As IEnumerable(Of List(Of String))
-            If n.Kind = ExpressionNode.NodeKind.Name Then Yield n.Parts
+        Private Iterator Function NamesIn(n As ExpressionNode) As IEnumerable(Of ExpressionNode)
+            If n.Kind = ExpressionNode.NodeKind.Name Then Yield n
             For Each a In n.Args
                 For Each x In NamesIn(a)
                     Yield x
