@@ -112,9 +112,8 @@ Public Class CommonBusinessItem
     End Function
 
     Public Function DocumentationItems() As IEnumerable(Of IDocumentableTreeItem) Implements IDocumentableTreeItemContainer.DocumentationItems
-        ' Items that do not implement IDocumentableTreeItem are left out. Items must be set,
-        ' because OfType throws on a null source.
-        Return Me.Items.OfType(Of IDocumentableTreeItem)()
+        ' Items that do not implement IDocumentableTreeItem are left out; a leaf item has none.
+        Return Me.Items.EmptyIfNull.OfType(Of IDocumentableTreeItem)()
     End Function
 
     Public Function DocumentationParent() As IDocumentableTreeItemContainer Implements IDocumentableTreeItem.DocumentationParent
