@@ -143,7 +143,13 @@ Namespace Global.Sydadex.Sql
         Public Function Invoke(node As ExpressionNode, dic As ExpressionDictionary, q As Func(Of ISydadexConsulta, DataTable), row As DataRow, depth As Integer) As Object
             Dim name = node.Op.ToUpperInvariant
             Dim a = node.Args
-            Dim ev As Func(Of Integer, Object) = Function(i) If(i < a.Count, a(i).EvaluateCell(dic, q, row, depth + 1), Nothing)
+            Dim known As New Dictionary(Of Integer, Object)
+            Dim ev As Func(Of Integer, Object) = Function(i)
+                                                     If Not known.ContainsKey(i) Then known(i) = If(i < a.Count, a(i).EvaluateCell(dic, q, row, depth + 1), Nothing)
+                                                     Return known(i)
+                                                 End Function
+            ' A date function of NULL is NULL, as in SQL: YEAR(NULL), DATEADD(day, 1, NULL) (each argument read once).
+            If {"YEAR", "MONTH", "DAY", "EOMONTH", "DATEPART", "DATEADD", "DATEDIFF"}.Contains(name) AndAlso Enumerable.Range(0, a.Count).Skip(If(name.StartsWith("DATE"), 1, 0)).Any(Function(i) ExpressionNode.IsNull(ev(i))) Then Return Nothing
             Select Case name
                 Case "NAMEOF"
                     Dim x = a.FirstOrDefault

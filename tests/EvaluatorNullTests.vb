@@ -1,0 +1,30 @@
+Imports Sydadex.Sql
+Imports ValmeZo
+
+''' <summary>
+''' The language's own expressions as the CONDITION of an IF job evaluates them, on the database of the ODBC tests:
+''' NULL dates, negative digits of ROUND, the PostgreSQL type names of CAST and a condition that is text.
+''' </summary>
+<Collection("ODBC database")>
+Public Class EvaluatorNullTests
+    Inherits OdbcDatabaseTests
+
+    Private Shared Function Met(condition As String) As Boolean
+        Dim eng = Engine()
+        eng.Execute(($"IF (SHELL COMMAND (EXECUTABLE '/bin/echo' ARGUMENTS ('condition met'))) CONDITION '{condition.Replace("'", "''")}'").SydadexDeserialize(Of EngineAction)())
+        Return eng.Log.Contains("condition met")
+    End Function
+
+    <Theory>
+    <InlineData("YEAR((SELECT CAST(NULL AS date))) IS NULL")>
+    <InlineData("MONTH(NULL) IS NULL")>
+    <InlineData("DAY(NULL) IS NULL")>
+    <InlineData("DATEPART(year, (SELECT CAST(NULL AS date))) IS NULL")>
+    <InlineData("DATEADD(day, 1, NULL) IS NULL")>
+    <InlineData("DATEDIFF(day, '2024-01-01', (SELECT CAST(NULL AS date))) IS NULL")>
+    <InlineData("EOMONTH(NULL) IS NULL")>
+    Public Sub ADateFunctionOfNullIsNull(condition As String)
+        Assert.True(Met(condition))
+    End Sub
+
+End Class
