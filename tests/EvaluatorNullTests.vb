@@ -27,4 +27,17 @@ Public Class EvaluatorNullTests
         Assert.True(Met(condition))
     End Sub
 
+    <Theory>
+    <InlineData("ROUND(1234, -2) = 1200")>
+    <InlineData("ROUND((SELECT 1250.0), -2) = 1300")>
+    Public Sub RoundWithNegativeDigitsRoundsToTensAndHundreds(condition As String)
+        Assert.True(Met(condition))
+    End Sub
+
+    <Fact>
+    Public Sub AConditionThatIsTextIsNotABoolean()
+        Dim ex = Assert.Throws(Of SydadexException)(Function() Met("IIF(1 = 1, 'maybe', 'no')"))
+        Assert.Contains("is not a Boolean", ex.Message)
+    End Sub
+
 End Class

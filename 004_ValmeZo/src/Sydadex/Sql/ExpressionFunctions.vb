@@ -229,10 +229,12 @@ Namespace Global.Sydadex.Sql
                 Case "CONVERT" : Return CastTo(ev(1), If(a(0).Kind = ExpressionNode.NodeKind.Name, a(0).Parts.Last, If(a(0).Kind = ExpressionNode.NodeKind.Function, a(0).Op, ExpressionNode.ToText(ev(0)))))
                 Case "ABS" : Return Math.Abs(Num(ev(0)))
                 Case "ROUND"
-                    ' A decimal is rounded as a decimal: ROUND(1.005, 2) is 1.01.
+                    ' A decimal is rounded as a decimal: ROUND(1.005, 2) is 1.01; negative digits round to tens, hundreds ...: ROUND(1234, -2) is 1200.
                     Dim v = ev(0)
-                    If TypeOf v Is Decimal Then Return Math.Round(CDec(v), If(a.Count > 1, CInt(Num(ev(1))), 0), MidpointRounding.AwayFromZero)
-                    Return Math.Round(Num(v), If(a.Count > 1, CInt(Num(ev(1))), 0), MidpointRounding.AwayFromZero)
+                    Dim n = If(a.Count > 1, CInt(Num(ev(1))), 0)
+                    Dim f = If(n < 0, CDec(Math.Pow(10, -n)), 1D)
+                    If TypeOf v Is Decimal Then Return Math.Round(CDec(v) / f, Math.Max(n, 0), MidpointRounding.AwayFromZero) * f
+                    Return Math.Round(Num(v) / f, Math.Max(n, 0), MidpointRounding.AwayFromZero) * f
                 Case "FLOOR" : Return Math.Floor(Num(ev(0)))
                 Case "CEILING", "CEIL" : Return Math.Ceiling(Num(ev(0)))
                 Case "POWER" : Return Math.Pow(Num(ev(0)), Num(ev(1)))
