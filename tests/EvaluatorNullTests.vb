@@ -34,6 +34,17 @@ Public Class EvaluatorNullTests
         Assert.True(Met(condition))
     End Sub
 
+    <Theory>
+    <InlineData("CAST('1.5' AS double precision) + 1 = 2.5")>
+    <InlineData("CAST('1.5' AS float8) + 1 = 2.5")>
+    <InlineData("CAST('7' AS int4) / 2 = 3")>
+    <InlineData("CAST('7' AS int8) / 2 = 3")>
+    <InlineData("CAST('t' AS boolean)")>
+    <InlineData("CAST('2024-01-02' AS timestamp) = '2024-01-02 00:00'")>
+    Public Sub CastTakesThePostgreSqlTypeNames(condition As String)
+        Assert.True(Met(condition))
+    End Sub
+
     <Fact>
     Public Sub AConditionThatIsTextIsNotABoolean()
         Dim ex = Assert.Throws(Of SydadexException)(Function() Met("IIF(1 = 1, 'maybe', 'no')"))

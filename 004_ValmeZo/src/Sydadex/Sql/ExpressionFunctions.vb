@@ -77,13 +77,13 @@ Namespace Global.Sydadex.Sql
             Dim p = t.IndexOf("("c)
             If p > 0 Then t = t.Substring(0, p).Trim
             Select Case t
-                Case "int", "integer", "smallint", "tinyint" : Return CInt(Math.Truncate(Num(v)))
-                Case "bigint" : Return CLng(Math.Truncate(Num(v)))
+                Case "int", "integer", "smallint", "tinyint", "int2", "int4" : Return CInt(Math.Truncate(Num(v)))
+                Case "bigint", "int8" : Return CLng(Math.Truncate(Num(v)))
                 Case "decimal", "numeric", "money", "smallmoney" : Return CDec(Num(v))
-                Case "float", "real" : Return Num(v)
-                Case "bit" : Return ExpressionNode.ToBool(v)
+                Case "float", "real", "float4", "float8", "double precision" : Return Num(v)
+                Case "bit", "boolean", "bool" : Return ExpressionNode.ToBool(v)
                 Case "date" : Return DateOf(v).Date
-                Case "datetime", "datetime2", "smalldatetime", "datetimeoffset" : Return DateOf(v)
+                Case "datetime", "datetime2", "smalldatetime", "datetimeoffset", "timestamp", "timestamptz" : Return DateOf(v)
                 Case Else : Return ExpressionNode.ToText(v)
             End Select
         End Function
