@@ -64,7 +64,7 @@ Namespace Global.Sydadex.Sql
             Return sb.ToString
         End Function
 
-        ''' <summary>[x] as "x"; SELECT [DISTINCT] TOP n ... as SELECT ... LIMIT n.</summary>
+        ''' <summary>[x] as "x"; SELECT [DISTINCT] TOP n ... as SELECT ... LIMIT n; CONCAT(a, b) as (a || b).</summary>
         Private Function ToAnsi(text As String) As String
             Dim tokens = SqlToken.TryTokenize(text)
             If tokens Is Nothing Then Return text
@@ -73,6 +73,7 @@ Namespace Global.Sydadex.Sql
             Dim limit As String = Nothing
             For i = 0 To tokens.Count - 1
                 Dim tk = tokens(i)
+                If tk.Start < pos Then Continue For
                 If tk.Kind = SqlTokenKind.QuotedIdentifier AndAlso tk.Text.StartsWith("[") Then
                     sb.Append(text, pos, tk.Start - pos)
                     sb.Append("""" & Identifier.Unbracket(tk.Text).Replace("""", """""") & """")
@@ -88,6 +89,19 @@ Namespace Global.Sydadex.Sql
                     limit = n.Text
                     pos = lastTk.End
                     ' the blank after the number stays as the separator
+                ElseIf tk.IsWord("CONCAT") AndAlso i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("(") Then
+                    ' CONCAT, which SQLite lacks before 3.44, as the standard ||: each value as text, a null as empty.
+                    Dim args As New List(Of String), depth = 0, start = tokens(i + 1).End, k = i
+                    Do
+                        k += 1
+                        If k = tokens.Count Then Exit Do
+                        depth += If(tokens(k).IsSymbol("("), 1, If(tokens(k).IsSymbol(")"), -1, 0))
+                        If depth = 0 OrElse (depth = 1 AndAlso tokens(k).IsSymbol(",")) Then args.Add(ToAnsi(text.Substring(start, tokens(k).Start - start)).Trim) : start = tokens(k).End
+                    Loop Until depth = 0
+                    If depth <> 0 Then Continue For
+                    sb.Append(text, pos, tk.Start - pos)
+                    sb.Append("(" & String.Join(" || ", args.Select(Function(a) If(SqlToken.TryTokenize(a)?.Count = 1 AndAlso SqlToken.TryTokenize(a)(0).Kind = SqlTokenKind.String, a, $"COALESCE(CAST({a} AS VARCHAR), '')"))) & ")")
+                    pos = tokens(k).End
                 End If
             Next
             sb.Append(text, pos, text.Length - pos)
