@@ -83,7 +83,8 @@ Public Class TableStatementInfo
 
 	''' <summary>
 	''' One join for each column (of the load, or of the CREATE TABLE) whose foreign key names a
-	''' referenced table. Other columns are skipped.
+	''' referenced table, and one for each ALTER TABLE ... ADD ... FOREIGN KEY of the project on
+	''' this table. Other columns are skipped.
 	''' </summary>
 	ReadOnly Iterator Property Joins As IEnumerable(Of IJoinModel) Implements ITableModel.Joins
 		Get
@@ -100,6 +101,11 @@ Public Class TableStatementInfo
 					End If
 				Next
 			End If
+			For Each alter In Project.SydadexFiles.SelectMany(Function(f) f.Instrucciones).Where(Function(i) i.Type = InstructionType.Tables_Fks AndAlso i.MainIdentifier.EsIgualA(Name))
+				For Each refTable In CType(alter, IStatement).Identifiers.Skip(1)
+					Yield New JoinModel() With {.ParentName = refTable.FullName}
+				Next
+			Next
 		End Get
 	End Property
 
