@@ -27,4 +27,14 @@ Public Class EtlProjectProbeTests
         Assert.Equal("[dwh].[Regions]", Assert.Single(customers.Joins).ParentName)
     End Sub
 
+    <Fact>
+    Public Sub StatementSqlShownIsTranspiledAsTheActiveEnvironmentRunsIt()
+        Dim p = Projects.DefaultProject()
+        ' The SQL the statement diagram and the table preview show (Transpile of one text).
+        Dim sql = String.Join(vbLf, p.Transpile("CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf & "LOAD INTO dwh.Customers KEY (Id) SELECT Id, Name FROM staging.Customers;"))
+        Assert.Contains("THEN UPDATE SET t.[DeleteDate] = getdate()", sql)
+        p.EntornoActivo = p.Entornos.NuevoEntorno(New Entorno With {.Name = "pg", .Datasource = New DatasourceGeneric With {.ConnectionString = "Driver={PostgreSQL Unicode}", .Dialect = SqlDialect.Ansi}})
+        Assert.EndsWith("LIMIT 1", Assert.Single(p.Transpile("SELECT TOP 1 Name FROM dwh.Customers")))
+    End Sub
+
 End Class

@@ -247,7 +247,7 @@ Public Class EtlProjectTests
         Dim sql = String.Join(vbLf, p.Transpile(
             "CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf &
             "LOAD INTO dwh.Customers KEY (Id) SELECT Id, Name FROM staging.Customers;"))
-        Dim create = sql.IndexOf("IF OBJECT_ID(N'[dwh].[Customers]', N'U') IS NULL SELECT TOP (0) s.* INTO [dwh].[Customers]")
+        Dim create = sql.IndexOf("IF OBJECT_ID(N'[dwh].[Customers]', N'U') IS NULL SELECT TOP (0) s.*")
         Assert.InRange(create, 0, sql.IndexOf("MERGE [dwh].[Customers]"))
     End Sub
 

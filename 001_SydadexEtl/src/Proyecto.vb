@@ -490,13 +490,14 @@ Partial Public Class Proyecto
 
     ''' <summary>
     ''' This is an iterator, so nothing is parsed or transpiled until the caller enumerates the
-    ''' result.
+    ''' result. Transpiled with the engine context of the active environment (its dialect and
+    ''' the project's ETL options), as deploys and runs are.
     ''' </summary>
     Public Iterator Function Transpile(sydadexSql As String) As IEnumerable(Of String)
         Dim existeCodigo As Boolean = Not sydadexSql.IsEmptyCode
 
         If existeCodigo Then
-            Dim context As New EngineContext With {.Replacements = Replacements(EntornoActivo)}
+            Dim context As EngineContext = CreateEngineContext()
 
             For Each instruccion In GetInstructions(sydadexSql)
                 For Each linea In instruccion.Transpile(context)
