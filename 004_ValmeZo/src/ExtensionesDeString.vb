@@ -2059,7 +2059,7 @@ Public Module ExtensionesDeString
             Return $"{columnType}({numericPrecision},{numericScale})"
         ElseIf esMax Then
             Return $"{columnType}(MAX)"
-        ElseIf cadenas.Contains(tipo) Then
+        ElseIf cadenas.Contains(tipo) AndAlso maxLength <> 0 Then
             Return $"{columnType}({maxLength})"
         Else
             'Estamos dentro de los no parametrizables
