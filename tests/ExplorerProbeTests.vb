@@ -21,4 +21,14 @@ Public Class ExplorerProbeTests
                      ds.GetTableInfo("explorer_probe.t".ToIdentifier).Columns.Select(Function(c) c.FullSqlType))
     End Sub
 
+    <Fact>
+    Public Sub RoutinesOfPostgreSqlShowTheirParameters()
+        Scalar("DROP SCHEMA IF EXISTS explorer_routines CASCADE; CREATE SCHEMA explorer_routines;
+                CREATE PROCEDURE explorer_routines.p(a integer, b varchar) LANGUAGE sql AS 'SELECT 1';
+                CREATE FUNCTION explorer_routines.f(x integer) RETURNS TABLE(a integer, b text) AS 'SELECT 1, ''a''' LANGUAGE sql; SELECT 1")
+        Dim routines = Source().GetRoutinesInfo("SchemaName='explorer_routines'")
+        Assert.Equal({"FUNCTION [explorer_routines].[f](x integer)", "PROCEDURE [explorer_routines].[p](a integer, b character varying)"},
+                     routines.Select(Function(r) r.Declaration))
+    End Sub
+
 End Class

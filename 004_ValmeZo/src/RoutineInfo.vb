@@ -24,9 +24,10 @@ Public Class RoutineInfo
         ' set up this item.
         Dim lparams_de_esta = parameters.Where(Function(p) p.SchemaName = SchemaName And p.RoutineName = RoutineName).ToList
         Me.Parameters = lparams_de_esta.Where(Function(p) Not p.IsFunctionReturnValue).OrderBy(Function(p) p.Position).ToList
-        ' Return-mode entries are kept out of Parameters. SingleOrDefault gives Nothing when
-        ' there are none and throws when more than one matches.
-        Me.ReturnParameter = lparams_de_esta.Where(Function(p) p.IsFunctionReturnValue).SingleOrDefault
+        ' Return-mode entries are kept out of Parameters. Only a single one is the return value;
+        ' several (a PostgreSQL function RETURNS TABLE) give Nothing.
+        Dim outs = lparams_de_esta.Where(Function(p) p.IsFunctionReturnValue).ToList
+        Me.ReturnParameter = If(outs.Count = 1, outs(0), Nothing)
 
     End Sub
 

@@ -264,11 +264,11 @@ Namespace Global.Sydadex.Sql
                            "r.ROUTINE_TYPE AS RoutineType, r.ROUTINE_DEFINITION AS RoutineDefinition, r.LAST_ALTERED AS LastAltered " &
                            "FROM INFORMATION_SCHEMA.ROUTINES r"
                 Case "routineparameters"
-                    Return "SELECT p.SPECIFIC_CATALOG AS DatabaseName, p.SPECIFIC_SCHEMA AS SchemaName, p.SPECIFIC_NAME AS RoutineName, " &
+                    Return "SELECT p.SPECIFIC_CATALOG AS DatabaseName, p.SPECIFIC_SCHEMA AS SchemaName, r.ROUTINE_NAME AS RoutineName, " &
                            "p.ORDINAL_POSITION AS Position, p.PARAMETER_MODE AS ParameterMode, p.PARAMETER_NAME AS ParameterName, p.DATA_TYPE AS DataType, " &
                            "CASE WHEN p.CHARACTER_MAXIMUM_LENGTH > 2147483647 THEN -1 ELSE p.CHARACTER_MAXIMUM_LENGTH END AS MaxLength, " &
                            "p.NUMERIC_PRECISION AS NumericPrecision, p.NUMERIC_SCALE AS NumericScale, p.DATETIME_PRECISION AS DatetimePrecision " &
-                           "FROM INFORMATION_SCHEMA.PARAMETERS p"
+                           "FROM INFORMATION_SCHEMA.PARAMETERS p JOIN INFORMATION_SCHEMA.ROUTINES r ON r.SPECIFIC_SCHEMA = p.SPECIFIC_SCHEMA AND r.SPECIFIC_NAME = p.SPECIFIC_NAME"
                 Case "logtable"
                     ' The log table is the one whose columns carry the extended property Crono$Audit,
                     ' its value naming the role of each column (Id, ParentId, RootId...).
