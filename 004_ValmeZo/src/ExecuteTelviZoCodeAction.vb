@@ -10,6 +10,11 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
     Property StrategyFile As FileInfo
 
     ''' <summary>
+    ''' The variables replaced in the code before it is parsed (a project's active environment's); Nothing for none.
+    ''' </summary>
+    Property Replacements As IEnumerable(Of Replacement)
+
+    ''' <summary>
     ''' The folder of the file the code was read from: a job's relative paths are taken from it.
     ''' </summary>
     Private ReadOnly Folder As DirectoryInfo
@@ -67,7 +72,7 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
         Dim job = [Try](Function() Code.SydadexDeserialize(Of EngineAction)(Folder))
         If job IsNot Nothing Then Return {job}
         ' Each parsed statement becomes one sub-action, in source order; a CSV statement writes in the job's folder, RUN and ACTION read their paths from it.
-        Return Code.ToInstructions(StrategyFile).Select(Function(stm) If(TypeOf stm Is CsvStatement, New CsvAction(stm, Folder), If(TypeOf stm Is RunStatement, New RunAction(stm, Folder), If(TypeOf stm Is ActionStatement, CType(stm, ActionStatement).Sdl.SydadexDeserialize(Of EngineAction)(Folder), stm.ConvertTo(Of EngineAction))))).ToList
+        Return Code.Replace(Replacements).ToInstructions(StrategyFile).Select(Function(stm) If(TypeOf stm Is CsvStatement, New CsvAction(stm, Folder), If(TypeOf stm Is RunStatement, New RunAction(stm, Folder), If(TypeOf stm Is ActionStatement, CType(stm, ActionStatement).Sdl.SydadexDeserialize(Of EngineAction)(Folder), stm.ConvertTo(Of EngineAction))))).ToList
     End Function
 
     Public Sub ChangeSydadexSql(newSydadexSql As String)
