@@ -359,7 +359,7 @@ Namespace Global.Sydadex.Sql
         ''' The text of a clause of the main SELECT (after its word, up to the next given word, a
         ''' semicolon or the end), or Nothing.
         ''' </summary>
-        Private Function ClauseOf(sql As String, word As String, nextWord As String) As String
+        Friend Function ClauseOf(sql As String, word As String, nextWord As String) As String
             If String.IsNullOrEmpty(sql) Then Return Nothing
             Dim tokens = SqlToken.TryTokenize(sql)
             If tokens Is Nothing Then Return Nothing
@@ -404,7 +404,7 @@ Namespace Global.Sydadex.Sql
         ''' <summary>
         ''' The window of TOP n [PERCENT] OVER (window) of the main SELECT of a text, or Nothing.
         ''' </summary>
-        Private Function TopWindowOf(sql As String) As String
+        Friend Function TopWindowOf(sql As String) As String
             Dim tokens = SqlToken.TryTokenize(sql)
             If tokens Is Nothing Then Return Nothing
             Dim i = tokens.FindIndex(Function(t) t.IsWord("TOP"))

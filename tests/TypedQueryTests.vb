@@ -1,0 +1,26 @@
+Imports System.Data
+Imports Sydadex.Sql
+Imports ValmeZo
+
+''' <summary>
+''' Catalog queries typed as text and read into a query, as the designer opens them, run on the PostgreSQL
+''' test database through ODBC (and SQLite): the query rebuilt from its parts keeps what the text asks.
+''' </summary>
+<Collection("ODBC database")>
+Public Class TypedQueryTests
+    Inherits OdbcDatabaseTests
+
+    Private Shared Function Rows(cat As ICommonCatalog, sql As String) As String
+        Return String.Join(" ", cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext)).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+    End Function
+
+    <Theory>
+    <InlineData("SELECT TOP 2 [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Importe] DESC", "Eva|100.00 Luis|60.00")>
+    <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] > 20 ORDER BY 2", "Ana|30.00 Luis|60.00 Eva|100.00")>
+    <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Importe] DESC) [Ciudad], [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Ciudad]", "Lyon|Eva|100.00 Madrid|Ana|30.00 Sevilla|Luis|60.00")>
+    Public Sub ATypedQueryKeepsItsOrderQualifyAndTopWindow(sql As String, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        Assert.Equal(expected, Rows(cat, New Query(cat, sql).SydadexSql))
+    End Sub
+
+End Class
