@@ -1,4 +1,6 @@
 Imports System.Data
+Imports System.IO
+Imports Sydadex.Etl
 Imports Sydadex.Sql
 Imports ValmeZo
 
@@ -21,6 +23,20 @@ Public Class TypedQueryTests
     Public Sub ATypedQueryKeepsItsOrderQualifyAndTopWindow(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Assert.Equal(expected, Rows(cat, New Query(cat, sql).SydadexSql))
+    End Sub
+
+    <Theory>
+    <InlineData(False, "SELECT TOP 50 PERCENT [Cliente] FROM DATABASE [Ventas] ORDER BY [Importe] DESC", "Eva Luis Ana Andrés")>
+    <InlineData(True, "SELECT TOP 50 PERCENT [Author Name] FROM DATABASE [library] ORDER BY [Author Name] DESC", "Onetti Cortazar")>
+    Public Sub ATopPercentRunsOnAnsiSourcesAndStaysTopPercentForSqlServer(sqlite As Boolean, sql As String, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        If sqlite Then
+            cat = New CatalogFile(ApiClientRouteTests.AuthorsCatalogFile(Directory.CreateTempSubdirectory("sydadex-sqlite"), "library")).Catalog
+            cat.DataSource.ExecuteNonQuery("INSERT INTO authors (Name) VALUES ('Borges'), ('Cortazar'), ('Onetti'), ('Arlt')", Nothing)
+        End If
+        Assert.Equal(expected, Rows(cat, sql))
+        cat.Dialect = SqlDialect.SqlServer2000
+        Assert.Contains("TOP (50) PERCENT", String.Join(vbLf, sql.Transpile({cat})))
     End Sub
 
 End Class

@@ -182,7 +182,9 @@ Namespace Global.Sydadex.Sql
             End If
             Dim qualify = ClauseOf(query.SydadexSql, "QUALIFY", "ORDER")
             Dim topWindow = TopWindowOf(query.SydadexSql)
-            Dim wrapped = anyCalculated OrElse qualify IsNot Nothing OrElse topWindow IsNot Nothing
+            ' A plain TOP n PERCENT, which Ansi sources lack, is written as TOP n PERCENT OVER (the query's ORDER BY).
+            Dim percentOver = query.IsTop AndAlso query.IsPercent AndAlso topWindow Is Nothing AndAlso cat.Dialect = SqlDialect.Ansi
+            Dim wrapped = anyCalculated OrElse qualify IsNot Nothing OrElse topWindow IsNot Nothing OrElse percentOver
             Dim orderBy = OrderByOf(query.SydadexSql)
             ' An ORDER BY of items the outer SELECT lacks orders the catalog's rows, by their number [Q_Order].
             Dim ordersInner = wrapped AndAlso Not OrdersBySelected(orderBy, New List(Of String), query)
@@ -194,6 +196,7 @@ Namespace Global.Sydadex.Sql
                 anyAggregate = anyAggregate OrElse IsAggregated(orderBy)
             End If
             If ordersInner Then columns.Add($"ROW_NUMBER() OVER ({orderBy}) AS [Q_Order]") : outer.Add("[Q_Order]") : orderBy = "ORDER BY [Q_Order]"
+            If percentOver Then topWindow = If(orderBy, "")
 
             ' Tables are found by the aliases the expanded texts qualify their columns with.
             Dim aliases = texts.SelectMany(Function(t) AliasesIn(t)).Distinct(StringComparer.OrdinalIgnoreCase).ToList
