@@ -31,11 +31,21 @@ Partial Public Module ExtensionesDeTable
     ''' <summary>
     ''' The CREATE TABLE statements of the tables as their database has them (columns with type,
     ''' identity, nullability and default, the primary key and the foreign keys), one after
-    ''' another with a blank line between them.
+    ''' another with a blank line between them, each after the tables of the list its foreign keys
+    ''' reference (a CREATE TABLE fails when a table it references does not exist yet).
     ''' </summary>
     <Extension()>
     Function CreateTablesSydadexSql(tables As IEnumerable(Of TableInfo)) As String
-        Return String.Join(Environment.NewLine & Environment.NewLine, tables.Select(Function(t) t.CreateTableSydadexSql))
+        Dim ordered As New List(Of TableInfo), visited As New HashSet(Of TableInfo), add As Action(Of TableInfo) = Nothing
+        add = Sub(t)
+                  If Not visited.Add(t) Then Return
+                  For Each fk In t.ForeignKeys
+                      tables.Where(Function(r) r.FullTableName.EsIgualA(fk.ReferencedTableIdentifier.FullName)).ToList.ForEach(add)
+                  Next
+                  ordered.Add(t)
+              End Sub
+        tables.ToList.ForEach(add)
+        Return String.Join(Environment.NewLine & Environment.NewLine, ordered.Select(Function(t) t.CreateTableSydadexSql))
     End Function
 
     <Extension()>
