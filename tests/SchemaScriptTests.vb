@@ -1,8 +1,10 @@
 Imports Sydadex.Sql
 Imports ValmeZo
+Imports Sydadex.Etl
 
 ''' <summary>
-''' The explorer's creation script of a whole schema, run as written on PostgreSQL through ODBC.
+''' The explorer's actions on a whole schema (its creation script, dropping its tables and views), run
+''' on PostgreSQL through ODBC.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class SchemaScriptTests
@@ -19,6 +21,15 @@ Public Class SchemaScriptTests
         Scalar("DROP TABLE schema_script.a, schema_script.b, schema_script.c; SELECT 1")
         ds.ExecuteNonQuery(script)
         Assert.Equal(2L, CLng(Scalar("SELECT count(*) FROM information_schema.table_constraints WHERE table_schema = 'schema_script' AND constraint_type = 'FOREIGN KEY'")))
+    End Sub
+
+    <Fact>
+    Public Sub DroppingTablesWithTheirViewDropsTheViewFirst()
+        Dim ds = Source()
+        Scalar("DROP SCHEMA IF EXISTS schema_drop CASCADE; CREATE SCHEMA schema_drop;
+                CREATE TABLE schema_drop.t (id integer); CREATE VIEW schema_drop.v AS SELECT id FROM schema_drop.t; SELECT 1")
+        ds.NewEngineContext.Execute(New DropMultipleTablesAction(ds.GetTablesInfo("SchemaName='schema_drop'")))
+        Assert.Empty(ds.GetTablesInfo("SchemaName='schema_drop'"))
     End Sub
 
 End Class

@@ -30,7 +30,8 @@ Public Class DropMultipleTablesAction
             Yield New ExecuteNonQueryAction(item.DropSentence)
         Next
 
-        For Each item In Me.Tables
+        ' Views go before the tables, as a table a view reads cannot be dropped first (PostgreSQL).
+        For Each item In Me.Tables.OrderBy(Function(t) Not t.IsView)
             Yield New ExecuteNonQueryAction(item.DropSql)
         Next
 
