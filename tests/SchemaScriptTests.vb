@@ -3,7 +3,7 @@ Imports ValmeZo
 Imports Sydadex.Etl
 
 ''' <summary>
-''' The explorer's actions on a whole schema (its creation script, dropping its tables and views), run
+''' The explorer's actions on a whole schema (its creation script, dropping its tables and views, or columns), run
 ''' on PostgreSQL through ODBC.
 ''' </summary>
 <Collection("ODBC database")>
@@ -30,6 +30,16 @@ Public Class SchemaScriptTests
                 CREATE TABLE schema_drop.t (id integer); CREATE VIEW schema_drop.v AS SELECT id FROM schema_drop.t; SELECT 1")
         ds.NewEngineContext.Execute(New DropMultipleTablesAction(ds.GetTablesInfo("SchemaName='schema_drop'")))
         Assert.Empty(ds.GetTablesInfo("SchemaName='schema_drop'"))
+    End Sub
+
+    <Fact>
+    Public Sub DroppingBothColumnsOfAForeignKeyDropsTheKeyOnce()
+        Dim ds = Source()
+        Scalar("DROP SCHEMA IF EXISTS schema_cols CASCADE; CREATE SCHEMA schema_cols; CREATE TABLE schema_cols.p (a int, b int, PRIMARY KEY (a, b));
+                CREATE TABLE schema_cols.h (id int, a int, b int, CONSTRAINT fk_h FOREIGN KEY (a, b) REFERENCES schema_cols.p (a, b)); SELECT 1")
+        Dim h = ds.GetTableInfo("schema_cols.h".ToIdentifier)
+        ds.NewEngineContext.Execute(New DropTableColumnsAction(h.Columns.Where(Function(c) c.ColumnName <> "id").ToList))
+        Assert.Equal({"id"}, ds.GetTableInfo("schema_cols.h".ToIdentifier).Columns.Select(Function(c) c.ColumnName))
     End Sub
 
 End Class

@@ -31,6 +31,8 @@ Public Class DropTableColumnAction
 		For Each fk In Me.ColumnInfo.AllForeignKeys
 			Yield New DropTableConstraintAction(fk.Table, fk.Name)
 		Next
+		' A key on several columns is dropped once: the next column of the table reads the keys left.
+		Me.ColumnInfo.Table.ForgetForeignKeys()
 		Yield New ExecuteNonQueryAction(DropSentence.ToInstruction) With {.Connection = Connection}
 	End Function
 End Class
