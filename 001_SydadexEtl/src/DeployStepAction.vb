@@ -30,18 +30,8 @@ Public Class DeployStepAction
     ''' after the views of the deploy its query reads.
     ''' </summary>
     Private Shared Function ReferencedTablesFirst(tables As List(Of Sql.IInstruccion)) As List(Of Sql.IInstruccion)
-        Dim ordered As New List(Of Sql.IInstruccion)
-        Dim visited As New HashSet(Of Sql.IInstruccion)
-        Dim add As Action(Of Sql.IInstruccion) = Nothing
-        add = Sub(t)
-                  If Not visited.Add(t) Then Return
-                  For Each referenced As String In If(TryCast(t, Sql.ICreateTable)?.ForeignTables, t.Identifiers.Select(Function(i) i.FullName))
-                      tables.Where(Function(r) r.MainIdentifier.EsIgualA(referenced)).ToList.ForEach(add)
-                  Next
-                  ordered.Add(t)
-              End Sub
-        tables.ForEach(add)
-        Return ordered
+        Return tables.ReferencedFirst(Function(t) If(TryCast(t, Sql.ICreateTable)?.ForeignTables, t.Identifiers.Select(Function(i) i.FullName)).
+                                          SelectMany(Function(referenced) tables.Where(Function(r) r.MainIdentifier.EsIgualA(referenced))))
     End Function
 
     Public Overrides Function ToString() As String

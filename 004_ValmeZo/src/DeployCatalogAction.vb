@@ -19,15 +19,8 @@ Public Class DeployCatalogAction
     ' Aliased tables and views get no table steps; everything is taken in table-name order, but each view
     ' after the views of the catalog its query reads (a CREATE VIEW fails when a view it reads does not exist yet).
     Dim tables As IEnumerable(Of CommonTable) = cols.Where(Function(t) Not t.IsView And Not t.HasAlias)
-    Dim views As New List(Of CommonTable), visited As New HashSet(Of CommonTable), add As Action(Of CommonTable) = Nothing
-    add = Sub(v)
-            If Not visited.Add(v) Then Return
-            For Each read In If(TryCast(v.SydadexSqlView, IStatement)?.Identifiers, New List(Of IIdentifier))
-              cols.Where(Function(r) r.IsView AndAlso r.TableName.EsIgualA(read.FullName)).ToList.ForEach(add)
-            Next
-            views.Add(v)
-          End Sub
-    cols.Where(Function(t) t.IsView).ToList.ForEach(add)
+    Dim views = cols.Where(Function(t) t.IsView).ReferencedFirst(Function(v) If(TryCast(v.SydadexSqlView, IStatement)?.Identifiers, New List(Of IIdentifier)).
+      SelectMany(Function(read) cols.Where(Function(r) r.IsView AndAlso r.TableName.EsIgualA(read.FullName))))
     For Each t In tables
       Yield New DeployCatalogTableAction(t)
       For Each i In t.Indexes.EmptyIfNull.Where(Function(idx) Not idx.IsPrimary)

@@ -36,15 +36,7 @@ Partial Public Module ExtensionesDeTable
     ''' </summary>
     <Extension()>
     Function CreateTablesSydadexSql(tables As IEnumerable(Of TableInfo)) As String
-        Dim ordered As New List(Of TableInfo), visited As New HashSet(Of TableInfo), add As Action(Of TableInfo) = Nothing
-        add = Sub(t)
-                  If Not visited.Add(t) Then Return
-                  For Each fk In t.ForeignKeys
-                      tables.Where(Function(r) r.FullTableName.EsIgualA(fk.ReferencedTableIdentifier.FullName)).ToList.ForEach(add)
-                  Next
-                  ordered.Add(t)
-              End Sub
-        tables.ToList.ForEach(add)
+        Dim ordered = tables.ReferencedFirst(Function(t) t.ForeignKeys.SelectMany(Function(fk) tables.Where(Function(r) r.FullTableName.EsIgualA(fk.ReferencedTableIdentifier.FullName))))
         Return String.Join(Environment.NewLine & Environment.NewLine, ordered.Select(Function(t) t.CreateTableSydadexSql))
     End Function
 

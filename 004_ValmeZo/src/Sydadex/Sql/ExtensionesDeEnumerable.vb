@@ -64,6 +64,23 @@ Namespace Global.Sydadex.Sql
 #End Region
 
         ''' <summary>
+        ''' The items in their order, but each after the items it references (a table after the tables
+        ''' its foreign keys name, a view after the views it reads), as a script that creates them needs;
+        ''' each item comes once, a cycle included.
+        ''' </summary>
+        <Extension>
+        Public Function ReferencedFirst(Of T)(items As IEnumerable(Of T), referenced As Func(Of T, IEnumerable(Of T))) As List(Of T)
+            Dim ordered As New List(Of T), visited As New HashSet(Of T), add As Action(Of T) = Nothing
+            add = Sub(x)
+                      If Not visited.Add(x) Then Return
+                      referenced(x).ToList.ForEach(add)
+                      ordered.Add(x)
+                  End Sub
+            items.ToList.ForEach(add)
+            Return ordered
+        End Function
+
+        ''' <summary>
         ''' A sequence of unknown item type, or an empty one for Nothing.
         ''' </summary>
         <Extension>
