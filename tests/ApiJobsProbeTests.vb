@@ -27,6 +27,15 @@ Public Class ApiJobsProbeTests
         Assert.Equal("Julio Cortazar", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 2")))
     End Sub
 
+    ''' <summary>A PUT whose body holds only the identity has no column to set: nothing is sent and the PUT succeeds.</summary>
+    <Fact>
+    Public Sub PutOfOnlyTheIdentitySendsNothing()
+        Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
+        Dim sent = Fixture.Api.ExecutedQueries.Count
+        Assert.Equal("PUT executed.", Fixture.Api.Put("authors/4", New With {.Id = 4}, New AuthenticatedUser With {.Username = "ana"}))
+        Assert.Equal(sent, Fixture.Api.ExecutedQueries.Count)
+    End Sub
+
 End Class
 
 <Collection("ODBC database")>

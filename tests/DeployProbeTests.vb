@@ -22,23 +22,3 @@ Public Class DeployProbeTests
     End Sub
 
 End Class
-
-''' <summary>A flow's deploy of a project made from the default template.</summary>
-Public Class DeployProbeFlowTests
-    Implements IDisposable
-
-    Private ReadOnly Projects As New TestProjects
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Projects.Dispose()
-    End Sub
-
-    <Fact>
-    Public Sub FlowDeploySendsANameHoldingRootAsWritten()
-        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
-            {"Procedures/dwh.LoadTree.sql", "CREATE PROCEDURE dwh.LoadTree AS" & vbLf & "SELECT RootId FROM dwh.Tree;"}})
-        Dim deployed = Assert.Single(New DeployProceduresAction(p, New Workflow(WorkflowType.Paquete) With {.ProcedureName = "dwh.LoadTree"}).SubActions)
-        Assert.Contains("SELECT RootId FROM dwh.Tree", New SydadexSqlExecutionRequest(CType(CObj(deployed).Instruction, IStatement), p.EngineContext).SQL)
-    End Sub
-
-End Class

@@ -3,7 +3,7 @@ Imports ValmeZo
 
 ''' <summary>
 ''' The language's own expressions as jobs evaluate them: the CONDITION of an IF action, with its sub-queries run on the
-''' database of the ODBC tests.
+''' database of the ODBC tests; NULL dates, negative digits of ROUND, the PostgreSQL type names of CAST and a condition that is text.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class EvaluatorProbeTests
@@ -44,6 +44,42 @@ Public Class EvaluatorProbeTests
     <InlineData("CASE NULL WHEN NULL THEN TRUE ELSE FALSE END")>
     Public Sub AComparisonWithNullIsUnknown(condition As String)
         Assert.False(Met(condition))
+    End Sub
+
+    <Theory>
+    <InlineData("YEAR((SELECT CAST(NULL AS date))) IS NULL")>
+    <InlineData("MONTH(NULL) IS NULL")>
+    <InlineData("DAY(NULL) IS NULL")>
+    <InlineData("DATEPART(year, (SELECT CAST(NULL AS date))) IS NULL")>
+    <InlineData("DATEADD(day, 1, NULL) IS NULL")>
+    <InlineData("DATEDIFF(day, '2024-01-01', (SELECT CAST(NULL AS date))) IS NULL")>
+    <InlineData("EOMONTH(NULL) IS NULL")>
+    Public Sub ADateFunctionOfNullIsNull(condition As String)
+        Assert.True(Met(condition))
+    End Sub
+
+    <Theory>
+    <InlineData("ROUND(1234, -2) = 1200")>
+    <InlineData("ROUND((SELECT 1250.0), -2) = 1300")>
+    Public Sub RoundWithNegativeDigitsRoundsToTensAndHundreds(condition As String)
+        Assert.True(Met(condition))
+    End Sub
+
+    <Theory>
+    <InlineData("CAST('1.5' AS double precision) + 1 = 2.5")>
+    <InlineData("CAST('1.5' AS float8) + 1 = 2.5")>
+    <InlineData("CAST('7' AS int4) / 2 = 3")>
+    <InlineData("CAST('7' AS int8) / 2 = 3")>
+    <InlineData("CAST('t' AS boolean)")>
+    <InlineData("CAST('2024-01-02' AS timestamp) = '2024-01-02 00:00'")>
+    Public Sub CastTakesThePostgreSqlTypeNames(condition As String)
+        Assert.True(Met(condition))
+    End Sub
+
+    <Fact>
+    Public Sub AConditionThatIsTextIsNotABoolean()
+        Dim ex = Assert.Throws(Of SydadexException)(Function() Met("IIF(1 = 1, 'maybe', 'no')"))
+        Assert.Contains("is not a Boolean", ex.Message)
     End Sub
 
 End Class
