@@ -196,6 +196,13 @@ Namespace Global.Sydadex.Sql
                 anyAggregate = anyAggregate OrElse IsAggregated(orderBy)
             End If
             If ordersInner Then columns.Add($"ROW_NUMBER() OVER ({orderBy}) AS [Q_Order]") : outer.Add("[Q_Order]") : orderBy = "ORDER BY [Q_Order]"
+            ' TOP n OVER (window): the first n rows of each partition, in the window's order; with PERCENT, the
+            ' first n percent of the partition's [Q_Rows] rows, rounded up as TOP n PERCENT: ([Q_Top] - 1) * 100 < n * [Q_Rows].
+            Dim numbered = Function(w As String) $"ROW_NUMBER() OVER ({w}) AS [Q_Top]{If(query.IsPercent, $", COUNT(*) OVER ({w} ROWS BETWEEN UNBOUNDED PRECEDING AND UNBOUNDED FOLLOWING) AS [Q_Rows]", "")}"
+            ' A window that names items the query's columns lack numbers the catalog's rows, where the items are expanded.
+            Dim window = ExpandBusinessItems(items, topWindow, New HashSet(Of ICommonBusinessItem)(items.Where(Function(bi) query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, bi.Name, StringComparison.OrdinalIgnoreCase)))))
+            Dim windowInner = window <> topWindow
+            If windowInner Then window = ExpandBusinessItems(items, topWindow, New HashSet(Of ICommonBusinessItem)) : texts.Add(window) : anyAggregate = anyAggregate OrElse IsAggregated(window) : columns.Add(numbered(window))
             If percentOver Then topWindow = If(orderBy, "")
 
             ' Tables are found by the aliases the expanded texts qualify their columns with.
@@ -223,10 +230,7 @@ Namespace Global.Sydadex.Sql
                 For Each c In calculated
                     calculatedFrom = $"SELECT [Q].*, {BracketAliases(c, names)} FROM ({calculatedFrom}) AS [Q]"
                 Next
-                ' TOP n OVER (window): the first n rows of each partition, in the window's order; with PERCENT, the
-                ' first n percent of the partition's [Q_Rows] rows, rounded up as TOP n PERCENT: ([Q_Top] - 1) * 100 < n * [Q_Rows].
-                Dim window = BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, topWindow), names)
-                If topWindow IsNot Nothing Then calculatedFrom = $"SELECT [Q].*, ROW_NUMBER() OVER ({window}) AS [Q_Top]{If(query.IsPercent, $", COUNT(*) OVER ({window} ROWS BETWEEN UNBOUNDED PRECEDING AND UNBOUNDED FOLLOWING) AS [Q_Rows]", "")} FROM ({calculatedFrom}) AS [Q]"
+                If topWindow IsNot Nothing AndAlso Not windowInner Then calculatedFrom = $"SELECT [Q].*, {numbered(BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, topWindow), names))} FROM ({calculatedFrom}) AS [Q]"
                 Dim calculatedSelect = $"SELECT {String.Join(", ", outer)} FROM ({calculatedFrom}) AS [Q]{If(topWindow Is Nothing, "", If(query.IsPercent, $" WHERE ([Q_Top] - 1) * 100 < {query.TopLimit} * [Q_Rows]", $" WHERE [Q_Top] <= {query.TopLimit}"))}"
                 sb.Clear.AppendLine($"SELECT{top} {If(ordersInner, String.Join(", ", outer.SkipLast(1)), "*")} FROM ({calculatedSelect}) AS [F]")
                 If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExpressionFunctions.WithForms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
