@@ -164,9 +164,27 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Public Overrides Function Transpile(context As Object) As IEnumerable(Of String)
             If CatalogName IsNot Nothing Then
-                Return {SqlTextAdapter.Adapt(Me.TranspileCatalogQuery(Me.ResolveCatalog(context)), context)}
+                Return {SqlTextAdapter.Adapt(HeaderValues().ApplyValues(Me.TranspileCatalogQuery(Me.ResolveCatalog(context)), SqlTextAdapter.DialectOf(context)), context)}
             End If
             Return MyBase.Transpile(context)
+        End Function
+
+        ''' <summary>The values of the parameters a report writes before its query: WITH (@a = 1, @b = 'x') SELECT ...</summary>
+        Private Function HeaderValues() As ExpressionDictionary
+            Dim dic As New ExpressionDictionary
+            Dim tokens = SqlToken.Tokenize(Me.Text)
+            If tokens.Count < 3 OrElse Not tokens(0).IsWord("WITH") OrElse Not tokens(1).IsSymbol("(") OrElse tokens(2).Kind <> SqlTokenKind.Variable Then Return dic
+            Dim depth = 0, start = 2
+            For i = 1 To tokens.Count - 1
+                If tokens(i).IsSymbol("(") Then depth += 1
+                If tokens(i).IsSymbol(")") Then depth -= 1
+                If depth = 0 OrElse (depth = 1 AndAlso tokens(i).IsSymbol(",")) Then
+                    dic(tokens(start).Text) = Me.Text.Substring(tokens(start + 2).Start, tokens(i).Start - tokens(start + 2).Start).ToExpression
+                    start = i + 1
+                End If
+                If depth = 0 Then Return dic
+            Next
+            Return dic
         End Function
 
 #Region "ICronoConsulta"

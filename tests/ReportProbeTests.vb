@@ -1,0 +1,38 @@
+Imports System.Data
+Imports System.IO
+Imports Sydadex.Sql
+Imports ValmeZo
+
+''' <summary>
+''' Reports as a user keeps and uses them, over the catalog of the catalog query tests on the ODBC source:
+''' a panel reading the report's parameters, saved and opened again.
+''' </summary>
+<Collection("ODBC database")>
+Public Class ReportProbeTests
+    Inherits OdbcDatabaseTests
+
+    ''' <summary>The catalog of the catalog query tests, saved in its file.</summary>
+    Private MustInherit Class Catalogs
+        Inherits CatalogQueryTests
+        Shared Function SavedCatalog() As FileInfo
+            Return CatalogFile()
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub APanelReadingTheParametersOfItsReportRunsWithTheirValues()
+        Dim catalogFile = Catalogs.SavedCatalog()
+        Dim dashboard As New Dashboard(catalogFile)
+        dashboard.Parameters = {New Parameter With {.Key = "@ciudad", .ValueSql = "'Sevilla'"}, New Parameter With {.Key = "@minimo", .ValueSql = "14"}}
+        dashboard.NewReport().Sheets.First.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Ciudad] = @ciudad AND [Importe] > @minimo")
+        Dim file As New FileInfo(Path.ChangeExtension(catalogFile.FullName, ".rep"))
+        Assert.True(dashboard.SaveAs(file.ToFileLocation))
+        Dim panel = New ReportDefinition(file.ToFileLocation).ReadDocument().AllPanels.Single()
+        panel.ExcuteAsync()
+        file.Delete()
+        catalogFile.Delete()
+        Assert.Null(panel.UltimoLog.Exception)
+        Assert.Equal({"Andrés|15.00", "Luis|60.00"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
+    End Sub
+
+End Class
