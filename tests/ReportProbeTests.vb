@@ -5,7 +5,8 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Reports as a user keeps and uses them, over the catalog of the catalog query tests on the ODBC source:
-''' a panel reading the report's parameters (written in any case), saved and opened again.
+''' a panel reading the report's parameters (written in any case), saved and opened again; a filter ORing a
+''' measure with a dimension.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class ReportProbeTests
@@ -35,6 +36,14 @@ Public Class ReportProbeTests
         catalogFile.Delete()
         Assert.Null(panel.UltimoLog.Exception)
         Assert.Equal({"Andrés|15.00", "Luis|60.00"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
+    End Sub
+
+    <Fact>
+    Public Sub AFilterThatOrsAMeasureWithADimensionRunsInTheHaving()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, "SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Cliente] IN ('Ana', 'Eva') OR [Importe] > 50")
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext))
+        Assert.Equal({"Ana|30.00", "Eva|100.00", "Luis|60.00"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
     End Sub
 
 End Class

@@ -170,12 +170,12 @@ Namespace Global.Sydadex.Sql
             Dim conditions As New List(Of String)
             Dim where = ExpandBusinessItems(items, ExpressionFunctions.WithForms(query.Predicates?.SydadexSql), New HashSet(Of ICommonBusinessItem))
             If Not String.IsNullOrWhiteSpace(where) Then conditions.Add(where) : texts.Add(where)
-            ' A condition that aggregates (a measure's, as the editor's default [Importe] > 0) is of the HAVING: each one joined by AND at the top.
+            ' A condition that aggregates (a measure's, as the editor's default [Importe] > 0) is of the HAVING: each one joined by AND at the top, an OR whole.
             Dim having As New List(Of String)
             Dim whereNode = If(IsAggregated(where), where.TryToExpression, Nothing)
-            If whereNode IsNot Nothing AndAlso Not whereNode.IsMultiPredicateOr Then
+            If whereNode IsNot Nothing Then
                 conditions.Remove(where)
-                For Each part In whereNode.PredicateList.Select(Function(c) c.SydadexSql)
+                For Each part In If(whereNode.IsMultiPredicateOr, {where}, whereNode.PredicateList.Select(Function(c) c.SydadexSql))
                     If IsAggregated(part) Then having.Add(part) Else conditions.Add(part)
                 Next
                 anyAggregate = True
