@@ -85,7 +85,7 @@ Public Module ExtensionesDeDataSource
             Dim name = DirectCast(dataSource, DatasourceNamed).DatasourceName
             ' Exact, case-sensitive name match; with duplicate names the first definition wins.
             ' Only one level is resolved.
-            ds = Config.Common.Connections.EmptyIfNull.Where(Function(def) def.Name.Equals(name)).FirstOrDefault
+            ds = Config.Common.Connections.EmptyIfNull.Where(Function(def) String.Equals(def.Name, name)).FirstOrDefault
             If ds Is Nothing Then Throw New CronoException(String.Format(Language.Literals.DataBaseConnectionNotExistsParameter, name))
 
         End If
