@@ -2,7 +2,7 @@ Imports ValmeZo
 Imports Sydadex.Sql
 
 ''' <summary>
-''' Connections kept in the common configuration, used by name (the common configuration is a
+''' Connections and credentials kept in the common configuration (the common configuration is a
 ''' setting of the process, so these run with the start path's folders).
 ''' </summary>
 <Collection(StartPathCollection.Name)>
@@ -22,6 +22,24 @@ Public Class SettingsProbeTests
             Assert.Equal(String.Format(Language.Literals.DataBaseConnectionNotExistsParameter, "nope"), New DatasourceNamed With {.DatasourceName = "nope"}.TestConnection().Message)
         Finally
             Config.Common.Connections = before
+            Config.Common.Save()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TwoSavedCredentialsForOneHostAreKeptAndTheFirstIsSent()
+        Dim before = Config.Common.Environment
+        Try
+            Config.Common.Environment = New EngineContext With {.NetworkCredentials = {
+                New HostNetworkCredentials With {.Host = New Uri("http://intranet.example"), .Username = "a", .Password = "1"},
+                New HostNetworkCredentials With {.Host = New Uri("https://intranet.example:8443/"), .Username = "b", .Password = "2"}}}
+            Config.Common.Save()
+            Config.Reload()
+
+            Assert.Equal(2, Config.Common.Environment.NetworkCredentials.Count)
+            Assert.Equal("a", Globals.CredentialsFor(New Uri("https://intranet.example/x")).UserName)
+        Finally
+            Config.Common.Environment = before
             Config.Common.Save()
         End Try
     End Sub

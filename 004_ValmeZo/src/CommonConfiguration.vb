@@ -133,9 +133,9 @@ Public Class CommonConfiguration
 
         For Each hnc In Environment?.NetworkCredentials.EmptyIfNull.SkipNulls
             Dim Host = hnc?.Host?.Host
-            ' Entries without a host or user name are skipped.
+            ' Entries without a host or user name are skipped; of two for one host the first counts.
             If Host.IsNotNullOrEmpty AndAlso hnc.Username.IsNotNullOrEmpty Then
-                dic.Add(Host, New Net.NetworkCredential(hnc.Username, hnc.Password))
+                dic.AddIfNotExists(Host, New Net.NetworkCredential(hnc.Username, hnc.Password))
             End If
         Next
 
