@@ -44,4 +44,22 @@ Public Class SettingsProbeTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AProxyTypedWithoutSchemeAfterNoProxyIsSaved()
+        Dim before = Config.Common.Environment
+        Try
+            Config.Common.Environment = New EngineContext With {.Proxy = New NetworkProxy With {.ProxyType = ProxyTypes.None}}
+            Config.Common.Save()
+            ' As the proxy panel saves it.
+            Config.Common.Environment.Proxy = New NetworkProxy With {.ProxyType = ProxyTypes.Proxy, .Address = "10.0.0.1", .Port = 8080}
+            Config.Common.Save()
+            Config.Reload()
+
+            Assert.Equal("10.0.0.1", Config.Common.Environment.Proxy.Address)
+        Finally
+            Config.Common.Environment = before
+            Config.Common.Save()
+        End Try
+    End Sub
+
 End Class

@@ -44,12 +44,12 @@ Public Class NetworkProxy
       ElseIf .ProxyType = ProxyTypes.Proxy Then
         Dim direccion = .Address & ":" & .Port
         ' If the address is malformed, the previous DefaultWebProxy stays in place, and the
-        ' credentials below are set on it.
+        ' credentials below are set on it (if there is one).
         If Uri.IsWellFormedUriString(direccion, UriKind.Absolute) Then
           ' True is BypassOnLocal, so local addresses skip the proxy.
           WebRequest.DefaultWebProxy = New WebProxy(direccion, True)
         End If
-        WebRequest.DefaultWebProxy.Credentials = New NetworkCredential(.Username, .Password, .Domain)
+        If WebRequest.DefaultWebProxy IsNot Nothing Then WebRequest.DefaultWebProxy.Credentials = New NetworkCredential(.Username, .Password, .Domain)
       Else
         'Sin proxy:
         WebRequest.DefaultWebProxy = Nothing
