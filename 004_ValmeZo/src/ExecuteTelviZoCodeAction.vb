@@ -71,8 +71,16 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
         ' A job's text is one engine action in SDL (JOB (...) NAME 'Load'): it runs as that action.
         Dim job = [Try](Function() Code.SydadexDeserialize(Of EngineAction)(Folder))
         If job IsNot Nothing Then Return {job}
-        ' Each parsed statement becomes one sub-action, in source order; a CSV statement writes in the job's folder, RUN and ACTION read their paths from it.
-        Return Code.Replace(Replacements).ToInstructions(StrategyFile).Select(Function(stm) If(TypeOf stm Is CsvStatement, New CsvAction(stm, Folder), If(TypeOf stm Is RunStatement, New RunAction(stm, Folder), If(TypeOf stm Is ActionStatement, CType(stm, ActionStatement).Sdl.SydadexDeserialize(Of EngineAction)(Folder), stm.ConvertTo(Of EngineAction))))).ToList
+        ' Each parsed statement becomes one sub-action, in source order.
+        Return Code.Replace(Replacements).ToInstructions(StrategyFile).Select(AddressOf ActionOf).ToList
+    End Function
+
+    ''' <summary>The sub-action of a statement: a CSV statement writes in the job's folder, RUN and ACTION read their paths from it.</summary>
+    Private Function ActionOf(stm As IInstruccion) As EngineAction
+        If TypeOf stm Is CsvStatement Then Return New CsvAction(stm, Folder)
+        If TypeOf stm Is RunStatement Then Return New RunAction(stm, Folder)
+        If TypeOf stm Is ActionStatement Then Return CType(stm, ActionStatement).Sdl.SydadexDeserialize(Of EngineAction)(Folder)
+        Return stm.ConvertTo(Of EngineAction)
     End Function
 
     Public Sub ChangeSydadexSql(newSydadexSql As String)
