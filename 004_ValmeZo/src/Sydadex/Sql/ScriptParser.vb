@@ -642,6 +642,8 @@ Namespace Global.Sydadex.Sql
             node.TableName = ReadIdentifier()
             If node.TableName Is Nothing Then Throw Fail("ON")
             node.References.Add(node.TableName)
+            ' PostgreSQL's USING method comes before the columns.
+            If IsWordAt(0, "USING") Then P += 2
             If Tok() IsNot Nothing AndAlso Tok().IsSymbol("(") Then
                 Dim open = P
                 SkipParens()
