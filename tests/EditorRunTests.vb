@@ -20,7 +20,8 @@ Public Class EditorRunTests
         p.EntornoActivo = p.Entornos.NuevoEntorno(New Entorno With {.Name = "pg", .Datasource = Source(),
             .Variables = New List(Of Replacement) From {New Replacement("$(Schema)", "editor_run")}})
         Dim engine = p.CreateEngineContext()
-        Dim run As New ExecuteTelviZoCodeAction("CREATE TABLE $(Schema).t (id int);", "Load.sql", p.StrategiesFile) With {.Replacements = engine.Replacements}
+        Dim run As New ExecuteTelviZoCodeAction("CREATE TABLE $(Schema).t (id int);", "Load.sql", p.StrategiesFile) With {
+            .Replacements = p.EntornoActivo.Variables}
         engine.Execute(run)
         Assert.Equal(ActionStatus.Correct, run.Status)
         Assert.Equal(1L, CLng(Scalar("SELECT count(*) FROM information_schema.tables WHERE table_schema = 'editor_run' AND table_name = 't'")))

@@ -551,7 +551,7 @@ Public Class ReleaseProjectAction
 
         ' These last steps run for every release mode, in this order; a mode that throws above
         ' stops before any tag or record is created.
-        Yield New CreateGitVersionTagAction(ProjectFile.Directory.GitDirectory, String.Format("{0}-{1}", Name, Version.DisplayString))
+        Yield New CreateGitVersionTagAction(ProjectFile.Directory, String.Format("{0}-{1}", Name, Version.DisplayString))
         Yield New SquirrelUpdateDeploydatabase(Me, releasify)
         Yield New DeployToLocalPublicAction(Name)
         Yield New DeployFirebaseAction(SydadexDirectories.LocalPublicDirectory)

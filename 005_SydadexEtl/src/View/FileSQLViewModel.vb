@@ -419,7 +419,7 @@ Public Class FileSQLViewModel
 		Try
 			data.FillCode(codeSetter)
 			Dim sqlSelected = data.CodeToExecute
-			data.Action = New ExecuteTelviZoCodeAction(sqlSelected, Nombre, Project.StrategiesFile) With {.Replacements = engine.Replacements}
+			data.Action = New ExecuteTelviZoCodeAction(sqlSelected, Nombre, Project.StrategiesFile) With {.Replacements = Project.EntornoActivo?.Variables}
 			' Adding the action to the history before executing makes LastAction identify this
 			' run. The stale-run checks in Catch and Finally depend on that.
 			ExecutedActions.Add(data.Action)
