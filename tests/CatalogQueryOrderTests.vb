@@ -4,7 +4,7 @@ Imports ValmeZo
 ''' <summary>
 ''' The ORDER BY of catalog queries run on the PostgreSQL test database through ODBC: positions keep the query
 ''' DISTINCT, a measure that is not a column groups the query, and with a calculated column an item that is not
-''' a column orders the rows as it does without one.
+''' a column orders the rows as it does without one; a selected column written with its guid, as a Query orders it, keeps the query DISTINCT.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class CatalogQueryOrderTests
@@ -18,6 +18,18 @@ Public Class CatalogQueryOrderTests
     Public Sub ACatalogQueryOrdersByPositionsMeasuresAndItemsOutsideItsColumns(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
+        Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+    End Sub
+
+    <Theory>
+    <InlineData("SELECT [Ciudad], CALCULATE [Ciudad] AS [Copia] FROM DATABASE [Ventas]", "Lyon Madrid Sevilla")>
+    <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] QUALIFY [Ciudad] <> 'Lyon'", "Madrid Sevilla")>
+    <InlineData("SELECT TOP 50 PERCENT [Ciudad] FROM DATABASE [Ventas]", "Lyon Madrid")>
+    Public Sub AQueryOrderedByASelectedColumnInItsGuidFormKeepsItsRowsDistinct(sql As String, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, sql)
+        query.Columns.First.OrderByPosition = 1
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext))
         Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
 

@@ -390,7 +390,7 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Private Function OrdersBySelected(orderBy As String, selected As List(Of String), query As ISydadexConsulta) As Boolean
             If String.IsNullOrWhiteSpace(orderBy) Then Return True
-            Dim tokens = SqlToken.TryTokenize(orderBy)
+            Dim tokens = SqlToken.TryTokenize(ExtensionesDeCatalogo.RemoveGuids(Nothing, orderBy))
             If tokens Is Nothing Then Return False
             Dim items As New List(Of List(Of SqlToken)) From {New List(Of SqlToken)}
             Dim depth = 0
