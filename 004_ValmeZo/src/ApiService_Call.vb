@@ -100,8 +100,11 @@ Partial Public Class ApiService
         ElseIf Method = HttpMethod.Put Then
             Dim Values = req.BodyDictionary
             Dim Dic = Data.DecodeDictionary(Values, Table, True)
-            ' With no column left to set (a body of only the identity) nothing is sent.
-            If Dic.Count = 0 Then Return ""
+            ' With no column left to set (a body of only the identity) its row is still looked up, and nothing is sent.
+            If Dic.Count = 0 Then
+                Table.GetPrimaryKeyRow(Predicate)
+                Return ""
+            End If
             Return Table.UpdateRowByItsPrimaryKeySentence(Dic, Predicate)
         ElseIf Method = HttpMethod.Post Then
             Dim Values = req.BodyDictionary
