@@ -164,7 +164,8 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Public Overrides Function Transpile(context As Object) As IEnumerable(Of String)
             If CatalogName IsNot Nothing Then
-                Return {SqlTextAdapter.Adapt(HeaderValues().ApplyValues(Me.TranspileCatalogQuery(Me.ResolveCatalog(context)), SqlTextAdapter.DialectOf(context)), context)}
+                Dim sql = HeaderValues().ApplyValues(Me.TranspileCatalogQuery(Me.ResolveCatalog(context)), SqlTextAdapter.DialectOf(context))
+                Return {SqlTextAdapter.Adapt(sql, context, True)}
             End If
             Return MyBase.Transpile(context)
         End Function

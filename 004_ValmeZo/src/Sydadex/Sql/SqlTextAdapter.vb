@@ -17,12 +17,17 @@ Namespace Global.Sydadex.Sql
             Return d
         End Function
 
-        Friend Function Adapt(text As String, context As Object) As String
+        ''' <param name="catalogQuery">The text is the SQL the program writes for a catalog query.</param>
+        Friend Function Adapt(text As String, context As Object, Optional catalogQuery As Boolean = False) As String
             If String.IsNullOrEmpty(text) Then Return text
             Dim variables = TryCast(context, ISharedContext)?.ParseOptions?.Variables
             If variables IsNot Nothing Then text = New ExpressionDictionary(variables.Where(Function(v) v IsNot Nothing).Select(Function(v) New KeyValuePair(Of String, IExpression)(v.Name, v.Expression))).ApplyValues(text, DialectOf(context))
             text = ExpandViews(text)
-            If DialectOf(context) = SqlDialect.Ansi Then text = ToAnsi(text) Else If DialectOf(context) <> SqlDialect.NotDefined Then text = BooleansAsBits(text)
+            If DialectOf(context) = SqlDialect.Ansi Then
+                text = ToAnsi(text, catalogQuery)
+            ElseIf DialectOf(context) <> SqlDialect.NotDefined Then
+                text = BooleansAsBits(text)
+            End If
             Return text
         End Function
 
@@ -64,8 +69,8 @@ Namespace Global.Sydadex.Sql
             Return sb.ToString
         End Function
 
-        ''' <summary>[x] as "x"; SELECT [DISTINCT] TOP n ... as SELECT ... LIMIT n; CONCAT(a, b) as (a || b).</summary>
-        Private Function ToAnsi(text As String) As String
+        ''' <summary>[x] as "x"; SELECT [DISTINCT] TOP n ... as SELECT ... LIMIT n; in a catalog query's SQL CONCAT(a, b) as (a || b).</summary>
+        Private Function ToAnsi(text As String, catalogQuery As Boolean) As String
             Dim tokens = SqlToken.TryTokenize(text)
             If tokens Is Nothing Then Return text
             Dim sb As New System.Text.StringBuilder
@@ -89,14 +94,18 @@ Namespace Global.Sydadex.Sql
                     limit = n.Text
                     pos = lastTk.End
                     ' the blank after the number stays as the separator
-                ElseIf tk.IsWord("CONCAT") AndAlso i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("(") Then
-                    ' CONCAT, which SQLite lacks before 3.44, as the standard ||: each value as text, a null as empty.
+                ElseIf catalogQuery AndAlso tk.IsWord("CONCAT") AndAlso i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("(") Then
+                    ' CONCAT in a catalog query's SQL (that of its LIKE forms and empty values), which SQLite lacks before 3.44,
+                    ' as the standard ||: each value as text, a null as empty. Given SQL keeps its own CONCAT.
                     Dim args As New List(Of String), depth = 0, start = tokens(i + 1).End, k = i
                     Do
                         k += 1
                         If k = tokens.Count Then Exit Do
                         depth += If(tokens(k).IsSymbol("("), 1, If(tokens(k).IsSymbol(")"), -1, 0))
-                        If depth = 0 OrElse (depth = 1 AndAlso tokens(k).IsSymbol(",")) Then args.Add(ToAnsi(text.Substring(start, tokens(k).Start - start)).Trim) : start = tokens(k).End
+                        If depth = 0 OrElse (depth = 1 AndAlso tokens(k).IsSymbol(",")) Then
+                            args.Add(ToAnsi(text.Substring(start, tokens(k).Start - start), True).Trim)
+                            start = tokens(k).End
+                        End If
                     Loop Until depth = 0
                     If depth <> 0 Then Continue For
                     sb.Append(text, pos, tk.Start - pos)
