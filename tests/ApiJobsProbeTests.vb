@@ -31,9 +31,13 @@ Public Class ApiJobsProbeTests
     <Fact>
     Public Sub PutOfOnlyTheIdentitySendsNothing()
         Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
-        Dim sent = Fixture.Api.ExecutedQueries.Count
-        Assert.Equal("PUT executed.", Fixture.Api.Put("authors/4", New With {.Id = 4}, New AuthenticatedUser With {.Username = "ana"}))
-        Assert.Equal(sent, Fixture.Api.ExecutedQueries.Count)
+        Try
+            Dim sent = Fixture.Api.ExecutedQueries.Count
+            Assert.Equal("PUT executed.", Fixture.Api.Put("authors/4", New With {.Id = 4}, New AuthenticatedUser With {.Username = "ana"}))
+            Assert.Equal(sent, Fixture.Api.ExecutedQueries.Count)
+        Finally
+            Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = False
+        End Try
     End Sub
 
 End Class

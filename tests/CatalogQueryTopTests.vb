@@ -4,7 +4,7 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Catalog queries of the catalog query tests on the ODBC source: the top filter's first percent of each
-''' group, and a typed calculated column that does not parse.
+''' group, and a typed column (calculated or not) or WHERE that does not parse.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class CatalogQueryTopTests
@@ -30,7 +30,9 @@ Public Class CatalogQueryTopTests
     <Theory>
     <InlineData("SELECT [Ciudad], [Importe], CALCULATE [Importe] * * 2 AS [X] FROM DATABASE [Ventas]")>
     <InlineData("SELECT [Ciudad], [Importe], CALCULATE rank(ORDER [Importe] DESC) AS [R] FROM DATABASE [Ventas]")>
-    Public Sub ATypedCalculatedColumnThatDoesNotParseIsASyntaxError(sql As String)
+    <InlineData("SELECT [Ciudad], [Importe] * * 2 AS [X] FROM DATABASE [Ventas]")>
+    <InlineData("SELECT [Ciudad], [Importe] FROM DATABASE [Ventas] WHERE [Importe] * * 2 > 1")>
+    Public Sub ATypedColumnOrConditionThatDoesNotParseIsASyntaxError(sql As String)
         Dim cat = CatalogQueryTests.Catalog()
         Assert.ThrowsAny(Of Sydadex.Sql.SyntaxErrorException)(Function() New Query(cat, sql))
         Assert.ThrowsAny(Of Sydadex.Sql.SyntaxErrorException)(Function() cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext)))

@@ -20,16 +20,6 @@ Public Class EngineActionsProbeTests
         Assert.True(written)
     End Sub
 
-    <Theory>
-    <InlineData("(SELECT count(*) FROM odbc_jobs.clientes) = 3", True)>
-    <InlineData("(SELECT count(*) FROM odbc_jobs.clientes) > 5", False)>
-    <InlineData("'Eva' = (SELECT nombre FROM odbc_jobs.clientes WHERE id = 3)", True)>
-    Public Sub AnIfConditionComparesASubQueryByItsFirstCell(condition As String, met As Boolean)
-        Dim eng = Engine()
-        eng.Execute(($"JOB (IF (SHELL COMMAND (EXECUTABLE '/bin/echo' ARGUMENTS ('condition met'))) (CONDITION '{condition.Replace("'", "''")}')) NAME 'If'").SydadexDeserialize(Of EngineAction)())
-        Assert.Equal(met, eng.Log.Contains("condition met"))
-    End Sub
-
     <Fact>
     Public Sub ACmdActionOfAJobIsReadBackFromItsSdlAndRuns()
         Dim cmd = New CmdAction(DirectCast("CMD sh -c 'echo one; echo two'".ToInstructions().Single(), CmdStatement))

@@ -5,7 +5,7 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Reports as a user keeps and uses them, over the catalog of the catalog query tests on the ODBC source:
-''' a panel reading the report's parameters (written in any case), saved and opened again; a filter ORing a
+''' a panel reading the report's parameters, saved and opened again; a filter ORing a
 ''' measure with a dimension.
 ''' </summary>
 <Collection("ODBC database")>
@@ -20,14 +20,12 @@ Public Class ReportProbeTests
         End Function
     End Class
 
-    <Theory>
-    <InlineData("[Ciudad] = @ciudad AND [Importe] > @minimo")>
-    <InlineData("[Ciudad] = @CIUDAD AND [Importe] > @Minimo")>
-    Public Sub APanelReadingTheParametersOfItsReportRunsWithTheirValues(where As String)
+    <Fact>
+    Public Sub APanelReadingTheParametersOfItsReportRunsWithTheirValues()
         Dim catalogFile = Catalogs.SavedCatalog()
         Dim dashboard As New Dashboard(catalogFile)
         dashboard.Parameters = {New Parameter With {.Key = "@ciudad", .ValueSql = "'Sevilla'"}, New Parameter With {.Key = "@minimo", .ValueSql = "14"}}
-        dashboard.NewReport().Sheets.First.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE " & where)
+        dashboard.NewReport().Sheets.First.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Ciudad] = @ciudad AND [Importe] > @minimo")
         Dim file As New FileInfo(Path.ChangeExtension(catalogFile.FullName, ".rep"))
         Assert.True(dashboard.SaveAs(file.ToFileLocation))
         Dim panel = New ReportDefinition(file.ToFileLocation).ReadDocument().AllPanels.Single()

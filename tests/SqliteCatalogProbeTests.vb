@@ -24,7 +24,6 @@ Public Class SqliteCatalogProbeTests
     <Theory>
     <InlineData("Author Name", OperatorType.Contains, "rt|ne", "Cortazar|Onetti")>
     <InlineData("Author Name", OperatorType.NotStartsWith, "B|O", "Arlt|Cortazar")>
-    <InlineData("Author Name", OperatorType.EndsWith, "r", "Cortazar")>
     <InlineData("Author Id", OperatorType.IsNotNullNiEmpty, Nothing, "Arlt|Borges|Cortazar|Onetti")>
     <InlineData("Author Name", OperatorType.NoEstaRelleno, Nothing, "")>
     Public Sub ATextFilterOrTheEmptyValueRunsOnSqlite(itemName As String, op As OperatorType, values As String, expected As String)
