@@ -19,12 +19,16 @@ Public Class ApiJobsProbeTests
     <Fact>
     Public Sub PutLeavesTheIdentityOutOfTheUpdate()
         Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
-        Dim client = Fixture.Client
-        Dim author = client.GetAuthor("2")
-        author.Name = "Julio Cortazar"
-        Assert.Equal("PUT executed.", CStr(client.UpdateAuthor("2", author)))
-        Assert.Matches("^UPDATE authors\s+SET\s+Name='Julio Cortazar'\s+WHERE\s+\[Id\] = 2\s*$", Fixture.Api.ExecutedQueries.Last)
-        Assert.Equal("Julio Cortazar", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 2")))
+        Try
+            Dim client = Fixture.Client
+            Dim author = client.GetAuthor("2")
+            author.Name = "Julio Cortazar"
+            Assert.Equal("PUT executed.", CStr(client.UpdateAuthor("2", author)))
+            Assert.Matches("^UPDATE authors\s+SET\s+Name='Julio Cortazar'\s+WHERE\s+\[Id\] = 2\s*$", Fixture.Api.ExecutedQueries.Last)
+            Assert.Equal("Julio Cortazar", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 2")))
+        Finally
+            Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = False
+        End Try
     End Sub
 
     ''' <summary>A PUT whose body holds only the identity has no column to set: nothing is sent and the PUT succeeds.</summary>

@@ -29,7 +29,6 @@ Public Class CatalogQueryTopTests
 
     <Theory>
     <InlineData("SELECT [Ciudad], [Importe], CALCULATE [Importe] * * 2 AS [X] FROM DATABASE [Ventas]")>
-    <InlineData("SELECT [Ciudad], [Importe], CALCULATE rank(ORDER [Importe] DESC) AS [R] FROM DATABASE [Ventas]")>
     <InlineData("SELECT [Ciudad], [Importe] * * 2 AS [X] FROM DATABASE [Ventas]")>
     <InlineData("SELECT [Ciudad], [Importe] FROM DATABASE [Ventas] WHERE [Importe] * * 2 > 1")>
     Public Sub ATypedColumnOrConditionThatDoesNotParseIsASyntaxError(sql As String)

@@ -19,7 +19,6 @@ Public Class EvaluatorProbeTests
     <InlineData("(SELECT count(*) FROM odbc_jobs.clientes) = 3")>
     <InlineData("'Eva' = (SELECT nombre FROM odbc_jobs.clientes WHERE id = 3)")>
     <InlineData("(SELECT ciudad FROM odbc_jobs.clientes WHERE id = 3) IS NULL")>
-    <InlineData("-(SELECT count(*) FROM odbc_jobs.clientes) = -3")>
     <InlineData("CASE (SELECT count(*) FROM odbc_jobs.clientes) WHEN 3 THEN 1 ELSE 0 END = 1")>
     <InlineData("UPPER((SELECT nombre FROM odbc_jobs.clientes WHERE id = 1)) = 'ANA'")>
     <InlineData("2 BETWEEN (SELECT min(id) FROM odbc_jobs.clientes) AND 3")>

@@ -17,10 +17,11 @@ Public Class DeployStepAction
     End Sub
 
     Protected Overrides Function CreateActions() As IEnumerable(Of Common.EngineAction)
-        ' Takes only instructions of this step's type, in file order. ToList fixes the set
-        ' when the actions are created.
+        ' Takes only instructions of this step's type, in file order, but tables and views each after
+        ' those they reference. ToList fixes the set when the actions are created.
         Dim instructions = Me.DeployProject.Instructions.Where(Function(i) i.Type = Me.InstructionType).ToList
-        If Me.InstructionType = Global.Sydadex.Sql.InstructionType.CreateTable OrElse Me.InstructionType = Global.Sydadex.Sql.InstructionType.CreateView Then instructions = ReferencedTablesFirst(instructions)
+        If Me.InstructionType = Global.Sydadex.Sql.InstructionType.CreateTable OrElse
+           Me.InstructionType = Global.Sydadex.Sql.InstructionType.CreateView Then instructions = ReferencedTablesFirst(instructions)
         Return instructions.Select(Function(i) New ExecuteInstructionAction(i)).ToList
     End Function
 

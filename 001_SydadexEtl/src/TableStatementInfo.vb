@@ -101,7 +101,8 @@ Public Class TableStatementInfo
 					End If
 				Next
 			End If
-			For Each alter In Project.SydadexFiles.SelectMany(Function(f) f.Instrucciones).Where(Function(i) i.Type = InstructionType.Tables_Fks AndAlso i.MainIdentifier.EsIgualA(Name))
+			For Each alter In Project.SydadexFiles.SelectMany(Function(f) f.Instrucciones).Where(Function(i) i.Type = InstructionType.Tables_Fks AndAlso
+						i.MainIdentifier.EsIgualA(Name))
 				For Each refTable In CType(alter, IStatement).Identifiers.Skip(1)
 					Yield New JoinModel() With {.ParentName = refTable.FullName}
 				Next

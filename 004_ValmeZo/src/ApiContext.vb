@@ -194,7 +194,8 @@ Public Class ApiContext
         ' Postponed predicates stay out of the query text, so the same query issued for different
         ' parent rows hits the cache in Execute. They are added as extra columns and applied in
         ' memory below. A query with a TopFilter takes them in its text, so its top is per parent row.
-        Dim postponiblesPredicates As List(Of ApiPredicate) = allPredicates.Where(Function(pre) pre.IsPosponible AndAlso Not If(query.TopFilter?.IsEnabled, False)).ToList()
+        Dim postponiblesPredicates As List(Of ApiPredicate) = allPredicates.Where(Function(pre) pre.IsPosponible AndAlso
+                                                                                                 Not If(query.TopFilter?.IsEnabled, False)).ToList()
         Dim immediatePredicates As IEnumerable(Of ApiPredicate) = allPredicates.Except(postponiblesPredicates)
 
         Dim expList = immediatePredicates.Select(Function(pred) pred.Expression).ToList()

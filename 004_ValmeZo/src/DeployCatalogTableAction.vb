@@ -18,7 +18,9 @@ Public Class DeployCatalogTableAction
     Dim columns As IEnumerable(Of String) = (From c As ITableColumn In Me.Table.TableColumns Select CType(c, ICommonTableColumn)).
       Select(Function(c) Me.ColumnCode(c))
     ' A key of several columns is one PRIMARY KEY clause after the columns.
-    If Me.Table.PrimaryKeyColumns.Count > 1 Then columns = columns.Append($"PRIMARY KEY ({Me.Table.PrimaryKeyColumns.Select(Function(c) c.Name.EncorchetaSiToca).JoinComma})")
+    If Me.Table.PrimaryKeyColumns.Count > 1 Then
+      columns = columns.Append($"PRIMARY KEY ({Me.Table.PrimaryKeyColumns.Select(Function(c) c.Name.EncorchetaSiToca).JoinComma})")
+    End If
     sb.AppendLine(columns.JoinCommaLines.Tabulado)
     sb.AppendLine(")")
     Return sb.ToString

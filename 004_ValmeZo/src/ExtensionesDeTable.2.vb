@@ -36,7 +36,8 @@ Partial Public Module ExtensionesDeTable
     ''' </summary>
     <Extension()>
     Function CreateTablesSydadexSql(tables As IEnumerable(Of TableInfo)) As String
-        Dim ordered = tables.ReferencedFirst(Function(t) t.ForeignKeys.SelectMany(Function(fk) tables.Where(Function(r) r.FullTableName.EsIgualA(fk.ReferencedTableIdentifier.FullName))))
+        Dim ordered = tables.ReferencedFirst(Function(t) t.ForeignKeys.SelectMany(
+                                                 Function(fk) tables.Where(Function(r) r.FullTableName.EsIgualA(fk.ReferencedTableIdentifier.FullName))))
         Return String.Join(Environment.NewLine & Environment.NewLine, ordered.Select(Function(t) t.CreateTableSydadexSql))
     End Function
 

@@ -71,7 +71,9 @@ Public MustInherit Class LanguageGenerator
         ' An array of scalars is an array of the type of its first item; a dictionary maps the type
         ' of its expression (the key) to the type of its first item.
         If Data.DirectoryKind = ApiDirectoryKind.Array Then Return ArrayType(GetTypeName(data.ActualItems.FirstOrDefault))
-        If Data.DirectoryKind = ApiDirectoryKind.Dictionary Then Return DictionaryType(GetLanguageType(GetDataType(data)), GetTypeName(data.ActualItems.FirstOrDefault))
+        If Data.DirectoryKind = ApiDirectoryKind.Dictionary Then
+            Return DictionaryType(GetLanguageType(GetDataType(data)), GetTypeName(data.ActualItems.FirstOrDefault))
+        End If
         Return "???"
     End Function
 

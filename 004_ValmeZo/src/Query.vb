@@ -231,22 +231,28 @@ Public Class Query
         ' columns' order, the final filter and the top filter's groups and order, of which the text is rebuilt.
         Dim text = ExtensionesDeCatalogo.RemoveGuids(Nothing, query.SydadexSql)
         For Each o In ByItems(ClauseOf(text, "ORDER", "QUALIFY")).Select(Function(item, k) (item, k))
-            Dim col = If(Val(o.item.Name) >= 1 AndAlso Val(o.item.Name) <= cols.Count, cols(CInt(Val(o.item.Name)) - 1), cols.FirstOrDefault(Function(c) String.Equals(c.Alias, o.item.Name, StringComparison.OrdinalIgnoreCase)))
-            If col IsNot Nothing Then col.OrderByPosition = o.k + 1 : col.IsDescending = o.item.Desc
+            Dim col = If(Val(o.item.Name) >= 1 AndAlso Val(o.item.Name) <= cols.Count, cols(CInt(Val(o.item.Name)) - 1),
+                         cols.FirstOrDefault(Function(c) String.Equals(c.Alias, o.item.Name, StringComparison.OrdinalIgnoreCase)))
+            If col IsNot Nothing Then
+                col.OrderByPosition = o.k + 1
+                col.IsDescending = o.item.Desc
+            End If
         Next
         Dim qualify = ClauseOf(text, "QUALIFY", "ORDER")
         If qualify IsNot Nothing Then FinalFilter = New ExpressionFilterable(qualify.ToExpression)
         Dim window = TopWindowOf(text)
         If window IsNot Nothing AndAlso TopFilter IsNot Nothing Then
             TopFilter.GroupBy = ByItems(ClauseOf(window, "PARTITION", "ORDER")).Select(Function(item) item.Name).ToList
-            TopFilter.OrderBy = ByItems(ClauseOf(window, "ORDER", "PARTITION")).Select(Function(item) New ColumnOrder With {.ColumnName = item.Name, .OrderMode = If(item.Desc, OrderMode.Desc, OrderMode.Asc)}).ToList
+            TopFilter.OrderBy = ByItems(ClauseOf(window, "ORDER", "PARTITION")).
+                Select(Function(item) New ColumnOrder With {.ColumnName = item.Name, .OrderMode = If(item.Desc, OrderMode.Desc, OrderMode.Asc)}).ToList
         End If
     End Sub
 
     ''' <summary>The items of a typed "BY a [ASC | DESC], b ..." list: each one's name and whether it is DESC.</summary>
     Private Shared Function ByItems(clause As String) As IEnumerable(Of (Name As String, Desc As Boolean))
         If clause Is Nothing Then Return {}
-        Return clause.Substring(2).Split(","c).Select(Function(s) Text.RegularExpressions.Regex.Match(s, "^\s*(.*?)(?:\s+(ASC|DESC))?\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase)).
+        Return clause.Substring(2).Split(","c).Select(Function(s) Text.RegularExpressions.Regex.Match(s, "^\s*(.*?)(?:\s+(ASC|DESC))?\s*$",
+                                                                                                 Text.RegularExpressions.RegexOptions.IgnoreCase)).
                       Select(Function(m) (Identifier.Unbracket(m.Groups(1).Value), m.Groups(2).Value.ToUpper = "DESC")).ToList
     End Function
 

@@ -28,7 +28,10 @@ Namespace Global.Sydadex.Sql
                 Dim marked = tokens(i - 2).IsSymbol("#")
                 Dim valueEnd = If(marked OrElse tokens(i - 2).IsWord("AS"), tokens(i - 2).Start, name.Start)
                 ' Only a name after AS or after a complete value is a column; else (50 + 7) the values fill the columns in order.
-                If Not (marked OrElse tokens(i - 2).IsWord("AS") OrElse (name.IsName AndAlso (tokens(i - 2).Kind <> SqlTokenKind.Symbol OrElse tokens(i - 2).IsSymbol(")")))) Then valueEnd = tokens(first).Start
+                If Not (marked OrElse tokens(i - 2).IsWord("AS") OrElse
+                        (name.IsName AndAlso (tokens(i - 2).Kind <> SqlTokenKind.Symbol OrElse tokens(i - 2).IsSymbol(")")))) Then
+                    valueEnd = tokens(first).Start
+                End If
                 If marked OrElse name.Text.StartsWith("#") Then keys.Add(columns.Count)
                 columns.Add(Identifier.Bracket(Identifier.Unbracket(name.Text.TrimStart("#"c))))
                 values.Add(text.Substring(tokens(first).Start, valueEnd - tokens(first).Start).Trim)

@@ -127,7 +127,8 @@ Namespace Global.Sydadex.Sql
             ' x [NOT] CONTAINS / STARTS WITH / ENDS WITH (v, ...) as every database writes it: x LIKE the value within % for any of the values.
             If n.Kind = ExpressionNode.NodeKind.Binary AndAlso LikeForms.TryGetValue(n.Op.Replace("NOT ", ""), form) Then
                 Dim values = If(args(1).Kind = ExpressionNode.NodeKind.List, args(1).Args, New List(Of ExpressionNode) From {args(1)})
-                Return ExpressionParser.Parse($"{If(n.Op.StartsWith("NOT "), "NOT ", "")}({String.Join(" OR ", values.Select(Function(v) $"({args(0).SydadexSql}) LIKE {String.Format(form, v.SydadexSql)}"))})")
+                Dim likes = values.Select(Function(v) $"({args(0).SydadexSql}) LIKE {String.Format(form, v.SydadexSql)}")
+                Return ExpressionParser.Parse($"{If(n.Op.StartsWith("NOT "), "NOT ", "")}({String.Join(" OR ", likes)})")
             End If
             If args.SequenceEqual(n.Args) Then Return n
             Return New ExpressionNode With {.Kind = n.Kind, .Op = n.Op, .Name = n.Name, .Parts = n.Parts, .Constant = n.Constant, .QueryText = n.QueryText, .Catalog = n.Catalog, .Args = args}
@@ -145,11 +146,14 @@ Namespace Global.Sydadex.Sql
             Dim a = node.Args
             Dim known As New Dictionary(Of Integer, Object)
             Dim ev As Func(Of Integer, Object) = Function(i)
-                                                     If Not known.ContainsKey(i) Then known(i) = If(i < a.Count, a(i).EvaluateCell(dic, q, row, depth + 1), Nothing)
+                                                     If Not known.ContainsKey(i) Then
+                                                         known(i) = If(i < a.Count, a(i).EvaluateCell(dic, q, row, depth + 1), Nothing)
+                                                     End If
                                                      Return known(i)
                                                  End Function
             ' A date function of NULL is NULL, as in SQL: YEAR(NULL), DATEADD(day, 1, NULL) (each argument read once).
-            If {"YEAR", "MONTH", "DAY", "EOMONTH", "DATEPART", "DATEADD", "DATEDIFF"}.Contains(name) AndAlso Enumerable.Range(0, a.Count).Skip(If(name.StartsWith("DATE"), 1, 0)).Any(Function(i) ExpressionNode.IsNull(ev(i))) Then Return Nothing
+            If {"YEAR", "MONTH", "DAY", "EOMONTH", "DATEPART", "DATEADD", "DATEDIFF"}.Contains(name) AndAlso
+               Enumerable.Range(0, a.Count).Skip(If(name.StartsWith("DATE"), 1, 0)).Any(Function(i) ExpressionNode.IsNull(ev(i))) Then Return Nothing
             Select Case name
                 Case "NAMEOF"
                     Dim x = a.FirstOrDefault
@@ -226,7 +230,8 @@ Namespace Global.Sydadex.Sql
                     Dim d = DateOf(ev(0))
                     Return New Date(d.Year, d.Month, 1).AddMonths(1 + If(a.Count > 1, CInt(Num(ev(1))), 0)).AddDays(-1)
                 Case "CAST" : Return CastTo(ev(0), ExpressionNode.ToText(ev(1)))
-                Case "CONVERT" : Return CastTo(ev(1), If(a(0).Kind = ExpressionNode.NodeKind.Name, a(0).Parts.Last, If(a(0).Kind = ExpressionNode.NodeKind.Function, a(0).Op, ExpressionNode.ToText(ev(0)))))
+                Case "CONVERT" : Return CastTo(ev(1), If(a(0).Kind = ExpressionNode.NodeKind.Name, a(0).Parts.Last,
+                                                         If(a(0).Kind = ExpressionNode.NodeKind.Function, a(0).Op, ExpressionNode.ToText(ev(0)))))
                 Case "ABS" : Return Math.Abs(Num(ev(0)))
                 Case "ROUND"
                     ' A decimal is rounded as a decimal: ROUND(1.005, 2) is 1.01; negative digits round to tens, hundreds ...: ROUND(1234, -2) is 1200.

@@ -227,7 +227,8 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>The value of a part of an expression: a sub-query there stands for its first cell, (SELECT count(*) FROM t) = 3.</summary>
-        Friend Function EvaluateCell(dic As ExpressionDictionary, queryExecutor As Func(Of ISydadexConsulta, DataTable), row As DataRow, depth As Integer) As Object
+        Friend Function EvaluateCell(dic As ExpressionDictionary, queryExecutor As Func(Of ISydadexConsulta, DataTable), row As DataRow,
+                                     depth As Integer) As Object
             Dim v = Evaluate(dic, queryExecutor, row, depth)
             Return If(TypeOf v Is DataTable, DirectCast(v, DataTable).FirstCellOrDefault(), v)
         End Function
@@ -242,7 +243,10 @@ Namespace Global.Sydadex.Sql
             Dim i = 0
             Dim input As Object = Nothing
             Dim hasInput = Op = "CASE INPUT"
-            If hasInput Then input = Args(0).EvaluateCell(dic, q, row, depth + 1) : i = 1
+            If hasInput Then
+                input = Args(0).EvaluateCell(dic, q, row, depth + 1)
+                i = 1
+            End If
             While i + 1 < Args.Count
                 Dim w = Args(i).EvaluateCell(dic, q, row, depth + 1)
                 If If(hasInput, Not IsNull(input) AndAlso ValuesEqual(input, w), ToBool(w)) Then Return Args(i + 1).EvaluateCell(dic, q, row, depth + 1)

@@ -195,14 +195,25 @@ Namespace Global.Sydadex.Sql
                 If Not String.IsNullOrWhiteSpace(orderBy) Then texts.Add(orderBy)
                 anyAggregate = anyAggregate OrElse IsAggregated(orderBy)
             End If
-            If ordersInner Then columns.Add($"ROW_NUMBER() OVER ({orderBy}) AS [Q_Order]") : outer.Add("[Q_Order]") : orderBy = "ORDER BY [Q_Order]"
+            If ordersInner Then
+                columns.Add($"ROW_NUMBER() OVER ({orderBy}) AS [Q_Order]")
+                outer.Add("[Q_Order]")
+                orderBy = "ORDER BY [Q_Order]"
+            End If
             ' TOP n OVER (window): the first n rows of each partition, in the window's order; with PERCENT, the
             ' first n percent of the partition's [Q_Rows] rows, rounded up as TOP n PERCENT: ([Q_Top] - 1) * 100 < n * [Q_Rows].
-            Dim numbered = Function(w As String) $"ROW_NUMBER() OVER ({w}) AS [Q_Top]{If(query.IsPercent, $", COUNT(*) OVER ({w} ROWS BETWEEN UNBOUNDED PRECEDING AND UNBOUNDED FOLLOWING) AS [Q_Rows]", "")}"
+            Dim numbered = Function(w As String) $"ROW_NUMBER() OVER ({w}) AS [Q_Top]" &
+                If(query.IsPercent, $", COUNT(*) OVER ({w} ROWS BETWEEN UNBOUNDED PRECEDING AND UNBOUNDED FOLLOWING) AS [Q_Rows]", "")
             ' A window that names items the query's columns lack numbers the catalog's rows, where the items are expanded.
-            Dim window = ExpandBusinessItems(items, topWindow, New HashSet(Of ICommonBusinessItem)(items.Where(Function(bi) query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, bi.Name, StringComparison.OrdinalIgnoreCase)))))
+            Dim window = ExpandBusinessItems(items, topWindow, New HashSet(Of ICommonBusinessItem)(
+                items.Where(Function(bi) query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, bi.Name, StringComparison.OrdinalIgnoreCase)))))
             Dim windowInner = window <> topWindow
-            If windowInner Then window = ExpandBusinessItems(items, topWindow, New HashSet(Of ICommonBusinessItem)) : texts.Add(window) : anyAggregate = anyAggregate OrElse IsAggregated(window) : columns.Add(numbered(window))
+            If windowInner Then
+                window = ExpandBusinessItems(items, topWindow, New HashSet(Of ICommonBusinessItem))
+                texts.Add(window)
+                anyAggregate = anyAggregate OrElse IsAggregated(window)
+                columns.Add(numbered(window))
+            End If
             If percentOver Then topWindow = If(orderBy, "")
 
             ' Tables are found by the aliases the expanded texts qualify their columns with.
@@ -230,8 +241,13 @@ Namespace Global.Sydadex.Sql
                 For Each c In calculated
                     calculatedFrom = $"SELECT [Q].*, {BracketAliases(c, names)} FROM ({calculatedFrom}) AS [Q]"
                 Next
-                If topWindow IsNot Nothing AndAlso Not windowInner Then calculatedFrom = $"SELECT [Q].*, {numbered(BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, topWindow), names))} FROM ({calculatedFrom}) AS [Q]"
-                Dim calculatedSelect = $"SELECT {String.Join(", ", outer)} FROM ({calculatedFrom}) AS [Q]{If(topWindow Is Nothing, "", If(query.IsPercent, $" WHERE ([Q_Top] - 1) * 100 < {query.TopLimit} * [Q_Rows]", $" WHERE [Q_Top] <= {query.TopLimit}"))}"
+                If topWindow IsNot Nothing AndAlso Not windowInner Then
+                    Dim topColumns = numbered(BracketAliases(ExtensionesDeCatalogo.RemoveGuids(Nothing, topWindow), names))
+                    calculatedFrom = $"SELECT [Q].*, {topColumns} FROM ({calculatedFrom}) AS [Q]"
+                End If
+                Dim calculatedSelect = $"SELECT {String.Join(", ", outer)} FROM ({calculatedFrom}) AS [Q]" &
+                    If(topWindow Is Nothing, "",
+                       If(query.IsPercent, $" WHERE ([Q_Top] - 1) * 100 < {query.TopLimit} * [Q_Rows]", $" WHERE [Q_Top] <= {query.TopLimit}"))
                 sb.Clear.AppendLine($"SELECT{top} {If(ordersInner, String.Join(", ", outer.SkipLast(1)), "*")} FROM ({calculatedSelect}) AS [F]")
                 If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExpressionFunctions.WithForms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If
@@ -402,7 +418,8 @@ Namespace Global.Sydadex.Sql
             Dim compact = Function(t As IEnumerable(Of SqlToken)) String.Concat(t.Select(Function(x) x.Text))
             Return items.All(Function(item)
                                  If item.Count > 1 AndAlso item.Last.IsWord("ASC", "DESC") Then item.RemoveAt(item.Count - 1)
-                                 If item.Count = 1 AndAlso item(0).Kind = SqlTokenKind.Number AndAlso Val(item(0).Text) >= 1 AndAlso Val(item(0).Text) <= query.Columns.EmptyIfNull.Count Then Return True
+                                 If item.Count = 1 AndAlso item(0).Kind = SqlTokenKind.Number AndAlso
+                                    Val(item(0).Text) >= 1 AndAlso Val(item(0).Text) <= query.Columns.EmptyIfNull.Count Then Return True
                                  If item.Count = 1 AndAlso query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, Identifier.Unbracket(item(0).Text), StringComparison.OrdinalIgnoreCase)) Then Return True
                                  Return selected.Any(Function(s) String.Equals(compact(SqlToken.TryTokenize(s).EmptyIfNull), compact(item), StringComparison.OrdinalIgnoreCase))
                              End Function)

@@ -120,7 +120,9 @@ Namespace Global.Sydadex.Sql
                 Dim op = FindConversion(t, value.GetType())
                 If op IsNot Nothing Then Return op.Invoke(Nothing, {value})
                 Dim converter = TypeDescriptor.GetConverter(t)
-                If converter.CanConvertFrom(value.GetType()) AndAlso converter.IsValid(value) Then Return converter.ConvertFrom(Nothing, CultureInfo.InvariantCulture, value)
+                If converter.CanConvertFrom(value.GetType()) AndAlso converter.IsValid(value) Then
+                    Return converter.ConvertFrom(Nothing, CultureInfo.InvariantCulture, value)
+                End If
                 Throw
             End Try
         End Function

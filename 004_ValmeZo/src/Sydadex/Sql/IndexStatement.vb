@@ -17,7 +17,11 @@ Namespace Global.Sydadex.Sql
             Dim name = If(Main?.Name, $"IX_{TableName?.Name}_{String.Join("_", IndexColumns)}")
             ' A source without dialect gets the name as Ansi's do ("x"), since it does not read [x] as such.
             Dim d = SqlTextAdapter.DialectOf(context)
-            If Main Is Nothing AndAlso TableName IsNot Nothing Then text = Regex.Replace(text, "\bINDEX\s+(IF\s+NOT\s+EXISTS\s+)?(?=ON\b)", Function(m) $"INDEX {m.Groups(1).Value}{If(d = SqlDialect.NotDefined, $"""{name}""", $"[{name}]")} ", RegexOptions.IgnoreCase)
+            If Main Is Nothing AndAlso TableName IsNot Nothing Then
+                Dim quoted = If(d = SqlDialect.NotDefined, $"""{name}""", $"[{name}]")
+                text = Regex.Replace(text, "\bINDEX\s+(IF\s+NOT\s+EXISTS\s+)?(?=ON\b)", Function(m) $"INDEX {m.Groups(1).Value}{quoted} ",
+                                     RegexOptions.IgnoreCase)
+            End If
             ' Ansi sources (PostgreSQL, MariaDB, SQLite) and those without dialect read IF NOT EXISTS as written.
             If Not IfNotExists OrElse d = SqlDialect.Ansi OrElse d = SqlDialect.NotDefined Then Return text
             text = Regex.Replace(text, "\bINDEX\s+IF\s+NOT\s+EXISTS\s+", "INDEX ", RegexOptions.IgnoreCase)

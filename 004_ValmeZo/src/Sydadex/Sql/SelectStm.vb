@@ -174,7 +174,8 @@ Namespace Global.Sydadex.Sql
         Private Function HeaderValues() As ExpressionDictionary
             Dim dic As New ExpressionDictionary
             Dim tokens = SqlToken.Tokenize(Me.Text)
-            If tokens.Count < 3 OrElse Not tokens(0).IsWord("WITH") OrElse Not tokens(1).IsSymbol("(") OrElse tokens(2).Kind <> SqlTokenKind.Variable Then Return dic
+            If tokens.Count < 3 OrElse Not tokens(0).IsWord("WITH") OrElse
+               Not tokens(1).IsSymbol("(") OrElse tokens(2).Kind <> SqlTokenKind.Variable Then Return dic
             Dim depth = 0, start = 2
             For i = 1 To tokens.Count - 1
                 If tokens(i).IsSymbol("(") Then depth += 1

@@ -109,7 +109,9 @@ Namespace Global.Sydadex.Sql
                     Loop Until depth = 0
                     If depth <> 0 Then Continue For
                     sb.Append(text, pos, tk.Start - pos)
-                    sb.Append("(" & String.Join(" || ", args.Select(Function(a) If(SqlToken.TryTokenize(a)?.Count = 1 AndAlso SqlToken.TryTokenize(a)(0).Kind = SqlTokenKind.String, a, $"COALESCE(CAST({a} AS VARCHAR), '')"))) & ")")
+                    sb.Append("(" & String.Join(" || ", args.Select(
+                        Function(a) If(SqlToken.TryTokenize(a)?.Count = 1 AndAlso SqlToken.TryTokenize(a)(0).Kind = SqlTokenKind.String, a,
+                                       $"COALESCE(CAST({a} AS VARCHAR), '')"))) & ")")
                     pos = tokens(k).End
                 End If
             Next

@@ -268,7 +268,8 @@ Namespace Global.Sydadex.Sql
                            "p.ORDINAL_POSITION AS Position, p.PARAMETER_MODE AS ParameterMode, p.PARAMETER_NAME AS ParameterName, p.DATA_TYPE AS DataType, " &
                            "CASE WHEN p.CHARACTER_MAXIMUM_LENGTH > 2147483647 THEN -1 ELSE p.CHARACTER_MAXIMUM_LENGTH END AS MaxLength, " &
                            "p.NUMERIC_PRECISION AS NumericPrecision, p.NUMERIC_SCALE AS NumericScale, p.DATETIME_PRECISION AS DatetimePrecision " &
-                           "FROM INFORMATION_SCHEMA.PARAMETERS p JOIN INFORMATION_SCHEMA.ROUTINES r ON r.SPECIFIC_SCHEMA = p.SPECIFIC_SCHEMA AND r.SPECIFIC_NAME = p.SPECIFIC_NAME"
+                           "FROM INFORMATION_SCHEMA.PARAMETERS p JOIN INFORMATION_SCHEMA.ROUTINES r " &
+                           "ON r.SPECIFIC_SCHEMA = p.SPECIFIC_SCHEMA AND r.SPECIFIC_NAME = p.SPECIFIC_NAME"
                 Case "logtable"
                     ' The log table is the one whose columns carry the extended property Crono$Audit,
                     ' its value naming the role of each column (Id, ParentId, RootId...).
