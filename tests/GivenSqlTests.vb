@@ -13,4 +13,12 @@ Public Class GivenSqlTests
         Assert.Equal("t", CStr(action.GetDataOnce.Rows(0)(0)))
     End Sub
 
+    <Fact>
+    Public Sub ACatalogItemsConcatGivesWhatTheSourcesConcatGives()
+        Dim cat = CatalogQueryTests.Catalog()
+        cat.AllBusinessItems.Single(Function(bi) bi.Name = "Madrileños").Definition = "CONCAT(c.ciudad = 'Madrid', '')".ToExpression
+        Dim query As New Query(cat, "SELECT [Madrileños] FROM DATABASE [Ventas] WHERE [Cliente] = 'Ana'")
+        Assert.Equal("t", CStr(cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows(0)(0)))
+    End Sub
+
 End Class

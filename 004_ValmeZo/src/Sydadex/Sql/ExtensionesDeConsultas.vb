@@ -131,10 +131,14 @@ Namespace Global.Sydadex.Sql
         ''' Without ALL (SELECT ALL) each combination of the columns comes once (DISTINCT) when the
         ''' ORDER BY names only columns of the SELECT.
         ''' </summary>
+        ''' <param name="ansi">The query runs on an Ansi source.</param>
         <Extension>
-        Public Function TranspileCatalogQuery(query As ISydadexConsulta, cat As ICommonCatalog) As String
+        Public Function TranspileCatalogQuery(query As ISydadexConsulta, cat As ICommonCatalog, Optional ansi As Boolean = False) As String
             If cat Is Nothing Then Throw New SydadexException(String.Format(Language.Literals.CatalogNotFoundParameterBetweenParentheses, query.CatalogName))
             Dim items = cat.AllBusinessItems.Where(Function(bi) bi.Definition IsNot Nothing).ToList
+            ' The functions and LIKE forms as their forms; on Ansi sources the CONCAT of those and of the empty values as ||,
+            ' before the items' definitions, which keep their own CONCAT, come in.
+            Dim forms = Function(sql As String) If(ansi, SqlTextAdapter.ConcatAsAnsi(ExpressionFunctions.WithForms(sql)), ExpressionFunctions.WithForms(sql))
 
             Dim columns As New List(Of String)
             Dim groupBy As New List(Of String)
@@ -148,13 +152,13 @@ Namespace Global.Sydadex.Sql
             For Each col In query.Columns.EmptyIfNull
                 Dim [alias] = $"[{If(col.Alias, "").Replace("]", "]]")}]"
                 If col.IsCalculated Then
-                    calculated.Add($"{ExpressionFunctions.WithForms(col.Expression.SydadexSqlWithoutGuids)} AS {[alias]}")
+                    calculated.Add($"{forms(col.Expression.SydadexSqlWithoutGuids)} AS {[alias]}")
                     outer.Add([alias])
                     anyCalculated = True
                     Continue For
                 End If
                 If Not String.IsNullOrEmpty(col.Alias) Then outer.Add([alias])
-                Dim sql = ExpandBusinessItems(items, ExpressionFunctions.WithForms(col.Expression?.SydadexSql), New HashSet(Of ICommonBusinessItem))
+                Dim sql = ExpandBusinessItems(items, forms(col.Expression?.SydadexSql), New HashSet(Of ICommonBusinessItem))
                 If String.IsNullOrWhiteSpace(sql) Then Continue For
                 texts.Add(sql)
                 ' The tables of an argument its form leaves out join too: countdistinct(a, b) counts a over b's FROM.
@@ -168,7 +172,7 @@ Namespace Global.Sydadex.Sql
             Dim selected = texts.ToList
 
             Dim conditions As New List(Of String)
-            Dim where = ExpandBusinessItems(items, ExpressionFunctions.WithForms(query.Predicates?.SydadexSql), New HashSet(Of ICommonBusinessItem))
+            Dim where = ExpandBusinessItems(items, forms(query.Predicates?.SydadexSql), New HashSet(Of ICommonBusinessItem))
             If Not String.IsNullOrWhiteSpace(where) Then conditions.Add(where) : texts.Add(where)
             ' A condition that aggregates (a measure's, as the editor's default [Importe] > 0) is of the HAVING: each one joined by AND at the top, an OR whole.
             Dim having As New List(Of String)
@@ -249,7 +253,7 @@ Namespace Global.Sydadex.Sql
                     If(topWindow Is Nothing, "",
                        If(query.IsPercent, $" WHERE ([Q_Top] - 1) * 100 < {query.TopLimit} * [Q_Rows]", $" WHERE [Q_Top] <= {query.TopLimit}"))
                 sb.Clear.AppendLine($"SELECT{top} {If(ordersInner, String.Join(", ", outer.SkipLast(1)), "*")} FROM ({calculatedSelect}) AS [F]")
-                If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(ExpressionFunctions.WithForms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
+                If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(forms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If
             If Not String.IsNullOrWhiteSpace(orderBy) Then sb.AppendLine(orderBy)
             Return sb.ToString

@@ -164,8 +164,9 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Public Overrides Function Transpile(context As Object) As IEnumerable(Of String)
             If CatalogName IsNot Nothing Then
-                Dim sql = HeaderValues().ApplyValues(Me.TranspileCatalogQuery(Me.ResolveCatalog(context)), SqlTextAdapter.DialectOf(context))
-                Return {SqlTextAdapter.Adapt(sql, context, True)}
+                Dim dialect = SqlTextAdapter.DialectOf(context)
+                Dim sql = HeaderValues().ApplyValues(Me.TranspileCatalogQuery(Me.ResolveCatalog(context), dialect = SqlDialect.Ansi), dialect)
+                Return {SqlTextAdapter.Adapt(sql, context)}
             End If
             Return MyBase.Transpile(context)
         End Function

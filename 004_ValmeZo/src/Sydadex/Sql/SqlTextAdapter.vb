@@ -17,14 +17,13 @@ Namespace Global.Sydadex.Sql
             Return d
         End Function
 
-        ''' <param name="catalogQuery">The text is the SQL the program writes for a catalog query.</param>
-        Friend Function Adapt(text As String, context As Object, Optional catalogQuery As Boolean = False) As String
+        Friend Function Adapt(text As String, context As Object) As String
             If String.IsNullOrEmpty(text) Then Return text
             Dim variables = TryCast(context, ISharedContext)?.ParseOptions?.Variables
             If variables IsNot Nothing Then text = New ExpressionDictionary(variables.Where(Function(v) v IsNot Nothing).Select(Function(v) New KeyValuePair(Of String, IExpression)(v.Name, v.Expression))).ApplyValues(text, DialectOf(context))
             text = ExpandViews(text)
             If DialectOf(context) = SqlDialect.Ansi Then
-                text = ToAnsi(text, catalogQuery)
+                text = ToAnsi(text)
             ElseIf DialectOf(context) <> SqlDialect.NotDefined Then
                 text = BooleansAsBits(text)
             End If
@@ -69,8 +68,8 @@ Namespace Global.Sydadex.Sql
             Return sb.ToString
         End Function
 
-        ''' <summary>[x] as "x"; SELECT [DISTINCT] TOP n ... as SELECT ... LIMIT n; in a catalog query's SQL CONCAT(a, b) as (a || b).</summary>
-        Private Function ToAnsi(text As String, catalogQuery As Boolean) As String
+        ''' <summary>[x] as "x"; SELECT [DISTINCT] TOP n ... as SELECT ... LIMIT n.</summary>
+        Private Function ToAnsi(text As String) As String
             Dim tokens = SqlToken.TryTokenize(text)
             If tokens Is Nothing Then Return text
             Dim sb As New System.Text.StringBuilder
@@ -78,7 +77,6 @@ Namespace Global.Sydadex.Sql
             Dim limit As String = Nothing
             For i = 0 To tokens.Count - 1
                 Dim tk = tokens(i)
-                If tk.Start < pos Then Continue For
                 If tk.Kind = SqlTokenKind.QuotedIdentifier AndAlso tk.Text.StartsWith("[") Then
                     sb.Append(text, pos, tk.Start - pos)
                     sb.Append("""" & Identifier.Unbracket(tk.Text).Replace("""", """""") & """")
@@ -94,31 +92,45 @@ Namespace Global.Sydadex.Sql
                     limit = n.Text
                     pos = lastTk.End
                     ' the blank after the number stays as the separator
-                ElseIf catalogQuery AndAlso tk.IsWord("CONCAT") AndAlso i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("(") Then
-                    ' CONCAT in a catalog query's SQL (that of its LIKE forms and empty values), which SQLite lacks before 3.44,
-                    ' as the standard ||: each value as text, a null as empty. Given SQL keeps its own CONCAT.
-                    Dim args As New List(Of String), depth = 0, start = tokens(i + 1).End, k = i
-                    Do
-                        k += 1
-                        If k = tokens.Count Then Exit Do
-                        depth += If(tokens(k).IsSymbol("("), 1, If(tokens(k).IsSymbol(")"), -1, 0))
-                        If depth = 0 OrElse (depth = 1 AndAlso tokens(k).IsSymbol(",")) Then
-                            args.Add(ToAnsi(text.Substring(start, tokens(k).Start - start), True).Trim)
-                            start = tokens(k).End
-                        End If
-                    Loop Until depth = 0
-                    If depth <> 0 Then Continue For
-                    sb.Append(text, pos, tk.Start - pos)
-                    sb.Append("(" & String.Join(" || ", args.Select(
-                        Function(a) If(SqlToken.TryTokenize(a)?.Count = 1 AndAlso SqlToken.TryTokenize(a)(0).Kind = SqlTokenKind.String, a,
-                                       $"COALESCE(CAST({a} AS VARCHAR), '')"))) & ")")
-                    pos = tokens(k).End
                 End If
             Next
             sb.Append(text, pos, text.Length - pos)
             Dim result = sb.ToString
             If limit IsNot Nothing Then result = result.TrimEnd.TrimEnd(";"c) & " LIMIT " & limit
             Return result
+        End Function
+
+        ''' <summary>
+        ''' CONCAT(a, b) as the standard (a || b), each value as text and a null as empty: the CONCAT of the LIKE forms and
+        ''' empty values a catalog query writes, for Ansi sources, as SQLite lacks CONCAT before 3.44.
+        ''' </summary>
+        Friend Function ConcatAsAnsi(text As String) As String
+            Dim tokens = SqlToken.TryTokenize(text)
+            If tokens Is Nothing Then Return text
+            Dim sb As New System.Text.StringBuilder
+            Dim pos = 0
+            For i = 0 To tokens.Count - 1
+                Dim tk = tokens(i)
+                If tk.Start < pos OrElse Not tk.IsWord("CONCAT") OrElse i + 1 = tokens.Count OrElse Not tokens(i + 1).IsSymbol("(") Then Continue For
+                Dim args As New List(Of String), depth = 0, start = tokens(i + 1).End, k = i
+                Do
+                    k += 1
+                    If k = tokens.Count Then Exit Do
+                    depth += If(tokens(k).IsSymbol("("), 1, If(tokens(k).IsSymbol(")"), -1, 0))
+                    If depth = 0 OrElse (depth = 1 AndAlso tokens(k).IsSymbol(",")) Then
+                        args.Add(ConcatAsAnsi(text.Substring(start, tokens(k).Start - start)).Trim)
+                        start = tokens(k).End
+                    End If
+                Loop Until depth = 0
+                If depth <> 0 Then Continue For
+                sb.Append(text, pos, tk.Start - pos)
+                sb.Append("(" & String.Join(" || ", args.Select(
+                    Function(a) If(SqlToken.TryTokenize(a)?.Count = 1 AndAlso SqlToken.TryTokenize(a)(0).Kind = SqlTokenKind.String, a,
+                                   $"COALESCE(CAST({a} AS VARCHAR), '')"))) & ")")
+                pos = tokens(k).End
+            Next
+            sb.Append(text, pos, text.Length - pos)
+            Return sb.ToString
         End Function
     End Module
 End Namespace
