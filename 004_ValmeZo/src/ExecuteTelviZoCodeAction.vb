@@ -69,7 +69,7 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
 
     Protected Overrides Function CreateActions() As IEnumerable(Of EngineAction)
         ' A job's text is one engine action in SDL (JOB (...) NAME 'Load'): it runs as that action.
-        Dim job = [Try](Function() Code.SydadexDeserialize(Of EngineAction)(Folder))
+        Dim job = [Try](Function() Code.Replace(Replacements).SydadexDeserialize(Of EngineAction)(Folder))
         If job IsNot Nothing Then Return {job}
         ' Each parsed statement becomes one sub-action, in source order.
         Return Code.Replace(Replacements).ToInstructions(StrategyFile).Select(AddressOf ActionOf).ToList

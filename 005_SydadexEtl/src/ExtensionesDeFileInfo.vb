@@ -20,7 +20,7 @@ Friend Module ExtensionesDeFileInfo
 
     <System.Runtime.CompilerServices.Extension()>
     Private Sub OpenJobExecutionPanel(ByVal file As System.IO.FileInfo, ByVal proyecto As Proyecto)
-        Dim origen As New ExecuteTelviZoCodeAction(file, Nothing)
+        Dim origen As New ExecuteTelviZoCodeAction(file, Nothing) With {.Replacements = proyecto.EntornoActivo?.Variables}
         proyecto.ExecuteInteractive(origen)
     End Sub
 

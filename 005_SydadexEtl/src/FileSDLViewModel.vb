@@ -46,7 +46,7 @@ Public Class FileSDLViewModel
 		UpdateSQLIfShould()
 		' The YAML header is stripped so that only code reaches the engine.
 		Dim lines As String = Texto.RemoveYamlHeader
-		Dim action As New ExecuteTelviZoCodeAction(lines, Nombre, Project.StrategiesFile)
+		Dim action As New ExecuteTelviZoCodeAction(lines, Nombre, Project.StrategiesFile) With {.Replacements = Project.EntornoActivo?.Variables}
 		Project.ExecuteInteractive(action)
 	End Sub
 	

@@ -32,7 +32,8 @@ Partial Public Class PanelEditorCronoSQL
                 .NameOfCreate = options?.NameOfCreate,
                 .ValidateCodeType = If(options Is Nothing, PanelEditorSydadexSqlCodeTypes.None, options.ValidateCodeType),
                 .ShowAcceptButton = options Is Nothing OrElse options.ShowAcceptButton,
-                .ShowCancelButton = options Is Nothing OrElse options.ShowCancelButton}
+                .ShowCancelButton = options Is Nothing OrElse options.ShowCancelButton,
+                .Replacements = options?.Replacements}
         End If
         Return Show(cronoOptions, context)
     End Function

@@ -47,6 +47,8 @@ Partial Public Class PanelEditorCronoSQL
     ''' </summary>
     Public ReadOnly Property NameOfCreate As String
 
+    Private ReadOnly Replacements As IEnumerable(Of Replacement)
+
     Private ReadOnly PopupMenu As New PopupMenu
 #End Region
 
@@ -63,6 +65,7 @@ Partial Public Class PanelEditorCronoSQL
         ' NameOfCreate is read-only, so it is set through its backing field, and only in this
         ' constructor.
         _NameOfCreate = options.NameOfCreate
+        Replacements = options.Replacements
         Me.MostrarBtnAceptar = options.ShowAcceptButton
         Me.MostrarBtnCancelar = options.ShowCancelButton
 
@@ -153,7 +156,7 @@ Partial Public Class PanelEditorCronoSQL
                 code = selection.SelectedText
             End If
             Dim file As FileInfo = Nothing
-            Dim codeAction As New ExecuteTelviZoCodeAction(code, Literals.CronoSqlEditor, file)
+            Dim codeAction As New ExecuteTelviZoCodeAction(code, Literals.CronoSqlEditor, file) With {.Replacements = Replacements}
             Try
                 ' The engine runs on a worker thread. The code after the Await continues on the UI
                 ' thread, where the bound properties are set.

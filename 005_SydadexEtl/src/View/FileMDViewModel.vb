@@ -65,7 +65,7 @@ Namespace View
                 System.Windows.Input.Mouse.OverrideCursor = Cursors.AppStarting
 
                 Dim htmlFile = TempDirectory.CombineDirectory(Project.Carpeta.Name).Combine(Nombre, FileExtensions.Html)
-                Dim transformAction As New NiceMarkdownTransformAction(Texto.RemoveYamlHeader(), htmlFile)
+                Dim transformAction As New NiceMarkdownTransformAction(Texto.RemoveYamlHeader().ApplyReplacements(Project.EntornoActivo?.Variables), htmlFile)
                 Dim context = Me.Project.CreateEngineContext()
                 context.MarkdownOptions = New MarkdownOptions
                 context.MarkdownOptions.IsMail = True

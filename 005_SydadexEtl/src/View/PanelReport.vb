@@ -224,7 +224,8 @@ Public Class PanelReport
         _DataTable = Nothing
         DataTableException = Nothing
         Dim ex As Exception = Nothing
-        Dim action As New ExecuteTelviZoCodeAction(SydadexSQL, ValmeZo.Language.Literals.Report, Me.Project.StrategiesFile)
+        Dim action As New ExecuteTelviZoCodeAction(SydadexSQL, ValmeZo.Language.Literals.Report, Me.Project.StrategiesFile) With {
+            .Replacements = Me.Project.EntornoActivo?.Variables}
         CurrentExecutingAction = action
 
         ' The exception is kept rather than rethrown, because this is an Async Sub and the failure

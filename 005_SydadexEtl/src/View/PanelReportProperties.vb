@@ -116,6 +116,7 @@ Partial Public Class PanelReportProperties
         Dim options As New PanelEditorSydadexSqlOptions
         options.SydadexSql = SydadexSql
         options.ValidateCodeType = PanelEditorSydadexSqlCodeTypes.Statement
+        options.Replacements = Project.EntornoActivo?.Variables
 
         Dim hostParameters = Project.CreateEngineContext
         Dim value = PanelEditorSydadexSQL.Show(options, hostParameters)
