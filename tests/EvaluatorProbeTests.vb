@@ -3,7 +3,7 @@ Imports ValmeZo
 
 ''' <summary>
 ''' The language's own expressions as jobs evaluate them: the CONDITION of an IF action, with its sub-queries run on the
-''' database of the ODBC tests; NULL dates, negative digits of ROUND, the PostgreSQL type names of CAST and a condition that is text.
+''' database of the ODBC tests; functions of NULL, negative digits of ROUND, the PostgreSQL type names of CAST and a condition that is text.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class EvaluatorProbeTests
@@ -49,7 +49,8 @@ Public Class EvaluatorProbeTests
     <Theory>
     <InlineData("YEAR((SELECT CAST(NULL AS date))) IS NULL")>
     <InlineData("DATEPART(year, (SELECT CAST(NULL AS date))) IS NULL")>
-    Public Sub ADateFunctionOfNullIsNull(condition As String)
+    <InlineData("ROUND((SELECT CAST(NULL AS int)), 0) IS NULL")>
+    Public Sub AFunctionOfNullIsNull(condition As String)
         Assert.True(Met(condition))
     End Sub
 
@@ -65,6 +66,7 @@ Public Class EvaluatorProbeTests
     <InlineData("CAST('7' AS int4) / 2 = 3")>
     <InlineData("CAST('7' AS int8) / 2 = 3")>
     <InlineData("CAST('t' AS boolean)")>
+    <InlineData("NOT CAST((SELECT 'f') AS boolean)")>
     <InlineData("CAST('2024-01-02' AS timestamp) = '2024-01-02 00:00'")>
     Public Sub CastTakesThePostgreSqlTypeNames(condition As String)
         Assert.True(Met(condition))

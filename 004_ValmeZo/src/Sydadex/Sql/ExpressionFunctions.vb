@@ -151,9 +151,12 @@ Namespace Global.Sydadex.Sql
                                                      End If
                                                      Return known(i)
                                                  End Function
-            ' A date function of NULL is NULL, as in SQL: YEAR(NULL), DATEADD(day, 1, NULL) (each argument read once).
-            If {"YEAR", "MONTH", "DAY", "EOMONTH", "DATEPART", "DATEADD", "DATEDIFF"}.Contains(name) AndAlso
-               Enumerable.Range(0, a.Count).Skip(If(name.StartsWith("DATE"), 1, 0)).Any(Function(i) ExpressionNode.IsNull(ev(i))) Then Return Nothing
+            ' A date, number or text function of NULL is NULL, as in SQL: YEAR(NULL), DATEADD(day, 1, NULL), ROUND(NULL, 0) (each argument read once).
+            If {"YEAR", "MONTH", "DAY", "EOMONTH", "DATEPART", "DATEADD", "DATEDIFF", "DATEFROMPARTS", "ABS", "ROUND", "FLOOR", "CEILING", "CEIL", "POWER",
+                "SQRT", "SIGN", "UPPER", "UCASE", "LOWER", "LCASE", "LEN", "LENGTH", "LTRIM", "RTRIM", "TRIM", "LEFT", "RIGHT", "SUBSTRING", "SUBSTR", "MID",
+                "REPLACE", "CHARINDEX", "REPLICATE", "REVERSE", "STR"}.Contains(name) AndAlso
+               Enumerable.Range(0, a.Count).Skip(If({"DATEPART", "DATEADD", "DATEDIFF"}.Contains(name), 1, 0)).
+                   Any(Function(i) ExpressionNode.IsNull(ev(i))) Then Return Nothing
             Select Case name
                 Case "NAMEOF"
                     Dim x = a.FirstOrDefault

@@ -369,8 +369,8 @@ Namespace Global.Sydadex.Sql
             If TypeOf v Is Boolean Then Return CBool(v)
             If TypeOf v Is String Then
                 Dim s = CStr(v).Trim
-                If s.Equals("true", StringComparison.OrdinalIgnoreCase) OrElse s = "1" Then Return True
-                If s.Equals("false", StringComparison.OrdinalIgnoreCase) OrElse s = "0" OrElse s = "" Then Return False
+                If {"true", "t", "yes", "y", "on", "1"}.Contains(s.ToLowerInvariant) Then Return True
+                If {"false", "f", "no", "n", "off", "0", ""}.Contains(s.ToLowerInvariant) Then Return False
             End If
             If IsNumber(v) Then Return Convert.ToDouble(v, CultureInfo.InvariantCulture) <> 0
             Return True

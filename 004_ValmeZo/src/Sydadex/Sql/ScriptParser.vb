@@ -597,7 +597,10 @@ Namespace Global.Sydadex.Sql
             If Tok() IsNot Nothing AndAlso Tok().IsSymbol("(") Then
                 Dim open = P
                 SkipParens()
-                node.ReadDefinitions(SplitTopLevel(open + 1, P - 1))
+                Dim parts = SplitTopLevel(open + 1, P - 1)
+                ' An empty column definition, (Id int,, Name text) or (Id int,), is a mistake.
+                If parts.Any(Function(x) x.Count = 0) OrElse T(P - 2).IsSymbol(",") Then Throw Fail(",")
+                node.ReadDefinitions(parts)
             End If
             P = first
             ParseSimple(InstructionType.CreateTable, node, "TABLE")
