@@ -19,8 +19,8 @@ Partial Public Class ApiService
         Return Real
     End Function
     Public Function GetObject(Of T)(path As String, user As AuthenticatedUser, Optional filter As Object = Nothing) As T
-        Dim Result As ObjectDictionary = [Get](path, user, filter)
-        Dim Json = Result.JsonSerialize
+        ' Whatever the resource gives (an object, a scalar, a dictionary) is converted through JSON into T.
+        Dim Json = ExtensionesDeObject_Common.JsonSerialize([Get](path, user, filter))
         Dim Real = Json.JsonDeserialize(Of T)
         Return Real
     End Function

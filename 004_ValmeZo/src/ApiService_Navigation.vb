@@ -13,8 +13,15 @@ Partial Public Class ApiService
             If Record Is Nothing Then Throw New RouteNotFoundApiException
             Throw New MethodNotAllowedApiException
         End If
-        ' Appends, so resolving the same request twice duplicates its variables.
-        req.Variables.AddRange(Record.GetVariables(path, req.Method))
+        ' A resource whose authorizations, or a parent's, do not let the user read it is refused, as an unauthorized catalog is.
+        If Record.ParentResources.Any(Function(r) Not req.User.AnonymousIfNull.HasReadAccess(r.Authorizations)) Then Throw New CatalogNotAuthorizedException
+        ' Appends, so resolving the same request twice duplicates its variables. A typed value that does not parse (abc for
+        ' :id#Number) is a route not found.
+        Try
+            req.Variables.AddRange(Record.GetVariables(path, req.Method))
+        Catch ex As FormatException
+            Throw New RouteNotFoundApiException
+        End Try
         Return Record
     End Function
 

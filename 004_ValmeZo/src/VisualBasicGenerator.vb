@@ -206,6 +206,9 @@ Public Class VisualBasicGenerator
 		If dt.DirectoryKind = ApiDirectoryKind.ObjectArray AndAlso met = HttpMethod.Get Then
 			nameType = ArrayType(nameType)
 		End If
+		' A scalar, an array or a dictionary is read as the type of the value it gives, not as the entity's class.
+		Dim isValue As Boolean = Not dt.DirectoryKind.IsIn(ApiDirectoryKind.Object, ApiDirectoryKind.ObjectArray)
+		If isValue AndAlso met = HttpMethod.Get Then nameType = GetTypeName(dt)
 
 		Dim parameters As List(Of String) = New List(Of String)()
 
@@ -225,8 +228,8 @@ Public Class VisualBasicGenerator
 			parameters.Add("Optional filter As Object = Nothing")
 
 			' The DirectoryKind name picks the base call, e.g. ObjectArray gives
-			' GetObjectArray(Of Customer).
-			peticion = String.Format("Get{0}(Of {1})", dt.DirectoryKind.ToString(), validNameEntity)
+			' GetObjectArray(Of Customer); a value is read through GetObject, e.g. GetObject(Of String).
+			peticion = If(isValue, $"GetObject(Of {nameType})", String.Format("Get{0}(Of {1})", dt.DirectoryKind.ToString(), validNameEntity))
 			body.Add("filter")
 		ElseIf met.IsIn(HttpMethod.Post, HttpMethod.Put) Then
 			parameters.Add(String.Format("obj As {0}", validNameEntity))
