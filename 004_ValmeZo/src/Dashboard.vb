@@ -621,11 +621,11 @@ Partial Public Class Dashboard
     Friend Function GetParameter(variableName As String) As Parameter
         ' Dashboard parameters are searched first, then the catalog's. A catalog hit is
         ' appended to Parameters so later lookups find it locally.
-        Dim p = Me.Parameters.FirstOrDefault(Function(p0) p0.Key.EsEquivalente(variableName))
+        Dim p = Me.Parameters.FirstOrDefault(Function(p0) ("@" & p0.ParamKey).EsEquivalente(variableName))
         If p IsNot Nothing Then
             Return p
         Else
-            p = Catalogo.Parameters.FirstOrDefault(Function(p0) p0.Key.EsEquivalente(variableName))
+            p = Catalogo.Parameters.FirstOrDefault(Function(p0) ("@" & p0.ParamKey).EsEquivalente(variableName))
             If p IsNot Nothing Then
                 Me.Parameters = Parameters.Concat({p})
                 Return p

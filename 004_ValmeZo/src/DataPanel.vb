@@ -611,7 +611,7 @@ Public Class DataPanel
             Return query
         Else
             Dim sqlParams = Catalogo.SqlVariablesEn(query).ToStringList
-            parameters = parameters.Where(Function(p) sqlParams.Contains(p.Key)).ToList
+            parameters = parameters.Where(Function(p) sqlParams.Contains("@" & p.ParamKey)).ToList
             Return parameters.AttachHeaderTo(query)
         End If
 

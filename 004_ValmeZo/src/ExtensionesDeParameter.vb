@@ -66,8 +66,8 @@ Public Module ExtensionesDeParameter
 #End Region
     <Extension>
     Public Function SydadexSql(param As Parameter) As String
-        ' Example: key Year with no value gives "Year = NULL".
-        Return $"{param.Key} = {If(param.Value Is Nothing, "NULL", param.Value.SydadexSql)}"
+        ' Example: key Year or @Year with no value gives "@Year = NULL".
+        Return $"@{param.ParamKey} = {If(param.Value Is Nothing, "NULL", param.Value.SydadexSql)}"
     End Function
 
     <Extension>

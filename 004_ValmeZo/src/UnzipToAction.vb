@@ -3,6 +3,7 @@ Imports Sydadex.Sql
 ''' <summary>
 ''' Decomprime el archivo
 ''' </summary>
+<SDL("UNZIP TO")>
 Public Class UnzipToAction
     Inherits EngineAction
 

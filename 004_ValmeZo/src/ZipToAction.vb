@@ -2,6 +2,7 @@ Imports System.IO
 Imports Sydadex.Sql
 Imports ValmeZo.Language
 
+<SDL("ZIP TO")>
 Public Class ZipToAction
     Inherits EngineAction
 

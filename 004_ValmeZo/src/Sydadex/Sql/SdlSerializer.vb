@@ -38,7 +38,7 @@ Public NotInheritable Class SdlSerializer
     Private Shared ReadOnly ScalarTypes As Type() = {GetType(String), GetType(Char), GetType(Boolean), GetType(Byte), GetType(SByte),
         GetType(Short), GetType(UShort), GetType(Integer), GetType(UInteger), GetType(Long), GetType(ULong), GetType(Single),
         GetType(Double), GetType(Decimal), GetType(Date), GetType(DateTimeOffset), GetType(TimeSpan), GetType(Guid),
-        GetType(System.Version), GetType(Uri), GetType(FileInfo), GetType(DirectoryInfo), GetType(CultureInfo), GetType(Byte()),
+        GetType(System.Version), GetType(Uri), GetType(FileInfo), GetType(DirectoryInfo), GetType(FileSystemInfo), GetType(CultureInfo), GetType(Byte()),
         GetType(DBNull), GetType(ValmeZo.PathString), GetType(XDocument)}
 
     Private Shared Function IsScalar(t As Type) As Boolean
@@ -1595,6 +1595,11 @@ Public NotInheritable Class SdlSerializer
                     Return New FileInfo(ResolvePath(text, baseDirectory))
                 Case GetType(DirectoryInfo)
                     Return New DirectoryInfo(ResolvePath(text, baseDirectory))
+                Case GetType(FileSystemInfo)
+                    ' A directory, unless the path has an extension and names no directory there.
+                    Dim full = ResolvePath(text, baseDirectory)
+                    If Directory.Exists(full) OrElse Not Path.HasExtension(full) Then Return New DirectoryInfo(full)
+                    Return New FileInfo(full)
                 Case GetType(CultureInfo)
                     Return CultureInfo.GetCultureInfo(text)
                 Case GetType(Byte())
