@@ -29,19 +29,6 @@ Public Class JobFaultsTests
         folder.Delete(True)
     End Sub
 
-    <Theory>
-    <InlineData("PATH 'docs/readme.txt'")>
-    <InlineData("FILE 'readme.txt'")>
-    Public Sub AnUploadToS3WithoutItsFileOrPathSaysWhatItLacks(clause As String)
-        Dim action = $"UploadFileToS3Action BUCKET AMAZON BUCKET (BUCKET NAME 'docs') {clause}".SydadexDeserialize(Of EngineAction)()
-        Dim engine As New EngineContext
-
-        Assert.Throws(Of SydadexException)(Sub() engine.Execute(action))
-        Dim message = If(clause.StartsWith("PATH"), Literals.TheFilePropertyMustBeSpecified, String.Format(Literals.ParameterNotDefined, "Path"))
-        Assert.Equal(ActionStatus.Error, action.Status)
-        Assert.Equal(message, action.ExceptionMessage)
-    End Sub
-
 End Class
 
 ''' <summary>

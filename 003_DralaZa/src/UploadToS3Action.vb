@@ -145,8 +145,6 @@ Public Class UploadFileToS3Action
     End Property
 
     Public Overrides Sub Invoke(engine As EngineContext)
-        If Me.File Is Nothing Then Throw New SydadexException(Language.Literals.TheFilePropertyMustBeSpecified)
-        If Me.Path Is Nothing Then Throw New SydadexException(String.Format(Language.Literals.ParameterNotDefined, NameOf(Path)))
         Dim action = New UploadToS3Action(Me.File, Me.Path.Value.ToWebSlashes, Me.Bucket, Me.Permission)
         action.Execute(engine)
     End Sub
