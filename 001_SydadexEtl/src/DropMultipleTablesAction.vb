@@ -30,8 +30,14 @@ Public Class DropMultipleTablesAction
             Yield New ExecuteNonQueryAction(item.DropSentence)
         Next
 
-        ' Views go before the tables, as a table a view reads cannot be dropped first (PostgreSQL).
-        For Each item In Me.Tables.OrderBy(Function(t) Not t.IsView)
+        ' Views go before the tables, as a table a view reads cannot be dropped first (PostgreSQL), and each view before the
+        ' views it reads: the reverse of the order that creates them.
+        Dim views = Me.Tables.Where(Function(t) t.IsView).ReferencedFirst(
+            Function(v) If(v.ViewDefinition.TryToInstruction?.Identifiers, New List(Of IIdentifier)).SelectMany(
+                Function(read) Me.Tables.Where(Function(r) r.IsView AndAlso r.TableName.EsIgualA(read.Name) AndAlso
+                                                   (read.Schema Is Nothing OrElse r.SchemaName.EsIgualA(read.Schema)))))
+        views.Reverse()
+        For Each item In views.Concat(Me.Tables.Where(Function(t) Not t.IsView))
             Yield New ExecuteNonQueryAction(item.DropSql)
         Next
 

@@ -45,7 +45,7 @@ Partial Public Module ExtensionesDeTable
     Function CreateTableSydadexSql(table As TableInfo) As String
         Dim columns = table.Columns.OrderBy(Function(c) c.Position).ToList
         Dim definitions = columns.Select(Function(c) {c.ColumnName.EncorchetaSiToca, c.FullSqlType, If(c.IsIdentity, "IDENTITY", Nothing), c.NullNotNull,
-                                                      If(c.DefaultConstraintName Is Nothing, Nothing, $"DEFAULT {c.ColumnDefault}")}.SkipNulls.JoinSpace).ToList
+                                                      If(c.ColumnDefault Is Nothing, Nothing, $"DEFAULT {c.ColumnDefault}")}.SkipNulls.JoinSpace).ToList
         Dim pk = columns.Where(Function(c) c.IsPk).Select(Function(c) c.ColumnName.EncorchetaSiToca).ToList
         If pk.Count > 0 Then
             Dim name = If(String.IsNullOrEmpty(table.PrimaryKeyConstraintName), String.Empty, $"CONSTRAINT {table.PrimaryKeyConstraintName.EncorchetaSiToca} ")

@@ -11,6 +11,7 @@ Public Class RoutineInfo
     Public Property DatabaseName As String
     Public Property SchemaName As String
     Public Property RoutineName As String
+    Public Property SpecificName As String
     Public Property RoutineType As String
     Public Property RoutineDefinition As String
     Public Property LastAltered As Date
@@ -20,9 +21,9 @@ Public Class RoutineInfo
 
     Public Sub New(ByVal row As DataRow, parameters As IEnumerable(Of RoutineParameterInfo))
         MyBase.New(row)
-        ' The match reads SchemaName and RoutineName, so it has to run after MyBase.New has
-        ' set up this item.
-        Dim lparams_de_esta = parameters.Where(Function(p) p.SchemaName = SchemaName And p.RoutineName = RoutineName).ToList
+        ' The match reads SchemaName and SpecificName (one per routine, where PostgreSQL has several
+        ' functions of one name), so it has to run after MyBase.New has set up this item.
+        Dim lparams_de_esta = parameters.Where(Function(p) p.SchemaName = SchemaName And p.SpecificName = SpecificName).ToList
         Me.Parameters = lparams_de_esta.Where(Function(p) Not p.IsFunctionReturnValue).OrderBy(Function(p) p.Position).ToList
         ' Return-mode entries are kept out of Parameters. Only a single one is the return value;
         ' several (a PostgreSQL function RETURNS TABLE) give Nothing.
@@ -68,10 +69,13 @@ Public Class RoutineInfo
     End Property
 
     Public Function DropSql() As String
+        ' A specific name other than the routine's (PostgreSQL) tells one of several routines of
+        ' that name apart, and the DROP needs its argument types.
+        Dim args = If(SpecificName = RoutineName, String.Empty, $"({String.Join(", ", Parameters.Select(Function(p) p.DataType))})")
         If IsFunction() Then
-            Return $"DROP FUNCTION {FullName}"
+            Return $"DROP FUNCTION {FullName}{args}"
         Else
-            Return $"DROP PROCEDURE {FullName}"
+            Return $"DROP PROCEDURE {FullName}{args}"
         End If
 
     End Function

@@ -11,6 +11,7 @@ Public Class RoutineParameterInfo
     Public Property DatabaseName As String
     Public Property SchemaName As String
     Public Property RoutineName As String
+    Public Property SpecificName As String
     Public Property Position As Integer
     Public Property ParameterMode As String
     Public Property ParameterName As String

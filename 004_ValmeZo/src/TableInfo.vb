@@ -20,6 +20,8 @@ Partial Public Class TableInfo
 
     Public Property TableType As String
 
+    Public Property ViewDefinition As String
+
     ''' <summary>
     ''' A table known by its name only (for instance one a script creates), with no data source.
     ''' </summary>

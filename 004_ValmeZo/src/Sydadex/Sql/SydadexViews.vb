@@ -40,6 +40,7 @@ Namespace Global.Sydadex.Sql
             TableName
             TableType
             PrimaryKeyConstraintName
+            ViewDefinition
         End Enum
 
         Public Enum Columns
@@ -120,6 +121,7 @@ Namespace Global.Sydadex.Sql
             DatabaseName
             SchemaName
             RoutineName
+            SpecificName
             RoutineType
             RoutineDefinition
             LastAltered
@@ -129,6 +131,7 @@ Namespace Global.Sydadex.Sql
             DatabaseName
             SchemaName
             RoutineName
+            SpecificName
             Position
             ParameterMode
             ParameterName
@@ -184,8 +187,9 @@ Namespace Global.Sydadex.Sql
                     Return "SELECT t.TABLE_CATALOG AS DatabaseName, t.TABLE_SCHEMA AS SchemaName, t.TABLE_NAME AS TableName, " &
                            "CASE WHEN t.TABLE_TYPE = 'VIEW' THEN 'VIEW' ELSE 'TABLE' END AS TableType, " &
                            "(SELECT MAX(c.CONSTRAINT_NAME) FROM INFORMATION_SCHEMA.TABLE_CONSTRAINTS c WHERE c.TABLE_SCHEMA = t.TABLE_SCHEMA " &
-                           "AND c.TABLE_NAME = t.TABLE_NAME AND c.CONSTRAINT_TYPE = 'PRIMARY KEY') AS PrimaryKeyConstraintName " &
-                           "FROM INFORMATION_SCHEMA.TABLES t WHERE t.TABLE_SCHEMA NOT IN ('information_schema', 'pg_catalog')"
+                           "AND c.TABLE_NAME = t.TABLE_NAME AND c.CONSTRAINT_TYPE = 'PRIMARY KEY') AS PrimaryKeyConstraintName, " &
+                           "v.VIEW_DEFINITION AS ViewDefinition FROM INFORMATION_SCHEMA.TABLES t LEFT JOIN INFORMATION_SCHEMA.VIEWS v " &
+                           "ON v.TABLE_SCHEMA = t.TABLE_SCHEMA AND v.TABLE_NAME = t.TABLE_NAME WHERE t.TABLE_SCHEMA NOT IN ('information_schema', 'pg_catalog')"
                 Case "columns"
                     Return "SELECT DB_NAME() AS DatabaseName, s.name AS SchemaName, o.name AS TableName, c.name AS ColumnName, " &
                            "CAST(CASE WHEN EXISTS (SELECT 1 FROM sys.index_columns ic JOIN sys.indexes i ON i.object_id = ic.object_id AND i.index_id = ic.index_id " &
@@ -218,7 +222,9 @@ Namespace Global.Sydadex.Sql
                            "AND k.CONSTRAINT_NAME = tc.CONSTRAINT_NAME AND k.TABLE_NAME = tc.TABLE_NAME) AS ColumnCount, " &
                            "(SELECT MIN(k.COLUMN_NAME) FROM INFORMATION_SCHEMA.KEY_COLUMN_USAGE k WHERE k.CONSTRAINT_SCHEMA = tc.CONSTRAINT_SCHEMA " &
                            "AND k.CONSTRAINT_NAME = tc.CONSTRAINT_NAME AND k.TABLE_NAME = tc.TABLE_NAME) AS ColumnName " &
-                           "FROM INFORMATION_SCHEMA.TABLE_CONSTRAINTS tc"
+                           "FROM INFORMATION_SCHEMA.TABLE_CONSTRAINTS tc WHERE NOT EXISTS (SELECT 1 FROM INFORMATION_SCHEMA.CHECK_CONSTRAINTS ck " &
+                           "WHERE ck.CONSTRAINT_SCHEMA = tc.CONSTRAINT_SCHEMA AND ck.CONSTRAINT_NAME = tc.CONSTRAINT_NAME " &
+                           "AND ck.CHECK_CLAUSE LIKE '% IS NOT NULL')"
                 Case "constraintscolumns"
                     Return "SELECT k.CONSTRAINT_CATALOG AS DatabaseName, k.CONSTRAINT_SCHEMA AS SchemaName, k.CONSTRAINT_NAME AS ConstraintName, " &
                            "k.TABLE_SCHEMA AS TableSchemaName, k.TABLE_NAME AS TableName, k.COLUMN_NAME AS ColumnName, k.ORDINAL_POSITION AS Position " &
@@ -261,14 +267,14 @@ Namespace Global.Sydadex.Sql
                            "WHERE i.type > 0"
                 Case "routines"
                     Return "SELECT r.ROUTINE_CATALOG AS DatabaseName, r.ROUTINE_SCHEMA AS SchemaName, r.ROUTINE_NAME AS RoutineName, " &
-                           "r.ROUTINE_TYPE AS RoutineType, r.ROUTINE_DEFINITION AS RoutineDefinition, r.LAST_ALTERED AS LastAltered " &
-                           "FROM INFORMATION_SCHEMA.ROUTINES r"
+                           "r.ROUTINE_TYPE AS RoutineType, r.ROUTINE_DEFINITION AS RoutineDefinition, r.LAST_ALTERED AS LastAltered, " &
+                           "r.SPECIFIC_NAME AS SpecificName FROM INFORMATION_SCHEMA.ROUTINES r"
                 Case "routineparameters"
                     Return "SELECT p.SPECIFIC_CATALOG AS DatabaseName, p.SPECIFIC_SCHEMA AS SchemaName, r.ROUTINE_NAME AS RoutineName, " &
                            "p.ORDINAL_POSITION AS Position, p.PARAMETER_MODE AS ParameterMode, p.PARAMETER_NAME AS ParameterName, p.DATA_TYPE AS DataType, " &
                            "CASE WHEN p.CHARACTER_MAXIMUM_LENGTH > 2147483647 THEN -1 ELSE p.CHARACTER_MAXIMUM_LENGTH END AS MaxLength, " &
-                           "p.NUMERIC_PRECISION AS NumericPrecision, p.NUMERIC_SCALE AS NumericScale, p.DATETIME_PRECISION AS DatetimePrecision " &
-                           "FROM INFORMATION_SCHEMA.PARAMETERS p JOIN INFORMATION_SCHEMA.ROUTINES r " &
+                           "p.NUMERIC_PRECISION AS NumericPrecision, p.NUMERIC_SCALE AS NumericScale, p.DATETIME_PRECISION AS DatetimePrecision, " &
+                           "p.SPECIFIC_NAME AS SpecificName FROM INFORMATION_SCHEMA.PARAMETERS p JOIN INFORMATION_SCHEMA.ROUTINES r " &
                            "ON r.SPECIFIC_SCHEMA = p.SPECIFIC_SCHEMA AND r.SPECIFIC_NAME = p.SPECIFIC_NAME"
                 Case "logtable"
                     ' The log table is the one whose columns carry the extended property Crono$Audit,
