@@ -26,7 +26,7 @@ Public Class ExplorerFaultsTests
     Public Sub CreationScriptKeepsTheDefaultsOfPostgreSqlColumns()
         Dim ds = Source()
         Scalar("DROP SCHEMA IF EXISTS explorer_defaults CASCADE; CREATE SCHEMA explorer_defaults;
-                CREATE TABLE explorer_defaults.t (id integer PRIMARY KEY, created timestamp DEFAULT now(), n varchar(5) DEFAULT 'a'); SELECT 1")
+                CREATE TABLE explorer_defaults.t (id serial PRIMARY KEY, created timestamp DEFAULT now(), n varchar(5) DEFAULT 'a'); SELECT 1")
         Dim script = {ds.GetTableInfo("explorer_defaults.t".ToIdentifier)}.CreateTablesSydadexSql
         Scalar("DROP TABLE explorer_defaults.t; SELECT 1")
         ds.ExecuteNonQuery(script)

@@ -44,8 +44,10 @@ Partial Public Module ExtensionesDeTable
     <Extension()>
     Function CreateTableSydadexSql(table As TableInfo) As String
         Dim columns = table.Columns.OrderBy(Function(c) c.Position).ToList
+        ' A sequence's nextval (a PostgreSQL serial) is no default of the script: dropping the table drops its sequence.
         Dim definitions = columns.Select(Function(c) {c.ColumnName.EncorchetaSiToca, c.FullSqlType, If(c.IsIdentity, "IDENTITY", Nothing), c.NullNotNull,
-                                                      If(c.ColumnDefault Is Nothing, Nothing, $"DEFAULT {c.ColumnDefault}")}.SkipNulls.JoinSpace).ToList
+                                                      If(c.ColumnDefault Is Nothing OrElse CStr(c.ColumnDefault).StartsWith("nextval("), Nothing,
+                                                         $"DEFAULT {c.ColumnDefault}")}.SkipNulls.JoinSpace).ToList
         Dim pk = columns.Where(Function(c) c.IsPk).Select(Function(c) c.ColumnName.EncorchetaSiToca).ToList
         If pk.Count > 0 Then
             Dim name = If(String.IsNullOrEmpty(table.PrimaryKeyConstraintName), String.Empty, $"CONSTRAINT {table.PrimaryKeyConstraintName.EncorchetaSiToca} ")
