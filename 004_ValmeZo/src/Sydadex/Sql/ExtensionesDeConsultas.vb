@@ -355,13 +355,22 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>
-        ''' True when the text calls an aggregate function (SUM, COUNT, AVG...).
+        ''' True when the text calls an aggregate function (SUM, COUNT, AVG...); one followed by OVER (a window) reads
+        ''' the rows without grouping them, so only an aggregate inside it counts.
         ''' </summary>
         Private Function IsAggregated(sql As String) As Boolean
             Dim tokens = SqlToken.TryTokenize(sql)
             If tokens Is Nothing Then Return False
             For i = 0 To tokens.Count - 2
-                If tokens(i).Kind = SqlTokenKind.Word AndAlso AggregateFunctions.Contains(tokens(i).Text) AndAlso tokens(i + 1).IsSymbol("(") Then Return True
+                If tokens(i).Kind = SqlTokenKind.Word AndAlso AggregateFunctions.Contains(tokens(i).Text) AndAlso tokens(i + 1).IsSymbol("(") Then
+                    Dim depth = 0, k = i + 1
+                    Do
+                        If tokens(k).IsSymbol("(") Then depth += 1
+                        If tokens(k).IsSymbol(")") Then depth -= 1
+                        k += 1
+                    Loop While depth > 0 AndAlso k < tokens.Count
+                    If k >= tokens.Count OrElse Not tokens(k).IsWord("OVER") Then Return True
+                End If
             Next
             Return False
         End Function
