@@ -7,6 +7,7 @@ Imports Sydadex.Sql
 ''' Copies an object within a single bucket, since source and destination share Bucket. The copy is
 ''' always public-read with reduced redundancy, whatever the source object's ACL was.
 ''' </summary>
+<SDL("COPY S3 TO S3")>
 Public Class CopyFileFromS3ToS3Action
     Inherits EngineAction
 

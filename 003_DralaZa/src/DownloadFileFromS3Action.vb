@@ -4,6 +4,7 @@ Imports Amazon.S3.Model
 Imports ValmeZo
 Imports Sydadex.Sql
 
+<SDL("DOWNLOAD FROM S3")>
 Public Class DownloadFileFromS3Action
     Inherits EngineAction
 

@@ -2,6 +2,7 @@ Imports System.Data.Common
 Imports System.Data.SqlClient
 Imports Sydadex.Sql
 
+<SDL("BULK QUERY")>
 Public Class BulkInsertTableAction
 	Inherits EngineAction
 

@@ -1,5 +1,6 @@
 Imports Crono.Sql
 
+<SDL("CLEAR TABLE")>
 Public Class CleanTableAcion
     Inherits Common.EngineAction
 

@@ -1,5 +1,6 @@
 Imports Sydadex.Sql
 
+<SDL("DISCONNECT EVERYONE")>
 Public Class DisconnectEveryoneAction
 	Inherits EngineAction
 
