@@ -14,30 +14,19 @@ Public Class JobSdlKeywordsTests
     Private Shared Function ActionsAsSet() As EngineAction()
         Dim source As New DatasourceGeneric With {.Name = "ventas", .ConnectionString = "Driver={PostgreSQL Unicode};Server=db;Database=ventas"}
         Dim bucket As New AmazonS3Bucket("docs") With {.Credentials = New AmazonKey With {.AccessKey = "AKIA", .SecretKey = "secret"}}
-        Dim clean = DirectCast(Activator.CreateInstance(GetType(CleanTableAcion), True), CleanTableAcion)
-        clean.TableName = "dbo.Ventas"
-        clean.CleanMode = CleanTableMode.Truncate
-        clean.Connection = source
         Dim file As New FileInfo(Path.Combine(Path.GetTempPath, "ventas.csv"))
         Return {New DownloadFileFromS3Action With {.Bucket = bucket, .File = file, .Path = "in/ventas.csv"},
                 New CopyFileFromS3ToS3Action With {.Bucket = bucket, .SourcePath = "in/ventas.csv", .TargetPath = "done/ventas.csv"},
-                New AmazonSimpleMailAction With {.Key = New AmazonKey With {.AccessKey = "AKIA", .SecretKey = "secret"}},
-                clean,
                 New DisconnectEveryoneAction With {.Connection = source, .DatabaseName = "Ventas"},
                 New BulkInsertTableAction With {.Connection = source, .Source = source, .Data = "SELECT [Cliente] FROM [Ventas]".ToSydadexConsulta,
-                                                .DropIfExists = True, .CreateIfNotExists = True, .TargetTable = "dbo.Clientes".ToIdentifier},
-                New BulkDataTableAction With {.Connection = source, .CleanMode = CleanTableMode.Drop, .BatchSize = 500,
-                                              .TargetTable = "dbo.Clientes".ToIdentifier}}
+                                                .DropIfExists = True, .CreateIfNotExists = True, .TargetTable = "dbo.Clientes".ToIdentifier}}
     End Function
 
     <Theory>
     <InlineData(GetType(DownloadFileFromS3Action))>
     <InlineData(GetType(CopyFileFromS3ToS3Action))>
-    <InlineData(GetType(AmazonSimpleMailAction))>
-    <InlineData(GetType(CleanTableAcion))>
     <InlineData(GetType(DisconnectEveryoneAction))>
     <InlineData(GetType(BulkInsertTableAction))>
-    <InlineData(GetType(BulkDataTableAction))>
     Public Sub AJobHoldingTheActionIsReadBackWithItAndItsProperties(actionType As Type)
         Dim job As New JobAction With {.Name = "Nightly", .Actions = {ActionsAsSet().Single(Function(a) a.GetType Is actionType)}}
         Dim text = job.SydadexSerialize()

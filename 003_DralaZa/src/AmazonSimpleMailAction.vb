@@ -13,7 +13,6 @@ Imports Sydadex.Sql
 ''' Sends a plain-text e-mail through SES. Attachments are never sent; their names are appended to
 ''' the body as a warning instead.
 ''' </summary>
-<SDL("SEND SES MAIL")>
 Public Class AmazonSimpleMailAction
     Inherits EngineAction
 

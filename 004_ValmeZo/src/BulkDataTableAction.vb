@@ -5,7 +5,6 @@ Imports Crono.Sql
 ''' Loads one DataTable into TargetTable in three steps: clean the target, run a create statement
 ''' built from the table's columns, then bulk copy.
 ''' </summary>
-<SDL("BULK DATA TABLE")>
 Public Class BulkDataTableAction
   Inherits EngineAction
   Public Property Description As String

@@ -1,6 +1,5 @@
 Imports Crono.Sql
 
-<SDL("CLEAR TABLE")>
 Public Class CleanTableAcion
     Inherits Common.EngineAction
 
