@@ -553,11 +553,6 @@ Public Module ExtensionesDeUri
     End Function
 
     Private ReadOnly SydadexServers As New ConcurrentDictionary(Of String, SydadexServerAnalysisInfo)
-    ''' <summary>
-    ''' This shared client is used only by PostAsync and GetAsync; the other requests create their
-    ''' own client.
-    ''' </summary>
-    Private ReadOnly Client As New HttpClient
     <Extension()>
     Public Function SydadexServerDeUri(uri As Uri, forceUpdate As Boolean) As SydadexServerAnalysisInfo
         If uri Is Nothing Then Throw New SydadexException(Literals.ServerUrlNotSpecified)
@@ -618,10 +613,9 @@ Public Module ExtensionesDeUri
 
     <Extension()>
     Public Function Redirection302(uri As Uri) As Uri
-        Dim handler As New Net.Http.HttpClientHandler() With {.AllowAutoRedirect = False}
         ' Automatic redirects are off so the 302 itself reaches this code. Only 302 (Found) yields
         ' a target; a 301 falls into the throw branch, and any 2xx returns Nothing.
-        Dim client As New Net.Http.HttpClient(handler)
+        Dim client = ClientFor(uri, False)
         Dim resp = client.GetAsync(uri).Result
         If resp.StatusCode = Net.HttpStatusCode.Found Then
             Return resp.Headers.Location
@@ -697,7 +691,7 @@ Public Module ExtensionesDeUri
 
     <Extension()>
     Public Function PostGhaphQL(uri As Uri, token As String, query As String, Optional variables As String = Nothing) As JsonElement
-        Dim client As New HttpClient
+        Dim client = ClientFor(uri)
         client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.UserAgent, "Sydadex")
         client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.Authorization, $"Bearer {token}".NoTranslate)
         Dim dic As New Dictionary(Of String, String) From {{"query", query}}
@@ -717,7 +711,7 @@ Public Module ExtensionesDeUri
     <Extension()>
     Public Async Function PostFormUrlEncodedAsync(Of T)(uri As Uri, dic As Dictionary(Of String, String)) As Task(Of T)
 
-        Dim client = New HttpClient
+        Dim client = ClientFor(uri)
         Dim req = New HttpRequestMessage(HttpMethod.Post, uri.ToString) With {.Content = New FormUrlEncodedContent(dic)}
         Dim resp As HttpResponseMessage = Await client.SendAsync(req).ConfigureAwait(False)
         Dim sRecordings As String = Await resp.Content.ReadAsStringAsync().ConfigureAwait(False)
@@ -727,12 +721,12 @@ Public Module ExtensionesDeUri
     <Extension>
     Public Async Function PostAsync(uri As Uri, Optional content As HttpContent = Nothing) As Task(Of HttpResponseMessage)
         ' A null content is replaced by an empty body.
-        Return Await Client.PostAsync(uri, content.IfIsNull(New StringContent(String.Empty)))
+        Return Await ClientFor(uri).PostAsync(uri, content.IfIsNull(New StringContent(String.Empty)))
     End Function
 
     <Extension>
     Public Async Function GetAsync(uri As Uri) As Task(Of HttpResponseMessage)
-        Return Await Client.GetAsync(uri)
+        Return Await ClientFor(uri).GetAsync(uri)
     End Function
 
 #Region "HTTP"
@@ -743,10 +737,12 @@ Public Module ExtensionesDeUri
     ''' read by itself) and sends the credentials the configuration has for its host
     ''' (Globals.CredentialsProvider).
     ''' </summary>
-    Private Function ClientFor(uri As Uri) As HttpClient
+    Private Function ClientFor(uri As Uri, Optional allowAutoRedirect As Boolean = True) As HttpClient
         Dim credential = Globals.CredentialsFor(uri)
         Dim proxy = Net.WebRequest.DefaultWebProxy
-        Return New HttpClient(New HttpClientHandler With {.Credentials = credential, .PreAuthenticate = True, .Proxy = proxy, .UseProxy = proxy IsNot Nothing}, disposeHandler:=True)
+        Dim handler As New HttpClientHandler With {.Credentials = credential, .PreAuthenticate = True, .Proxy = proxy, .UseProxy = proxy IsNot Nothing}
+        handler.AllowAutoRedirect = allowAutoRedirect
+        Return New HttpClient(handler, disposeHandler:=True)
     End Function
 
     Private Function Send(uri As Uri, method As HttpMethod, content As HttpContent, authHeader As String, msTimeout As Integer) As HttpResponseMessage
