@@ -825,7 +825,7 @@ Partial Public Module ExtensionesDeDataTable
         If dataType Is GetType(String) Then Return row.GetItem(Of String)(col).EnUnaLinea()
         If dataType Is GetType(Double) Then Return row.GetItem(Of Double)(col).ToNeutralFormat
         If dataType Is GetType(Decimal) Then Return row.GetItem(Of Decimal)(col).ToNeutralFormat
-        If dataType Is GetType(Integer) Then Return row.GetItem(Of Integer)(col).ToString
+        If dataType Is GetType(Integer) Then Return row.GetItem(Of Integer)(col).ToString(Globalization.CultureInfo.InvariantCulture)
         If dataType Is GetType(Date) Then Return If(row.GetItem(Of Date)(col).IsDateWithTime, row.GetItem(Of Date)(col).ToIsoFormatWithTime, row.GetItem(Of Date)(col).ToIsoFormat)
         Return Convert.ToString(row(col), Globalization.CultureInfo.InvariantCulture)
     End Function
