@@ -229,7 +229,10 @@ Namespace Global.Sydadex.Sql
             If bk.Count > 0 Then
                 Dim close = text.LastIndexOf(")"c)
                 If close > 0 Then
-                    text = text.Substring(0, close).TrimEnd & $"," & vbCrLf & $"    CONSTRAINT {Identifier.Bracket("BK_" & Main.Name)} UNIQUE ({String.Join(", ", bk.Select(Function(c) Identifier.Bracket(c.ColumnName)))})" & vbCrLf & text.Substring(close)
+                    ' Each column named as its definition names it: an unquoted name stays so, as PostgreSQL folds it.
+                    Dim names = bk.Select(Function(c) SqlToken.Tokenize(ColumnTexts(c))(0).Text)
+                    text = text.Substring(0, close).TrimEnd & $"," & vbCrLf &
+                        $"    CONSTRAINT {Identifier.Bracket("BK_" & Main.Name)} UNIQUE ({String.Join(", ", names)})" & vbCrLf & text.Substring(close)
                 End If
             End If
             If (IfNotExists OrElse OrAlter) AndAlso SqlTextAdapter.DialectOf(context) <> SqlDialect.Ansi Then

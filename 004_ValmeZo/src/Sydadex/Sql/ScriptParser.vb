@@ -546,7 +546,7 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' CREATE PROCEDURE [name] [parameters] [WITH ...] AS body. The body runs to the end of
-        ''' the batch or to the next CREATE of a routine, view, schema or database.
+        ''' the batch or to the next CREATE of a routine, view, schema or database; a body written as a string, to its ";".
         ''' </summary>
         Private Function ParseRoutine(type As InstructionType, nameAt As Integer) As ScriptNode
             Dim first = P
@@ -572,6 +572,8 @@ Namespace Global.Sydadex.Sql
             If P >= T.Count Then Throw Fail("AS?")
             P += 1
             If TypeOf node Is CreateProcedureStatement Then DirectCast(node, CreateProcedureStatement).BodyStart = StartOf(P)
+            ' PostgreSQL's AS $$ ... $$ [LANGUAGE x].
+            Dim stringBody = Tok() IsNot Nothing AndAlso Tok().Kind = SqlTokenKind.String
             While P < T.Count
                 Dim tk = Tok()
                 If tk.Kind = SqlTokenKind.BatchSeparator Then Exit While
@@ -583,6 +585,7 @@ Namespace Global.Sydadex.Sql
                 If tk.IsWord("END", "ELSE") Then Throw Fail(tk.Text)
                 Dim child = ParseStatement()
                 If child IsNot Nothing Then node.AddChild(child)
+                If stringBody Then Exit While
             End While
             Return NodeFor(type, first, P, node)
         End Function

@@ -108,6 +108,14 @@ Namespace Global.Sydadex.Sql
                         End If
                     Loop
                     list.Add(New SqlToken With {.Kind = SqlTokenKind.QuotedIdentifier, .Text = text.Substring(s, i - s), .Start = s})
+                ElseIf c = "$"c AndAlso DollarTag.IsMatch(text, i) Then
+                    ' PostgreSQL's $$ ... $$ and $tag$ ... $tag$: one string, whatever it holds.
+                    Dim tag = DollarTag.Match(text, i).Value
+                    Dim e = text.IndexOf(tag, i + tag.Length, StringComparison.Ordinal)
+                    If e < 0 Then Throw New Global.Crono.Sql.SyntaxErrorException(ValmeZo.Language.Literals.ThereIsASyntaxError & " " & tag,
+                                                                                 New Location(text, i, 1))
+                    list.Add(New SqlToken With {.Kind = SqlTokenKind.String, .Text = text.Substring(i, e + tag.Length - i), .Start = i})
+                    i = e + tag.Length
                 ElseIf c = "@"c OrElse ((c = "#"c OrElse c = "$"c) AndAlso i + 1 < n AndAlso IsWordChar(text(i + 1))) Then
                     Dim s = i
                     i += 1
@@ -149,6 +157,8 @@ Namespace Global.Sydadex.Sql
             End While
             Return list
         End Function
+
+        Private Shared ReadOnly DollarTag As New System.Text.RegularExpressions.Regex("\G\$(?:[A-Za-z_]\w*)?\$")
 
         Private Shared Function IsWordChar(c As Char) As Boolean
             Return Char.IsLetterOrDigit(c) OrElse c = "_"c
