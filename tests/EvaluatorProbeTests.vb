@@ -3,7 +3,7 @@ Imports ValmeZo
 
 ''' <summary>
 ''' The language's own expressions as jobs evaluate them: the CONDITION of an IF action, with its sub-queries run on the
-''' database of the ODBC tests; functions of NULL, negative digits of ROUND, the PostgreSQL type names of CAST and a condition that is text.
+''' database of the ODBC tests; functions of NULL, negative digits of ROUND, the PostgreSQL type names of CAST, a cast of text that is no number and a condition that is text.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class EvaluatorProbeTests
@@ -50,6 +50,7 @@ Public Class EvaluatorProbeTests
     <InlineData("YEAR((SELECT CAST(NULL AS date))) IS NULL")>
     <InlineData("DATEPART(year, (SELECT CAST(NULL AS date))) IS NULL")>
     <InlineData("ROUND((SELECT CAST(NULL AS int)), 0) IS NULL")>
+    <InlineData("('a' || (SELECT CAST(NULL AS text))) IS NULL")>
     Public Sub AFunctionOfNullIsNull(condition As String)
         Assert.True(Met(condition))
     End Sub
@@ -76,6 +77,12 @@ Public Class EvaluatorProbeTests
     Public Sub AConditionThatIsTextIsNotABoolean()
         Dim ex = Assert.Throws(Of SydadexException)(Function() Met("IIF(1 = 1, 'maybe', 'no')"))
         Assert.Contains("is not a Boolean", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ACastOfTextThatIsNoNumberIsASyntaxError()
+        Dim ex = Assert.Throws(Of SydadexException)(Function() Met("CAST((SELECT 'abc') AS int) = 1"))
+        Assert.Equal($"{Language.Literals.ThereIsASyntaxError} abc", ex.Message)
     End Sub
 
 End Class

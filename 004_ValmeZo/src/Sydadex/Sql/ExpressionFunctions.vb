@@ -11,7 +11,11 @@ Namespace Global.Sydadex.Sql
 
         Private Function Num(v As Object) As Double
             If ExpressionNode.IsNull(v) Then Return 0
-            If TypeOf v Is String Then Return Double.Parse(CStr(v), NumberStyles.Float, CultureInfo.InvariantCulture)
+            If TypeOf v Is String Then
+                Dim d As Double
+                If Double.TryParse(CStr(v), NumberStyles.Float, CultureInfo.InvariantCulture, d) Then Return d
+                Throw New SydadexException($"{Language.Literals.ThereIsASyntaxError} {v}")
+            End If
             Return Convert.ToDouble(v, CultureInfo.InvariantCulture)
         End Function
 

@@ -350,6 +350,8 @@ Namespace Global.Sydadex.Sql
                     Dim m = LikeMatch(ToText(l), ToText(r2))
                     Return If(opU = "LIKE", m, Not m)
                 Case "&", "||"
+                    ' || of NULL is NULL, as in SQL; & joins NULL as an empty text.
+                    If opU = "||" AndAlso (IsNull(l) OrElse IsNull(r2)) Then Return Nothing
                     Return ToText(l) & ToText(r2)
                 Case Else
                     If IsNull(l) OrElse IsNull(r2) Then Return Nothing
