@@ -191,7 +191,7 @@ Namespace Global.Sydadex.Sql
             Dim wrapped = anyCalculated OrElse qualify IsNot Nothing OrElse topWindow IsNot Nothing OrElse percentOver
             Dim orderBy = OrderByOf(query.SydadexSql)
             ' An ORDER BY of items the outer SELECT lacks orders the catalog's rows, by their number [Q_Order].
-            Dim ordersInner = wrapped AndAlso Not OrdersBySelected(orderBy, New List(Of String), query)
+            Dim ordersInner = wrapped AndAlso Not OrdersBySelected(orderBy, New List(Of String), query, cat)
             If wrapped AndAlso Not ordersInner Then
                 orderBy = ExtensionesDeCatalogo.RemoveGuids(Nothing, orderBy)
             Else
@@ -230,7 +230,7 @@ Namespace Global.Sydadex.Sql
             Dim sb As New Text.StringBuilder
             Dim top = If(query.IsTop AndAlso topWindow Is Nothing, $" TOP ({query.TopLimit}){If(query.IsPercent, " PERCENT", "")}", "")
             sb.Append("SELECT")
-            If query.IsSelectDistinct OrElse (Not query.IsSelectAll AndAlso OrdersBySelected(orderBy, selected, query)) Then sb.Append(" DISTINCT")
+            If query.IsSelectDistinct OrElse (Not query.IsSelectAll AndAlso OrdersBySelected(orderBy, selected, query, cat)) Then sb.Append(" DISTINCT")
             If Not wrapped Then sb.Append(top)
             sb.AppendLine()
             sb.AppendLine(vbTab & String.Join("," & vbCrLf & vbTab, columns))
@@ -415,11 +415,12 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' True when each item of the ORDER BY (ASC / DESC aside) is a column of the SELECT, by its
-        ''' text, its alias or its position, as a DISTINCT query needs.
+        ''' text, its alias or its position, as a DISTINCT query needs; an item written with its guid goes by its alias only when no
+        ''' other item has its name.
         ''' </summary>
-        Private Function OrdersBySelected(orderBy As String, selected As List(Of String), query As ISydadexConsulta) As Boolean
+        Private Function OrdersBySelected(orderBy As String, selected As List(Of String), query As ISydadexConsulta, cat As ICommonCatalog) As Boolean
             If String.IsNullOrWhiteSpace(orderBy) Then Return True
-            Dim tokens = SqlToken.TryTokenize(ExtensionesDeCatalogo.RemoveGuids(Nothing, orderBy))
+            Dim tokens = SqlToken.TryTokenize(cat.RemoveUnnecessaryGuids(orderBy))
             If tokens Is Nothing Then Return False
             Dim items As New List(Of List(Of SqlToken)) From {New List(Of SqlToken)}
             Dim depth = 0

@@ -601,8 +601,8 @@ Namespace Global.Sydadex.Sql
                 Dim open = P
                 SkipParens()
                 Dim parts = SplitTopLevel(open + 1, P - 1)
-                ' An empty column definition, (Id int,, Name text) or (Id int,), is a mistake.
-                If parts.Any(Function(x) x.Count = 0) OrElse T(P - 2).IsSymbol(",") Then Throw Fail(",")
+                ' An empty column definition, (Id int,, Name text), is a mistake; a last comma, (Id int,), SQL Server takes.
+                If parts.Any(Function(x) x.Count = 0) Then Throw Fail(",")
                 node.ReadDefinitions(parts)
             End If
             P = first
