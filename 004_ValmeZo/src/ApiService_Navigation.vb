@@ -13,8 +13,11 @@ Partial Public Class ApiService
             If Record Is Nothing Then Throw New RouteNotFoundApiException
             Throw New MethodNotAllowedApiException
         End If
-        ' A resource whose authorizations, or a parent's, do not let the user read it is refused, as an unauthorized catalog is.
-        If Record.ParentResources.Any(Function(r) Not req.User.AnonymousIfNull.HasReadAccess(r.Authorizations)) Then Throw New CatalogNotAuthorizedException
+        ' A resource whose authorizations, or a parent's, do not let the user read it (R, RW or All) is refused, as an
+        ' unauthorized catalog is.
+        If Record.ParentResources.Any(Function(r) req.User.AnonymousIfNull.AutorizacionEfectiva(r.Authorizations).Access = AccessType.D) Then
+            Throw New CatalogNotAuthorizedException
+        End If
         ' Appends, so resolving the same request twice duplicates its variables. A typed value that does not parse (abc for
         ' :id#Number) is a route not found.
         Try

@@ -68,8 +68,10 @@ Public Class ExecuteTelviZoCodeAction : Inherits TelviZoCodeActionBase
     End Sub
 
     Protected Overrides Function CreateActions() As IEnumerable(Of EngineAction)
-        ' A job's text is one engine action in SDL (JOB (...) NAME 'Load'): it runs as that action.
-        Dim job = [Try](Function() Code.Replace(Replacements).SydadexDeserialize(Of EngineAction)(Folder))
+        ' A job's text is one engine action in SDL (JOB (...) NAME 'Load'): it runs as that action. A variable's value is
+        ' text of the SDL there, so its quotes are doubled as the SDL writes them.
+        Dim sdlReplacements = Replacements?.Select(Function(r) New Replacement(r.Key, r.Value?.Replace("'", "''")))
+        Dim job = [Try](Function() Code.Replace(sdlReplacements).SydadexDeserialize(Of EngineAction)(Folder))
         If job IsNot Nothing Then Return {job}
         ' Each parsed statement becomes one sub-action, in source order.
         Return Code.Replace(Replacements).ToInstructions(StrategyFile).Select(AddressOf ActionOf).ToList

@@ -70,8 +70,10 @@ Public Class RoutineInfo
 
     Public Function DropSql() As String
         ' A specific name other than the routine's (PostgreSQL) tells one of several routines of
-        ' that name apart, and the DROP needs its argument types.
-        Dim args = If(SpecificName = RoutineName, String.Empty, $"({String.Join(", ", Parameters.Select(Function(p) p.DataType))})")
+        ' that name apart, and the DROP needs its argument types; an array or a type of the database's own has no type
+        ' name in the view, so such a routine is dropped by its name.
+        Dim args = If(SpecificName = RoutineName OrElse Parameters.Any(Function(p) p.DataType = "ARRAY" OrElse p.DataType = "USER-DEFINED"),
+                      String.Empty, $"({String.Join(", ", Parameters.Select(Function(p) p.DataType))})")
         If IsFunction() Then
             Return $"DROP FUNCTION {FullName}{args}"
         Else

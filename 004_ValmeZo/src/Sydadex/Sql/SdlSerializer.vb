@@ -1407,9 +1407,9 @@ Public NotInheritable Class SdlSerializer
                 If p IsNot Nothing Then Return Tuple.Create(p, count)
             Next
             ' Written by hand, a single word may stand for the one property whose name starts or
-            ' ends with it (CLEAN for CleanMode, PREFIX for TablePrefix), unless it opens a keyword.
-            If words.Count > 0 AndAlso Not _Keywords.Keys.Any(Function(key) key.Equals(words(0), StringComparison.OrdinalIgnoreCase) OrElse
-                                                                               key.StartsWith(words(0) & " ", StringComparison.OrdinalIgnoreCase)) Then
+            ' ends with it (CLEAN for CleanMode, PREFIX for TablePrefix, ZIP for ZipFiles), unless the words there write a keyword.
+            Dim written As String = String.Join(" ", words) & " "
+            If words.Count > 0 AndAlso Not _Keywords.Keys.Any(Function(key) written.StartsWith(key & " ", StringComparison.OrdinalIgnoreCase)) Then
                 Dim w As String = words(0)
                 Dim matches = props.Where(Function(x) x.Name.StartsWith(w, StringComparison.OrdinalIgnoreCase) OrElse x.Name.EndsWith(w, StringComparison.OrdinalIgnoreCase)).ToList
                 If matches.Count = 1 Then Return Tuple.Create(matches(0), 1)
