@@ -65,4 +65,15 @@ Public Class ApiFaultsTests
         authors.Authorizations = Nothing
     End Sub
 
+    <Fact>
+    Public Sub AUserAResourceLetsReadAndWriteReadsIt()
+        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
+        authors.Authorizations = {New Authorization("ana", AccessType.RW)}
+        Try
+            Assert.Equal("Borges", CStr(Fixture.Api.Get("authors/1", New AuthenticatedUser With {.Username = "ana"})("Name")))
+        Finally
+            authors.Authorizations = Nothing
+        End Try
+    End Sub
+
 End Class

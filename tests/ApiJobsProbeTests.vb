@@ -44,6 +44,18 @@ Public Class ApiJobsProbeTests
         End Try
     End Sub
 
+    ''' <summary>A PUT whose body holds only the identity still finds its row first: to a missing id it answers not found.</summary>
+    <Fact>
+    Public Sub PutOfOnlyTheIdentityToAMissingRowIsNotFound()
+        Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
+        Try
+            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Fixture.Api.Put("authors/99", New With {.Id = 99}, New AuthenticatedUser With {.Username = "ana"}))
+            Assert.Equal(Language.Literals.TheRecordToDeleteOrUpdateWasNotFound, ex.Message)
+        Finally
+            Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = False
+        End Try
+    End Sub
+
 End Class
 
 <Collection("ODBC database")>

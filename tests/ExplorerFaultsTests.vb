@@ -3,7 +3,7 @@ Imports ValmeZo
 Imports Sydadex.Etl
 
 ''' <summary>
-''' The database explorer on PostgreSQL through ODBC (Ansi dialect): functions of one name, the defaults in a
+''' The database explorer on PostgreSQL through ODBC (Ansi dialect): functions of one name or taking an array, the defaults in a
 ''' table's creation script, a table's constraints, and views dropped together.
 ''' </summary>
 <Collection("ODBC database")>
@@ -50,6 +50,15 @@ Public Class ExplorerFaultsTests
                 CREATE VIEW explorer_views.b AS SELECT id FROM explorer_views.a; SELECT 1")
         ds.NewEngineContext.Execute(New DropMultipleTablesAction(ds.GetTablesInfo("SchemaName='explorer_views'")))
         Assert.Empty(ds.GetTablesInfo("SchemaName='explorer_views'"))
+    End Sub
+
+    <Fact>
+    Public Sub AFunctionTakingAnArrayIsDropped()
+        Dim ds = Source()
+        Scalar("DROP SCHEMA IF EXISTS explorer_array CASCADE; CREATE SCHEMA explorer_array;
+                CREATE FUNCTION explorer_array.f(x integer[]) RETURNS integer AS 'SELECT 1' LANGUAGE sql; SELECT 1")
+        ds.NewEngineContext.Execute(New DropMultipleRoutinesAction(ds.GetRoutinesInfo("SchemaName='explorer_array'")))
+        Assert.Empty(ds.GetRoutinesInfo("SchemaName='explorer_array'"))
     End Sub
 
 End Class

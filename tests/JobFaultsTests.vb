@@ -38,16 +38,9 @@ End Class
 Public Class JobFaultsReportTests
     Inherits OdbcDatabaseTests
 
-    Private MustInherit Class Catalogs
-        Inherits CatalogQueryTests
-        Shared Function SavedCatalog() As FileInfo
-            Return CatalogFile()
-        End Function
-    End Class
-
     <Fact>
     Public Sub AReportRunsWithParametersKeyedWithoutTheirAtAndWithTheirNewValues()
-        Dim catalogFile = Catalogs.SavedCatalog()
+        Dim catalogFile = ReportProbeTests.Catalogs.SavedCatalog()
         Dim dashboard As New Dashboard(catalogFile)
         dashboard.Parameters = {New Parameter With {.Key = "ciudad", .ValueSql = "'Sevilla'"}, New Parameter With {.Key = "minimo", .ValueSql = "14"}}
         dashboard.NewReport().Sheets.First.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Ciudad] = @ciudad AND [Importe] > @minimo")

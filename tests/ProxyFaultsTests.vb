@@ -16,15 +16,7 @@ Public Class ProxyFaultsTests
     <Fact>
     Public Sub AHyperlinkCalledFromAGridGoesThroughTheProxyOfTheSettings()
         Dim proxy As New TcpListener(IPAddress.Loopback, 0)
-        proxy.Start()
-        Dim asked = Task.Run(Function()
-                                 Using client = proxy.AcceptTcpClient(), stream = client.GetStream(), reader As New StreamReader(stream)
-                                     Dim line = reader.ReadLine()
-                                     Dim answer = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: 2" & vbCrLf & vbCrLf & "ok")
-                                     stream.Write(answer, 0, answer.Length)
-                                     Return line
-                                 End Using
-                             End Function)
+        Dim asked = MachineSettingsTests.FirstRequestLine(proxy)
         Dim before = Config.Common.Environment
         Try
             ' As the proxy panel saves it.

@@ -13,7 +13,7 @@ Public Class ReportProbeTests
     Inherits OdbcDatabaseTests
 
     ''' <summary>The catalog of the catalog query tests, saved in its file.</summary>
-    Private MustInherit Class Catalogs
+    Friend MustInherit Class Catalogs
         Inherits CatalogQueryTests
         Shared Function SavedCatalog() As FileInfo
             Return CatalogFile()

@@ -58,18 +58,23 @@ Public Class MachineSettingsTests
         Me.Machine = machine
     End Sub
 
+    ''' <summary>Starts the proxy, which answers ok to one request: the task gives that request's first line.</summary>
+    Friend Shared Function FirstRequestLine(proxy As TcpListener) As Task(Of String)
+        proxy.Start()
+        Return Task.Run(Function()
+                            Using client = proxy.AcceptTcpClient(), stream = client.GetStream(), reader As New StreamReader(stream)
+                                Dim line = reader.ReadLine()
+                                Dim answer = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: 2" & vbCrLf & vbCrLf & "ok")
+                                stream.Write(answer, 0, answer.Length)
+                                Return line
+                            End Using
+                        End Function)
+    End Function
+
     <Fact>
     Public Sub TheProgramsRequestsGoThroughTheProxyOfTheSettings()
         Dim proxy As New TcpListener(IPAddress.Loopback, 0)
-        proxy.Start()
-        Dim asked = Task.Run(Function()
-                                 Using client = proxy.AcceptTcpClient(), stream = client.GetStream(), reader As New StreamReader(stream)
-                                     Dim line = reader.ReadLine()
-                                     Dim answer = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: 2" & vbCrLf & vbCrLf & "ok")
-                                     stream.Write(answer, 0, answer.Length)
-                                     Return line
-                                 End Using
-                             End Function)
+        Dim asked = FirstRequestLine(proxy)
         Dim before = Config.Common.Environment
         Config.Common.Environment = New EngineContext With {.Proxy = New NetworkProxy With {.ProxyType = ProxyTypes.Proxy, .Address = "http://127.0.0.1", .Port = DirectCast(proxy.LocalEndpoint, IPEndPoint).Port}}
         Try
