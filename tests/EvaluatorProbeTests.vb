@@ -3,7 +3,8 @@ Imports ValmeZo
 
 ''' <summary>
 ''' The language's own expressions as jobs evaluate them: the CONDITION of an IF action, with its sub-queries run on the
-''' database of the ODBC tests; functions of NULL, negative digits of ROUND, the PostgreSQL type names of CAST, a cast of text that is no number and a condition that is text.
+''' database of the ODBC tests; functions of NULL, negative digits of ROUND, the PostgreSQL type names of CAST, a cast of
+''' text that is no number and a condition that is text.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class EvaluatorProbeTests

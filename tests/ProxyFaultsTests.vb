@@ -20,7 +20,8 @@ Public Class ProxyFaultsTests
         Dim before = Config.Common.Environment
         Try
             ' As the proxy panel saves it.
-            Config.Common.Environment = New EngineContext With {.Proxy = New NetworkProxy With {.ProxyType = ProxyTypes.Proxy, .Address = "http://127.0.0.1", .Port = DirectCast(proxy.LocalEndpoint, IPEndPoint).Port}}
+            Config.Common.Environment = New EngineContext With {
+                .Proxy = New NetworkProxy With {.ProxyType = ProxyTypes.Proxy, .Address = "http://127.0.0.1", .Port = DirectCast(proxy.LocalEndpoint, IPEndPoint).Port}}
             Config.Common.Save()
 
             Using response = New Uri("http://reports.example/api/refresh").GetAsync().Result
