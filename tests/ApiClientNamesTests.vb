@@ -67,4 +67,28 @@ Public Class ApiClientNamesTests
         root.Delete(True)
     End Sub
 
+    ''' <summary>
+    ''' A dictionary (name to id) and a scalar (an author's name) resource named as entities get client functions
+    ''' that the generated VB client has, typed as the values they give.
+    ''' </summary>
+    <Fact>
+    Public Sub DictionaryAndScalarResourcesAreReadByTheGeneratedClient()
+        Dim root = Directory.CreateTempSubdirectory("sydadex-apivalues")
+        Dim catalog = New CatalogFile(ApiClientRouteTests.AuthorsCatalogFile(root, "library")).Catalog
+        Dim item = Function(n As String, definition As String) CType(New ApiData With {.Name = n, .Expression = definition.ToExpression(catalog)}, IApiData)
+        Dim ids As New ApiData With {.Name = "Ids", .DirectoryKind = ApiDirectoryKind.Dictionary, .EntityName = "Ids",
+                                     .Expression = "[Author Name]".ToExpression(catalog), .Items = {item("Id", "[Author Id]")}}
+        Dim authorName As New ApiData With {.Name = "AuthorName", .DirectoryKind = ApiDirectoryKind.Scalar, .EntityName = "AuthorName",
+                                            .Predicate = "[Author Id] = @id".ToExpression(catalog), .Items = {item("Name", "[Author Name]")}}
+        CType(catalog.ApiResourceRoot, ApiResource).Items = {
+            New ApiResource With {.Path = "ids", .AllowGET = True, .Table = "authors", .Data = ids},
+            New ApiResource With {.Path = "name/:id#Number", .AllowGET = True, .Table = "authors", .Data = authorName}}
+        Dim api As New ApiService(catalog)
+        api.Catalog.DataSource.ExecuteNonQuery("INSERT INTO authors (Name) VALUES ('Borges'), ('Cortazar')", Nothing)
+        Dim service = Client(api)
+        Assert.Equal(2, service.GetIds()("Cortazar"))
+        Assert.Equal("Cortazar", CStr(service.GetAuthorName("2")))
+        root.Delete(True)
+    End Sub
+
 End Class
