@@ -18,12 +18,14 @@ Public Class CatalogQueryTopTests
         For Each itemName In {"Ciudad", "Cliente", "Importe"}
             query.Columns.AddColumna(items(itemName))
         Next
-        query.TopFilter = New TopFilter With {.IsEnabled = True, .Limit = 50, .IsPercent = True, .GroupBy = {"Ciudad"}, .OrderBy = {New ColumnOrder With {.ColumnName = "Importe", .OrderMode = OrderMode.Desc}}}
+        query.TopFilter = New TopFilter With {.IsEnabled = True, .Limit = 50, .IsPercent = True, .GroupBy = {"Ciudad"},
+            .OrderBy = {New ColumnOrder With {.ColumnName = "Importe", .OrderMode = OrderMode.Desc}}}
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext))
         Assert.Equal({"Lyon|Eva|100.00", "Madrid|Alba|7.00", "Madrid|Ana|30.00", "Sevilla|Andrés|15.00", "Sevilla|Luis|60.00"},
                      dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
         Dim tsql = String.Join(vbLf, query.SydadexSql.Transpile({cat}))
-        Assert.Contains("COUNT(*) OVER (PARTITION BY [Ciudad] ORDER BY [Importe] DESC ROWS BETWEEN UNBOUNDED PRECEDING AND UNBOUNDED FOLLOWING) AS [Q_Rows]", tsql)
+        Assert.Contains("COUNT(*) OVER (PARTITION BY [Ciudad] ORDER BY [Importe] DESC" &
+                        " ROWS BETWEEN UNBOUNDED PRECEDING AND UNBOUNDED FOLLOWING) AS [Q_Rows]", tsql)
         Assert.Contains("WHERE ([Q_Top] - 1) * 100 < 50 * [Q_Rows]", tsql)
     End Sub
 

@@ -17,10 +17,14 @@ Public Class CatalogViewsProbeTests
 
     <Fact>
     Public Sub ACatalogViewReadingAViewOfALaterNameDeploysAfterIt()
-        Scalar("DROP SCHEMA IF EXISTS catalog_views CASCADE; CREATE SCHEMA catalog_views; CREATE TABLE catalog_views.regions (id int, name varchar(50)); SELECT 1")
-        Dim top As New CommonTable("catalog_views", "a_top") With {.IsView = True, .SydadexSqlView = "SELECT count(*) AS n FROM catalog_views.b_base".ToSydadexConsulta}
-        Dim base As New CommonTable("catalog_views", "b_base") With {.IsView = True, .SydadexSqlView = "SELECT name FROM catalog_views.regions".ToSydadexConsulta}
-        Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi, .Tables = New List(Of ITable) From {top, base}}, Source())
+        Scalar("DROP SCHEMA IF EXISTS catalog_views CASCADE; CREATE SCHEMA catalog_views;" &
+               " CREATE TABLE catalog_views.regions (id int, name varchar(50)); SELECT 1")
+        Dim top As New CommonTable("catalog_views", "a_top") With {.IsView = True,
+            .SydadexSqlView = "SELECT count(*) AS n FROM catalog_views.b_base".ToSydadexConsulta}
+        Dim base As New CommonTable("catalog_views", "b_base") With {.IsView = True,
+            .SydadexSqlView = "SELECT name FROM catalog_views.regions".ToSydadexConsulta}
+        Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi,
+            .Tables = New List(Of ITable) From {top, base}}, Source())
         Engine().Execute(deploy)
         Assert.Equal(ActionStatus.Correct, deploy.Status)
         Assert.Equal(2L, CLng(Scalar("SELECT count(*) FROM information_schema.views WHERE table_schema = 'catalog_views'")))

@@ -16,10 +16,13 @@ Partial Public Class DeployTests
         Dim regions As New CommonTable("deploy_rule", "regions") With {.PkColumns = {"id"}}
         regions.TableColumns = {New CommonTableColumn With {.Name = "id", .DataType = "int", .Table = regions}}
         Dim cities As New CommonTable("deploy_rule", "cities") With {.PkColumns = {"id"}, .ForeignKeys = {New ForeignKey With {
-            .Name = "fk_cities_regions", .ColumnNames = {"region"}, .ReferencedTableName = "deploy_rule.regions", .ReferencedColumnNames = {"id"}, .DeleteRule = rule}}}
+            .Name = "fk_cities_regions", .ColumnNames = {"region"},
+            .ReferencedTableName = "deploy_rule.regions", .ReferencedColumnNames = {"id"}, .DeleteRule = rule}}}
         cities.TableColumns = {New CommonTableColumn With {.Name = "id", .DataType = "int", .Table = cities},
-                               New CommonTableColumn With {.Name = "region", .DataType = "int", .IsNullable = True, .Table = cities}}
-        Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi, .Tables = New List(Of ITable) From {regions, cities}}, Source())
+                               New CommonTableColumn With {.Name = "region", .DataType = "int", .IsNullable = True,
+                                                        .Table = cities}}
+        Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi,
+            .Tables = New List(Of ITable) From {regions, cities}}, Source())
         Engine().Execute(deploy)
         Assert.Equal(ActionStatus.Correct, deploy.Status)
         Assert.Equal(expected, CStr(Scalar("SELECT delete_rule FROM information_schema.referential_constraints WHERE constraint_schema = 'deploy_rule'")))

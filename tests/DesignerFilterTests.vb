@@ -12,7 +12,8 @@ Public Class DesignerFilterTests
     Inherits OdbcDatabaseTests
 
     Private Shared Function Rows(cat As ICommonCatalog, query As Query) As String
-        Return String.Join("|", cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows.Cast(Of DataRow).Select(Function(r) r(0)).Order)
+        Return String.Join("|", cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)) _
+            .Rows.Cast(Of DataRow).Select(Function(r) r(0)).Order)
     End Function
 
     <Fact>

@@ -13,7 +13,8 @@ Public Class EngineActionsProbeTests
     <Fact>
     Public Sub AnActionStatementOfAScriptFileWritesItsRelativeOutputInTheScriptsFolder()
         Dim folder = Directory.CreateTempSubdirectory("action-statement")
-        File.WriteAllText(Path.Combine(folder.FullName, "Export.sql"), "ACTION EXPORT DATASET (OUTPUT 'clientes.ds' INCLUDE TABLES ('[odbc_jobs].[clientes]'));")
+        File.WriteAllText(Path.Combine(folder.FullName, "Export.sql"),
+                          "ACTION EXPORT DATASET (OUTPUT 'clientes.ds' INCLUDE TABLES ('[odbc_jobs].[clientes]'));")
         Engine().Execute(New ExecuteTelviZoCodeAction(New FileInfo(Path.Combine(folder.FullName, "Export.sql"))))
         Dim written = File.Exists(Path.Combine(folder.FullName, "clientes.ds"))
         folder.Delete(True)

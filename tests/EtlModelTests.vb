@@ -85,9 +85,11 @@ Public Class EtlModelTests
     Public Sub StatementSqlShownIsTranspiledAsTheActiveEnvironmentRunsIt()
         Dim p = Projects.DefaultProject()
         ' The SQL the statement diagram and the table preview show (Transpile of one text).
-        Dim sql = String.Join(vbLf, p.Transpile("CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf & "LOAD INTO dwh.Customers KEY (Id) SELECT Id, Name FROM staging.Customers;"))
+        Dim sql = String.Join(vbLf, p.Transpile("CREATE PROCEDURE dwh.LoadCustomers AS" & vbLf &
+            "LOAD INTO dwh.Customers KEY (Id) SELECT Id, Name FROM staging.Customers;"))
         Assert.Contains("THEN UPDATE SET t.[DeleteDate] = getdate()", sql)
-        p.EntornoActivo = p.Entornos.NuevoEntorno(New Entorno With {.Name = "pg", .Datasource = New DatasourceGeneric With {.ConnectionString = "Driver={PostgreSQL Unicode}", .Dialect = SqlDialect.Ansi}})
+        p.EntornoActivo = p.Entornos.NuevoEntorno(New Entorno With {
+            .Name = "pg", .Datasource = New DatasourceGeneric With {.ConnectionString = "Driver={PostgreSQL Unicode}", .Dialect = SqlDialect.Ansi}})
         Assert.EndsWith("LIMIT 1", Assert.Single(p.Transpile("SELECT TOP 1 Name FROM dwh.Customers")))
     End Sub
 
@@ -108,7 +110,8 @@ Public Class EtlModelOdbcTests
 
     <Fact>
     Public Sub SqlTableReadsItsColumnsAndRowsThroughTheSourcesDialect()
-        Dim table As New SqlTableModel With {.SourceName = "odbc", .TargetTableName = "Top", .SydadexSql = "SELECT TOP 2 [nombre] FROM odbc_jobs.clientes ORDER BY id"}
+        Dim table As New SqlTableModel With {.SourceName = "odbc", .TargetTableName = "Top",
+            .SydadexSql = "SELECT TOP 2 [nombre] FROM odbc_jobs.clientes ORDER BY id"}
         Dim bulk As New BulkAction With {.Sources = {Source()}, .TargetConnection = Source(), .Tables = New List(Of TableModel) From {table}}
         table.UpdateColumnsFromSource(bulk)
         Assert.Equal({"nombre"}, table.Columns.Select(Function(c) c.Name))

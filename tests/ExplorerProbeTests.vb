@@ -13,7 +13,8 @@ Public Class ExplorerProbeTests
     Public Sub CreationScriptOfATableRunsOnPostgreSql()
         Dim ds = Source()
         Scalar("DROP SCHEMA IF EXISTS explorer_probe CASCADE; CREATE SCHEMA explorer_probe;
-                CREATE TABLE explorer_probe.t (id integer PRIMARY KEY, nombre varchar(40) NOT NULL, alta timestamp, activo boolean, importe double precision); SELECT 1")
+                CREATE TABLE explorer_probe.t (id integer PRIMARY KEY, nombre varchar(40) NOT NULL,
+                alta timestamp, activo boolean, importe double precision); SELECT 1")
         Dim script = {ds.GetTableInfo("explorer_probe.t".ToIdentifier)}.CreateTablesSydadexSql
         Scalar("DROP TABLE explorer_probe.t; SELECT 1")
         ds.ExecuteNonQuery(script)

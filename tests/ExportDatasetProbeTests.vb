@@ -18,7 +18,8 @@ Public Class ExportDatasetProbeTests
 
     <Fact>
     Public Sub AChartOfAJobIsReadBackFromItsSdlAndRuns()
-        Dim chart = New ChartAction(DirectCast("CHART HEADER (TITLE 'Ciudades') SELECT ciudad, count(*) AS n FROM odbc_jobs.clientes GROUP BY ciudad".ToInstructions().Single(), ChartStatement))
+        Dim chart = New ChartAction(DirectCast(
+            "CHART HEADER (TITLE 'Ciudades') SELECT ciudad, count(*) AS n FROM odbc_jobs.clientes GROUP BY ciudad".ToInstructions().Single(), ChartStatement))
         Dim job = New JobAction With {.Name = "Chart", .Actions = {chart}}.SydadexSerialize().SydadexDeserialize(Of EngineAction)()
         Engine().Execute(job)
         Dim read = DirectCast(DirectCast(job, JobAction).Actions.Single, ChartAction)
@@ -28,9 +29,11 @@ Public Class ExportDatasetProbeTests
 
     <Fact>
     Public Sub AnExportJobWhoseCatalogFileIsMissingStopsWithCatalogNotFound()
-        Dim query As New ExportQuery With {.Name = "Madrid", .CatalogGuid = "ventas-guid", .Query = New Query(CatalogQueryTests.Catalog(), "SELECT [Cliente] FROM DATABASE [Ventas]")}
+        Dim query As New ExportQuery With {.Name = "Madrid", .CatalogGuid = "ventas-guid",
+            .Query = New Query(CatalogQueryTests.Catalog(), "SELECT [Cliente] FROM DATABASE [Ventas]")}
         Dim job As New ExportJobAction With {.OutputDirectory = Directory.CreateTempSubdirectory("export-job"), .Source = New ExportSource With {
-            .Catalogs = New List(Of FileInfo) From {New FileInfo(Path.Combine(Path.GetTempPath(), "no-such.catalog"))}, .Items = New List(Of IExportQueryBase) From {query}}}
+            .Catalogs = New List(Of FileInfo) From {New FileInfo(Path.Combine(Path.GetTempPath(), "no-such.catalog"))},
+            .Items = New List(Of IExportQueryBase) From {query}}}
         Dim read = New JobAction With {.Name = "Export", .Actions = {job}}.SydadexSerialize().SydadexDeserialize(Of EngineAction)()
         Dim ex = Assert.Throws(Of CatalogNotFoundException)(Sub() Call New EngineContext().Execute(read))
         Assert.Contains("ventas-guid", ex.Message)

@@ -27,7 +27,8 @@ Public Class JobFilesProbeTests
     <Fact>
     Public Sub ExecuteFileRunsTheCsvAndActionStatementsOfAScript()
         Dim folder = Directory.CreateTempSubdirectory("execute-file")
-        File.WriteAllText(Path.Combine(folder.FullName, "Export.sql"), "ACTION EXECUTE SQL (CODE ('SELECT 1'));" & vbLf & "CSV 'cities.csv' SELECT ciudad FROM odbc_jobs.clientes ORDER BY id;")
+        File.WriteAllText(Path.Combine(folder.FullName, "Export.sql"), "ACTION EXECUTE SQL (CODE ('SELECT 1'));" & vbLf &
+                          "CSV 'cities.csv' SELECT ciudad FROM odbc_jobs.clientes ORDER BY id;")
         Dim action As New ExecuteFileAction With {.Name = New FileInfo(Path.Combine(folder.FullName, "Export.sql"))}
         Engine().Execute(action)
         Dim csv = File.ReadAllText(Path.Combine(folder.FullName, "cities.csv"))

@@ -21,7 +21,8 @@ Public Class ScriptIndexTests
     <Theory>
     <InlineData("CREATE INDEX ON [dbo].[log$1] (c)", "CREATE INDEX [IX_log$1_c] ON [dbo].[log$1] (c)")>
     <InlineData("CREATE INDEX ON s.Docs USING gin (Body)", "CREATE INDEX [IX_Docs_Body] ON s.Docs USING gin (Body)")>
-    <InlineData("CREATE INDEX IF NOT EXISTS ON [dbo].[log$1] (c)", "IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'IX_log$1_c' AND object_id = OBJECT_ID(N'[dbo].[log$1]'))" & vbLf & "CREATE INDEX [IX_log$1_c] ON [dbo].[log$1] (c)")>
+    <InlineData("CREATE INDEX IF NOT EXISTS ON [dbo].[log$1] (c)", "IF NOT EXISTS (SELECT 1 FROM sys.indexes" &
+        " WHERE name = N'IX_log$1_c' AND object_id = OBJECT_ID(N'[dbo].[log$1]'))" & vbLf & "CREATE INDEX [IX_log$1_c] ON [dbo].[log$1] (c)")>
     Public Sub ANamelessIndexTakesItsTableNameAsItIs(sql As String, expected As String)
         Assert.Equal(expected, String.Join(vbLf, sql.Transpile()).Replace(vbCrLf, vbLf))
     End Sub
