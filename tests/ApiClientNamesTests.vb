@@ -10,12 +10,16 @@ Public Class ApiClientNamesTests
 
     ''' <summary>The CatalogUserApiService of the VB client generated for api and compiled here, for a user; the client must compile.</summary>
     Private Shared Function Client(api As ApiService) As Object
-        Dim references = AppDomain.CurrentDomain.GetAssemblies.Where(Function(a) Not a.IsDynamic AndAlso a.Location <> "").Select(Function(a) MetadataReference.CreateFromFile(a.Location))
-        Dim compilation = VisualBasicCompilation.Create("NamesClient", {VisualBasicSyntaxTree.ParseText(api.GenerateClientCode(GeneratorLanguages.VisualBasic))}, references,
-            New VisualBasicCompilationOptions(OutputKind.DynamicallyLinkedLibrary, globalImports:={"System", "System.Collections.Generic", "ValmeZo", "Sydadex.Sql"}.Select(Function(n) GlobalImport.Parse(n))))
+        Dim references = AppDomain.CurrentDomain.GetAssemblies.Where(Function(a) Not a.IsDynamic AndAlso a.Location <> "").
+            Select(Function(a) MetadataReference.CreateFromFile(a.Location))
+        Dim compilation = VisualBasicCompilation.Create("NamesClient",
+            {VisualBasicSyntaxTree.ParseText(api.GenerateClientCode(GeneratorLanguages.VisualBasic))}, references,
+            New VisualBasicCompilationOptions(OutputKind.DynamicallyLinkedLibrary,
+                globalImports:={"System", "System.Collections.Generic", "ValmeZo", "Sydadex.Sql"}.Select(Function(n) GlobalImport.Parse(n))))
         Using stream As New MemoryStream
             Assert.Empty(compilation.Emit(stream).Diagnostics.Where(Function(d) d.Severity = DiagnosticSeverity.Error).Select(Function(d) d.GetMessage))
-            Return Activator.CreateInstance(Reflection.Assembly.Load(stream.ToArray).GetType("Sydadex.API.Library.CatalogUserApiService"), api, New AuthenticatedUser With {.Username = "ana"})
+            Return Activator.CreateInstance(Reflection.Assembly.Load(stream.ToArray).GetType("Sydadex.API.Library.CatalogUserApiService"),
+                api, New AuthenticatedUser With {.Username = "ana"})
         End Using
     End Function
 
@@ -27,9 +31,12 @@ Public Class ApiClientNamesTests
     Public Sub TwoWritableResourcesOfOneEntityEachGetTheirFunctions()
         Dim root = Directory.CreateTempSubdirectory("sydadex-apinames")
         Dim catalog = New CatalogFile(ApiClientRouteTests.AuthorsCatalogFile(root, "library")).Catalog
-        Dim resource = Function(path As String, name As String, predicate As String) CType(New ApiResource With {.Path = path, .AllowGET = True, .AllowPUT = True, .AllowDELETE = True, .Table = "authors",
-            .Data = New ApiData With {.Name = name, .DirectoryKind = ApiDirectoryKind.Object, .ReferencedEntityName = "Author", .Predicate = predicate.ToExpression}}, IApiResource)
-        CType(CType(catalog.ApiResourceRoot, ApiResource).Items.Single, ApiResource).Items = {resource(":id#Number", "Author", "[Author Id] = @id"), resource("byname/:name", "AuthorByName", "[Author Name] = @name")}
+        Dim resource = Function(path As String, name As String, predicate As String) CType(New ApiResource With {.Path = path,
+            .AllowGET = True, .AllowPUT = True, .AllowDELETE = True, .Table = "authors",
+            .Data = New ApiData With {.Name = name, .DirectoryKind = ApiDirectoryKind.Object, .ReferencedEntityName = "Author",
+                .Predicate = predicate.ToExpression}}, IApiResource)
+        CType(CType(catalog.ApiResourceRoot, ApiResource).Items.Single, ApiResource).Items = {resource(":id#Number", "Author", "[Author Id] = @id"),
+            resource("byname/:name", "AuthorByName", "[Author Name] = @name")}
         Dim api As New ApiService(catalog)
         api.Catalog.DataSource.ExecuteNonQuery("INSERT INTO authors (Name) VALUES ('Borges'), ('Cortazar'), ('Onetti')", Nothing)
         Dim service = Client(api)
@@ -40,7 +47,8 @@ Public Class ApiClientNamesTests
         renamed = service.GetAuthor("1")
         renamed.Name = "Jorge Luis Borges"
         Assert.Equal("PUT executed.", CStr(service.UpdateAuthor("1", renamed)))
-        Assert.Equal("1 Jorge Luis Borges, 2 Julio Cortazar", api.Catalog.DataSource.ExecuteScalar(Of String)("SELECT group_concat(Id || ' ' || Name, ', ') FROM authors"))
+        Assert.Equal("1 Jorge Luis Borges, 2 Julio Cortazar",
+            api.Catalog.DataSource.ExecuteScalar(Of String)("SELECT group_concat(Id || ' ' || Name, ', ') FROM authors"))
         root.Delete(True)
     End Sub
 
@@ -52,10 +60,13 @@ Public Class ApiClientNamesTests
     Public Sub ArraysAndDictionariesOfAnEntityAreTypedInTheClients()
         Dim root = Directory.CreateTempSubdirectory("sydadex-apikinds")
         Dim catalog = New CatalogFile(ApiClientRouteTests.AuthorsCatalogFile(root, "library")).Catalog
-        Dim item = Function(name As String, definition As String) CType(New ApiData With {.Name = name, .Expression = definition.ToExpression(catalog)}, IApiData)
-        CType(catalog.ApiResourceRoot, ApiResource).Items = {New ApiResource With {.Path = "shelf", .AllowGET = True, .Table = "authors", .Data = New ApiData With {.Name = "Shelf", .DirectoryKind = ApiDirectoryKind.Object, .EntityName = "Shelf", .Items = {
+        Dim item = Function(name As String, definition As String) CType(New ApiData With {.Name = name,
+            .Expression = definition.ToExpression(catalog)}, IApiData)
+        CType(catalog.ApiResourceRoot, ApiResource).Items = {New ApiResource With {.Path = "shelf", .AllowGET = True, .Table = "authors",
+            .Data = New ApiData With {.Name = "Shelf", .DirectoryKind = ApiDirectoryKind.Object, .EntityName = "Shelf", .Items = {
             New ApiData With {.Name = "Names", .DirectoryKind = ApiDirectoryKind.Array, .Items = {item("Name", "[Author Name]")}},
-            New ApiData With {.Name = "Ids", .DirectoryKind = ApiDirectoryKind.Dictionary, .Expression = "[Author Name]".ToExpression(catalog), .Items = {item("Id", "[Author Id]")}}}}}}
+            New ApiData With {.Name = "Ids", .DirectoryKind = ApiDirectoryKind.Dictionary,
+                .Expression = "[Author Name]".ToExpression(catalog), .Items = {item("Id", "[Author Id]")}}}}}}
         Dim api As New ApiService(catalog)
         api.Catalog.DataSource.ExecuteNonQuery("INSERT INTO authors (Name) VALUES ('Borges'), ('Cortazar')", Nothing)
         Dim typeScript = api.GenerateClientCode(GeneratorLanguages.TypeScript)

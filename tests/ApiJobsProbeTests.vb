@@ -56,6 +56,55 @@ Public Class ApiJobsProbeTests
         End Try
     End Sub
 
+    ''' <summary>A route value that does not parse as its type (abc for :id#Number) is a route not found, not a FormatException.</summary>
+    <Fact>
+    Public Sub ARouteValueThatDoesNotParseIsARouteNotFound()
+        Assert.Throws(Of RouteNotFoundApiException)(Sub() Fixture.Api.Get("authors/abc", New AuthenticatedUser With {.Username = "ana"}))
+    End Sub
+
+    ''' <summary>The authorizations of a resource are applied: a user they do not let read it is refused as an unauthorized catalog is.</summary>
+    <Fact>
+    Public Sub AResourceRefusesAUserItsAuthorizationsDoNotAllow()
+        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
+        authors.Authorizations = {New Authorization("ana", AccessType.R)}
+        Try
+            Assert.Equal("Borges", CStr(Fixture.Api.Get("authors/1", New AuthenticatedUser With {.Username = "ana"})("Name")))
+            Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Get("authors/1", New AuthenticatedUser With {.Username = "bob"}))
+        Finally
+            authors.Authorizations = Nothing
+        End Try
+    End Sub
+
+    ''' <summary>A user a resource lets only read (R) is refused its PUT, POST and DELETE as an unauthorized catalog is.</summary>
+    <Fact>
+    Public Sub AResourceRefusesTheWritesOfAUserItLetsOnlyRead()
+        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
+        authors.Authorizations = {New Authorization("luis", AccessType.R)}
+        Try
+            Dim luis As New AuthenticatedUser With {.Username = "luis"}
+            Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Put("authors/99", New With {.Name = "Arlt"}, luis))
+            Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Post("authors", New With {.Id = 98, .Name = "Arlt"}, luis))
+            Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Delete("authors/99", luis))
+        Finally
+            authors.Authorizations = Nothing
+        End Try
+    End Sub
+
+    ''' <summary>Exists and DeleteIfExists ask as their user: one the resource lets read and write (RW) finds and deletes the row.</summary>
+    <Fact>
+    Public Sub ExistsAndDeleteIfExistsAskAsTheirUser()
+        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
+        authors.Authorizations = {New Authorization("ana", AccessType.RW)}
+        Try
+            Dim ana As New AuthenticatedUser With {.Username = "ana"}
+            Assert.True(Fixture.Api.Exists("authors/1", ana))
+            Fixture.Api.DeleteIfExists("authors/3", ana)
+            Assert.Equal(0L, CLng(Fixture.Scalar("SELECT COUNT(*) FROM authors WHERE Id = 3")))
+        Finally
+            authors.Authorizations = Nothing
+        End Try
+    End Sub
+
 End Class
 
 <Collection("ODBC database")>

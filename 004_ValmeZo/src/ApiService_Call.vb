@@ -3,7 +3,7 @@ Imports Sydadex.Sql
 
 Partial Public Class ApiService
     Public Function Exists(path As String, Optional user As AuthenticatedUser = Nothing) As Boolean
-        Return [Get](path) IsNot Nothing
+        Return [Get](path, user) IsNot Nothing
     End Function
     Public Function GetDictionary(path As String, user As AuthenticatedUser) As ObjectDictionary
         Return [Get](path, user)

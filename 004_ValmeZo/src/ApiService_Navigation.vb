@@ -14,8 +14,12 @@ Partial Public Class ApiService
             Throw New MethodNotAllowedApiException
         End If
         ' A resource whose authorizations, or a parent's, do not let the user read it (R, RW or All) is refused, as an
-        ' unauthorized catalog is.
+        ' unauthorized catalog is. A PUT, POST or DELETE needs RW or All where authorizations are set (R only reads).
         If Record.ParentResources.Any(Function(r) req.User.AnonymousIfNull.AutorizacionEfectiva(r.Authorizations).Access = AccessType.D) Then
+            Throw New CatalogNotAuthorizedException
+        End If
+        If req.Method <> HttpMethod.Get AndAlso Record.ParentResources.Any(Function(r) Not r.Authorizations.IsNullOrEmpty AndAlso
+                Not req.User.AnonymousIfNull.AutorizacionEfectiva(r.Authorizations).Access.IsIn(AccessType.RW, AccessType.All)) Then
             Throw New CatalogNotAuthorizedException
         End If
         ' Appends, so resolving the same request twice duplicates its variables. A typed value that does not parse (abc for

@@ -195,8 +195,8 @@ Public Class VisualBasicGenerator
 
 		Dim nameType As String
 
-		' Only GET returns the entity type; the other methods return the String from the base
-		' call.
+		' GET returns the entity type (an array of it, or the type of a value resource's value, below); the other
+		' methods return the String from the base call.
 		If met = HttpMethod.Get Then
 			nameType = nameEntity
 		Else
