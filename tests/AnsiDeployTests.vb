@@ -23,23 +23,42 @@ Partial Public Class DeployTests
         Assert.Equal(1L, CLng(Scalar("SELECT count(*) FROM pg_indexes WHERE schemaname = 'deploy_ansi' AND indexname = 'ix_regions_name'")))
     End Sub
 
+    <Theory>
+    <InlineData("CREATE TABLE IF NOT EXISTS")>
+    <InlineData("CREATE OR ALTER TABLE")>
+    Public Sub ATableWithABusinessKeyWrittenUnquotedDeploysTwice(create As String)
+        Scalar("DROP SCHEMA IF EXISTS deploy_bk CASCADE; CREATE SCHEMA deploy_bk; SELECT 1")
+        Dim p = NewProject(Source(), New Dictionary(Of String, String) From {
+            {"Tables/Clientes.sql", create & " deploy_bk.Clientes (Id int PRIMARY KEY, Nombre varchar(20) BUSINESS KEY);"}})
+        For Each time In {1, 2}
+            Dim deploy As New DeployProjectAction(p)
+            p.CreateEngineContext().Execute(deploy)
+            Assert.Equal(ActionStatus.Correct, deploy.Status)
+        Next
+        Assert.Equal("nombre", CStr(Scalar("SELECT column_name FROM information_schema.constraint_column_usage " &
+                                           "WHERE table_schema = 'deploy_bk' AND constraint_name = 'BK_Clientes'")))
+    End Sub
+
     <Fact>
     Public Sub ACatalogWithATableAnIndexAndAViewDeploysAgainWithOneMoreColumn()
         Scalar("DROP SCHEMA IF EXISTS deploy_catalog CASCADE; CREATE SCHEMA deploy_catalog; SELECT 1")
         Dim table As New CommonTable("deploy_catalog", "Regions") With {.PkColumns = {"Id"},
             .Indexes = {New TableIndex With {.Name = "IX_Regions_Name", .Column = "Name", .ColumnsCount = 1}}}
-        Dim view As New CommonTable("deploy_catalog", "RegionNames") With {.IsView = True, .SydadexSqlView = "SELECT Name FROM deploy_catalog.Regions".ToSydadexConsulta}
+        Dim view As New CommonTable("deploy_catalog", "RegionNames") With {.IsView = True,
+            .SydadexSqlView = "SELECT Name FROM deploy_catalog.Regions".ToSydadexConsulta}
         Dim columns As New List(Of ITableColumn) From {
             New CommonTableColumn With {.Name = "Id", .DataType = "int", .Table = table},
             New CommonTableColumn With {.Name = "Name", .DataType = "varchar(50)", .IsNullable = True, .Table = table}}
         For Each extra In {Nothing, New CommonTableColumn With {.Name = "City", .DataType = "varchar(50)", .IsNullable = True, .Table = table}}
             If extra IsNot Nothing Then columns.Add(extra)
             table.TableColumns = columns.ToArray
-            Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi, .Tables = New List(Of ITable) From {table, view}}, Source())
+            Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi,
+                .Tables = New List(Of ITable) From {table, view}}, Source())
             Engine().Execute(deploy)
             Assert.Equal(ActionStatus.Correct, deploy.Status)
         Next
-        Assert.Equal("id name city", CStr(Scalar("SELECT string_agg(column_name, ' ' ORDER BY ordinal_position) FROM information_schema.columns WHERE table_schema = 'deploy_catalog' AND table_name = 'regions'")))
+        Assert.Equal("id name city", CStr(Scalar("SELECT string_agg(column_name, ' ' ORDER BY ordinal_position) FROM information_schema.columns " &
+                                                 "WHERE table_schema = 'deploy_catalog' AND table_name = 'regions'")))
         Assert.Equal(1L, CLng(Scalar("SELECT count(*) FROM pg_indexes WHERE schemaname = 'deploy_catalog' AND indexname = 'ix_regions_name'")))
         Assert.Equal(1L, CLng(Scalar("SELECT count(*) FROM information_schema.views WHERE table_schema = 'deploy_catalog' AND table_name = 'regionnames'")))
     End Sub
@@ -56,14 +75,17 @@ Partial Public Class DeployTests
 
     <Fact>
     Public Sub CatalogIndexAndViewStepsWriteSqlServersForms()
-        Dim unreachable As New DatasourceGeneric With {.Name = "unreachable", .ConnectionString = "Driver={No such driver}", .Dialect = SqlDialect.SqlServer2000}
+        Dim unreachable As New DatasourceGeneric With {.Name = "unreachable", .ConnectionString = "Driver={No such driver}",
+            .Dialect = SqlDialect.SqlServer2000}
         Dim table As New CommonTable("dwh", "Regions")
         Dim view As New CommonTable("dwh", "RegionNames") With {.IsView = True, .SydadexSqlView = "SELECT Name FROM dwh.Regions".ToSydadexConsulta}
-        Dim steps As New List(Of DeployCatalogStepAction) From {New DeployCatalogTableIndex(table, New TableIndex With {.Name = "IX_Name", .Column = "Name", .ColumnsCount = 1}), New DeployCatalogViewAction(view)}
+        Dim steps As New List(Of DeployCatalogStepAction) From {
+            New DeployCatalogTableIndex(table, New TableIndex With {.Name = "IX_Name", .Column = "Name", .ColumnsCount = 1}), New DeployCatalogViewAction(view)}
         For Each [step] In steps
             Assert.ThrowsAny(Of Exception)(Sub() unreachable.NewEngineContext().Execute([step]))
         Next
-        Assert.Equal({"IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'IX_Name' AND object_id = OBJECT_ID(N'[dwh].[Regions]'))" & vbLf & "CREATE INDEX IX_Name ON dwh.Regions(Name)",
+        Assert.Equal({"IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'IX_Name' AND object_id = OBJECT_ID(N'[dwh].[Regions]'))" & vbLf &
+                      "CREATE INDEX IX_Name ON dwh.Regions(Name)",
                       "CREATE OR ALTER VIEW dwh.RegionNames AS" & vbLf & "SELECT Name FROM dwh.Regions"},
                      steps.Select(Function(s) Assert.Single(s.SydadexSqlRequests).SQL.Replace(vbCrLf, vbLf)))
     End Sub

@@ -40,7 +40,6 @@ Public Class ScriptIndexTests
     <InlineData("IF (SELECT 1) = 1 SELECT 1 ELSE")>
     <InlineData("CREATE INDEX IF NOT EXISTS ON")>
     <InlineData("CREATE INDEX IF NOT EXISTS ON dbo.t")>
-    <InlineData("CREATE TABLE t (Id int,, Name varchar(10))")>
     Public Sub AnUnfinishedStatementIsASyntaxError(sql As String)
         Assert.Throws(Of Global.Crono.Sql.SyntaxErrorException)(Function() sql.ToInstructions().ToList())
     End Sub

@@ -37,13 +37,37 @@ Public Class ScriptSplitTests
         Dim script As New ExecuteTelviZoCodeAction(create & " split_view.v AS WITH c AS (SELECT 1 AS a) SELECT a FROM c", "Views", Nothing)
         Engine().Execute(script)
         Assert.Equal(ActionStatus.Correct, script.Status)
-        Dim view As New CommonTable("split_view", "w") With {.IsView = True, .SydadexSqlView = "WITH c AS (SELECT a FROM split_view.v) SELECT a FROM c".ToSydadexConsulta}
-        Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi, .Tables = New List(Of ITable) From {view}}, Source())
+        Dim view As New CommonTable("split_view", "w") With {.IsView = True,
+            .SydadexSqlView = "WITH c AS (SELECT a FROM split_view.v) SELECT a FROM c".ToSydadexConsulta}
+        Dim deploy As New DeployCatalogAction(New CommonCatalog With {.DataSource = Source(), .Dialect = SqlDialect.Ansi,
+            .Tables = New List(Of ITable) From {view}}, Source())
         Engine().Execute(deploy)
         Assert.Equal(ActionStatus.Correct, deploy.Status)
         Assert.Equal(1, CInt(Scalar("SELECT a FROM split_view.w")))
         ' The catalog's form, as SQL Server's T-SQL.
-        Assert.Equal("CREATE OR ALTER VIEW dbo.w AS WITH c AS (SELECT 1 AS a) SELECT a FROM c", Assert.Single("CREATE OR REPLACE VIEW dbo.w WITH c AS (SELECT 1 AS a) SELECT a FROM c".Transpile()))
+        Assert.Equal("CREATE OR ALTER VIEW dbo.w AS WITH c AS (SELECT 1 AS a) SELECT a FROM c",
+                     Assert.Single("CREATE OR REPLACE VIEW dbo.w WITH c AS (SELECT 1 AS a) SELECT a FROM c".Transpile()))
+    End Sub
+
+    <Fact>
+    Public Sub ADoBlockWithTheStatementsOfItsDollarQuotedBodyIsOneStatement()
+        Scalar("DROP SCHEMA IF EXISTS split_do CASCADE; CREATE SCHEMA split_do; SELECT 1")
+        Dim script As New ExecuteTelviZoCodeAction("DO $$ BEGIN CREATE TABLE split_do.t (id int); INSERT INTO split_do.t VALUES (1); END $$;",
+                                                   "Load.sql", Nothing)
+        Engine().Execute(script)
+        Assert.Equal(ActionStatus.Correct, script.Status)
+        Assert.Equal(1L, CLng(Scalar("SELECT count(*) FROM split_do.t")))
+    End Sub
+
+    <Fact>
+    Public Sub AFunctionWithATaggedDollarBodyEndsAtItsSemicolonAndTheQueryAfterItGivesItsRows()
+        Scalar("DROP SCHEMA IF EXISTS split_fn CASCADE; CREATE SCHEMA split_fn; SELECT 1")
+        Dim script As New ExecuteTelviZoCodeAction("CREATE FUNCTION split_fn.Next(x int) RETURNS int LANGUAGE plpgsql AS $fn$" & vbLf &
+                                                   "BEGIN IF x > 0 THEN RETURN x + 1; END IF; RETURN 0; END; $fn$;" & vbLf &
+                                                   "SELECT split_fn.Next(1) AS v;", "Load.sql", Nothing)
+        Engine().Execute(script)
+        Assert.Equal(ActionStatus.Correct, script.Status)
+        Assert.Equal(2, CInt(Assert.Single(script.Tables).Rows(0)("v")))
     End Sub
 
     <Theory>

@@ -215,7 +215,12 @@ Namespace Global.Sydadex.Sql
             Dim adds = ColumnDefinitions.Where(Function(c) Not c.PrimaryKey).Select(Function(c) If(SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi,
                 $"ALTER TABLE {name} ADD COLUMN IF NOT EXISTS {ColumnTexts(c)}",
                 $"IF COL_LENGTH(N'{Main.FullName.Replace("'", "''")}', N'{c.ColumnName.Replace("'", "''")}') IS NULL ALTER TABLE {name} ADD {ColumnTexts(c)}"))
-            Return MyBase.Transpile(context).Concat(adds.Select(Function(a) SqlTextAdapter.Adapt(AutoIncrement(a, context), context))).ToList
+            Return MyBase.Transpile(context).Concat(
+                adds.Select(Function(a) SqlTextAdapter.Adapt(AutoIncrement(WithoutBusinessKey(a), context), context))).ToList
+        End Function
+
+        Private Shared Function WithoutBusinessKey(text As String) As String
+            Return Regex.Replace(text, "\s+BUSINESS\s+KEY\b", String.Empty, RegexOptions.IgnoreCase)
         End Function
 
         Private Shared Function AutoIncrement(text As String, context As Object) As String
@@ -225,7 +230,7 @@ Namespace Global.Sydadex.Sql
         Protected Overrides Function TranspileText(text As String, context As Object) As String
             text = AutoIncrement(Regex.Replace(text, "^CREATE\s+OR\s+ALTER\s+TABLE\s+", "CREATE TABLE IF NOT EXISTS ", RegexOptions.IgnoreCase), context)
             Dim bk = ColumnDefinitions.Where(Function(c) c.IsBusinessKey).ToList
-            text = Regex.Replace(text, "\s+BUSINESS\s+KEY\b", String.Empty, RegexOptions.IgnoreCase)
+            text = WithoutBusinessKey(text)
             If bk.Count > 0 Then
                 Dim close = text.LastIndexOf(")"c)
                 If close > 0 Then

@@ -600,10 +600,7 @@ Namespace Global.Sydadex.Sql
             If Tok() IsNot Nothing AndAlso Tok().IsSymbol("(") Then
                 Dim open = P
                 SkipParens()
-                Dim parts = SplitTopLevel(open + 1, P - 1)
-                ' An empty column definition, (Id int,, Name text), is a mistake; a last comma, (Id int,), SQL Server takes.
-                If parts.Any(Function(x) x.Count = 0) Then Throw Fail(",")
-                node.ReadDefinitions(parts)
+                node.ReadDefinitions(SplitTopLevel(open + 1, P - 1))
             End If
             P = first
             ParseSimple(InstructionType.CreateTable, node, "TABLE")

@@ -224,7 +224,7 @@ Namespace Global.Sydadex.Sql
                            "AND k.CONSTRAINT_NAME = tc.CONSTRAINT_NAME AND k.TABLE_NAME = tc.TABLE_NAME) AS ColumnName " &
                            "FROM INFORMATION_SCHEMA.TABLE_CONSTRAINTS tc WHERE NOT EXISTS (SELECT 1 FROM INFORMATION_SCHEMA.CHECK_CONSTRAINTS ck " &
                            "WHERE ck.CONSTRAINT_SCHEMA = tc.CONSTRAINT_SCHEMA AND ck.CONSTRAINT_NAME = tc.CONSTRAINT_NAME " &
-                           "AND ck.CHECK_CLAUSE LIKE '% IS NOT NULL')"
+                           "AND ck.CONSTRAINT_NAME LIKE '%_not_null' AND ck.CHECK_CLAUSE LIKE '% IS NOT NULL')"
                 Case "constraintscolumns"
                     Return "SELECT k.CONSTRAINT_CATALOG AS DatabaseName, k.CONSTRAINT_SCHEMA AS SchemaName, k.CONSTRAINT_NAME AS ConstraintName, " &
                            "k.TABLE_SCHEMA AS TableSchemaName, k.TABLE_NAME AS TableName, k.COLUMN_NAME AS ColumnName, k.ORDINAL_POSITION AS Position " &
