@@ -14,12 +14,14 @@ Public Class SettingsProbeTests
     <Fact>
     Public Sub ANamedSourceFindsItsSavedConnectionBesideOneWithoutAName()
         Dim before = Config.Common.Connections
-        Config.Common.Connections = {New DatasourceGeneric With {.ConnectionString = "DSN=x"}, New DatasourceGeneric With {.Name = "pg", .Dialect = SqlDialect.Ansi, .ConnectionString = "DSN=pg"}}
+        Config.Common.Connections = {New DatasourceGeneric With {.ConnectionString = "DSN=x"},
+                                     New DatasourceGeneric With {.Name = "pg", .Dialect = SqlDialect.Ansi, .ConnectionString = "DSN=pg"}}
         Config.Common.Save()
         Config.Reload()
         Try
             Assert.Equal(SqlDialect.Ansi, New DatasourceNamed With {.DatasourceName = "pg"}.ActualDialect)
-            Assert.Equal(String.Format(Language.Literals.DataBaseConnectionNotExistsParameter, "nope"), New DatasourceNamed With {.DatasourceName = "nope"}.TestConnection().Message)
+            Assert.Equal(String.Format(Language.Literals.DataBaseConnectionNotExistsParameter, "nope"),
+                         New DatasourceNamed With {.DatasourceName = "nope"}.TestConnection().Message)
         Finally
             Config.Common.Connections = before
             Config.Common.Save()

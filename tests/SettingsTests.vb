@@ -24,7 +24,8 @@ Public Class CalendasClientTests
                  For i = 1 To 3
                      Dim context = listener.GetContext()
                      seen.Add($"{context.Request.HttpMethod} {context.Request.Url.AbsolutePath} {context.Request.Headers("Authorization")}")
-                     Dim body = Text.Encoding.UTF8.GetBytes(If(context.Request.Url.AbsolutePath.EndsWith("/raw"), "raw event", New JsonMessage("ok").JsonSerialize))
+                     Dim body = Text.Encoding.UTF8.GetBytes(If(context.Request.Url.AbsolutePath.EndsWith("/raw"), "raw event",
+                                                               New JsonMessage("ok").JsonSerialize))
                      context.Response.OutputStream.Write(body, 0, body.Length)
                      context.Response.Close()
                  Next
@@ -76,7 +77,8 @@ Public Class MachineSettingsTests
         Dim proxy As New TcpListener(IPAddress.Loopback, 0)
         Dim asked = FirstRequestLine(proxy)
         Dim before = Config.Common.Environment
-        Config.Common.Environment = New EngineContext With {.Proxy = New NetworkProxy With {.ProxyType = ProxyTypes.Proxy, .Address = "http://127.0.0.1", .Port = DirectCast(proxy.LocalEndpoint, IPEndPoint).Port}}
+        Config.Common.Environment = New EngineContext With {.Proxy = New NetworkProxy With {
+            .ProxyType = ProxyTypes.Proxy, .Address = "http://127.0.0.1", .Port = DirectCast(proxy.LocalEndpoint, IPEndPoint).Port}}
         Try
             Config.Common.Init()
 
@@ -86,6 +88,39 @@ Public Class MachineSettingsTests
             Config.Common.Environment = before
             Config.Common.Init()
             proxy.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TwentyHyperlinkCallsToAKeepAliveServerLeaveAtMostOneConnectionOpen()
+        Dim server As New TcpListener(IPAddress.Loopback, 0)
+        server.Start()
+        Dim open = 0
+        Dim answer = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: 2" & vbCrLf & vbCrLf & "ok")
+        Task.Run(Sub()
+                     While True
+                         Dim accepted = server.AcceptTcpClient()
+                         Threading.Interlocked.Increment(open)
+                         Task.Run(Sub()
+                                      Using client = accepted, stream = client.GetStream(), reader As New StreamReader(stream)
+                                          Dim line = reader.ReadLine()
+                                          While line IsNot Nothing
+                                              If line = "" Then stream.Write(answer, 0, answer.Length)
+                                              line = reader.ReadLine()
+                                          End While
+                                      End Using
+                                      Threading.Interlocked.Decrement(open)
+                                  End Sub)
+                     End While
+                 End Sub)
+        Try
+            Dim url As New Uri($"http://127.0.0.1:{DirectCast(server.LocalEndpoint, IPEndPoint).Port}/refresh")
+            For i = 1 To 20
+                Assert.Equal("ok", url.GetAsync().Result.Content.ReadAsStringAsync().Result)
+            Next
+            Assert.True(Threading.SpinWait.SpinUntil(Function() open <= 1, 5000), $"{open} connections open")
+        Finally
+            server.Stop()
         End Try
     End Sub
 

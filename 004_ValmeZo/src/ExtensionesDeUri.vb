@@ -615,15 +615,15 @@ Public Module ExtensionesDeUri
     Public Function Redirection302(uri As Uri) As Uri
         ' Automatic redirects are off so the 302 itself reaches this code. Only 302 (Found) yields
         ' a target; a 301 falls into the throw branch, and any 2xx returns Nothing.
-        Dim client = ClientFor(uri, False)
-        Dim resp = client.GetAsync(uri).Result
-        If resp.StatusCode = Net.HttpStatusCode.Found Then
-            Return resp.Headers.Location
-        ElseIf resp.IsSuccessStatusCode Then
-            Return Nothing
-        Else
-            Throw resp.Exception
-        End If
+        Using client = ClientFor(uri, False), resp = client.GetAsync(uri).Result
+            If resp.StatusCode = Net.HttpStatusCode.Found Then
+                Return resp.Headers.Location
+            ElseIf resp.IsSuccessStatusCode Then
+                Return Nothing
+            Else
+                Throw resp.Exception
+            End If
+        End Using
     End Function
 
     <Extension()>
@@ -691,42 +691,48 @@ Public Module ExtensionesDeUri
 
     <Extension()>
     Public Function PostGhaphQL(uri As Uri, token As String, query As String, Optional variables As String = Nothing) As JsonElement
-        Dim client = ClientFor(uri)
-        client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.UserAgent, "Sydadex")
-        client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.Authorization, $"Bearer {token}".NoTranslate)
-        Dim dic As New Dictionary(Of String, String) From {{"query", query}}
-        If variables IsNot Nothing Then
-            dic.Add("variables", variables)
-        End If
-        Dim content As StringContent = JsonSerialize(dic).ToStringContent(MimeType.applicationJson, Nothing)
+        Using client = ClientFor(uri)
+            client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.UserAgent, "Sydadex")
+            client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.Authorization, $"Bearer {token}".NoTranslate)
+            Dim dic As New Dictionary(Of String, String) From {{"query", query}}
+            If variables IsNot Nothing Then
+                dic.Add("variables", variables)
+            End If
+            Dim content As StringContent = JsonSerialize(dic).ToStringContent(MimeType.applicationJson, Nothing)
 
-        Dim resp = client.PostAsync(uri.ToString, content).Result
-        If resp.IsSuccessStatusCode Then
-            Return resp.StringContent.ToJsonElement
-        Else
-            Throw resp.Exception
-        End If
+            Dim resp = client.PostAsync(uri.ToString, content).Result
+            If resp.IsSuccessStatusCode Then
+                Return resp.StringContent.ToJsonElement
+            Else
+                Throw resp.Exception
+            End If
+        End Using
     End Function
 
     <Extension()>
     Public Async Function PostFormUrlEncodedAsync(Of T)(uri As Uri, dic As Dictionary(Of String, String)) As Task(Of T)
 
-        Dim client = ClientFor(uri)
-        Dim req = New HttpRequestMessage(HttpMethod.Post, uri.ToString) With {.Content = New FormUrlEncodedContent(dic)}
-        Dim resp As HttpResponseMessage = Await client.SendAsync(req).ConfigureAwait(False)
-        Dim sRecordings As String = Await resp.Content.ReadAsStringAsync().ConfigureAwait(False)
-        Return sRecordings.JsonDeserialize(Of T)
+        Using client = ClientFor(uri)
+            Dim req = New HttpRequestMessage(HttpMethod.Post, uri.ToString) With {.Content = New FormUrlEncodedContent(dic)}
+            Dim resp As HttpResponseMessage = Await client.SendAsync(req).ConfigureAwait(False)
+            Dim sRecordings As String = Await resp.Content.ReadAsStringAsync().ConfigureAwait(False)
+            Return sRecordings.JsonDeserialize(Of T)
+        End Using
     End Function
 
     <Extension>
     Public Async Function PostAsync(uri As Uri, Optional content As HttpContent = Nothing) As Task(Of HttpResponseMessage)
         ' A null content is replaced by an empty body.
-        Return Await ClientFor(uri).PostAsync(uri, content.IfIsNull(New StringContent(String.Empty)))
+        Using client = ClientFor(uri)
+            Return Await client.PostAsync(uri, content.IfIsNull(New StringContent(String.Empty)))
+        End Using
     End Function
 
     <Extension>
     Public Async Function GetAsync(uri As Uri) As Task(Of HttpResponseMessage)
-        Return Await ClientFor(uri).GetAsync(uri)
+        Using client = ClientFor(uri)
+            Return Await client.GetAsync(uri)
+        End Using
     End Function
 
 #Region "HTTP"
@@ -746,11 +752,11 @@ Public Module ExtensionesDeUri
     End Function
 
     Private Function Send(uri As Uri, method As HttpMethod, content As HttpContent, authHeader As String, msTimeout As Integer) As HttpResponseMessage
-        Using request As New HttpRequestMessage(method, uri)
+        Using request As New HttpRequestMessage(method, uri), client = ClientFor(uri)
             request.Content = content
             If Not String.IsNullOrEmpty(authHeader) Then request.Headers.TryAddWithoutValidation("Authorization", authHeader)
             Using cts = If(msTimeout > 0, New Threading.CancellationTokenSource(msTimeout), New Threading.CancellationTokenSource())
-                Return ClientFor(uri).SendAsync(request, HttpCompletionOption.ResponseContentRead, cts.Token).GetAwaiter().GetResult()
+                Return client.SendAsync(request, HttpCompletionOption.ResponseContentRead, cts.Token).GetAwaiter().GetResult()
             End Using
         End Using
     End Function
@@ -860,11 +866,11 @@ Public Module ExtensionesDeUri
 
     Private Function DownloadBytesOf(uri As Uri, authHeader As String, progress As DownloadProgress, msTimeout As Integer) As Byte()
         If uri.IsFile Then Return File.ReadAllBytes(uri.LocalPath)
-        Using request As New HttpRequestMessage(HttpMethod.Get, uri)
+        Using request As New HttpRequestMessage(HttpMethod.Get, uri), client = ClientFor(uri)
             If Not String.IsNullOrEmpty(authHeader) Then request.Headers.TryAddWithoutValidation("Authorization", authHeader)
             Try
                 Using cts = If(msTimeout > 0, New Threading.CancellationTokenSource(msTimeout), New Threading.CancellationTokenSource())
-                    Using response = ClientFor(uri).SendAsync(request, HttpCompletionOption.ResponseHeadersRead, cts.Token).GetAwaiter().GetResult()
+                    Using response = client.SendAsync(request, HttpCompletionOption.ResponseHeadersRead, cts.Token).GetAwaiter().GetResult()
                         If Not response.IsSuccessStatusCode Then Throw New SydadexWebException(response, response.Content.ReadAsStringAsync().GetAwaiter().GetResult())
                         Dim total = If(response.Content.Headers.ContentLength, 0L)
                         Using source = response.Content.ReadAsStream(cts.Token), target As New MemoryStream
