@@ -615,15 +615,16 @@ Public Module ExtensionesDeUri
     Public Function Redirection302(uri As Uri) As Uri
         ' Automatic redirects are off so the 302 itself reaches this code. Only 302 (Found) yields
         ' a target; a 301 falls into the throw branch, and any 2xx returns Nothing.
-        Using client = ClientFor(uri, False), resp = client.GetAsync(uri).Result
-            If resp.StatusCode = Net.HttpStatusCode.Found Then
-                Return resp.Headers.Location
-            ElseIf resp.IsSuccessStatusCode Then
-                Return Nothing
-            Else
-                Throw resp.Exception
-            End If
-        End Using
+        Dim client = ClientFor(uri, False)
+        Dim resp = client.GetAsync(uri).Result
+        client.Dispose()
+        If resp.StatusCode = Net.HttpStatusCode.Found Then
+            Return resp.Headers.Location
+        ElseIf resp.IsSuccessStatusCode Then
+            Return Nothing
+        Else
+            Throw resp.Exception
+        End If
     End Function
 
     <Extension()>
@@ -691,33 +692,33 @@ Public Module ExtensionesDeUri
 
     <Extension()>
     Public Function PostGhaphQL(uri As Uri, token As String, query As String, Optional variables As String = Nothing) As JsonElement
-        Using client = ClientFor(uri)
-            client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.UserAgent, "Sydadex")
-            client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.Authorization, $"Bearer {token}".NoTranslate)
-            Dim dic As New Dictionary(Of String, String) From {{"query", query}}
-            If variables IsNot Nothing Then
-                dic.Add("variables", variables)
-            End If
-            Dim content As StringContent = JsonSerialize(dic).ToStringContent(MimeType.applicationJson, Nothing)
+        Dim client = ClientFor(uri)
+        client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.UserAgent, "Sydadex")
+        client.DefaultRequestHeaders.Add(Net.HttpRequestHeader.Authorization, $"Bearer {token}".NoTranslate)
+        Dim dic As New Dictionary(Of String, String) From {{"query", query}}
+        If variables IsNot Nothing Then
+            dic.Add("variables", variables)
+        End If
+        Dim content As StringContent = JsonSerialize(dic).ToStringContent(MimeType.applicationJson, Nothing)
 
-            Dim resp = client.PostAsync(uri.ToString, content).Result
-            If resp.IsSuccessStatusCode Then
-                Return resp.StringContent.ToJsonElement
-            Else
-                Throw resp.Exception
-            End If
-        End Using
+        Dim resp = client.PostAsync(uri.ToString, content).Result
+        client.Dispose()
+        If resp.IsSuccessStatusCode Then
+            Return resp.StringContent.ToJsonElement
+        Else
+            Throw resp.Exception
+        End If
     End Function
 
     <Extension()>
     Public Async Function PostFormUrlEncodedAsync(Of T)(uri As Uri, dic As Dictionary(Of String, String)) As Task(Of T)
 
-        Using client = ClientFor(uri)
-            Dim req = New HttpRequestMessage(HttpMethod.Post, uri.ToString) With {.Content = New FormUrlEncodedContent(dic)}
-            Dim resp As HttpResponseMessage = Await client.SendAsync(req).ConfigureAwait(False)
-            Dim sRecordings As String = Await resp.Content.ReadAsStringAsync().ConfigureAwait(False)
-            Return sRecordings.JsonDeserialize(Of T)
-        End Using
+        Dim client = ClientFor(uri)
+        Dim req = New HttpRequestMessage(HttpMethod.Post, uri.ToString) With {.Content = New FormUrlEncodedContent(dic)}
+        Dim resp As HttpResponseMessage = Await client.SendAsync(req).ConfigureAwait(False)
+        Dim sRecordings As String = Await resp.Content.ReadAsStringAsync().ConfigureAwait(False)
+        client.Dispose()
+        Return sRecordings.JsonDeserialize(Of T)
     End Function
 
     <Extension>
