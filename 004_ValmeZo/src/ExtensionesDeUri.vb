@@ -617,6 +617,7 @@ Public Module ExtensionesDeUri
         ' a target; a 301 falls into the throw branch, and any 2xx returns Nothing.
         Dim client = ClientFor(uri, False)
         Dim resp = client.GetAsync(uri).Result
+        client.Dispose()
         If resp.StatusCode = Net.HttpStatusCode.Found Then
             Return resp.Headers.Location
         ElseIf resp.IsSuccessStatusCode Then
@@ -701,6 +702,7 @@ Public Module ExtensionesDeUri
         Dim content As StringContent = JsonSerialize(dic).ToStringContent(MimeType.applicationJson, Nothing)
 
         Dim resp = client.PostAsync(uri.ToString, content).Result
+        client.Dispose()
         If resp.IsSuccessStatusCode Then
             Return resp.StringContent.ToJsonElement
         Else
@@ -715,18 +717,23 @@ Public Module ExtensionesDeUri
         Dim req = New HttpRequestMessage(HttpMethod.Post, uri.ToString) With {.Content = New FormUrlEncodedContent(dic)}
         Dim resp As HttpResponseMessage = Await client.SendAsync(req).ConfigureAwait(False)
         Dim sRecordings As String = Await resp.Content.ReadAsStringAsync().ConfigureAwait(False)
+        client.Dispose()
         Return sRecordings.JsonDeserialize(Of T)
     End Function
 
     <Extension>
     Public Async Function PostAsync(uri As Uri, Optional content As HttpContent = Nothing) As Task(Of HttpResponseMessage)
         ' A null content is replaced by an empty body.
-        Return Await ClientFor(uri).PostAsync(uri, content.IfIsNull(New StringContent(String.Empty)))
+        Using client = ClientFor(uri)
+            Return Await client.PostAsync(uri, content.IfIsNull(New StringContent(String.Empty)))
+        End Using
     End Function
 
     <Extension>
     Public Async Function GetAsync(uri As Uri) As Task(Of HttpResponseMessage)
-        Return Await ClientFor(uri).GetAsync(uri)
+        Using client = ClientFor(uri)
+            Return Await client.GetAsync(uri)
+        End Using
     End Function
 
 #Region "HTTP"
@@ -746,11 +753,11 @@ Public Module ExtensionesDeUri
     End Function
 
     Private Function Send(uri As Uri, method As HttpMethod, content As HttpContent, authHeader As String, msTimeout As Integer) As HttpResponseMessage
-        Using request As New HttpRequestMessage(method, uri)
+        Using request As New HttpRequestMessage(method, uri), client = ClientFor(uri)
             request.Content = content
             If Not String.IsNullOrEmpty(authHeader) Then request.Headers.TryAddWithoutValidation("Authorization", authHeader)
             Using cts = If(msTimeout > 0, New Threading.CancellationTokenSource(msTimeout), New Threading.CancellationTokenSource())
-                Return ClientFor(uri).SendAsync(request, HttpCompletionOption.ResponseContentRead, cts.Token).GetAwaiter().GetResult()
+                Return client.SendAsync(request, HttpCompletionOption.ResponseContentRead, cts.Token).GetAwaiter().GetResult()
             End Using
         End Using
     End Function
@@ -860,11 +867,11 @@ Public Module ExtensionesDeUri
 
     Private Function DownloadBytesOf(uri As Uri, authHeader As String, progress As DownloadProgress, msTimeout As Integer) As Byte()
         If uri.IsFile Then Return File.ReadAllBytes(uri.LocalPath)
-        Using request As New HttpRequestMessage(HttpMethod.Get, uri)
+        Using request As New HttpRequestMessage(HttpMethod.Get, uri), client = ClientFor(uri)
             If Not String.IsNullOrEmpty(authHeader) Then request.Headers.TryAddWithoutValidation("Authorization", authHeader)
             Try
                 Using cts = If(msTimeout > 0, New Threading.CancellationTokenSource(msTimeout), New Threading.CancellationTokenSource())
-                    Using response = ClientFor(uri).SendAsync(request, HttpCompletionOption.ResponseHeadersRead, cts.Token).GetAwaiter().GetResult()
+                    Using response = client.SendAsync(request, HttpCompletionOption.ResponseHeadersRead, cts.Token).GetAwaiter().GetResult()
                         If Not response.IsSuccessStatusCode Then Throw New SydadexWebException(response, response.Content.ReadAsStringAsync().GetAwaiter().GetResult())
                         Dim total = If(response.Content.Headers.ContentLength, 0L)
                         Using source = response.Content.ReadAsStream(cts.Token), target As New MemoryStream
