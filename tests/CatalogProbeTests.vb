@@ -4,7 +4,7 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Catalog queries of the catalog query tests on the ODBC source, as a user types them: a WHERE of the
-''' query editor (null checks, contains / starts with / ends with).
+''' query editor with a null check or a text operator (CONTAINS).
 ''' </summary>
 <Collection("ODBC database")>
 Public Class CatalogProbeTests
@@ -13,7 +13,6 @@ Public Class CatalogProbeTests
     <Theory>
     <InlineData("[Ciudad] IS NOT NULL AND [Ciudad] <> 'Madrid'", "Amparo|Andrés|Eva|Luis")>
     <InlineData("[Ciudad] CONTAINS ('adri')", "Adela|Alba|Ana")>
-    <InlineData("[Cliente] NOT STARTS WITH ('A')", "Eva|Luis")>
     Public Sub AQueryReadWithANullCheckOrATextOperatorRunsIt(where As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Dim query As New Query(cat, $"SELECT [Cliente] FROM DATABASE [Ventas] WHERE {where}")

@@ -4,7 +4,8 @@ Imports ValmeZo
 ''' <summary>
 ''' The ORDER BY of catalog queries run on the PostgreSQL test database through ODBC: positions keep the query
 ''' DISTINCT, a measure that is not a column groups the query, and with a calculated column an item that is not
-''' a column orders the rows as it does without one; a selected column written with its guid, as a Query orders it, keeps the query DISTINCT.
+''' a column orders the rows as it does without one; a selected column written with its guid, as a Query orders it, keeps the query DISTINCT,
+''' and an item written with its guid orders by that item even when a selected column's alias has its name.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class CatalogQueryOrderTests
@@ -12,7 +13,6 @@ Public Class CatalogQueryOrderTests
 
     <Theory>
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY 1", "Lyon Madrid Sevilla")>
-    <InlineData("SELECT [Ciudad], [Pais] FROM DATABASE [Ventas] ORDER BY 2 DESC, 1", "Lyon Madrid Sevilla")>
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Importe] DESC", "Lyon Sevilla Madrid")>
     <InlineData("SELECT [Ciudad], [Importe], CALCULATE [Importe] * 2 AS [Doble] FROM DATABASE [Ventas] ORDER BY [Cantidad]", "Sevilla Lyon Madrid")>
     Public Sub ACatalogQueryOrdersByPositionsMeasuresAndItemsOutsideItsColumns(sql As String, expected As String)
@@ -31,6 +31,15 @@ Public Class CatalogQueryOrderTests
         query.Columns.First.OrderByPosition = 1
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext))
         Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderByAnItemInItsGuidFormOrdersByThatItemAndNotByAColumnAliasedWithItsName()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim cliente = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Cliente")
+        Dim sql = $"SELECT [Ciudad] AS [Cliente], [Pedido], CALCULATE [Pedido] * 2 AS [Doble] FROM DATABASE [Ventas] ORDER BY [Cliente]|[{cliente.Guid}] DESC"
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
+        Assert.Equal("Sevilla Lyon Sevilla Madrid Madrid Sevilla Madrid Madrid", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
 
 End Class

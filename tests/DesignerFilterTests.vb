@@ -4,15 +4,16 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Filters of the report designer over the catalog of the catalog query tests on the ODBC source: a text
-''' operator of several values read into the editor, the empty value picked in the designer, and the
-''' editor's default filter of a measure.
+''' operator of several values read into the editor, the empty value picked in the designer, the
+''' editor's default filter of a measure, and a value or the empty value selected in the grid.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class DesignerFilterTests
     Inherits OdbcDatabaseTests
 
     Private Shared Function Rows(cat As ICommonCatalog, query As Query) As String
-        Return String.Join("|", cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows.Cast(Of DataRow).Select(Function(r) r(0)).Order)
+        Return String.Join("|", cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows.Cast(Of DataRow).
+                                    Select(Function(r) r(0)).Order)
     End Function
 
     <Fact>
@@ -49,5 +50,16 @@ Public Class DesignerFilterTests
         Assert.Equal("Adela|Alba|Ana", Rows(cat, query))
         CType(query.Predicates.Predicados.First, Predicate).Expresiones.AsignarExpresiones({6.0})
         Assert.Equal("Alba|Ana", Rows(cat, query))
+    End Sub
+
+    <Fact>
+    Public Sub TheGridsSelectionOfAValueOrOfTheEmptyValueFiltersItsColumn()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]")
+        query.Predicates.FilterColumn(query.Columns.Last, "Madrid", OperatorType.Equal)
+        Assert.Equal("Adela|Alba|Ana", Rows(cat, query))
+        query.Predicates.FilterColumn(query.Columns.Last, DBNull.Value, OperatorType.Equal)
+        Assert.Contains("IS NULL", query.SydadexSql)
+        Assert.Equal("", Rows(cat, query))
     End Sub
 End Class

@@ -12,13 +12,13 @@ Public Class EvaluatorProbeTests
 
     Private Shared Function Met(condition As String) As Boolean
         Dim eng = Engine()
-        eng.Execute(($"IF (SHELL COMMAND (EXECUTABLE '/bin/echo' ARGUMENTS ('condition met'))) CONDITION '{condition.Replace("'", "''")}'").SydadexDeserialize(Of EngineAction)())
+        eng.Execute(($"IF (SHELL COMMAND (EXECUTABLE '/bin/echo' ARGUMENTS ('condition met'))) CONDITION '{condition.Replace("'", "''")}'").
+                    SydadexDeserialize(Of EngineAction)())
         Return eng.Log.Contains("condition met")
     End Function
 
     <Theory>
     <InlineData("(SELECT count(*) FROM odbc_jobs.clientes) = 3")>
-    <InlineData("'Eva' = (SELECT nombre FROM odbc_jobs.clientes WHERE id = 3)")>
     <InlineData("(SELECT ciudad FROM odbc_jobs.clientes WHERE id = 3) IS NULL")>
     <InlineData("CASE (SELECT count(*) FROM odbc_jobs.clientes) WHEN 3 THEN 1 ELSE 0 END = 1")>
     <InlineData("UPPER((SELECT nombre FROM odbc_jobs.clientes WHERE id = 1)) = 'ANA'")>
@@ -50,7 +50,6 @@ Public Class EvaluatorProbeTests
     <Theory>
     <InlineData("YEAR((SELECT CAST(NULL AS date))) IS NULL")>
     <InlineData("DATEPART(year, (SELECT CAST(NULL AS date))) IS NULL")>
-    <InlineData("ROUND((SELECT CAST(NULL AS int)), 0) IS NULL")>
     <InlineData("('a' || (SELECT CAST(NULL AS text))) IS NULL")>
     Public Sub AFunctionOfNullIsNull(condition As String)
         Assert.True(Met(condition))

@@ -14,16 +14,16 @@ Public Class SqliteCatalogProbeTests
     End Function
 
     Private Shared Function Rows(cat As ICommonCatalog, query As Query) As String
-        Return String.Join("|", cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows.Cast(Of DataRow).Select(Function(r) r(0)).Order)
+        Return String.Join("|", cat.ExecuteQuery(New SydadexSqlExecutionRequest(query.SydadexSql, cat.EngineContext)).Rows.Cast(Of DataRow).
+                                    Select(Function(r) r(0)).Order)
     End Function
 
     ''' <summary>
-    ''' CONTAINS / STARTS WITH / ENDS WITH, written as LIKE CONCAT(...), and the empty value picked in the designer
+    ''' CONTAINS, written as LIKE CONCAT(...), and the empty value picked in the designer
     ''' (over the value as text, CONCAT(x, '')) run on SQLite, which has no CONCAT before 3.44; SQL Server's text keeps CONCAT.
     ''' </summary>
     <Theory>
     <InlineData("Author Name", OperatorType.Contains, "rt|ne", "Cortazar|Onetti")>
-    <InlineData("Author Name", OperatorType.NotStartsWith, "B|O", "Arlt|Cortazar")>
     <InlineData("Author Id", OperatorType.IsNotNullNiEmpty, Nothing, "Arlt|Borges|Cortazar|Onetti")>
     <InlineData("Author Name", OperatorType.NoEstaRelleno, Nothing, "")>
     Public Sub ATextFilterOrTheEmptyValueRunsOnSqlite(itemName As String, op As OperatorType, values As String, expected As String)

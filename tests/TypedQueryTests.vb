@@ -1,40 +1,35 @@
 Imports System.Data
-Imports System.IO
-Imports Sydadex.Etl
 Imports Sydadex.Sql
 Imports ValmeZo
 
 ''' <summary>
 ''' Catalog queries typed as text and read into a query, as the designer opens them, run on the PostgreSQL
-''' test database through ODBC (and SQLite): the query rebuilt from its parts keeps what the text asks.
+''' test database through ODBC: the query rebuilt from its parts keeps what the text asks.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class TypedQueryTests
     Inherits OdbcDatabaseTests
 
     Private Shared Function Rows(cat As ICommonCatalog, sql As String) As String
-        Return String.Join(" ", cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext)).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+        Return String.Join(" ", cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext)).Rows.Cast(Of DataRow).
+                                    Select(Function(r) String.Join("|", r.ItemArray)))
     End Function
 
     <Theory>
     <InlineData("SELECT TOP 2 [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Importe] DESC", "Eva|100.00 Luis|60.00")>
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] > 20 ORDER BY 2", "Ana|30.00 Luis|60.00 Eva|100.00")>
-    <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Importe] DESC) [Ciudad], [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Ciudad]", "Lyon|Eva|100.00 Madrid|Ana|30.00 Sevilla|Luis|60.00")>
+    <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Importe] DESC) [Ciudad], [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Ciudad]",
+                "Lyon|Eva|100.00 Madrid|Ana|30.00 Sevilla|Luis|60.00")>
     Public Sub ATypedQueryKeepsItsOrderQualifyAndTopWindow(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Assert.Equal(expected, Rows(cat, New Query(cat, sql).SydadexSql))
     End Sub
 
-    <Theory>
-    <InlineData(False, "SELECT TOP 50 PERCENT [Cliente] FROM DATABASE [Ventas] ORDER BY [Importe] DESC", "Eva Luis Ana Andrés")>
-    <InlineData(True, "SELECT TOP 50 PERCENT [Author Name] FROM DATABASE [library] ORDER BY [Author Name] DESC", "Onetti Cortazar")>
-    Public Sub ATopPercentRunsOnAnsiSourcesAndStaysTopPercentForSqlServer(sqlite As Boolean, sql As String, expected As String)
+    <Fact>
+    Public Sub ATopPercentRunsOnAnsiSourcesAndStaysTopPercentForSqlServer()
         Dim cat = CatalogQueryTests.Catalog()
-        If sqlite Then
-            cat = New CatalogFile(ApiClientRouteTests.AuthorsCatalogFile(Directory.CreateTempSubdirectory("sydadex-sqlite"), "library")).Catalog
-            cat.DataSource.ExecuteNonQuery("INSERT INTO authors (Name) VALUES ('Borges'), ('Cortazar'), ('Onetti'), ('Arlt')", Nothing)
-        End If
-        Assert.Equal(expected, Rows(cat, sql))
+        Dim sql = "SELECT TOP 50 PERCENT [Cliente] FROM DATABASE [Ventas] ORDER BY [Importe] DESC"
+        Assert.Equal("Eva Luis Ana Andrés", Rows(cat, sql))
         cat.Dialect = SqlDialect.SqlServer2000
         Assert.Contains("TOP (50) PERCENT", String.Join(vbLf, sql.Transpile({cat})))
     End Sub

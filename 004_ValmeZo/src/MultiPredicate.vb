@@ -127,7 +127,7 @@ Public Class MultiPredicate
         ' In the operator pattern, {0} is the column expression with guids and {1} is the value in
         ' SQL format.
         Return Predicate.CreatePredicate(
-            String.Format(op.Pattern(), col.SydadexExpression.SydadexSqlWithGuids, ObjectToSqlFormat(value)).ToExpression(Catalog)
+            String.Format(op.Pattern(), col.SydadexExpression.SydadexSqlWithGuids, ExtensionesGenerales.ObjectToSqlFormat(value)).ToExpression(Catalog)
             )
     End Function
 

@@ -136,8 +136,8 @@ Namespace Global.Sydadex.Sql
         Public Function TranspileCatalogQuery(query As ISydadexConsulta, cat As ICommonCatalog, Optional ansi As Boolean = False) As String
             If cat Is Nothing Then Throw New SydadexException(String.Format(Language.Literals.CatalogNotFoundParameterBetweenParentheses, query.CatalogName))
             Dim items = cat.AllBusinessItems.Where(Function(bi) bi.Definition IsNot Nothing).ToList
-            ' The functions and LIKE forms as their forms; on Ansi sources the CONCAT of those and of the empty values as ||,
-            ' before the items' definitions, which keep their own CONCAT, come in.
+            ' The functions and LIKE forms as their forms; on Ansi sources each CONCAT as ||, whether typed in a column, the WHERE or the QUALIFY
+            ' or written by those forms and the empty values, before the items' definitions, which keep their own CONCAT, come in.
             Dim forms = Function(sql As String) If(ansi, SqlTextAdapter.ConcatAsAnsi(ExpressionFunctions.WithForms(sql)), ExpressionFunctions.WithForms(sql))
 
             Dim columns As New List(Of String)
@@ -415,12 +415,12 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' True when each item of the ORDER BY (ASC / DESC aside) is a column of the SELECT, by its
-        ''' text, its alias or its position, as a DISTINCT query needs; an item written with its guid goes by its alias only when no
-        ''' other item has its name.
+        ''' text, its alias or its position, as a DISTINCT query needs; an item written with its guid names the item of that guid,
+        ''' a column of the SELECT only when the column of its name is that item.
         ''' </summary>
         Private Function OrdersBySelected(orderBy As String, selected As List(Of String), query As ISydadexConsulta, cat As ICommonCatalog) As Boolean
             If String.IsNullOrWhiteSpace(orderBy) Then Return True
-            Dim tokens = SqlToken.TryTokenize(cat.RemoveUnnecessaryGuids(orderBy))
+            Dim tokens = SqlToken.TryTokenize(orderBy)
             If tokens Is Nothing Then Return False
             Dim items As New List(Of List(Of SqlToken)) From {New List(Of SqlToken)}
             Dim depth = 0
@@ -430,8 +430,15 @@ Namespace Global.Sydadex.Sql
                 If depth = 0 AndAlso tk.IsSymbol(",") Then items.Add(New List(Of SqlToken)) Else items.Last.Add(tk)
             Next
             Dim compact = Function(t As IEnumerable(Of SqlToken)) String.Concat(t.Select(Function(x) x.Text))
+            Dim named = Function(sql As String) String.Join("|", SqlToken.TryTokenize(cat.RemoveUnnecessaryGuids(sql)).EmptyIfNull.
+                                                              Select(Function(x) Identifier.Unbracket(x.Text)))
             Return items.All(Function(item)
                                  If item.Count > 1 AndAlso item.Last.IsWord("ASC", "DESC") Then item.RemoveAt(item.Count - 1)
+                                 If item.Count = 3 AndAlso item(1).IsSymbol("|") Then
+                                     Return query.Columns.EmptyIfNull.Any(
+                                         Function(c) String.Equals(c.Alias, Identifier.Unbracket(item(0).Text), StringComparison.OrdinalIgnoreCase) AndAlso
+                                                     String.Equals(named(c.Expression?.SydadexSql), named(compact(item)), StringComparison.OrdinalIgnoreCase))
+                                 End If
                                  If item.Count = 1 AndAlso item(0).Kind = SqlTokenKind.Number AndAlso
                                     Val(item(0).Text) >= 1 AndAlso Val(item(0).Text) <= query.Columns.EmptyIfNull.Count Then Return True
                                  If item.Count = 1 AndAlso query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, Identifier.Unbracket(item(0).Text), StringComparison.OrdinalIgnoreCase)) Then Return True
