@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Text
 Imports System.Xml.Linq
+Imports Amazon.S3.Model
 Imports DralaZa
 Imports ValmeZo
 Imports Sydadex.Sql
@@ -111,7 +112,8 @@ End Class
 ''' Squirrel.exe (Windows only) are small scripts that write their command line to commands.txt and
 ''' the files the step waits for. The program reads the tools' paths from the machine's deploy
 ''' environment ({git:TelviZo}/deploy/COMPUTER.enviroment.txt in the user's documents): the tests
-''' point the documents (HOME) at their folder, in a collection that runs alone.
+''' point the documents (HOME) at their folder, in a collection that runs alone. A whole release, with
+''' moto_server for S3, records itself in the deploy database that environment names.
 ''' </summary>
 <Collection(ReleaseJobsBuildStepsTests.DeployEnvironment)>
 Public Class ReleaseJobsBuildStepsTests
@@ -313,6 +315,50 @@ Public Class ReleaseJobsBuildStepsTests
         Assert.True(releasify.FullFile.Exists)
         Assert.Equal("SetupTool-1.2.3.exe", releasify.SetupFile.Name)
         Assert.True(releasify.SetupFile.Exists)
+    End Sub
+
+    <Fact>
+    Public Sub AuditStepRecordsTheReleaseInTheDeployDatabaseOfTheEnvironment()
+        Dim connection = Environment.GetEnvironmentVariable("SYDADEX_ODBC_CONNECTION")
+        ' audit.Releases made by hand, its columns named as in AuditDatabase (quoted, as the Audit step writes them on PostgreSQL).
+        Dim columns = "IdRelease serial,Name text,Version text,MajorVersion int,MinorVersion int,InitialVersion text,Date timestamp,StartDate timestamp," &
+            "EndDate timestamp,ExpirationDate timestamp,ComputerName text,AmazonDirectory text,ReleaseMode text,FileName text,Length int,Uri text,Hash text," &
+            "SetupName text,SetupUri text,IsInitialRelease boolean,Architecture32 boolean,ImmediateUpdate boolean,MachineWideMsi boolean,IsTesting boolean," &
+            "EmergencyStop boolean"
+        Using conn As New Data.Odbc.OdbcConnection(connection), cmd As New Data.Odbc.OdbcCommand("DROP SCHEMA IF EXISTS audit CASCADE; CREATE SCHEMA audit; " &
+                $"CREATE TABLE audit.""Releases"" ({String.Join(", ", columns.Split(","c).Select(Function(c) """" & c.Replace(" ", """ ")))})", conn)
+            conn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        ' The deploy database written as SydadexSerialize writes a data source, on a line of the machine's environment file.
+        Dim documents = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments, Environment.SpecialFolderOption.DoNotVerify)
+        Dim environmentFile = Path.Combine(documents, "GitHub", "TelviZo", "deploy", Environment.MachineName & ".enviroment.txt")
+        IO.File.WriteAllText(environmentFile, "---" & vbLf & $"DeployDatabase=GENERIC (NAME 'deploy' CONNECTION STRING '{connection}' DIALECT Ansi)" &
+                             IO.File.ReadAllText(environmentFile).Substring(3))
+        Dim release = NewRelease(Of ReleaseProjectAction)(ReleaseMode.SydadexPackage)
+        release.IsInitialRelease = True
+        Process.Start(If(Environment.GetEnvironmentVariable("DOTNET_HOST_PATH"), "dotnet"), $"restore ""{release.ProjectFile.FullName}""").WaitForExit()
+
+        Using services As New ReleaseServices
+            Assert.NotNull(services.AwsUrl) ' starts moto_server, where the release uploads its package
+            Dim engine As New EngineContext With {.AmazonKey = services.Key}
+            Using client = engine.AmazonS3(release.Config.AmazonBucket)
+                Dim region As New PutBucketConfiguration With {.LocationConstraint = New Amazon.S3.BucketLocationConstraint(AmazonS3Bucket.DefaultRegion)}
+                client.PutBucketAsync(New PutBucketRequest With {.BucketName = release.Config.BucketName, .PutBucketConfiguration = region}).GetAwaiter.GetResult()
+            End Using
+            ' The public folder and Firebase steps after the Audit step need the audit service and the Firebase CLI.
+            Record.Exception(Sub() engine.Execute(release))
+        End Using
+        Dim audit As New Data.DataTable
+        Using conn As New Data.Odbc.OdbcConnection(connection),
+              cmd As New Data.Odbc.OdbcCommand("SELECT ""Name"", ""Version"", ""FileName"", ""Length"", ""Hash"" FROM audit.""Releases""", conn)
+            conn.Open()
+            audit.Load(cmd.ExecuteReader)
+        End Using
+        Dim package = New FileInfo(Path.Combine(Work.FullName, "build", "Tool", "releasify", "Tool-1.2.3-full.nupkg"))
+        Dim hash = Convert.ToHexString(Security.Cryptography.SHA1.HashData(IO.File.ReadAllBytes(package.FullName)))
+        Dim row = Assert.Single(audit.Rows.Cast(Of Data.DataRow))
+        Assert.Equal({"Tool", "1.2.3", package.Name, CStr(package.Length), hash}, row.ItemArray.Select(Function(v) CStr(v)))
     End Sub
 
 End Class

@@ -1643,6 +1643,8 @@ Public NotInheritable Class SdlSerializer
         End If
         Dim built = BuildFrom(target, value, baseDirectory, 0)
         If built IsNot Nothing Then Return built
+        ' A text where an interface is expected (the data source of a header line) is the SDL of such an object.
+        If text IsNot Nothing AndAlso target.IsInterface Then Return Deserialize(text, target, baseDirectory)
         Throw New SydadexException($"SDL: {value} is not a {t.Name}.")
     End Function
 
