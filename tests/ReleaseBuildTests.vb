@@ -346,7 +346,8 @@ Public Class ReleaseJobsBuildStepsTests
                 Dim region As New PutBucketConfiguration With {.LocationConstraint = New Amazon.S3.BucketLocationConstraint(AmazonS3Bucket.DefaultRegion)}
                 client.PutBucketAsync(New PutBucketRequest With {.BucketName = release.Config.BucketName, .PutBucketConfiguration = region}).GetAwaiter.GetResult()
             End Using
-            ' The public folder and Firebase steps after the Audit step need the audit service and the Firebase CLI.
+            ' The public folder and Firebase steps after the Audit step need the audit service (this machine, where nothing listens) and the Firebase CLI.
+            Environment.SetEnvironmentVariable("SYDADEX_AUDIT_URL", "http://127.0.0.1:9/")
             Record.Exception(Sub() engine.Execute(release))
         End Using
         Dim audit As New Data.DataTable
