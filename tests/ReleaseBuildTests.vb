@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Text
 Imports System.Xml.Linq
-Imports Amazon.S3.Model
 Imports DralaZa
 Imports ValmeZo
 Imports Sydadex.Sql
@@ -340,12 +339,8 @@ Public Class ReleaseJobsBuildStepsTests
         Process.Start(If(Environment.GetEnvironmentVariable("DOTNET_HOST_PATH"), "dotnet"), $"restore ""{release.ProjectFile.FullName}""").WaitForExit()
 
         Using services As New ReleaseServices
-            Assert.NotNull(services.AwsUrl) ' starts moto_server, where the release uploads its package
+            services.NewBucket(release.Config.AmazonBucket) ' on moto_server, where the release uploads its package
             Dim engine As New EngineContext With {.AmazonKey = services.Key}
-            Using client = engine.AmazonS3(release.Config.AmazonBucket)
-                Dim region As New PutBucketConfiguration With {.LocationConstraint = New Amazon.S3.BucketLocationConstraint(AmazonS3Bucket.DefaultRegion)}
-                client.PutBucketAsync(New PutBucketRequest With {.BucketName = release.Config.BucketName, .PutBucketConfiguration = region}).GetAwaiter.GetResult()
-            End Using
             ' The public folder and Firebase steps after the Audit step need the audit service (this machine, where nothing listens) and the Firebase CLI.
             Environment.SetEnvironmentVariable("SYDADEX_AUDIT_URL", "http://127.0.0.1:9/")
             Record.Exception(Sub() engine.Execute(release))

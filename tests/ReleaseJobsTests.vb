@@ -64,6 +64,18 @@ Public Class ReleaseServices
         End Get
     End Property
 
+    ''' <summary>
+    ''' The bucket made on moto_server (started on first use), in its region.
+    ''' </summary>
+    Public Function NewBucket(bucket As AmazonS3Bucket) As AmazonS3Bucket
+        Assert.NotNull(AwsUrl)
+        Using client = New EngineContext With {.AmazonKey = Key}.AmazonS3(bucket)
+            Dim region As New PutBucketConfiguration With {.LocationConstraint = New Amazon.S3.BucketLocationConstraint(bucket.Region)}
+            client.PutBucketAsync(New PutBucketRequest With {.BucketName = bucket.BucketName, .PutBucketConfiguration = region}).GetAwaiter.GetResult()
+        End Using
+        Return bucket
+    End Function
+
     Private Sub Setting(name As String, value As String)
         If Not OldSettings.ContainsKey(name) Then OldSettings(name) = Environment.GetEnvironmentVariable(name)
         Environment.SetEnvironmentVariable(name, value)
@@ -181,12 +193,7 @@ Public Class ReleaseJobsTests
     ''' A new bucket on moto with the test key as its credentials.
     ''' </summary>
     Private Function NewBucket() As AmazonS3Bucket
-        Assert.NotNull(Services.AwsUrl) ' starts moto_server on first use
-        Dim bucket As New AmazonS3Bucket($"release-{Guid.NewGuid:N}") With {.Credentials = Services.Key}
-        Using client = Engine().AmazonS3(bucket)
-            client.PutBucketAsync(New PutBucketRequest With {.BucketName = bucket.BucketName, .PutBucketConfiguration = New PutBucketConfiguration With {.LocationConstraint = New Amazon.S3.BucketLocationConstraint(bucket.Region)}}).GetAwaiter.GetResult()
-        End Using
-        Return bucket
+        Return Services.NewBucket(New AmazonS3Bucket($"release-{Guid.NewGuid:N}") With {.Credentials = Services.Key})
     End Function
 
     Private Function NewFile(relativePath As String, text As String) As FileInfo

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports Amazon.S3.Model
 Imports DralaZa
 Imports Sydadex.Sql
 Imports ValmeZo
@@ -199,12 +198,8 @@ Public Class SdlS3Tests
 
     <Fact>
     Public Sub UploadFileToS3ActionReadFromItsSdlUploadsToItsPath()
-        Assert.NotNull(Services.AwsUrl)
         Dim engine As New EngineContext With {.AmazonKey = Services.Key}
-        Dim bucket As New AmazonS3Bucket($"sdl-{Guid.NewGuid:N}") With {.Credentials = Services.Key}
-        Using client = engine.AmazonS3(bucket)
-            client.PutBucketAsync(New PutBucketRequest With {.BucketName = bucket.BucketName, .PutBucketConfiguration = New PutBucketConfiguration With {.LocationConstraint = New Amazon.S3.BucketLocationConstraint(bucket.Region)}}).GetAwaiter.GetResult()
-        End Using
+        Dim bucket = Services.NewBucket(New AmazonS3Bucket($"sdl-{Guid.NewGuid:N}") With {.Credentials = Services.Key})
         Dim file As New FileInfo(Path.Combine(Path.GetTempPath(), $"sdl-{Guid.NewGuid:N}.txt"))
         IO.File.WriteAllText(file.FullName, "uploaded")
         Dim sdl = New UploadFileToS3Action With {.Bucket = bucket, .File = file, .Path = "docs/readme.txt"}.SydadexSerialize
