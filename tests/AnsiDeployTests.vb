@@ -40,6 +40,14 @@ Partial Public Class DeployTests
     End Sub
 
     <Fact>
+    Public Sub TheColumnAdditionsOfCreateOrAlterTableDropOnlyTheWordsBusinessKeyInTSql()
+        Dim create = "CREATE OR ALTER TABLE dwh.T (Id int PRIMARY KEY, Code int BUSINESS KEY NOT NULL, Label varchar(30) DEFAULT 'a BUSINESS KEY')"
+        Assert.Equal({"IF COL_LENGTH(N'[dwh].[T]', N'Code') IS NULL ALTER TABLE dwh.T ADD Code int NOT NULL",
+                      "IF COL_LENGTH(N'[dwh].[T]', N'Label') IS NULL ALTER TABLE dwh.T ADD Label varchar(30) DEFAULT 'a BUSINESS KEY'"},
+                     create.Transpile().Skip(1))
+    End Sub
+
+    <Fact>
     Public Sub ACatalogWithATableAnIndexAndAViewDeploysAgainWithOneMoreColumn()
         Scalar("DROP SCHEMA IF EXISTS deploy_catalog CASCADE; CREATE SCHEMA deploy_catalog; SELECT 1")
         Dim table As New CommonTable("deploy_catalog", "Regions") With {.PkColumns = {"Id"},

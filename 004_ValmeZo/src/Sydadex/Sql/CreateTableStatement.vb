@@ -13,7 +13,7 @@ Namespace Global.Sydadex.Sql
         Public Property IfNotExists As Boolean
         Public ReadOnly Property ColumnDefinitions As New List(Of ColumnDefinition)
         Public ReadOnly Property ForeignKeys As New List(Of ForeignConstraint)
-        ''' <summary>Each column's text as written, for the ADD of CREATE OR ALTER.</summary>
+        ''' <summary>Each column's text as written but its BUSINESS KEY, for the ADD of CREATE OR ALTER.</summary>
         Private ReadOnly ColumnTexts As New Dictionary(Of ColumnDefinition, String)
 
         Public ReadOnly Property OrAlter As Boolean
@@ -172,6 +172,8 @@ Namespace Global.Sydadex.Sql
                 ElseIf tk.IsWord("CLUSTERED") Then
                     col.Clustered = True : i += 1
                 ElseIf tk.IsWord("BUSINESS") AndAlso i + 1 < part.Count AndAlso part(i + 1).IsWord("KEY") Then
+                    Dim written = ColumnTexts(col)
+                    ColumnTexts(col) = written.Remove(written.Length - (part.Last.End - part(i - 1).End), part(i + 1).End - part(i - 1).End)
                     col.IsBusinessKey = True : i += 2
                 ElseIf tk.IsWord("DEFAULT") AndAlso i + 1 < part.Count Then
                     i += 1
@@ -215,12 +217,7 @@ Namespace Global.Sydadex.Sql
             Dim adds = ColumnDefinitions.Where(Function(c) Not c.PrimaryKey).Select(Function(c) If(SqlTextAdapter.DialectOf(context) = SqlDialect.Ansi,
                 $"ALTER TABLE {name} ADD COLUMN IF NOT EXISTS {ColumnTexts(c)}",
                 $"IF COL_LENGTH(N'{Main.FullName.Replace("'", "''")}', N'{c.ColumnName.Replace("'", "''")}') IS NULL ALTER TABLE {name} ADD {ColumnTexts(c)}"))
-            Return MyBase.Transpile(context).Concat(
-                adds.Select(Function(a) SqlTextAdapter.Adapt(AutoIncrement(WithoutBusinessKey(a), context), context))).ToList
-        End Function
-
-        Private Shared Function WithoutBusinessKey(text As String) As String
-            Return Regex.Replace(text, "\s+BUSINESS\s+KEY\b", String.Empty, RegexOptions.IgnoreCase)
+            Return MyBase.Transpile(context).Concat(adds.Select(Function(a) SqlTextAdapter.Adapt(AutoIncrement(a, context), context))).ToList
         End Function
 
         Private Shared Function AutoIncrement(text As String, context As Object) As String
@@ -230,7 +227,7 @@ Namespace Global.Sydadex.Sql
         Protected Overrides Function TranspileText(text As String, context As Object) As String
             text = AutoIncrement(Regex.Replace(text, "^CREATE\s+OR\s+ALTER\s+TABLE\s+", "CREATE TABLE IF NOT EXISTS ", RegexOptions.IgnoreCase), context)
             Dim bk = ColumnDefinitions.Where(Function(c) c.IsBusinessKey).ToList
-            text = WithoutBusinessKey(text)
+            text = Regex.Replace(text, "\s+BUSINESS\s+KEY\b", String.Empty, RegexOptions.IgnoreCase)
             If bk.Count > 0 Then
                 Dim close = text.LastIndexOf(")"c)
                 If close > 0 Then
