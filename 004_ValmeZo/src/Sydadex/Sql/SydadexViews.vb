@@ -215,6 +215,8 @@ Namespace Global.Sydadex.Sql
                            "c.COLLATION_NAME AS CollationName " &
                            "FROM INFORMATION_SCHEMA.COLUMNS c"
                 Case "constraints"
+                    ' Sin las comprobaciones que PostgreSQL hace de las columnas NOT NULL, que escribe IS NOT NULL en mayúsculas (REPLACE
+                    ' distingue mayúsculas también en MariaDB, que escribe en minúsculas las de un usuario, aunque se llamen ..._not_null).
                     Return "SELECT tc.CONSTRAINT_CATALOG AS DatabaseName, tc.CONSTRAINT_SCHEMA AS SchemaName, tc.CONSTRAINT_NAME AS ConstraintName, " &
                            "tc.TABLE_SCHEMA AS TableSchemaName, tc.TABLE_NAME AS TableName, tc.CONSTRAINT_TYPE AS ConstraintType, " &
                            "'NO' AS IsDeferrable, 'NO' AS InitiallyDeferred, " &
@@ -224,7 +226,8 @@ Namespace Global.Sydadex.Sql
                            "AND k.CONSTRAINT_NAME = tc.CONSTRAINT_NAME AND k.TABLE_NAME = tc.TABLE_NAME) AS ColumnName " &
                            "FROM INFORMATION_SCHEMA.TABLE_CONSTRAINTS tc WHERE NOT EXISTS (SELECT 1 FROM INFORMATION_SCHEMA.CHECK_CONSTRAINTS ck " &
                            "WHERE ck.CONSTRAINT_SCHEMA = tc.CONSTRAINT_SCHEMA AND ck.CONSTRAINT_NAME = tc.CONSTRAINT_NAME " &
-                           "AND ck.CONSTRAINT_NAME LIKE '%_not_null' AND ck.CHECK_CLAUSE LIKE '% IS NOT NULL')"
+                           "AND ck.CONSTRAINT_NAME LIKE '%_not_null' AND ck.CHECK_CLAUSE LIKE '% IS NOT NULL' " &
+                           "AND REPLACE(ck.CHECK_CLAUSE, ' IS NOT NULL', '') <> ck.CHECK_CLAUSE)"
                 Case "constraintscolumns"
                     Return "SELECT k.CONSTRAINT_CATALOG AS DatabaseName, k.CONSTRAINT_SCHEMA AS SchemaName, k.CONSTRAINT_NAME AS ConstraintName, " &
                            "k.TABLE_SCHEMA AS TableSchemaName, k.TABLE_NAME AS TableName, k.COLUMN_NAME AS ColumnName, k.ORDINAL_POSITION AS Position " &
