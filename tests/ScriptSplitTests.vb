@@ -17,6 +17,15 @@ Public Class ScriptSplitTests
         Projects.Dispose()
     End Sub
 
+    ''' <summary>The code run as the editor runs a project's file, on an environment of the PostgreSQL source.</summary>
+    Private Function EditorRun(code As String) As ExecuteTelviZoCodeAction
+        Dim p = Projects.DefaultProject()
+        p.EntornoActivo = p.Entornos.NuevoEntorno(New Entorno With {.Name = "pg", .Datasource = Source()})
+        Dim run As New ExecuteTelviZoCodeAction(code, "Load.sql", p.StrategiesFile)
+        p.CreateEngineContext().Execute(run)
+        Return run
+    End Function
+
     <Theory>
     <InlineData("SET NOCOUNT ON")>
     <InlineData("SET XACT_ABORT ON")>
@@ -52,9 +61,7 @@ Public Class ScriptSplitTests
     <Fact>
     Public Sub ADoBlockWithTheStatementsOfItsDollarQuotedBodyIsOneStatement()
         Scalar("DROP SCHEMA IF EXISTS split_do CASCADE; CREATE SCHEMA split_do; SELECT 1")
-        Dim script As New ExecuteTelviZoCodeAction("DO $$ BEGIN CREATE TABLE split_do.t (id int); INSERT INTO split_do.t VALUES (1); END $$;",
-                                                   "Load.sql", Nothing)
-        Engine().Execute(script)
+        Dim script = EditorRun("DO $$ BEGIN CREATE TABLE split_do.t (id int); INSERT INTO split_do.t VALUES (1); END $$;")
         Assert.Equal(ActionStatus.Correct, script.Status)
         Assert.Equal(1L, CLng(Scalar("SELECT count(*) FROM split_do.t")))
     End Sub
@@ -62,10 +69,9 @@ Public Class ScriptSplitTests
     <Fact>
     Public Sub AFunctionWithATaggedDollarBodyEndsAtItsSemicolonAndTheQueryAfterItGivesItsRows()
         Scalar("DROP SCHEMA IF EXISTS split_fn CASCADE; CREATE SCHEMA split_fn; SELECT 1")
-        Dim script As New ExecuteTelviZoCodeAction("CREATE FUNCTION split_fn.Next(x int) RETURNS int LANGUAGE plpgsql AS $fn$" & vbLf &
-                                                   "BEGIN IF x > 0 THEN RETURN x + 1; END IF; RETURN 0; END; $fn$;" & vbLf &
-                                                   "SELECT split_fn.Next(1) AS v;", "Load.sql", Nothing)
-        Engine().Execute(script)
+        Dim script = EditorRun("CREATE FUNCTION split_fn.Next(x int) RETURNS int LANGUAGE plpgsql AS $fn$" & vbLf &
+                               "BEGIN IF x > 0 THEN RETURN x + 1; END IF; RETURN 0; END; $fn$;" & vbLf &
+                               "SELECT split_fn.Next(1) AS v;")
         Assert.Equal(ActionStatus.Correct, script.Status)
         Assert.Equal(2, CInt(Assert.Single(script.Tables).Rows(0)("v")))
     End Sub
