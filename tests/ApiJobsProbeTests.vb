@@ -90,6 +90,21 @@ Public Class ApiJobsProbeTests
         End Try
     End Sub
 
+    ''' <summary>A user a parent resource lets only read (R) writes a resource whose own authorizations let it read and write (RW).</summary>
+    <Fact>
+    Public Sub TheNearestAuthorizationsOfAResourceLetAUserWrite()
+        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
+        authors.Authorizations = {New Authorization("*", AccessType.R)}
+        CType(authors.Items.First, ApiResource).Authorizations = {New Authorization("ana", AccessType.RW)}
+        Try
+            Assert.Equal("PUT executed.", Fixture.Api.Put("authors/4", New With {.Name = "Roberto Arlt"}, New AuthenticatedUser With {.Username = "ana"}))
+            Assert.Equal("Roberto Arlt", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 4")))
+        Finally
+            authors.Authorizations = Nothing
+            CType(authors.Items.First, ApiResource).Authorizations = Nothing
+        End Try
+    End Sub
+
     ''' <summary>Exists and DeleteIfExists ask as their user: one the resource lets read and write (RW) finds and deletes the row.</summary>
     <Fact>
     Public Sub ExistsAndDeleteIfExistsAskAsTheirUser()

@@ -14,12 +14,14 @@ Partial Public Class ApiService
             Throw New MethodNotAllowedApiException
         End If
         ' A resource whose authorizations, or a parent's, do not let the user read it (R, RW or All) is refused, as an
-        ' unauthorized catalog is. A PUT, POST or DELETE needs RW or All where authorizations are set (R only reads).
+        ' unauthorized catalog is. A PUT, POST or DELETE needs RW or All in the nearest authorizations set, the resource's or a
+        ' parent's, as for a location (R only reads).
         If Record.ParentResources.Any(Function(r) req.User.AnonymousIfNull.AutorizacionEfectiva(r.Authorizations).Access = AccessType.D) Then
             Throw New CatalogNotAuthorizedException
         End If
-        If req.Method <> HttpMethod.Get AndAlso Record.ParentResources.Any(Function(r) Not r.Authorizations.IsNullOrEmpty AndAlso
-                Not req.User.AnonymousIfNull.AutorizacionEfectiva(r.Authorizations).Access.IsIn(AccessType.RW, AccessType.All)) Then
+        Dim Nearest = Record.ParentResources.LastOrDefault(Function(r) Not r.Authorizations.IsNullOrEmpty)
+        If req.Method <> HttpMethod.Get AndAlso Nearest IsNot Nothing AndAlso
+                Not req.User.AnonymousIfNull.AutorizacionEfectiva(Nearest.Authorizations).Access.IsIn(AccessType.RW, AccessType.All) Then
             Throw New CatalogNotAuthorizedException
         End If
         ' Appends, so resolving the same request twice duplicates its variables. A typed value that does not parse (abc for
