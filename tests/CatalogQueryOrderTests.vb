@@ -5,7 +5,7 @@ Imports ValmeZo
 ''' The ORDER BY of catalog queries run on the PostgreSQL test database through ODBC: positions keep the query
 ''' DISTINCT, a measure that is not a column groups the query, and with a calculated column an item that is not
 ''' a column orders the rows as it does without one; a selected column written with its guid, as a Query orders it, keeps the query DISTINCT,
-''' and an item written with its guid orders by that item even when a selected column's alias has its name.
+''' and an item written with its guid orders by that item even when a selected column's alias has its name, then by a calculated column after it.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class CatalogQueryOrderTests
@@ -40,6 +40,16 @@ Public Class CatalogQueryOrderTests
         Dim sql = $"SELECT [Ciudad] AS [Cliente], [Pedido], CALCULATE [Pedido] * 2 AS [Doble] FROM DATABASE [Ventas] ORDER BY [Cliente]|[{cliente.Guid}] DESC"
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
         Assert.Equal("Sevilla Lyon Sevilla Madrid Madrid Sevilla Madrid Madrid", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderByAnItemInItsGuidFormThenByACalculatedColumnOrdersByTheItemThenByThatColumn()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim cliente = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Cliente")
+        Dim sql = "SELECT [Ciudad] AS [Cliente], [Pedido], CALCULATE [Pedido] * 2 AS [Uno] FROM DATABASE [Ventas] " &
+                  $"ORDER BY [Cliente]|[{cliente.Guid}] DESC, [Uno] DESC"
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
+        Assert.Equal("12 13 15 11 10 17 14 16", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(1))))
     End Sub
 
 End Class

@@ -190,19 +190,28 @@ Namespace Global.Sydadex.Sql
             Dim percentOver = query.IsTop AndAlso query.IsPercent AndAlso topWindow Is Nothing AndAlso cat.Dialect = SqlDialect.Ansi
             Dim wrapped = anyCalculated OrElse qualify IsNot Nothing OrElse topWindow IsNot Nothing OrElse percentOver
             Dim orderBy = OrderByOf(query.SydadexSql)
-            ' An ORDER BY of items the outer SELECT lacks orders the catalog's rows, by their number [Q_Order].
+            ' An ORDER BY of items the outer SELECT lacks orders the catalog's rows by the rank of each such item, [Q_Order1]...,
+            ' in its place among the columns of the outer SELECT it names, calculated ones too.
             Dim ordersInner = wrapped AndAlso Not OrdersBySelected(orderBy, New List(Of String), query, cat)
+            Dim shown = outer.Count
             If wrapped AndAlso Not ordersInner Then
                 orderBy = ExtensionesDeCatalogo.RemoveGuids(Nothing, orderBy)
+            ElseIf ordersInner Then
+                Dim parts = OrderByItems(orderBy).Select(Function(p) orderBy.Substring(p.First.Start, p.Last.End - p.First.Start)).ToList
+                For i = 0 To parts.Count - 1
+                    If OrdersBySelected("ORDER BY " & parts(i), New List(Of String), query, cat) Then Continue For
+                    Dim ranked = ExpandBusinessItems(items, "ORDER BY " & parts(i), New HashSet(Of ICommonBusinessItem))
+                    texts.Add(ranked)
+                    anyAggregate = anyAggregate OrElse IsAggregated(ranked)
+                    columns.Add($"DENSE_RANK() OVER ({ranked}) AS [Q_Order{i + 1}]")
+                    outer.Add($"[Q_Order{i + 1}]")
+                    parts(i) = $"[Q_Order{i + 1}]"
+                Next
+                orderBy = ExtensionesDeCatalogo.RemoveGuids(Nothing, "ORDER BY " & String.Join(", ", parts))
             Else
                 orderBy = ExpandBusinessItems(items, orderBy, New HashSet(Of ICommonBusinessItem))
                 If Not String.IsNullOrWhiteSpace(orderBy) Then texts.Add(orderBy)
                 anyAggregate = anyAggregate OrElse IsAggregated(orderBy)
-            End If
-            If ordersInner Then
-                columns.Add($"ROW_NUMBER() OVER ({orderBy}) AS [Q_Order]")
-                outer.Add("[Q_Order]")
-                orderBy = "ORDER BY [Q_Order]"
             End If
             ' TOP n OVER (window): the first n rows of each partition, in the window's order; with PERCENT, the
             ' first n percent of the partition's [Q_Rows] rows, rounded up as TOP n PERCENT: ([Q_Top] - 1) * 100 < n * [Q_Rows].
@@ -252,7 +261,7 @@ Namespace Global.Sydadex.Sql
                 Dim calculatedSelect = $"SELECT {String.Join(", ", outer)} FROM ({calculatedFrom}) AS [Q]" &
                     If(topWindow Is Nothing, "",
                        If(query.IsPercent, $" WHERE ([Q_Top] - 1) * 100 < {query.TopLimit} * [Q_Rows]", $" WHERE [Q_Top] <= {query.TopLimit}"))
-                sb.Clear.AppendLine($"SELECT{top} {If(ordersInner, String.Join(", ", outer.SkipLast(1)), "*")} FROM ({calculatedSelect}) AS [F]")
+                sb.Clear.AppendLine($"SELECT{top} {If(ordersInner, String.Join(", ", outer.Take(shown)), "*")} FROM ({calculatedSelect}) AS [F]")
                 If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(forms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If
             If Not String.IsNullOrWhiteSpace(orderBy) Then sb.AppendLine(orderBy)
@@ -422,13 +431,7 @@ Namespace Global.Sydadex.Sql
             If String.IsNullOrWhiteSpace(orderBy) Then Return True
             Dim tokens = SqlToken.TryTokenize(orderBy)
             If tokens Is Nothing Then Return False
-            Dim items As New List(Of List(Of SqlToken)) From {New List(Of SqlToken)}
-            Dim depth = 0
-            For Each tk In tokens.Skip(2)
-                If tk.IsSymbol("(") Then depth += 1
-                If tk.IsSymbol(")") Then depth -= 1
-                If depth = 0 AndAlso tk.IsSymbol(",") Then items.Add(New List(Of SqlToken)) Else items.Last.Add(tk)
-            Next
+            Dim items = OrderByItems(orderBy)
             Dim compact = Function(t As IEnumerable(Of SqlToken)) String.Concat(t.Select(Function(x) x.Text))
             Dim named = Function(sql As String) String.Join("|", SqlToken.TryTokenize(cat.RemoveUnnecessaryGuids(sql)).EmptyIfNull.
                                                               Select(Function(x) Identifier.Unbracket(x.Text)))
@@ -444,6 +447,20 @@ Namespace Global.Sydadex.Sql
                                  If item.Count = 1 AndAlso query.Columns.EmptyIfNull.Any(Function(c) String.Equals(c.Alias, Identifier.Unbracket(item(0).Text), StringComparison.OrdinalIgnoreCase)) Then Return True
                                  Return selected.Any(Function(s) String.Equals(compact(SqlToken.TryTokenize(s).EmptyIfNull), compact(item), StringComparison.OrdinalIgnoreCase))
                              End Function)
+        End Function
+
+        ''' <summary>
+        ''' The items of an ORDER BY clause (its commas between parentheses aside), each as its tokens with its ASC / DESC.
+        ''' </summary>
+        Private Function OrderByItems(orderBy As String) As List(Of List(Of SqlToken))
+            Dim items As New List(Of List(Of SqlToken)) From {New List(Of SqlToken)}
+            Dim depth = 0
+            For Each tk In SqlToken.TryTokenize(orderBy).Skip(2)
+                If tk.IsSymbol("(") Then depth += 1
+                If tk.IsSymbol(")") Then depth -= 1
+                If depth = 0 AndAlso tk.IsSymbol(",") Then items.Add(New List(Of SqlToken)) Else items.Last.Add(tk)
+            Next
+            Return items
         End Function
 
         ''' <summary>
