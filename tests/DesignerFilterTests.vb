@@ -5,7 +5,8 @@ Imports ValmeZo
 ''' <summary>
 ''' Filters of the report designer over the catalog of the catalog query tests on the ODBC source: a text
 ''' operator of several values read into the editor, the empty value picked in the designer, the
-''' editor's default filter of a measure, and a value or the empty value selected in the grid.
+''' editor's default filter of a measure, and a value or the empty value selected in the grid, also of a condition item's or a
+''' comparison's column.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class DesignerFilterTests
@@ -61,5 +62,21 @@ Public Class DesignerFilterTests
         query.Predicates.FilterColumn(query.Columns.Last, DBNull.Value, OperatorType.Equal)
         Assert.Contains("IS NULL", query.SydadexSql)
         Assert.Equal("", Rows(cat, query))
+    End Sub
+
+    <Fact>
+    Public Sub TheGridsExclusionOfAValueOfAConditionItemKeepsTheOtherRows()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, "SELECT [Cliente], [Madrileños] FROM DATABASE [Ventas]")
+        query.Predicates.FilterColumn(query.Columns.Last, True, OperatorType.NOEquals)
+        Assert.Equal("Amparo|Andrés|Eva|Luis", Rows(cat, query))
+    End Sub
+
+    <Fact>
+    Public Sub TheGridsSelectionOfAValueOfAComparisonColumnFiltersItsRows()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, "SELECT [Cliente], ([Ciudad] = 'Madrid') AS [M] FROM DATABASE [Ventas]")
+        query.Predicates.FilterColumn(query.Columns.Last, True, OperatorType.Equals)
+        Assert.Equal("Adela|Alba|Ana", Rows(cat, query))
     End Sub
 End Class

@@ -92,7 +92,9 @@ Public Class Predicate
     End Sub
 
     Public Function EsPredicadoPredefinido() As Object
-        Return BusinessItem IsNot Nothing AndAlso BusinessItem.EsFiltro
+        ' Only the condition item alone: compared with a value or checked for NULL it keeps its operator.
+        Return BusinessItem IsNot Nothing AndAlso BusinessItem.EsFiltro AndAlso Expresiones.Count = 0 AndAlso
+            Not {OperatorType.EsNulo, OperatorType.NoEsNulo}.Contains(_Operator)
     End Function
 
     Public Function EsPredicadoDeIndicador() As Boolean

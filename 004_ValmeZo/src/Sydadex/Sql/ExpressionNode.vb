@@ -154,7 +154,8 @@ Namespace Global.Sydadex.Sql
                             Dim right = Args(1)
                             Return $"{Wrap(Args(0), 5)} {Op} {If(right.Kind = NodeKind.List OrElse right.Kind = NodeKind.Query, right.SydadexSql, "(" & right.SydadexSql & ")")}"
                         Case Else
-                            Return $"{Wrap(Args(0), lvl)} {Op} {Wrap(Args(1), lvl + 1)}"
+                            ' A comparison keeps the parentheses of a comparison on its left, (a = b) = TRUE: SQL does not chain them.
+                            Return $"{Wrap(Args(0), If(lvl = 4, 5, lvl))} {Op} {Wrap(Args(1), lvl + 1)}"
                     End Select
             End Select
         End Function
