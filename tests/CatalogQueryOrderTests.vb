@@ -4,7 +4,8 @@ Imports ValmeZo
 ''' <summary>
 ''' The ORDER BY of catalog queries run on the PostgreSQL test database through ODBC: positions keep the query
 ''' DISTINCT, a measure that is not a column groups the query, and with a calculated column an item that is not
-''' a column orders the rows as it does without one; a selected column written with its guid, as a Query orders it, keeps the query DISTINCT,
+''' a column (even one whose name a column's alias takes) orders the rows as it does without one;
+''' a selected column written with its guid, as a Query orders it, keeps the query DISTINCT,
 ''' and an item written with its guid orders by that item even when a selected column's alias has its name, then by a calculated column after it.
 ''' </summary>
 <Collection("ODBC database")>
@@ -50,6 +51,14 @@ Public Class CatalogQueryOrderTests
                   $"ORDER BY [Cliente]|[{cliente.Guid}] DESC, [Uno] DESC"
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
         Assert.Equal("12 13 15 11 10 17 14 16", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(1))))
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderByTheNameOfAnItemThatASelectedColumnsAliasTakesThenByAnotherItemOrdersByTheItemAsWithoutACalculatedColumn()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim sql = "SELECT [Ciudad] AS [Cliente], [Pedido], CALCULATE [Pedido] * 2 AS [Uno] FROM DATABASE [Ventas] ORDER BY [Cliente], [Fecha]"
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
+        Assert.Equal("16 14 17 10 11 15 13 12", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(1))))
     End Sub
 
 End Class

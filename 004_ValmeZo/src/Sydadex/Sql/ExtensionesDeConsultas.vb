@@ -191,7 +191,7 @@ Namespace Global.Sydadex.Sql
             Dim wrapped = anyCalculated OrElse qualify IsNot Nothing OrElse topWindow IsNot Nothing OrElse percentOver
             Dim orderBy = OrderByOf(query.SydadexSql)
             ' An ORDER BY of items the outer SELECT lacks orders the catalog's rows by the rank of each such item, [Q_Order1]...,
-            ' in its place among the columns of the outer SELECT it names, calculated ones too.
+            ' in its place among the columns of the outer SELECT it names, calculated ones too; a business item's name names the item, as unwrapped.
             Dim ordersInner = wrapped AndAlso Not OrdersBySelected(orderBy, New List(Of String), query, cat)
             Dim shown = outer.Count
             If wrapped AndAlso Not ordersInner Then
@@ -199,8 +199,8 @@ Namespace Global.Sydadex.Sql
             ElseIf ordersInner Then
                 Dim parts = OrderByItems(orderBy).Select(Function(p) orderBy.Substring(p.First.Start, p.Last.End - p.First.Start)).ToList
                 For i = 0 To parts.Count - 1
-                    If OrdersBySelected("ORDER BY " & parts(i), New List(Of String), query, cat) Then Continue For
                     Dim ranked = ExpandBusinessItems(items, "ORDER BY " & parts(i), New HashSet(Of ICommonBusinessItem))
+                    If ranked = "ORDER BY " & parts(i) AndAlso OrdersBySelected(ranked, New List(Of String), query, cat) Then Continue For
                     texts.Add(ranked)
                     anyAggregate = anyAggregate OrElse IsAggregated(ranked)
                     columns.Add($"DENSE_RANK() OVER ({ranked}) AS [Q_Order{i + 1}]")
