@@ -6,7 +6,7 @@ Imports ValmeZo
 ''' Filters of the report designer over the catalog of the catalog query tests on the ODBC source: a text
 ''' operator of several values read into the editor, the empty value picked in the designer, the
 ''' editor's default filter of a measure, and a value or the empty value selected in the grid, also of a condition item's or a
-''' comparison's column.
+''' comparison's column, and a condition item compared with a condition.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class DesignerFilterTests
@@ -78,5 +78,14 @@ Public Class DesignerFilterTests
         Dim query As New Query(cat, "SELECT [Cliente], ([Ciudad] = 'Madrid') AS [M] FROM DATABASE [Ventas]")
         query.Predicates.FilterColumn(query.Columns.Last, True, OperatorType.Equals)
         Assert.Equal("Adela|Alba|Ana", Rows(cat, query))
+    End Sub
+
+    <Theory>
+    <InlineData("[Madrileños] <> ([Ciudad] = 'Lyon')", "Adela|Alba|Ana|Eva")>
+    <InlineData("[Madrileños] = (NOT [DesdeFebrero])", "Amparo|Ana|Andrés|Luis")>
+    Public Sub AConditionItemComparedWithAConditionKeepsItsParentheses(condition As String, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, "SELECT [Cliente] FROM DATABASE [Ventas] WHERE " & condition)
+        Assert.Equal(expected, Rows(cat, query))
     End Sub
 End Class

@@ -351,7 +351,9 @@ Public Class Predicate
         ' A missing collection yields no values.
         If Expresiones Is Nothing Then Return
         For Each v In Expresiones
-            Yield v.SydadexSql
+            ' A condition as the value, [a] = ([b] = 'x') or [a] = (NOT [b]), keeps its parentheses; THAT writes its own.
+            Dim condicion = (TypeOf v Is PredicateBase AndAlso Not Me.Operator.EsQue) OrElse If(TryCast(v.Value, ExpressionNode)?.Level, 8) < 5
+            Yield If(condicion, $"({v.SydadexSql})", v.SydadexSql)
         Next
     End Function
 
