@@ -6,7 +6,7 @@ Imports ValmeZo
 ''' Filters of the report designer over the catalog of the catalog query tests on the ODBC source: a text
 ''' operator of several values read into the editor, the empty value picked in the designer, the
 ''' editor's default filter of a measure, and a value or the empty value selected in the grid, also of a condition item's or a
-''' comparison's column, and a condition item compared with a condition.
+''' comparison's column, a condition item compared with a condition, and a query's OR filter saved as SDL and read back.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class DesignerFilterTests
@@ -87,5 +87,14 @@ Public Class DesignerFilterTests
         Dim cat = CatalogQueryTests.Catalog()
         Dim query As New Query(cat, "SELECT [Cliente] FROM DATABASE [Ventas] WHERE " & condition)
         Assert.Equal(expected, Rows(cat, query))
+    End Sub
+
+    <Fact>
+    Public Sub AQueryWhoseFilterIsAnOrSavedAsSdlAndReadBackKeepsTheOr()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, "SELECT [Cliente] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Lyon' OR ([Ciudad] = 'Madrid' AND [Cliente] LIKE 'Al%')")
+        Dim read = query.SydadexSerialize.SydadexDeserialize(Of Query)
+        read.Catalog = cat
+        Assert.Equal("Alba|Eva", Rows(cat, read))
     End Sub
 End Class

@@ -51,6 +51,8 @@ Public Class Query
 
     Private Property IQuery_Predicates As IEnumerable(Of IQueryPredicateBase) Implements IQuery.Predicates
         Get
+            ' An OR group is written as one group of its own, so its union is kept; an AND group as its predicates.
+            If Predicates?.UnionType = TiposUnionFiltros.Or Then Return {Predicates}
             Return Predicates?.SubPredicates
         End Get
         Set(value As IEnumerable(Of IQueryPredicateBase))
