@@ -429,9 +429,8 @@ Namespace Global.Sydadex.Sql
         ''' </summary>
         Private Function OrdersBySelected(orderBy As String, selected As List(Of String), query As ISydadexConsulta, cat As ICommonCatalog) As Boolean
             If String.IsNullOrWhiteSpace(orderBy) Then Return True
-            Dim tokens = SqlToken.TryTokenize(orderBy)
-            If tokens Is Nothing Then Return False
             Dim items = OrderByItems(orderBy)
+            If items Is Nothing Then Return False
             Dim compact = Function(t As IEnumerable(Of SqlToken)) String.Concat(t.Select(Function(x) x.Text))
             Dim named = Function(sql As String) String.Join("|", SqlToken.TryTokenize(cat.RemoveUnnecessaryGuids(sql)).EmptyIfNull.
                                                               Select(Function(x) Identifier.Unbracket(x.Text)))
@@ -450,12 +449,15 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>
-        ''' The items of an ORDER BY clause (its commas between parentheses aside), each as its tokens with its ASC / DESC.
+        ''' The items of an ORDER BY clause (its commas between parentheses aside), each as its tokens with its ASC / DESC;
+        ''' Nothing when the text does not tokenize.
         ''' </summary>
         Private Function OrderByItems(orderBy As String) As List(Of List(Of SqlToken))
+            Dim tokens = SqlToken.TryTokenize(orderBy)
+            If tokens Is Nothing Then Return Nothing
             Dim items As New List(Of List(Of SqlToken)) From {New List(Of SqlToken)}
             Dim depth = 0
-            For Each tk In SqlToken.TryTokenize(orderBy).Skip(2)
+            For Each tk In tokens.Skip(2)
                 If tk.IsSymbol("(") Then depth += 1
                 If tk.IsSymbol(")") Then depth -= 1
                 If depth = 0 AndAlso tk.IsSymbol(",") Then items.Add(New List(Of SqlToken)) Else items.Last.Add(tk)
