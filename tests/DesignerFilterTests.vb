@@ -6,7 +6,7 @@ Imports ValmeZo
 ''' Filters of the report designer over the catalog of the catalog query tests on the ODBC source: a text
 ''' operator of several values read into the editor, the empty value picked in the designer, the
 ''' editor's default filter of a measure, and a value or the empty value selected in the grid, also of a condition item's or a
-''' comparison's column, a condition item compared with a condition, and a query's OR filter saved as SDL and read back.
+''' comparison's column, a condition item compared with a condition, and a query's OR filter saved as SDL and read back, also when cleared.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class DesignerFilterTests
@@ -96,5 +96,12 @@ Public Class DesignerFilterTests
         Dim read = query.SydadexSerialize.SydadexDeserialize(Of Query)
         read.Catalog = cat
         Assert.Equal("Alba|Eva", Rows(cat, read))
+    End Sub
+
+    <Fact>
+    Public Sub AQueryWhoseOrFilterIsClearedIsSavedWithoutAFilterGroup()
+        Dim query As New Query(CatalogQueryTests.Catalog(), "SELECT [Cliente] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Lyon' OR [Ciudad] = 'Madrid'")
+        query.ClearPredicates()
+        Assert.DoesNotContain("PREDICATES", query.SydadexSerialize)
     End Sub
 End Class

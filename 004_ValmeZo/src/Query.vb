@@ -51,8 +51,8 @@ Public Class Query
 
     Private Property IQuery_Predicates As IEnumerable(Of IQueryPredicateBase) Implements IQuery.Predicates
         Get
-            ' An OR group is written as one group of its own, so its union is kept; an AND group as its predicates.
-            If Predicates?.UnionType = TiposUnionFiltros.Or Then Return {Predicates}
+            ' An OR group of several predicates is written as one group of its own, so its union is kept; others as their predicates.
+            If Predicates?.UnionType = TiposUnionFiltros.Or AndAlso Predicates.Predicados.Count > 1 Then Return {Predicates}
             Return Predicates?.SubPredicates
         End Get
         Set(value As IEnumerable(Of IQueryPredicateBase))
