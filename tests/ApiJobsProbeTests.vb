@@ -62,62 +62,63 @@ Public Class ApiJobsProbeTests
         Assert.Throws(Of RouteNotFoundApiException)(Sub() Fixture.Api.Get("authors/abc", New AuthenticatedUser With {.Username = "ana"}))
     End Sub
 
+    ''' <summary>
+    ''' Runs the test with the authorizations given to the authors resource and to its item (authors/:id), then takes them away.
+    ''' </summary>
+    Private Sub WithAuthorizations(authors As Authorization(), item As Authorization(), test As Action)
+        Dim resource = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
+        resource.Authorizations = authors
+        CType(resource.Items.First, ApiResource).Authorizations = item
+        Try
+            test()
+        Finally
+            resource.Authorizations = Nothing
+            CType(resource.Items.First, ApiResource).Authorizations = Nothing
+        End Try
+    End Sub
+
     ''' <summary>The authorizations of a resource are applied: a user they do not let read it is refused as an unauthorized catalog is.</summary>
     <Fact>
     Public Sub AResourceRefusesAUserItsAuthorizationsDoNotAllow()
-        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
-        authors.Authorizations = {New Authorization("ana", AccessType.R)}
-        Try
-            Assert.Equal("Borges", CStr(Fixture.Api.Get("authors/1", New AuthenticatedUser With {.Username = "ana"})("Name")))
-            Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Get("authors/1", New AuthenticatedUser With {.Username = "bob"}))
-        Finally
-            authors.Authorizations = Nothing
-        End Try
+        WithAuthorizations({New Authorization("ana", AccessType.R)}, Nothing,
+            Sub()
+                Assert.Equal("Borges", CStr(Fixture.Api.Get("authors/1", New AuthenticatedUser With {.Username = "ana"})("Name")))
+                Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Get("authors/1", New AuthenticatedUser With {.Username = "bob"}))
+            End Sub)
     End Sub
 
     ''' <summary>A user a resource lets only read (R) is refused its PUT, POST and DELETE as an unauthorized catalog is.</summary>
     <Fact>
     Public Sub AResourceRefusesTheWritesOfAUserItLetsOnlyRead()
-        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
-        authors.Authorizations = {New Authorization("luis", AccessType.R)}
-        Try
-            Dim luis As New AuthenticatedUser With {.Username = "luis"}
-            Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Put("authors/99", New With {.Name = "Arlt"}, luis))
-            Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Post("authors", New With {.Id = 98, .Name = "Arlt"}, luis))
-            Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Delete("authors/99", luis))
-        Finally
-            authors.Authorizations = Nothing
-        End Try
+        WithAuthorizations({New Authorization("luis", AccessType.R)}, Nothing,
+            Sub()
+                Dim luis As New AuthenticatedUser With {.Username = "luis"}
+                Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Put("authors/99", New With {.Name = "Arlt"}, luis))
+                Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Post("authors", New With {.Id = 98, .Name = "Arlt"}, luis))
+                Assert.Throws(Of CatalogNotAuthorizedException)(Sub() Fixture.Api.Delete("authors/99", luis))
+            End Sub)
     End Sub
 
     ''' <summary>A user a parent resource lets only read (R) writes a resource whose own authorizations let it read and write (RW).</summary>
     <Fact>
     Public Sub TheNearestAuthorizationsOfAResourceLetAUserWrite()
-        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
-        authors.Authorizations = {New Authorization("*", AccessType.R)}
-        CType(authors.Items.First, ApiResource).Authorizations = {New Authorization("ana", AccessType.RW)}
-        Try
-            Assert.Equal("PUT executed.", Fixture.Api.Put("authors/4", New With {.Name = "Roberto Arlt"}, New AuthenticatedUser With {.Username = "ana"}))
-            Assert.Equal("Roberto Arlt", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 4")))
-        Finally
-            authors.Authorizations = Nothing
-            CType(authors.Items.First, ApiResource).Authorizations = Nothing
-        End Try
+        WithAuthorizations({New Authorization("*", AccessType.R)}, {New Authorization("ana", AccessType.RW)},
+            Sub()
+                Assert.Equal("PUT executed.", Fixture.Api.Put("authors/4", New With {.Name = "Roberto Arlt"}, New AuthenticatedUser With {.Username = "ana"}))
+                Assert.Equal("Roberto Arlt", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 4")))
+            End Sub)
     End Sub
 
     ''' <summary>Exists and DeleteIfExists ask as their user: one the resource lets read and write (RW) finds and deletes the row.</summary>
     <Fact>
     Public Sub ExistsAndDeleteIfExistsAskAsTheirUser()
-        Dim authors = CType(CType(Fixture.Api.Catalog.ApiResourceRoot, ApiResource).Items.First, ApiResource)
-        authors.Authorizations = {New Authorization("ana", AccessType.RW)}
-        Try
-            Dim ana As New AuthenticatedUser With {.Username = "ana"}
-            Assert.True(Fixture.Api.Exists("authors/1", ana))
-            Fixture.Api.DeleteIfExists("authors/3", ana)
-            Assert.Equal(0L, CLng(Fixture.Scalar("SELECT COUNT(*) FROM authors WHERE Id = 3")))
-        Finally
-            authors.Authorizations = Nothing
-        End Try
+        WithAuthorizations({New Authorization("ana", AccessType.RW)}, Nothing,
+            Sub()
+                Dim ana As New AuthenticatedUser With {.Username = "ana"}
+                Assert.True(Fixture.Api.Exists("authors/1", ana))
+                Fixture.Api.DeleteIfExists("authors/3", ana)
+                Assert.Equal(0L, CLng(Fixture.Scalar("SELECT COUNT(*) FROM authors WHERE Id = 3")))
+            End Sub)
     End Sub
 
 End Class

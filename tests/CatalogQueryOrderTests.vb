@@ -34,31 +34,20 @@ Public Class CatalogQueryOrderTests
         Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
 
-    <Fact>
-    Public Sub AnOrderByAnItemInItsGuidFormOrdersByThatItemAndNotByAColumnAliasedWithItsName()
+    ''' <summary>
+    ''' With a calculated column, an item in its guid form ({0}) then that column, or an item's name that a selected column's
+    ''' alias takes then another item, orders by the item, not by the column aliased with its name.
+    ''' </summary>
+    <Theory>
+    <InlineData("[Cliente]|[{0}] DESC, [Uno] DESC", "12 13 15 11 10 17 14 16")>
+    <InlineData("[Cliente], [Fecha]", "16 14 17 10 11 15 13 12")>
+    Public Sub AnOrderByAnItemOfTheNameOfAColumnsAliasOrdersByThatItem(orderBy As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Dim cliente = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Cliente")
-        Dim sql = $"SELECT [Ciudad] AS [Cliente], [Pedido], CALCULATE [Pedido] * 2 AS [Doble] FROM DATABASE [Ventas] ORDER BY [Cliente]|[{cliente.Guid}] DESC"
+        Dim sql = "SELECT [Ciudad] AS [Cliente], [Pedido], CALCULATE [Pedido] * 2 AS [Uno] FROM DATABASE [Ventas] ORDER BY " &
+                  String.Format(orderBy, cliente.Guid)
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
-        Assert.Equal("Sevilla Lyon Sevilla Madrid Madrid Sevilla Madrid Madrid", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
-    End Sub
-
-    <Fact>
-    Public Sub AnOrderByAnItemInItsGuidFormThenByACalculatedColumnOrdersByTheItemThenByThatColumn()
-        Dim cat = CatalogQueryTests.Catalog()
-        Dim cliente = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Cliente")
-        Dim sql = "SELECT [Ciudad] AS [Cliente], [Pedido], CALCULATE [Pedido] * 2 AS [Uno] FROM DATABASE [Ventas] " &
-                  $"ORDER BY [Cliente]|[{cliente.Guid}] DESC, [Uno] DESC"
-        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
-        Assert.Equal("12 13 15 11 10 17 14 16", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(1))))
-    End Sub
-
-    <Fact>
-    Public Sub AnOrderByTheNameOfAnItemThatASelectedColumnsAliasTakesThenByAnotherItemOrdersByTheItemAsWithoutACalculatedColumn()
-        Dim cat = CatalogQueryTests.Catalog()
-        Dim sql = "SELECT [Ciudad] AS [Cliente], [Pedido], CALCULATE [Pedido] * 2 AS [Uno] FROM DATABASE [Ventas] ORDER BY [Cliente], [Fecha]"
-        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
-        Assert.Equal("16 14 17 10 11 15 13 12", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(1))))
+        Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(1))))
     End Sub
 
 End Class

@@ -64,20 +64,15 @@ Public Class DesignerFilterTests
         Assert.Equal("", Rows(cat, query))
     End Sub
 
-    <Fact>
-    Public Sub TheGridsExclusionOfAValueOfAConditionItemKeepsTheOtherRows()
+    ''' <summary>The exclusion of True in a condition item's column keeps the other rows; its selection in a comparison's column, its rows.</summary>
+    <Theory>
+    <InlineData("[Madrileños]", OperatorType.NOEquals, "Amparo|Andrés|Eva|Luis")>
+    <InlineData("([Ciudad] = 'Madrid') AS [M]", OperatorType.Equals, "Adela|Alba|Ana")>
+    Public Sub TheGridsSelectionOrExclusionOfTrueInAConditionsColumnFiltersItsRows(column As String, op As OperatorType, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
-        Dim query As New Query(cat, "SELECT [Cliente], [Madrileños] FROM DATABASE [Ventas]")
-        query.Predicates.FilterColumn(query.Columns.Last, True, OperatorType.NOEquals)
-        Assert.Equal("Amparo|Andrés|Eva|Luis", Rows(cat, query))
-    End Sub
-
-    <Fact>
-    Public Sub TheGridsSelectionOfAValueOfAComparisonColumnFiltersItsRows()
-        Dim cat = CatalogQueryTests.Catalog()
-        Dim query As New Query(cat, "SELECT [Cliente], ([Ciudad] = 'Madrid') AS [M] FROM DATABASE [Ventas]")
-        query.Predicates.FilterColumn(query.Columns.Last, True, OperatorType.Equals)
-        Assert.Equal("Adela|Alba|Ana", Rows(cat, query))
+        Dim query As New Query(cat, $"SELECT [Cliente], {column} FROM DATABASE [Ventas]")
+        query.Predicates.FilterColumn(query.Columns.Last, True, op)
+        Assert.Equal(expected, Rows(cat, query))
     End Sub
 
     <Theory>

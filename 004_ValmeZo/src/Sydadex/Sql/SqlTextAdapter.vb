@@ -101,8 +101,8 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>
-        ''' CONCAT(a, b) as the standard (a || b), each value as text and a null as empty: the CONCAT of the LIKE forms and
-        ''' empty values a catalog query writes, for Ansi sources, as SQLite lacks CONCAT before 3.44.
+        ''' CONCAT(a, b) as the standard (a || b), each value as text and a null as empty: the CONCAT of a catalog query, typed or
+        ''' written by its LIKE forms and empty values, for Ansi sources, as SQLite lacks CONCAT before 3.44.
         ''' </summary>
         Friend Function ConcatAsAnsi(text As String) As String
             Dim tokens = SqlToken.TryTokenize(text)
