@@ -12,48 +12,53 @@ Public Class ApiJobsProbeTests
         Me.Fixture = fixture
     End Sub
 
+    ''' <summary>Runs the test with the authors' first column marked as the catalog's identity, then unmarks it.</summary>
+    Private Sub WithIdentity(test As Action)
+        Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
+        Try
+            test()
+        Finally
+            Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = False
+        End Try
+    End Sub
+
     ''' <summary>
     ''' The generated client's UpdateAuthor after GetAuthor leaves the catalog's identity column out of the SET
     ''' (SQL Server and PostgreSQL refuse to update it); the resource's predicate finds the row.
     ''' </summary>
     <Fact>
     Public Sub PutLeavesTheIdentityOutOfTheUpdate()
-        Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
-        Try
-            Dim client = Fixture.Client
-            Dim author = client.GetAuthor("2")
-            author.Name = "Julio Cortazar"
-            Assert.Equal("PUT executed.", CStr(client.UpdateAuthor("2", author)))
-            Assert.Matches("^UPDATE authors\s+SET\s+Name='Julio Cortazar'\s+WHERE\s+\[Id\] = 2\s*$", Fixture.Api.ExecutedQueries.Last)
-            Assert.Equal("Julio Cortazar", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 2")))
-        Finally
-            Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = False
-        End Try
+        WithIdentity(
+            Sub()
+                Dim client = Fixture.Client
+                Dim author = client.GetAuthor("2")
+                author.Name = "Julio Cortazar"
+                Assert.Equal("PUT executed.", CStr(client.UpdateAuthor("2", author)))
+                Assert.Matches("^UPDATE authors\s+SET\s+Name='Julio Cortazar'\s+WHERE\s+\[Id\] = 2\s*$", Fixture.Api.ExecutedQueries.Last)
+                Assert.Equal("Julio Cortazar", CStr(Fixture.Scalar("SELECT Name FROM authors WHERE Id = 2")))
+            End Sub)
     End Sub
 
     ''' <summary>A PUT whose body holds only the identity has no column to set: nothing is sent and the PUT succeeds.</summary>
     <Fact>
     Public Sub PutOfOnlyTheIdentitySendsNothing()
-        Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
-        Try
-            Dim sent = Fixture.Api.ExecutedQueries.Count
-            Assert.Equal("PUT executed.", Fixture.Api.Put("authors/4", New With {.Id = 4}, New AuthenticatedUser With {.Username = "ana"}))
-            Assert.Equal(sent, Fixture.Api.ExecutedQueries.Count)
-        Finally
-            Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = False
-        End Try
+        WithIdentity(
+            Sub()
+                Dim sent = Fixture.Api.ExecutedQueries.Count
+                Assert.Equal("PUT executed.", Fixture.Api.Put("authors/4", New With {.Id = 4}, New AuthenticatedUser With {.Username = "ana"}))
+                Assert.Equal(sent, Fixture.Api.ExecutedQueries.Count)
+            End Sub)
     End Sub
 
     ''' <summary>A PUT whose body holds only the identity still finds its row first: to a missing id it answers not found.</summary>
     <Fact>
     Public Sub PutOfOnlyTheIdentityToAMissingRowIsNotFound()
-        Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = True
-        Try
-            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Fixture.Api.Put("authors/99", New With {.Id = 99}, New AuthenticatedUser With {.Username = "ana"}))
-            Assert.Equal(Language.Literals.TheRecordToDeleteOrUpdateWasNotFound, ex.Message)
-        Finally
-            Fixture.Api.Catalog.Tables.First.TableColumns.First.IsIdentity = False
-        End Try
+        WithIdentity(
+            Sub()
+                Dim ex = Assert.ThrowsAny(Of Exception)(
+                    Sub() Fixture.Api.Put("authors/99", New With {.Id = 99}, New AuthenticatedUser With {.Username = "ana"}))
+                Assert.Equal(Language.Literals.TheRecordToDeleteOrUpdateWasNotFound, ex.Message)
+            End Sub)
     End Sub
 
     ''' <summary>A route value that does not parse as its type (abc for :id#Number) is a route not found, not a FormatException.</summary>
