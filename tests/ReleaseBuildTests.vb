@@ -342,7 +342,7 @@ Public Class ReleaseJobsBuildStepsTests
             services.NewBucket(release.Config.AmazonBucket) ' on moto_server, where the release uploads its package
             Dim engine As New EngineContext With {.AmazonKey = services.Key}
             ' The public folder and Firebase steps after the Audit step need the audit service (this machine, where nothing listens) and the Firebase CLI.
-            Environment.SetEnvironmentVariable("SYDADEX_AUDIT_URL", "http://127.0.0.1:9/")
+            services.Setting("SYDADEX_AUDIT_URL", "http://127.0.0.1:9/")
             Record.Exception(Sub() engine.Execute(release))
         End Using
         Dim audit As New Data.DataTable

@@ -76,7 +76,7 @@ Public Class ReleaseServices
         Return bucket
     End Function
 
-    Private Sub Setting(name As String, value As String)
+    Public Sub Setting(name As String, value As String)
         If Not OldSettings.ContainsKey(name) Then OldSettings(name) = Environment.GetEnvironmentVariable(name)
         Environment.SetEnvironmentVariable(name, value)
     End Sub

@@ -19,9 +19,9 @@ Partial Public Class ApiService
         If Record.ParentResources.Any(Function(r) req.User.AnonymousIfNull.AutorizacionEfectiva(r.Authorizations).Access = AccessType.D) Then
             Throw New CatalogNotAuthorizedException
         End If
-        Dim nearest = Record.ParentResources.LastOrDefault(Function(r) Not r.Authorizations.IsNullOrEmpty)
-        If req.Method <> HttpMethod.Get AndAlso nearest IsNot Nothing AndAlso
-                Not req.User.AnonymousIfNull.AutorizacionEfectiva(nearest.Authorizations).Access.IsIn(AccessType.RW, AccessType.All) Then
+        Dim Nearest = Record.ParentResources.LastOrDefault(Function(r) Not r.Authorizations.IsNullOrEmpty)
+        If req.Method <> HttpMethod.Get AndAlso Nearest IsNot Nothing AndAlso
+                Not req.User.AnonymousIfNull.AutorizacionEfectiva(Nearest.Authorizations).Access.IsIn(AccessType.RW, AccessType.All) Then
             Throw New CatalogNotAuthorizedException
         End If
         ' Appends, so resolving the same request twice duplicates its variables. A typed value that does not parse (abc for
