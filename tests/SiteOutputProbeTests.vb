@@ -20,6 +20,21 @@ Public Class SiteOutputProbeTests
         Assert.Equal({"<p>Cádiz</p>", "<p>Rio Tinto</p>"}, pages)
     End Sub
 
+    ''' <summary>The full check of the statistics lists an image whose address nothing answers under the broken external links.</summary>
+    <Fact>
+    Public Sub AnImageNothingAnswersIsABrokenExternalLink()
+        Dim root = Directory.CreateTempSubdirectory("sydadex-staticprobe")
+        Dim site = root.CreateSubdirectory("site")
+        File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}---{vbLf}")
+        File.WriteAllText(Path.Combine(site.FullName, "index.cxml"), "<div><img src=""http://127.0.0.1:9/x.png""/></div>")
+        Dim action As New CreateStaticWebAction With {.Site = site, .OutputDirectory = root.CreateSubdirectory("out")}
+        action.Invoke(New EngineContext)
+        action.ActualizarInfo(True)
+        Dim info = File.ReadAllText(action.GenerationInfoFile.FullName)
+        root.Delete(True)
+        Assert.Matches("Broken external links \(images\)</h1>\s*<ul>\s*<li>http://127.0.0.1:9/x.png \(1\)</li>", info)
+    End Sub
+
     ''' <summary>A table block of a markdown file (the rows of its query, as a pipe table) becomes an HTML table.</summary>
     <Fact>
     Public Sub ATableBlockOfMarkdownBecomesAnHtmlTable()

@@ -504,7 +504,7 @@ Public Module ExtensionesDeUri
 
     <Extension()>
     Public Function Accesible(uri As Uri) As Boolean
-        Return uri.TryStatusCode = Net.HttpStatusCode.OK
+        Return uri.TryStatusCode.GetValueOrDefault = Net.HttpStatusCode.OK
     End Function
 
     <Extension()>
