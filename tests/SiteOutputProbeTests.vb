@@ -5,13 +5,20 @@ Imports ValmeZo
 ''' <summary>What the program writes for a site and a markdown text: the static copy of a site, the HTML of a markdown file.</summary>
 Public Class SiteOutputProbeTests
 
-    ''' <summary>A route page is written under the decoded name a static server reads for the encoded link.</summary>
-    <Fact>
-    Public Sub ARoutePageIsWrittenUnderItsDecodedName()
+    ''' <summary>A temporary folder holding a web directory "site" whose index page is the text given.</summary>
+    Private Shared Function NewSite(index As String) As DirectoryInfo
         Dim root = Directory.CreateTempSubdirectory("sydadex-staticprobe")
         Dim site = root.CreateSubdirectory("site")
         File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}---{vbLf}")
-        File.WriteAllText(Path.Combine(site.FullName, "index.cxml"), "<div><a href=""city/C%C3%A1diz.html"">Cádiz</a><a href=""city/Rio%20Tinto.html"">Rio Tinto</a></div>")
+        File.WriteAllText(Path.Combine(site.FullName, "index.cxml"), index)
+        Return root
+    End Function
+
+    ''' <summary>A route page is written under the decoded name a static server reads for the encoded link.</summary>
+    <Fact>
+    Public Sub ARoutePageIsWrittenUnderItsDecodedName()
+        Dim root = NewSite("<div><a href=""city/C%C3%A1diz.html"">Cádiz</a><a href=""city/Rio%20Tinto.html"">Rio Tinto</a></div>")
+        Dim site = root.GetDirectories("site").Single
         File.WriteAllText(Path.Combine(site.FullName, "city.cxml"), $"---{vbLf}route='city/{{name}}.html'{vbLf}---{vbLf}<p><TEXT_NODE Text=""@name""/></p>")
         Dim output = root.CreateSubdirectory("out")
         Call New CreateStaticWebAction With {.Site = site, .OutputDirectory = output}.Invoke(New EngineContext)
@@ -23,11 +30,8 @@ Public Class SiteOutputProbeTests
     ''' <summary>The full check of the statistics lists an image whose address nothing answers under the broken external links.</summary>
     <Fact>
     Public Sub AnImageNothingAnswersIsABrokenExternalLink()
-        Dim root = Directory.CreateTempSubdirectory("sydadex-staticprobe")
-        Dim site = root.CreateSubdirectory("site")
-        File.WriteAllText(Path.Combine(site.FullName, "directory.config"), $"---{vbLf}IsWebDirectory=TRUE{vbLf}---{vbLf}")
-        File.WriteAllText(Path.Combine(site.FullName, "index.cxml"), "<div><img src=""http://127.0.0.1:9/x.png""/></div>")
-        Dim action As New CreateStaticWebAction With {.Site = site, .OutputDirectory = root.CreateSubdirectory("out")}
+        Dim root = NewSite("<div><img src=""http://127.0.0.1:9/x.png""/></div>")
+        Dim action As New CreateStaticWebAction With {.Site = root.GetDirectories("site").Single, .OutputDirectory = root.CreateSubdirectory("out")}
         action.Invoke(New EngineContext)
         action.ActualizarInfo(True)
         Dim info = File.ReadAllText(action.GenerationInfoFile.FullName)
