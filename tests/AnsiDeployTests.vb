@@ -26,10 +26,11 @@ Partial Public Class DeployTests
     <Theory>
     <InlineData("CREATE TABLE IF NOT EXISTS")>
     <InlineData("CREATE OR ALTER TABLE")>
-    Public Sub ATableWithABusinessKeyWrittenUnquotedDeploysTwice(create As String)
+    Public Sub ATableWithABusinessKeyWrittenUnquotedDeploysTwiceKeepingTheWordsInItsQuotedText(create As String)
         Scalar("DROP SCHEMA IF EXISTS deploy_bk CASCADE; CREATE SCHEMA deploy_bk; SELECT 1")
         Dim p = NewProject(Source(), New Dictionary(Of String, String) From {
-            {"Tables/Clientes.sql", create & " deploy_bk.Clientes (Id int PRIMARY KEY, Nombre varchar(20) BUSINESS KEY);"}})
+            {"Tables/Clientes.sql", create & " deploy_bk.Clientes (Id int PRIMARY KEY, Nombre varchar(20) BUSINESS KEY, " &
+                "Memo varchar(40) NULL DEFAULT 'the BUSINESS KEY of it', ""Has BUSINESS KEY"" int NULL);"}})
         For Each time In {1, 2}
             Dim deploy As New DeployProjectAction(p)
             p.CreateEngineContext().Execute(deploy)
@@ -37,6 +38,9 @@ Partial Public Class DeployTests
         Next
         Assert.Equal("nombre", CStr(Scalar("SELECT column_name FROM information_schema.constraint_column_usage " &
                                            "WHERE table_schema = 'deploy_bk' AND constraint_name = 'BK_Clientes'")))
+        Assert.Equal("id nombre memo 'the BUSINESS KEY of it'::character varying Has BUSINESS KEY",
+                     CStr(Scalar("SELECT string_agg(column_name || coalesce(' ' || column_default, ''), ' ' ORDER BY ordinal_position) " &
+                                 "FROM information_schema.columns WHERE table_schema = 'deploy_bk' AND table_name = 'clientes'")))
     End Sub
 
     <Fact>

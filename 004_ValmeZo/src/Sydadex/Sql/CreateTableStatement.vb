@@ -15,6 +15,8 @@ Namespace Global.Sydadex.Sql
         Public ReadOnly Property ForeignKeys As New List(Of ForeignConstraint)
         ''' <summary>Each column's text as written but its BUSINESS KEY, for the ADD of CREATE OR ALTER.</summary>
         Private ReadOnly ColumnTexts As New Dictionary(Of ColumnDefinition, String)
+        ''' <summary>Where each column's BUSINESS KEY stands in Source, the blanks before it included, and its length.</summary>
+        Private ReadOnly BusinessKeyWords As New Dictionary(Of Integer, Integer)
 
         Public ReadOnly Property OrAlter As Boolean
             Get
@@ -174,6 +176,7 @@ Namespace Global.Sydadex.Sql
                 ElseIf tk.IsWord("BUSINESS") AndAlso i + 1 < part.Count AndAlso part(i + 1).IsWord("KEY") Then
                     Dim written = ColumnTexts(col)
                     ColumnTexts(col) = written.Remove(written.Length - (part.Last.End - part(i - 1).End), part(i + 1).End - part(i - 1).End)
+                    BusinessKeyWords(part(i - 1).End) = part(i + 1).End - part(i - 1).End
                     col.IsBusinessKey = True : i += 2
                 ElseIf tk.IsWord("DEFAULT") AndAlso i + 1 < part.Count Then
                     i += 1
@@ -225,9 +228,11 @@ Namespace Global.Sydadex.Sql
         End Function
 
         Protected Overrides Function TranspileText(text As String, context As Object) As String
+            For Each w In BusinessKeyWords.OrderByDescending(Function(x) x.Key)
+                text = text.Remove(w.Key - Start, w.Value)
+            Next
             text = AutoIncrement(Regex.Replace(text, "^CREATE\s+OR\s+ALTER\s+TABLE\s+", "CREATE TABLE IF NOT EXISTS ", RegexOptions.IgnoreCase), context)
             Dim bk = ColumnDefinitions.Where(Function(c) c.IsBusinessKey).ToList
-            text = Regex.Replace(text, "\s+BUSINESS\s+KEY\b", String.Empty, RegexOptions.IgnoreCase)
             If bk.Count > 0 Then
                 Dim close = text.LastIndexOf(")"c)
                 If close > 0 Then
