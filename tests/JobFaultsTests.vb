@@ -29,6 +29,13 @@ Public Class JobFaultsTests
         folder.Delete(True)
     End Sub
 
+    <Fact>
+    Public Sub AJobWhoseDataSourceIsATextThatIsNoneNamesTheJobsLine()
+        Dim text = "JOB ACTIONS (" & vbLf & " BULK (TARGET CONNECTION 'nosuch')) NAME 'x'"
+        Dim ex = Assert.Throws(Of Sydadex.Sql.SyntaxErrorException)(Function() text.SydadexDeserialize(Of EngineAction)())
+        Assert.Equal("SDL, line 2: nosuch is not a IDataSource (SDL: nosuch is not a IDataSource.).", ex.Message)
+    End Sub
+
 End Class
 
 ''' <summary>

@@ -1062,7 +1062,7 @@ Public NotInheritable Class SdlSerializer
             Throw Fail($"no keyword of the loaded types gives a {t.Name} here.")
         End Function
 
-        Private Function IsKeywordStart(t As Type) As Boolean
+        Public Function IsKeywordStart(t As Type) As Boolean
             If t Is GetType(Boolean) OrElse t Is GetType(Boolean?) OrElse t Is GetType(Object) Then Return False
             Return MatchKeyword(Function(c) Fits(c, t)) IsNot Nothing
         End Function
@@ -1643,8 +1643,10 @@ Public NotInheritable Class SdlSerializer
         End If
         Dim built = BuildFrom(target, value, baseDirectory, 0)
         If built IsNot Nothing Then Return built
-        ' A text where an interface is expected (the data source of a header line) is the SDL of such an object.
-        If text IsNot Nothing AndAlso target.IsInterface Then Return Deserialize(text, target, baseDirectory)
+        ' A text where an interface is expected, started by the keyword of such an object (its words before any quote or bracket tell
+        ' it), is the SDL of that object: the data source of a header line.
+        Dim keyword = text IsNot Nothing AndAlso target.IsInterface AndAlso New Reader(text.Split("'"c, "["c)(0), Nothing).IsKeywordStart(target)
+        If keyword Then Return Deserialize(text, target, baseDirectory)
         Throw New SydadexException($"SDL: {value} is not a {t.Name}.")
     End Function
 
