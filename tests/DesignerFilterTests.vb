@@ -5,8 +5,9 @@ Imports ValmeZo
 ''' <summary>
 ''' Filters of the report designer over the catalog of the catalog query tests on the ODBC source: a text
 ''' operator of several values read into the editor, the empty value picked in the designer, the
-''' editor's default filter of a measure, and a value or the empty value selected in the grid, also of a condition item's or a
-''' comparison's column, a condition item compared with a condition, and a query's OR filter saved as SDL and read back, also when cleared.
+''' editor's default filter of a measure, and a value or the empty value selected in the grid, also of a condition item's, a
+''' comparison's or an OR's column and in a query whose filter is an OR, a condition item compared with a condition, and a query's OR
+''' filter saved as SDL and read back, also when cleared.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class DesignerFilterTests
@@ -64,15 +65,24 @@ Public Class DesignerFilterTests
         Assert.Equal("", Rows(cat, query))
     End Sub
 
-    ''' <summary>The exclusion of True in a condition item's column keeps the other rows; its selection in a comparison's column, its rows.</summary>
+    ''' <summary>The exclusion of True in a condition item's or an OR's column keeps the other rows; its selection in a comparison's column, its rows.</summary>
     <Theory>
     <InlineData("[Madrileños]", OperatorType.NOEquals, "Amparo|Andrés|Eva|Luis")>
     <InlineData("([Ciudad] = 'Madrid') AS [M]", OperatorType.Equals, "Adela|Alba|Ana")>
+    <InlineData("([Ciudad] = 'Madrid' OR [Ciudad] = 'Lyon') AS [ML]", OperatorType.NOEquals, "Amparo|Andrés|Luis")>
     Public Sub TheGridsSelectionOrExclusionOfTrueInAConditionsColumnFiltersItsRows(column As String, op As OperatorType, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Dim query As New Query(cat, $"SELECT [Cliente], {column} FROM DATABASE [Ventas]")
         query.Predicates.FilterColumn(query.Columns.Last, True, op)
         Assert.Equal(expected, Rows(cat, query))
+    End Sub
+
+    <Fact>
+    Public Sub TheGridsExclusionOfAValueNarrowsTheRowsOfAQueryWhoseFilterIsAnOr()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim query As New Query(cat, "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Sevilla' OR [Ciudad] = 'Lyon'")
+        query.Predicates.FilterColumn(query.Columns.Last, "Sevilla", OperatorType.NOEquals)
+        Assert.Equal("Eva", Rows(cat, query))
     End Sub
 
     <Theory>

@@ -125,13 +125,16 @@ Public Class MultiPredicate
         End If
 
         ' In the operator pattern, {0} is the column expression with guids and {1} is the value in
-        ' SQL format.
+        ' SQL format; the parentheses keep a column of an OR, AND or NOT one operand.
         Return Predicate.CreatePredicate(
-            String.Format(op.Pattern(), col.SydadexExpression.SydadexSqlWithGuids, ExtensionesGenerales.ObjectToSqlFormat(value)).ToExpression(Catalog)
+            String.Format(op.Pattern(), $"({col.SydadexExpression.SydadexSqlWithGuids})", ExtensionesGenerales.ObjectToSqlFormat(value)).ToExpression(Catalog)
             )
     End Function
 
     Public Sub FilterColumn(col As QueryColumn, value As Object, op As OperatorType)
+        ' The value narrows the rows: an OR filter becomes a group of its own, joined with it by AND, as read back from its SDL.
+        If UnionType = TiposUnionFiltros.Or AndAlso Predicados.Count > 1 Then SubPredicates = {New MultiPredicate(Predicados) With {.UnionType = UnionType}}
+        UnionType = TiposUnionFiltros.And
         Predicados.Add(CreateFilterColumn(col, value, op))
     End Sub
 

@@ -263,14 +263,15 @@ Public Class Predicate
     Public Overrides Function SydadexSql() As String
 
         Dim valor As String
+        ' A condition on the left, ([a] = 'x' OR [b]) = v or (NOT [a]) IS NULL, keeps its parentheses.
+        Dim HuecoIzquierdo As String = If(If(TryCast(Value, ExpressionNode)?.Level, 8) < 5, $"({MyBase.SydadexSql()})", MyBase.SydadexSql())
         ' Null checks take no value: the pattern gets the left side only.
         If {OperatorType.EsNulo, OperatorType.NoEsNulo}.Contains(Me.Operator) Then
-            valor = String.Format(Me.Operator.Pattern, MyBase.SydadexSql())
+            valor = String.Format(Me.Operator.Pattern, HuecoIzquierdo)
         ElseIf Me.Value Is Nothing Then
             ' With no left value, "***" is emitted in place of the condition.
             valor = "***"
         Else
-            Dim HuecoIzquierdo As String = MyBase.SydadexSql()
             Dim ValoresSql As List(Of String) = Me.ValoresEnSql.ToList
             If (Me.Operator = OperatorType.Entre And ValoresSql.Count > 0) Then
                 ' The pattern takes the left side, the first value and the last value. With
