@@ -5,7 +5,7 @@ Imports ValmeZo
 ''' The ORDER BY of catalog queries run on the PostgreSQL test database through ODBC: positions keep the query
 ''' DISTINCT, a measure that is not a column groups the query, and with a calculated column an item that is not
 ''' a column (even one whose name a column's alias takes) orders the rows as it does without one;
-''' a selected column written with its guid, as a Query orders it, keeps the query DISTINCT,
+''' a selected column written with its guid, as a Query orders it, with NULLS LAST, or as an item another column's alias names, keeps the query DISTINCT,
 ''' and an item written with its guid orders by that item even when a selected column's alias has its name, then by a calculated column after it.
 ''' </summary>
 <Collection("ODBC database")>
@@ -16,6 +16,8 @@ Public Class CatalogQueryOrderTests
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY 1", "Lyon Madrid Sevilla")>
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Importe] DESC", "Lyon Sevilla Madrid")>
     <InlineData("SELECT [Ciudad], [Importe], CALCULATE [Importe] * 2 AS [Doble] FROM DATABASE [Ventas] ORDER BY [Cantidad]", "Sevilla Lyon Madrid")>
+    <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC NULLS LAST", "Sevilla Madrid Lyon")>
+    <InlineData("SELECT [Ciudad] AS [Lugar], CALCULATE [Lugar] AS [Copia] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC", "Sevilla Madrid Lyon")>
     Public Sub ACatalogQueryOrdersByPositionsMeasuresAndItemsOutsideItsColumns(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))

@@ -197,10 +197,18 @@ Namespace Global.Sydadex.Sql
             If wrapped AndAlso Not ordersInner Then
                 orderBy = ExtensionesDeCatalogo.RemoveGuids(Nothing, orderBy)
             ElseIf ordersInner Then
-                Dim parts = OrderByItems(orderBy).Select(Function(p) orderBy.Substring(p.First.Start, p.Last.End - p.First.Start)).ToList
+                Dim split = OrderByItems(orderBy)
+                Dim parts = split.Select(Function(p) orderBy.Substring(p.First.Start, p.Last.End - p.First.Start)).ToList
                 For i = 0 To parts.Count - 1
                     Dim ranked = ExpandBusinessItems(items, "ORDER BY " & parts(i), New HashSet(Of ICommonBusinessItem))
                     If ranked = "ORDER BY " & parts(i) AndAlso OrdersBySelected(ranked, New List(Of String), query, cat) Then Continue For
+                    Dim same = query.Columns.EmptyIfNull.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso OrdersBySelected(ranked,
+                        {ExpandBusinessItems(items, c.Expression?.SydadexSql, New HashSet(Of ICommonBusinessItem))}.ToList, query, cat))?.Alias
+                    If Not String.IsNullOrEmpty(same) Then
+                        parts(i) = $"[{same.Replace("]", "]]")}]" &
+                            String.Concat(split(i).SkipWhile(Function(t) Not t.IsWord("ASC", "DESC", "NULLS")).Select(Function(t) " " & t.Text))
+                        Continue For
+                    End If
                     texts.Add(ranked)
                     anyAggregate = anyAggregate OrElse IsAggregated(ranked)
                     columns.Add($"DENSE_RANK() OVER ({ranked}) AS [Q_Order{i + 1}]")
@@ -435,6 +443,7 @@ Namespace Global.Sydadex.Sql
             Dim named = Function(sql As String) String.Join("|", SqlToken.TryTokenize(cat.RemoveUnnecessaryGuids(sql)).EmptyIfNull.
                                                               Select(Function(x) Identifier.Unbracket(x.Text)))
             Return items.All(Function(item)
+                                 If item.Count > 2 AndAlso item(item.Count - 2).IsWord("NULLS") Then item.RemoveRange(item.Count - 2, 2)
                                  If item.Count > 1 AndAlso item.Last.IsWord("ASC", "DESC") Then item.RemoveAt(item.Count - 1)
                                  If item.Count = 3 AndAlso item(1).IsSymbol("|") Then
                                      Return query.Columns.EmptyIfNull.Any(
