@@ -77,12 +77,16 @@ Public Class DesignerFilterTests
         Assert.Equal(expected, Rows(cat, query))
     End Sub
 
-    <Fact>
-    Public Sub TheGridsExclusionOfAValueNarrowsTheRowsOfAQueryWhoseFilterIsAnOr()
+    ''' <summary>Also when the OR's predicates are switched off: the excluded value alone filters.</summary>
+    <Theory>
+    <InlineData(True, "Eva")>
+    <InlineData(False, "Adela|Alba|Ana|Eva")>
+    Public Sub TheGridsExclusionOfAValueNarrowsTheRowsOfAQueryWhoseFilterIsAnOr(enabled As Boolean, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Dim query As New Query(cat, "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Sevilla' OR [Ciudad] = 'Lyon'")
+        query.Predicates.Predicados.ToList.ForEach(Sub(p) p.IsEnabled = enabled)
         query.Predicates.FilterColumn(query.Columns.Last, "Sevilla", OperatorType.NOEquals)
-        Assert.Equal("Eva", Rows(cat, query))
+        Assert.Equal(expected, Rows(cat, query))
     End Sub
 
     <Theory>

@@ -86,7 +86,8 @@ Public Class MultiPredicate
     End Function
 
     Public Function EnabledPredicates() As IEnumerable(Of PredicateBase)
-        Return Predicados.Where(Function(p) p.IsEnabled)
+        ' A group with no enabled predicate writes no condition, so it is left out too.
+        Return Predicados.Where(Function(p) p.IsEnabled AndAlso (TypeOf p IsNot MultiPredicate OrElse CType(p, MultiPredicate).EnabledPredicates.Any))
     End Function
 
 #End Region
