@@ -18,6 +18,8 @@ Public Class CatalogQueryOrderTests
     <InlineData("SELECT [Ciudad], [Importe], CALCULATE [Importe] * 2 AS [Doble] FROM DATABASE [Ventas] ORDER BY [Cantidad]", "Sevilla Lyon Madrid")>
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC NULLS LAST", "Sevilla Madrid Lyon")>
     <InlineData("SELECT [Ciudad] AS [Lugar], CALCULATE [Lugar] AS [Copia] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC", "Sevilla Madrid Lyon")>
+    <InlineData("SELECT [Pais], STRING_AGG([Ciudad], '' ORDER BY [Ciudad] DESC) AS [L], CALCULATE 1 AS [U] FROM DATABASE [Ventas]" &
+        " ORDER BY STRING_AGG([Ciudad], '' ORDER BY [Ciudad] DESC)", "Francia España")>
     Public Sub ACatalogQueryOrdersByPositionsMeasuresAndItemsOutsideItsColumns(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))

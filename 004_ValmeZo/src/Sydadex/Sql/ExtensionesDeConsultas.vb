@@ -205,8 +205,8 @@ Namespace Global.Sydadex.Sql
                     Dim same = query.Columns.EmptyIfNull.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso OrdersBySelected(ranked,
                         {ExpandBusinessItems(items, c.Expression?.SydadexSql, New HashSet(Of ICommonBusinessItem))}.ToList, query, cat))?.Alias
                     If Not String.IsNullOrEmpty(same) Then
-                        parts(i) = $"[{same.Replace("]", "]]")}]" &
-                            String.Concat(split(i).SkipWhile(Function(t) Not t.IsWord("ASC", "DESC", "NULLS")).Select(Function(t) " " & t.Text))
+                        parts(i) = $"[{same.Replace("]", "]]")}]" & String.Concat(split(i).Skip(1 + split(i).FindLastIndex(
+                            Function(t) Not t.IsWord("ASC", "DESC", "NULLS", "FIRST", "LAST"))).Select(Function(t) " " & t.Text))
                         Continue For
                     End If
                     texts.Add(ranked)
