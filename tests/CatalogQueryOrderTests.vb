@@ -54,4 +54,13 @@ Public Class CatalogQueryOrderTests
         Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(1))))
     End Sub
 
+    <Fact>
+    Public Sub AnOrderByAnItemNamedLastInASelectedColumnsExpressionOrdersByThatColumn()
+        Dim cat = CatalogQueryTests.Catalog()
+        cat.AllBusinessItems.Single(Function(bi) bi.Name = "Producto").Name = "Last"
+        Dim sql = "SELECT [Pais] || Last AS [X], CALCULATE 1 AS [U] FROM DATABASE [Ventas] ORDER BY [Pais] || Last DESC"
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
+        Assert.Equal("Franciapan Españavino Españaqueso Españapan", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+    End Sub
+
 End Class

@@ -205,8 +205,9 @@ Namespace Global.Sydadex.Sql
                     Dim same = query.Columns.EmptyIfNull.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso OrdersBySelected(ranked,
                         {ExpandBusinessItems(items, c.Expression?.SydadexSql, New HashSet(Of ICommonBusinessItem))}.ToList, query, cat))?.Alias
                     If Not String.IsNullOrEmpty(same) Then
-                        parts(i) = $"[{same.Replace("]", "]]")}]" & String.Concat(split(i).Skip(1 + split(i).FindLastIndex(
-                            Function(t) Not t.IsWord("ASC", "DESC", "NULLS", "FIRST", "LAST"))).Select(Function(t) " " & t.Text))
+                        Dim own = If(split(i).Count > 2 AndAlso split(i)(split(i).Count - 2).IsWord("NULLS"), 2, 0)
+                        If split(i).Count > own + 1 AndAlso split(i)(split(i).Count - own - 1).IsWord("ASC", "DESC") Then own += 1
+                        parts(i) = $"[{same.Replace("]", "]]")}]" & String.Concat(split(i).TakeLast(own).Select(Function(t) " " & t.Text))
                         Continue For
                     End If
                     texts.Add(ranked)
