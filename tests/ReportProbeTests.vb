@@ -5,8 +5,8 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Reports as a user keeps and uses them, over the catalog of the catalog query tests on the ODBC source:
-''' a panel reading the report's parameters, saved and opened again; a filter ORing a
-''' measure with a dimension.
+''' a panel reading the report's parameters, saved and opened again; a panel's OR filter narrowed by the panel before it;
+''' a filter ORing a measure with a dimension.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class ReportProbeTests
@@ -34,6 +34,19 @@ Public Class ReportProbeTests
         catalogFile.Delete()
         Assert.Null(panel.UltimoLog.Exception)
         Assert.Equal({"Andrés|15.00", "Luis|60.00"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
+    End Sub
+
+    ''' <summary>A panel whose own filter is an OR takes the filter of the panel before it as one more condition.</summary>
+    <Fact>
+    Public Sub APanelWhoseFilterIsAnOrIsNarrowedByThePanelBeforeIt()
+        Dim catalogFile = Catalogs.SavedCatalog()
+        Dim sheet = New Dashboard(catalogFile).NewReport().Sheets.First
+        sheet.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Importe] > 14")
+        Dim panel = sheet.NuevoPanel("SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Sevilla' OR [Ciudad] = 'Lyon'")
+        panel.ExcuteAsync()
+        catalogFile.Delete()
+        Assert.Null(panel.UltimoLog.Exception)
+        Assert.Equal({"Andrés", "Eva", "Luis"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).Order)
     End Sub
 
     <Fact>

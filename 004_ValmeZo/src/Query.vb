@@ -366,7 +366,9 @@ Public Class Query
         If Predicates IsNot Nothing AndAlso TienePredicados() <> 0 Then
             Dim sPred = Predicates.SydadexSqlThatAppliesTo(Me)
 
-            If Not sPred.IsNullOrEmpty Then lst.Add(sPred)
+            ' An OR filter joined with an additional filter keeps its parentheses.
+            Dim orWithMore = Predicates.UnionType = TiposUnionFiltros.Or AndAlso Not String.IsNullOrEmpty(filtroAdicional)
+            If Not sPred.IsNullOrEmpty Then lst.Add(If(orWithMore, $"({sPred})", sPred))
         End If
         If Not String.IsNullOrEmpty(filtroAdicional) Then
             lst.Add(filtroAdicional)
