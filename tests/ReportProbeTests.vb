@@ -5,7 +5,7 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Reports as a user keeps and uses them, over the catalog of the catalog query tests on the ODBC source:
-''' a panel reading the report's parameters, saved and opened again; a panel's OR filter narrowed by the panel before it;
+''' a panel reading the report's parameters, saved and opened again; a panel's OR filter narrowed by the panel before it, and narrowing the one after it;
 ''' a filter ORing a measure with a dimension.
 ''' </summary>
 <Collection("ODBC database")>
@@ -47,6 +47,19 @@ Public Class ReportProbeTests
         catalogFile.Delete()
         Assert.Null(panel.UltimoLog.Exception)
         Assert.Equal({"Andrés", "Eva", "Luis"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).Order)
+    End Sub
+
+    ''' <summary>The OR filter of a panel narrows the panel after it as one condition.</summary>
+    <Fact>
+    Public Sub ThePanelAfterAPanelWhoseFilterIsAnOrIsNarrowedByTheWholeOr()
+        Dim catalogFile = Catalogs.SavedCatalog()
+        Dim sheet = New Dashboard(catalogFile).NewReport().Sheets.First
+        sheet.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Cliente] LIKE 'A%' OR [Cliente] = 'Eva'")
+        Dim panel = sheet.NuevoPanel("SELECT [Ciudad], [Importe] FROM DATABASE [Ventas]")
+        panel.ExcuteAsync()
+        catalogFile.Delete()
+        Assert.Null(panel.UltimoLog.Exception)
+        Assert.Equal({"Lyon|100.00", "Madrid|42.00", "Sevilla|27.00"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
     End Sub
 
     <Fact>

@@ -1403,7 +1403,10 @@ Public Class DataPanel
 
     Private Iterator Function PredicatesThatAffects(panel As DataPanel) As IEnumerable(Of PredicateBase)
         If Consulta?.Predicates IsNot Nothing Then
-            For Each predicate In Consulta.Predicates.EnabledPredicates
+            Dim predicates = Consulta.Predicates.EnabledPredicates
+            ' An OR filter narrows the other panels as one condition, as its own panel applies it.
+            If Consulta.Predicates.UnionType = TiposUnionFiltros.Or AndAlso predicates.Count > 1 Then predicates = {Consulta.Predicates}
+            For Each predicate In predicates
                 If panel.IsAffectedByPanelPredicate(Me, predicate) Then
                     Yield predicate
                 End If
