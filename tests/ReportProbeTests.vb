@@ -49,6 +49,21 @@ Public Class ReportProbeTests
         Assert.Equal({"Andrés", "Eva", "Luis"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).Order)
     End Sub
 
+    ''' <summary>A panel with a top filter or a QUALIFY narrows the panel after it to the customers of its rows.</summary>
+    <Theory>
+    <InlineData("SELECT TOP 2 [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Importe] DESC", "Eva|Lyon,Luis|Sevilla")>
+    <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] BETWEEN 20 AND 70", "Ana|Madrid,Luis|Sevilla")>
+    Public Sub APanelWithATopFilterOrAQualifyNarrowsThePanelAfterItToItsRows(first As String, expected As String)
+        Dim catalogFile = Catalogs.SavedCatalog()
+        Dim sheet = New Dashboard(catalogFile).NewReport().Sheets.First
+        sheet.NuevoPanel(first)
+        Dim panel = sheet.NuevoPanel("SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]")
+        panel.ExcuteAsync()
+        catalogFile.Delete()
+        Assert.Null(panel.UltimoLog.Exception)
+        Assert.Equal(expected.Split(","c), panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
+    End Sub
+
     <Fact>
     Public Sub AFilterThatOrsAMeasureWithADimensionRunsInTheHaving()
         Dim cat = CatalogQueryTests.Catalog()

@@ -172,7 +172,34 @@ Namespace Global.Sydadex.Sql
             Dim selected = texts.ToList
 
             Dim conditions As New List(Of String)
-            Dim where = ExpandBusinessItems(items, forms(query.Predicates?.SydadexSql), New HashSet(Of ICommonBusinessItem))
+            ' IS [NOT] IN (SELECT ...), a panel's rows filtering the others: [NOT] EXISTS a row of that catalog query whose columns that
+            ' aggregate nothing equal this row's; [Q_In1]... stands for the sub-query until the condition is expanded.
+            Dim predicates = query.Predicates?.SydadexSql
+            Dim subQueries As New List(Of String)
+            Dim tks = If(SqlToken.TryTokenize(predicates), New List(Of SqlToken))
+            Dim withExists As New Text.StringBuilder
+            Dim copied = 0
+            For i = 0 To tks.Count - 3
+                Dim n = If(tks(i + 1).IsWord("NOT"), 1, 0)
+                If tks(i).Start < copied OrElse Not tks(i).IsWord("IS") OrElse Not tks(i + n + 1).IsWord("IN") Then Continue For
+                Dim k = i + n + 2, depth = 0
+                Do
+                    depth += If(tks(k).IsSymbol("("), 1, If(tks(k).IsSymbol(")"), -1, 0))
+                    k += 1
+                Loop While depth > 0
+                Dim inner = ParseSingleSelect(predicates.Substring(tks(i + n + 2).End, tks(k - 1).Start - tks(i + n + 2).End), cat)
+                Dim innerSql = inner.TranspileCatalogQuery(cat, ansi)
+                subQueries.Add(If(ansi, SqlTextAdapter.ToAnsi(innerSql), innerSql))
+                Dim name = $"[Q_In{subQueries.Count}]"
+                Dim matches = inner.Columns.Where(Function(c) Not c.IsCalculated AndAlso
+                    Not IsAggregated(ExpandBusinessItems(items, c.Expression.SydadexSql, New HashSet(Of ICommonBusinessItem)))).
+                    Select(Function(c) $"{name}.[{c.Alias.Replace("]", "]]")}] = {c.Expression.SydadexSql}")
+                withExists.Append(predicates, copied, tks(i).Start - copied)
+                withExists.Append($"{If(n = 1, "NOT ", "")}EXISTS (SELECT 1 FROM {name} WHERE {String.Join(" AND ", matches)})")
+                copied = tks(k - 1).End
+            Next
+            predicates = withExists.Append(predicates, copied, If(predicates?.Length, 0) - copied).ToString
+            Dim where = ExpandBusinessItems(items, forms(predicates), New HashSet(Of ICommonBusinessItem))
             If Not String.IsNullOrWhiteSpace(where) Then conditions.Add(where) : texts.Add(where)
             ' A condition that aggregates (a measure's, as the editor's default [Importe] > 0) is of the HAVING: each one joined by AND at the top, an OR whole.
             Dim having As New List(Of String)
@@ -274,6 +301,9 @@ Namespace Global.Sydadex.Sql
                 If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(forms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If
             If Not String.IsNullOrWhiteSpace(orderBy) Then sb.AppendLine(orderBy)
+            For i = 1 To subQueries.Count
+                sb.Replace($"FROM [Q_In{i}]", $"FROM ({subQueries(i - 1)}) AS [Q_In{i}]")
+            Next
             Return sb.ToString
         End Function
 

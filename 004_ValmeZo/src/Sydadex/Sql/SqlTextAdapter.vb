@@ -69,7 +69,7 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>[x] as "x"; SELECT [DISTINCT] TOP n ... as SELECT ... LIMIT n.</summary>
-        Private Function ToAnsi(text As String) As String
+        Friend Function ToAnsi(text As String) As String
             Dim tokens = SqlToken.TryTokenize(text)
             If tokens Is Nothing Then Return text
             Dim sb As New System.Text.StringBuilder
