@@ -5,7 +5,8 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Reports as a user keeps and uses them, over the catalog of the catalog query tests on the ODBC source:
-''' a panel reading the report's parameters, saved and opened again; a panel's OR filter narrowed by the panel before it, and narrowing the one after it;
+''' a panel reading the report's parameters, saved and opened again; the panel after another showing the rows
+''' that panel keeps (an OR filter on either, a top filter, a QUALIFY);
 ''' a filter ORing a measure with a dimension.
 ''' </summary>
 <Collection("ODBC database")>
@@ -36,30 +37,28 @@ Public Class ReportProbeTests
         Assert.Equal({"Andrés|15.00", "Luis|60.00"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
     End Sub
 
-    ''' <summary>A panel whose own filter is an OR takes the filter of the panel before it as one more condition.</summary>
-    <Fact>
-    Public Sub APanelWhoseFilterIsAnOrIsNarrowedByThePanelBeforeIt()
+    ''' <summary>
+    ''' The panel after another shows the rows that panel keeps: its own OR filter and the filter before it each as one condition,
+    ''' also an OR before it; with a top filter or a QUALIFY before it, the customers of that panel's rows.
+    ''' </summary>
+    <Theory>
+    <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Importe] > 14",
+        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Sevilla' OR [Ciudad] = 'Lyon'", "Andrés|Sevilla,Eva|Lyon,Luis|Sevilla")>
+    <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Cliente] LIKE 'A%' OR [Cliente] = 'Eva'",
+        "SELECT [Ciudad], [Importe] FROM DATABASE [Ventas]", "Lyon|100.00,Madrid|42.00,Sevilla|27.00")>
+    <InlineData("SELECT TOP 2 [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Importe] DESC",
+        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Eva|Lyon,Luis|Sevilla")>
+    <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] BETWEEN 20 AND 70",
+        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Ana|Madrid,Luis|Sevilla")>
+    Public Sub ThePanelAfterAnotherShowsTheRowsThatPanelKeeps(first As String, second As String, expected As String)
         Dim catalogFile = Catalogs.SavedCatalog()
         Dim sheet = New Dashboard(catalogFile).NewReport().Sheets.First
-        sheet.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Importe] > 14")
-        Dim panel = sheet.NuevoPanel("SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Sevilla' OR [Ciudad] = 'Lyon'")
+        sheet.NuevoPanel(first)
+        Dim panel = sheet.NuevoPanel(second)
         panel.ExcuteAsync()
         catalogFile.Delete()
         Assert.Null(panel.UltimoLog.Exception)
-        Assert.Equal({"Andrés", "Eva", "Luis"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))).Order)
-    End Sub
-
-    ''' <summary>The OR filter of a panel narrows the panel after it as one condition.</summary>
-    <Fact>
-    Public Sub ThePanelAfterAPanelWhoseFilterIsAnOrIsNarrowedByTheWholeOr()
-        Dim catalogFile = Catalogs.SavedCatalog()
-        Dim sheet = New Dashboard(catalogFile).NewReport().Sheets.First
-        sheet.NuevoPanel("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Cliente] LIKE 'A%' OR [Cliente] = 'Eva'")
-        Dim panel = sheet.NuevoPanel("SELECT [Ciudad], [Importe] FROM DATABASE [Ventas]")
-        panel.ExcuteAsync()
-        catalogFile.Delete()
-        Assert.Null(panel.UltimoLog.Exception)
-        Assert.Equal({"Lyon|100.00", "Madrid|42.00", "Sevilla|27.00"}, panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
+        Assert.Equal(expected.Split(","c), panel.DataTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).Order)
     End Sub
 
     <Fact>
