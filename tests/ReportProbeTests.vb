@@ -39,21 +39,24 @@ Public Class ReportProbeTests
 
     ''' <summary>
     ''' The panel after another shows the rows that panel keeps: its own OR filter and the filter before it each as one condition,
-    ''' also an OR before it; with a top filter or a QUALIFY before it, the customers of that panel's rows.
+    ''' also an OR before it, unless its predicates narrow only their own panel; with a top filter or a QUALIFY before it, the customers of that panel's rows.
     ''' </summary>
     <Theory>
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Importe] > 14",
         "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas] WHERE [Ciudad] = 'Sevilla' OR [Ciudad] = 'Lyon'", "Andrés|Sevilla,Eva|Lyon,Luis|Sevilla")>
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Cliente] LIKE 'A%' OR [Cliente] = 'Eva'",
         "SELECT [Ciudad], [Importe] FROM DATABASE [Ventas]", "Lyon|100.00,Madrid|42.00,Sevilla|27.00")>
+    <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Cliente] LIKE 'A%' OR [Cliente] = 'Eva'",
+        "SELECT [Ciudad], [Importe] FROM DATABASE [Ventas]", "Lyon|100.00,Madrid|42.00,Sevilla|87.00", PanelFilterMode.OwnerPanel)>
     <InlineData("SELECT TOP 2 [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Importe] DESC",
         "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Eva|Lyon,Luis|Sevilla")>
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] BETWEEN 20 AND 70",
         "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Ana|Madrid,Luis|Sevilla")>
-    Public Sub ThePanelAfterAnotherShowsTheRowsThatPanelKeeps(first As String, second As String, expected As String)
+    Public Sub ThePanelAfterAnotherShowsTheRowsThatPanelKeeps(first As String, second As String, expected As String,
+                                                              Optional affects As PanelFilterMode = PanelFilterMode.NextPanels)
         Dim catalogFile = Catalogs.SavedCatalog()
         Dim sheet = New Dashboard(catalogFile).NewReport().Sheets.First
-        sheet.NuevoPanel(first)
+        sheet.NuevoPanel(first).Consulta.Predicates.Predicados.ForEach(Sub(p) p.PanelFilterMode = affects)
         Dim panel = sheet.NuevoPanel(second)
         panel.ExcuteAsync()
         catalogFile.Delete()

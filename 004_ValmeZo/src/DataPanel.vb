@@ -1404,8 +1404,11 @@ Public Class DataPanel
     Private Iterator Function PredicatesThatAffects(panel As DataPanel) As IEnumerable(Of PredicateBase)
         If Consulta?.Predicates IsNot Nothing Then
             Dim predicates = Consulta.Predicates.EnabledPredicates
-            ' An OR filter narrows the other panels as one condition, as its own panel applies it.
-            If Consulta.Predicates.UnionType = TiposUnionFiltros.Or AndAlso predicates.Count > 1 Then predicates = {Consulta.Predicates}
+            ' An OR filter narrows as one condition, as its own panel applies it, the other panels that each of its predicates narrows.
+            If Consulta.Predicates.UnionType = TiposUnionFiltros.Or AndAlso predicates.Count > 1 Then
+                If predicates.All(Function(p) panel.IsAffectedByPanelPredicate(Me, p)) Then Yield Consulta.Predicates
+                Return
+            End If
             For Each predicate In predicates
                 If panel.IsAffectedByPanelPredicate(Me, predicate) Then
                     Yield predicate
