@@ -195,7 +195,7 @@ Namespace Global.Sydadex.Sql
                     Not IsAggregated(ExpandBusinessItems(items, c.Expression.SydadexSql, New HashSet(Of ICommonBusinessItem)))).
                     Select(Function(c) $"{name}.[{c.Alias.Replace("]", "]]")}] = {c.Expression.SydadexSql}")
                 withExists.Append(predicates, copied, tks(i).Start - copied)
-                withExists.Append($"{If(n = 1, "NOT ", "")}EXISTS (SELECT 1 FROM {name} WHERE {String.Join(" AND ", matches)})")
+                withExists.Append($"{If(n = 1, "NOT ", "")}EXISTS (SELECT 1 FROM {name} WHERE {String.Join(" AND ", matches.DefaultIfEmpty("1 = 1"))})")
                 copied = tks(k - 1).End
             Next
             predicates = withExists.Append(predicates, copied, If(predicates?.Length, 0) - copied).ToString
