@@ -232,9 +232,7 @@ Namespace Global.Sydadex.Sql
                     Dim same = query.Columns.EmptyIfNull.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso OrdersBySelected(ranked,
                         {ExpandBusinessItems(items, c.Expression?.SydadexSql, New HashSet(Of ICommonBusinessItem))}.ToList, query, cat))?.Alias
                     If Not String.IsNullOrEmpty(same) Then
-                        Dim own = If(split(i).Count > 2 AndAlso split(i)(split(i).Count - 2).IsWord("NULLS"), 2, 0)
-                        If split(i).Count > own + 1 AndAlso split(i)(split(i).Count - own - 1).IsWord("ASC", "DESC") Then own += 1
-                        parts(i) = $"[{same.Replace("]", "]]")}]" & String.Concat(split(i).TakeLast(own).Select(Function(t) " " & t.Text))
+                        parts(i) = $"[{same.Replace("]", "]]")}]" & String.Concat(split(i).TakeLast(OrderWords(split(i))).Select(Function(t) " " & t.Text))
                         Continue For
                     End If
                     texts.Add(ranked)
@@ -461,8 +459,14 @@ Namespace Global.Sydadex.Sql
             Return If(start < 0, Nothing, sql.Substring(start).Trim)
         End Function
 
+        ''' <summary>How many of an ORDER BY item's last words are its own NULLS FIRST or LAST and, before them, ASC or DESC.</summary>
+        Private Function OrderWords(item As List(Of SqlToken)) As Integer
+            Dim n = If(item.Count > 2 AndAlso item(item.Count - 2).IsWord("NULLS"), 2, 0)
+            Return If(item.Count > n + 1 AndAlso item(item.Count - n - 1).IsWord("ASC", "DESC"), n + 1, n)
+        End Function
+
         ''' <summary>
-        ''' True when each item of the ORDER BY (ASC / DESC aside) is a column of the SELECT, by its
+        ''' True when each item of the ORDER BY (its own ASC / DESC and NULLS words aside) is a column of the SELECT, by its
         ''' text, its alias or its position, as a DISTINCT query needs; an item written with its guid names the item of that guid,
         ''' a column of the SELECT only when the column of its name is that item.
         ''' </summary>
@@ -474,8 +478,7 @@ Namespace Global.Sydadex.Sql
             Dim named = Function(sql As String) String.Join("|", SqlToken.TryTokenize(cat.RemoveUnnecessaryGuids(sql)).EmptyIfNull.
                                                               Select(Function(x) Identifier.Unbracket(x.Text)))
             Return items.All(Function(item)
-                                 If item.Count > 2 AndAlso item(item.Count - 2).IsWord("NULLS") Then item.RemoveRange(item.Count - 2, 2)
-                                 If item.Count > 1 AndAlso item.Last.IsWord("ASC", "DESC") Then item.RemoveAt(item.Count - 1)
+                                 item.RemoveRange(item.Count - OrderWords(item), OrderWords(item))
                                  If item.Count = 3 AndAlso item(1).IsSymbol("|") Then
                                      Return query.Columns.EmptyIfNull.Any(
                                          Function(c) String.Equals(c.Alias, Identifier.Unbracket(item(0).Text), StringComparison.OrdinalIgnoreCase) AndAlso
