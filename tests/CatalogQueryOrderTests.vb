@@ -55,12 +55,12 @@ Public Class CatalogQueryOrderTests
     End Sub
 
     <Fact>
-    Public Sub AnOrderByAnItemNamedLastInASelectedColumnsExpressionOrdersByThatColumn()
+    Public Sub NullsLastInTheOrderByOfACatalogWithAnItemNamedLastStaysWords()
         Dim cat = CatalogQueryTests.Catalog()
         cat.AllBusinessItems.Single(Function(bi) bi.Name = "Producto").Name = "Last"
-        Dim sql = "SELECT [Pais] || Last AS [X], CALCULATE 1 AS [U] FROM DATABASE [Ventas] ORDER BY [Pais] || Last DESC"
+        Dim sql = "SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC NULLS LAST"
         Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
-        Assert.Equal("Franciapan Españavino Españaqueso Españapan", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+        Assert.Equal("Sevilla Madrid Lyon", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
 
 End Class

@@ -363,8 +363,8 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' Replaces each reference to a business item ([Name], [Name]|[guid]) by its definition
-        ''' between parentheses, down to the columns of the tables. Qualified names, function names
-        ''' and aliases are left alone; an item met again inside itself is not expanded again.
+        ''' between parentheses, down to the columns of the tables. Qualified names, function names,
+        ''' aliases and the FIRST or LAST of NULLS FIRST / LAST are left alone; an item met again inside itself is not expanded again.
         ''' </summary>
         Private Function ExpandBusinessItems(items As List(Of ICommonBusinessItem), sql As String, expanding As HashSet(Of ICommonBusinessItem)) As String
             If String.IsNullOrEmpty(sql) Then Return sql
@@ -375,7 +375,7 @@ Namespace Global.Sydadex.Sql
             For i = 0 To tokens.Count - 1
                 Dim tk = tokens(i)
                 If Not tk.IsName Then Continue For
-                If i > 0 AndAlso (tokens(i - 1).IsSymbol(".") OrElse tokens(i - 1).IsSymbol("|") OrElse tokens(i - 1).IsWord("AS")) Then Continue For
+                If i > 0 AndAlso (tokens(i - 1).IsSymbol(".") OrElse tokens(i - 1).IsSymbol("|") OrElse tokens(i - 1).IsWord("AS", "NULLS")) Then Continue For
                 If i + 1 < tokens.Count AndAlso (tokens(i + 1).IsSymbol(".") OrElse tokens(i + 1).IsSymbol("(")) Then Continue For
                 Dim [end] = tk.End
                 Dim item As ICommonBusinessItem = Nothing
