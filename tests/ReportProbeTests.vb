@@ -40,7 +40,7 @@ Public Class ReportProbeTests
     ''' <summary>
     ''' The panel after another shows the rows that panel keeps: its own OR filter and the filter before it each as one condition,
     ''' also an OR before it, unless its predicates narrow only their own panel; with a top filter or a QUALIFY before it, the customers of that panel's rows
-    ''' (all rows while a panel of measures alone shows its row).
+    ''' (a NULL among them too; all rows while a panel of measures alone shows its row).
     ''' </summary>
     <Theory>
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Importe] > 14",
@@ -51,8 +51,8 @@ Public Class ReportProbeTests
         "SELECT [Ciudad], [Importe] FROM DATABASE [Ventas]", "Lyon|100.00,Madrid|42.00,Sevilla|87.00", PanelFilterMode.OwnerPanel)>
     <InlineData("SELECT TOP 2 [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Importe] DESC",
         "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Eva|Lyon,Luis|Sevilla")>
-    <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] BETWEEN 20 AND 70",
-        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Ana|Madrid,Luis|Sevilla")>
+    <InlineData("SELECT TOP 2 NULLIF([Ciudad], 'Sevilla') AS [Otra] FROM DATABASE [Ventas] ORDER BY [Otra] DESC",
+        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Adela|Madrid,Alba|Madrid,Amparo|Sevilla,Ana|Madrid,Andrés|Sevilla,Luis|Sevilla")>
     <InlineData("SELECT [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] > 100", "SELECT [Ciudad] FROM DATABASE [Ventas]", "Lyon,Madrid,Sevilla")>
     Public Sub ThePanelAfterAnotherShowsTheRowsThatPanelKeeps(first As String, second As String, expected As String,
                                                               Optional affects As PanelFilterMode = PanelFilterMode.NextPanels)

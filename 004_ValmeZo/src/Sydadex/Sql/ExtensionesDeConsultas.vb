@@ -173,7 +173,7 @@ Namespace Global.Sydadex.Sql
 
             Dim conditions As New List(Of String)
             ' IS [NOT] IN (SELECT ...), a panel's rows filtering the others: [NOT] EXISTS a row of that catalog query whose columns that
-            ' aggregate nothing equal this row's; [Q_In1]... stands for the sub-query until the condition is expanded.
+            ' aggregate nothing equal this row's, a NULL matching a NULL; [Q_In1]... stands for the sub-query, which replaces it when the statement is written.
             Dim predicates = query.Predicates?.SydadexSql
             Dim subQueries As New List(Of String)
             Dim tks = If(SqlToken.TryTokenize(predicates), New List(Of SqlToken))
@@ -193,7 +193,8 @@ Namespace Global.Sydadex.Sql
                 Dim name = $"[Q_In{subQueries.Count}]"
                 Dim matches = inner.Columns.Where(Function(c) Not c.IsCalculated AndAlso
                     Not IsAggregated(ExpandBusinessItems(items, c.Expression.SydadexSql, New HashSet(Of ICommonBusinessItem)))).
-                    Select(Function(c) $"{name}.[{c.Alias.Replace("]", "]]")}] = {c.Expression.SydadexSql}")
+                    Select(Function(c) String.Format("({0} = {1} OR {0} IS NULL AND {1} IS NULL)",
+                        $"{name}.[{c.Alias.Replace("]", "]]")}]", c.Expression.SydadexSql))
                 withExists.Append(predicates, copied, tks(i).Start - copied)
                 withExists.Append($"{If(n = 1, "NOT ", "")}EXISTS (SELECT 1 FROM {name} WHERE {String.Join(" AND ", matches.DefaultIfEmpty("1 = 1"))})")
                 copied = tks(k - 1).End
