@@ -24,13 +24,14 @@ Partial Public Class DeployTests
     End Sub
 
     <Theory>
-    <InlineData("CREATE TABLE IF NOT EXISTS")>
-    <InlineData("CREATE OR ALTER TABLE")>
-    Public Sub ATableWithABusinessKeyWrittenUnquotedDeploysTwiceKeepingTheWordsInItsQuotedText(create As String)
+    <InlineData("CREATE TABLE IF NOT EXISTS", "")>
+    <InlineData("CREATE OR ALTER TABLE", "")>
+    <InlineData("CREATE TABLE IF NOT EXISTS", " -- the last column" & vbLf)>
+    Public Sub ATableWithABusinessKeyWrittenUnquotedDeploysTwiceKeepingTheWordsInItsQuotedText(create As String, lastLineEnd As String)
         Scalar("DROP SCHEMA IF EXISTS deploy_bk CASCADE; CREATE SCHEMA deploy_bk; SELECT 1")
         Dim p = NewProject(Source(), New Dictionary(Of String, String) From {
             {"Tables/Clientes.sql", create & " deploy_bk.Clientes (Id int PRIMARY KEY, Nombre varchar(20) BUSINESS KEY, " &
-                "Memo varchar(40) NULL DEFAULT 'the BUSINESS KEY of it', ""Has BUSINESS KEY"" int NULL);"}})
+                "Memo varchar(40) NULL DEFAULT 'the BUSINESS KEY of it', ""Has BUSINESS KEY"" int NULL" & lastLineEnd & ");"}})
         For Each time In {1, 2}
             Dim deploy As New DeployProjectAction(p)
             p.CreateEngineContext().Execute(deploy)

@@ -17,6 +17,8 @@ Namespace Global.Sydadex.Sql
         Private ReadOnly ColumnTexts As New Dictionary(Of ColumnDefinition, String)
         ''' <summary>Where each column's BUSINESS KEY stands in Source, the blanks before it included, and its length.</summary>
         Private ReadOnly BusinessKeyWords As New Dictionary(Of Integer, Integer)
+        ''' <summary>Where the last column or constraint ends in Source, before any comment after it.</summary>
+        Private DefinitionsEnd As Integer
 
         Public ReadOnly Property OrAlter As Boolean
             Get
@@ -49,6 +51,7 @@ Namespace Global.Sydadex.Sql
         Friend Sub ReadDefinitions(parts As List(Of List(Of SqlToken)))
             For Each part In parts
                 If part.Count = 0 Then Continue For
+                DefinitionsEnd = part.Last.End
                 Dim first = part(0)
                 If first.IsWord("CONSTRAINT", "PRIMARY", "FOREIGN", "UNIQUE", "INDEX", "CHECK", "PERIOD") Then
                     ReadTableConstraint(part)
@@ -228,20 +231,18 @@ Namespace Global.Sydadex.Sql
         End Function
 
         Protected Overrides Function TranspileText(text As String, context As Object) As String
+            Dim bk = ColumnDefinitions.Where(Function(c) c.IsBusinessKey).ToList
+            If bk.Count > 0 Then
+                ' Each column named as its definition names it: an unquoted name stays so, as PostgreSQL folds it.
+                Dim names = bk.Select(Function(c) SqlToken.Tokenize(ColumnTexts(c))(0).Text)
+                ' After the last definition, not after a comment ending its line; the BUSINESS KEY words all stand before it.
+                text = text.Insert(DefinitionsEnd - Start, $"," & vbCrLf &
+                    $"    CONSTRAINT {Identifier.Bracket("BK_" & Main.Name)} UNIQUE ({String.Join(", ", names)})")
+            End If
             For Each w In BusinessKeyWords.OrderByDescending(Function(x) x.Key)
                 text = text.Remove(w.Key - Start, w.Value)
             Next
             text = AutoIncrement(Regex.Replace(text, "^CREATE\s+OR\s+ALTER\s+TABLE\s+", "CREATE TABLE IF NOT EXISTS ", RegexOptions.IgnoreCase), context)
-            Dim bk = ColumnDefinitions.Where(Function(c) c.IsBusinessKey).ToList
-            If bk.Count > 0 Then
-                Dim close = text.LastIndexOf(")"c)
-                If close > 0 Then
-                    ' Each column named as its definition names it: an unquoted name stays so, as PostgreSQL folds it.
-                    Dim names = bk.Select(Function(c) SqlToken.Tokenize(ColumnTexts(c))(0).Text)
-                    text = text.Substring(0, close).TrimEnd & $"," & vbCrLf &
-                        $"    CONSTRAINT {Identifier.Bracket("BK_" & Main.Name)} UNIQUE ({String.Join(", ", names)})" & vbCrLf & text.Substring(close)
-                End If
-            End If
             If (IfNotExists OrElse OrAlter) AndAlso SqlTextAdapter.DialectOf(context) <> SqlDialect.Ansi Then
                 text = Regex.Replace(text, "^(CREATE\s+TABLE\s+)IF\s+NOT\s+EXISTS\s+", "$1", RegexOptions.IgnoreCase)
                 text = $"IF OBJECT_ID(N'{Main.FullName.Replace("'", "''")}', N'U') IS NULL" & vbCrLf & text
