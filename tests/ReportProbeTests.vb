@@ -54,6 +54,8 @@ Public Class ReportProbeTests
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] BETWEEN 20 AND 70",
         "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Ana|Madrid,Luis|Sevilla")>
     <InlineData("SELECT [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] > 100", "SELECT [Ciudad] FROM DATABASE [Ventas]", "Lyon,Madrid,Sevilla")>
+    <InlineData("SELECT TOP 1 [Ciudad] AS [Lugar] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC NULLS LAST",
+        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Amparo|Sevilla,Andrés|Sevilla,Luis|Sevilla")>
     Public Sub ThePanelAfterAnotherShowsTheRowsThatPanelKeeps(first As String, second As String, expected As String,
                                                               Optional affects As PanelFilterMode = PanelFilterMode.NextPanels)
         Dim catalogFile = Catalogs.SavedCatalog()

@@ -229,12 +229,14 @@ Public Class Query
         If query.IsTop OrElse query.TopLimit > 0 OrElse query.IsPercent Then
             TopFilter = New TopFilter With {.IsEnabled = query.IsTop, .Limit = query.TopLimit, .IsPercent = query.IsPercent}
         End If
-        ' The typed ORDER BY (of columns, by name or position), QUALIFY and TOP n OVER (window) become the
-        ' columns' order, the final filter and the top filter's groups and order, of which the text is rebuilt.
+        ' The typed ORDER BY (of columns, by name, position or the expression of one not calculated), QUALIFY and TOP n OVER (window)
+        ' become the columns' order, the final filter and the top filter's groups and order, of which the text is rebuilt.
         Dim text = ExtensionesDeCatalogo.RemoveGuids(Nothing, query.SydadexSql)
         For Each o In ByItems(ClauseOf(text, "ORDER", "QUALIFY")).Select(Function(item, k) (item, k))
             Dim col = If(Val(o.item.Name) >= 1 AndAlso Val(o.item.Name) <= cols.Count, cols(CInt(Val(o.item.Name)) - 1),
-                         cols.FirstOrDefault(Function(c) String.Equals(c.Alias, o.item.Name, StringComparison.OrdinalIgnoreCase)))
+                         If(cols.FirstOrDefault(Function(c) String.Equals(c.Alias, o.item.Name, StringComparison.OrdinalIgnoreCase)),
+                            cols.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso String.Equals(o.item.Name, Identifier.Unbracket(
+                                ExtensionesDeCatalogo.RemoveGuids(Nothing, c.SydadexExpression?.SydadexSql)), StringComparison.OrdinalIgnoreCase))))
             If col IsNot Nothing Then
                 col.OrderByPosition = o.k + 1
                 col.IsDescending = o.item.Desc
@@ -250,12 +252,12 @@ Public Class Query
         End If
     End Sub
 
-    ''' <summary>The items of a typed "BY a [ASC | DESC], b ..." list: each one's name and whether it is DESC.</summary>
+    ''' <summary>The items of a typed "BY a [ASC | DESC] [NULLS FIRST | LAST], b ..." list: each one's name and whether it is DESC.</summary>
     Private Shared Function ByItems(clause As String) As IEnumerable(Of (Name As String, Desc As Boolean))
         If clause Is Nothing Then Return {}
-        Return clause.Substring(2).Split(","c).Select(Function(s) Text.RegularExpressions.Regex.Match(s, "^\s*(.*?)(?:\s+(ASC|DESC))?\s*$",
-                                                                                                 Text.RegularExpressions.RegexOptions.IgnoreCase)).
-                      Select(Function(m) (Identifier.Unbracket(m.Groups(1).Value), m.Groups(2).Value.ToUpper = "DESC")).ToList
+        Dim by = "ORDER " & clause
+        Return OrderByItems(by).Select(Function(t) (Identifier.Unbracket(by.Substring(t(0).Start, t(t.Count - OrderWords(t) - 1).End - t(0).Start)),
+                                                    t.Skip(t.Count - OrderWords(t)).Any(Function(w) w.IsWord("DESC")))).ToList
     End Function
 
     Public Sub New(c As ICommonCatalog)

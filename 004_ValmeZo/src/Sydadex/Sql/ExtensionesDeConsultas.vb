@@ -460,7 +460,7 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>How many of an ORDER BY item's last words are its own NULLS FIRST or LAST and, before them, ASC or DESC.</summary>
-        Private Function OrderWords(item As List(Of SqlToken)) As Integer
+        Friend Function OrderWords(item As List(Of SqlToken)) As Integer
             Dim n = If(item.Count > 2 AndAlso item(item.Count - 2).IsWord("NULLS"), 2, 0)
             Return If(item.Count > n + 1 AndAlso item(item.Count - n - 1).IsWord("ASC", "DESC"), n + 1, n)
         End Function
@@ -495,7 +495,7 @@ Namespace Global.Sydadex.Sql
         ''' The items of an ORDER BY clause (its commas between parentheses aside), each as its tokens with its ASC / DESC;
         ''' Nothing when the text does not tokenize.
         ''' </summary>
-        Private Function OrderByItems(orderBy As String) As List(Of List(Of SqlToken))
+        Friend Function OrderByItems(orderBy As String) As List(Of List(Of SqlToken))
             Dim tokens = SqlToken.TryTokenize(orderBy)
             If tokens Is Nothing Then Return Nothing
             Dim items As New List(Of List(Of SqlToken)) From {New List(Of SqlToken)}
