@@ -54,6 +54,8 @@ Public Class ReportProbeTests
     <InlineData("SELECT TOP 2 NULLIF([Ciudad], 'Sevilla') AS [Otra] FROM DATABASE [Ventas] ORDER BY [Otra] DESC",
         "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Adela|Madrid,Alba|Madrid,Amparo|Sevilla,Ana|Madrid,Andrés|Sevilla,Luis|Sevilla")>
     <InlineData("SELECT [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] > 100", "SELECT [Ciudad] FROM DATABASE [Ventas]", "Lyon,Madrid,Sevilla")>
+    <InlineData("SELECT TOP 1 [Ciudad] AS [Lugar] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC NULLS LAST",
+        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Amparo|Sevilla,Andrés|Sevilla,Luis|Sevilla")>
     Public Sub ThePanelAfterAnotherShowsTheRowsThatPanelKeeps(first As String, second As String, expected As String,
                                                               Optional affects As PanelFilterMode = PanelFilterMode.NextPanels)
         Dim catalogFile = Catalogs.SavedCatalog()
