@@ -4,7 +4,8 @@ Imports ValmeZo
 
 ''' <summary>
 ''' Catalog queries typed as text and read into a query, as the designer opens them, run on the PostgreSQL
-''' test database through ODBC: the query rebuilt from its parts keeps what the text asks.
+''' test database through ODBC: the query rebuilt from its parts keeps what the text asks (a column that two ORDER BY items
+''' name in the order of the first; an ORDER BY ending in a comma).
 ''' </summary>
 <Collection("ODBC database")>
 Public Class TypedQueryTests
@@ -20,6 +21,8 @@ Public Class TypedQueryTests
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] > 20 ORDER BY 2", "Ana|30.00 Luis|60.00 Eva|100.00")>
     <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Importe] DESC) [Ciudad], [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Ciudad]",
                 "Lyon|Eva|100.00 Madrid|Ana|30.00 Sevilla|Luis|60.00")>
+    <InlineData("SELECT [Ciudad] AS [Lugar] FROM DATABASE [Ventas] ORDER BY [Lugar], [Ciudad] DESC", "Lyon Madrid Sevilla")>
+    <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC,", "Sevilla Madrid Lyon")>
     Public Sub ATypedQueryKeepsItsOrderQualifyAndTopWindow(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Assert.Equal(expected, Rows(cat, New Query(cat, sql).SydadexSql))

@@ -237,7 +237,8 @@ Public Class Query
                          If(cols.FirstOrDefault(Function(c) String.Equals(c.Alias, o.item.Name, StringComparison.OrdinalIgnoreCase)),
                             cols.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso String.Equals(o.item.Name, Identifier.Unbracket(
                                 ExtensionesDeCatalogo.RemoveGuids(Nothing, c.SydadexExpression?.SydadexSql)), StringComparison.OrdinalIgnoreCase))))
-            If col IsNot Nothing Then
+            ' A column that an earlier item already orders keeps that order, as SQL does.
+            If col IsNot Nothing AndAlso col.OrderByPosition = 0 Then
                 col.OrderByPosition = o.k + 1
                 col.IsDescending = o.item.Desc
             End If
@@ -252,12 +253,15 @@ Public Class Query
         End If
     End Sub
 
-    ''' <summary>The items of a typed "BY a [ASC | DESC] [NULLS FIRST | LAST], b ..." list: each one's name and whether it is DESC.</summary>
+    ''' <summary>
+    ''' The items of a typed "BY a [ASC | DESC] [NULLS FIRST | LAST], b ..." list, empty ones aside: each one's name and whether it is DESC.
+    ''' </summary>
     Private Shared Function ByItems(clause As String) As IEnumerable(Of (Name As String, Desc As Boolean))
         If clause Is Nothing Then Return {}
         Dim by = "ORDER " & clause
-        Return OrderByItems(by).Select(Function(t) (Identifier.Unbracket(by.Substring(t(0).Start, t(t.Count - OrderWords(t) - 1).End - t(0).Start)),
-                                                    t.Skip(t.Count - OrderWords(t)).Any(Function(w) w.IsWord("DESC")))).ToList
+        Return OrderByItems(by).Where(Function(t) t.Count > 0).
+            Select(Function(t) (Identifier.Unbracket(by.Substring(t(0).Start, t(t.Count - OrderWords(t) - 1).End - t(0).Start)),
+                                t.Skip(t.Count - OrderWords(t)).Any(Function(w) w.IsWord("DESC")))).ToList
     End Function
 
     Public Sub New(c As ICommonCatalog)
