@@ -54,12 +54,17 @@ Public Class CatalogQueryOrderTests
         Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(1))))
     End Sub
 
-    <Fact>
-    Public Sub NullsLastInTheOrderByOfACatalogWithAnItemNamedLastStaysWords()
+    ''' <summary>DESC NULLS LAST stays words in a catalog with an item of the name of one of them, typed or with the items' guids.</summary>
+    <Theory>
+    <InlineData("Last", False)>
+    <InlineData("Desc", False)>
+    <InlineData("Nulls", False)>
+    <InlineData("Desc", True)>
+    Public Sub DescNullsLastInTheOrderByOfACatalogWithAnItemOfTheNameOfOneOfItsWordsStayWords(name As String, guids As Boolean)
         Dim cat = CatalogQueryTests.Catalog()
-        cat.AllBusinessItems.Single(Function(bi) bi.Name = "Producto").Name = "Last"
+        cat.AllBusinessItems.Single(Function(bi) bi.Name = "Producto").Name = name
         Dim sql = "SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC NULLS LAST"
-        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(If(guids, cat.AddGuids(sql), sql), cat.EngineContext))
         Assert.Equal("Sevilla Madrid Lyon", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
 

@@ -20,6 +20,8 @@ Public Class TypedQueryTests
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] > 20 ORDER BY 2", "Ana|30.00 Luis|60.00 Eva|100.00")>
     <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Importe] DESC) [Ciudad], [Cliente], [Importe] FROM DATABASE [Ventas] ORDER BY [Ciudad]",
                 "Lyon|Eva|100.00 Madrid|Ana|30.00 Sevilla|Luis|60.00")>
+    <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Desc] DESC) [Ciudad], [Cliente] AS [Desc] FROM DATABASE [Ventas] ORDER BY [Ciudad]",
+                "Lyon|Eva Madrid|Ana Sevilla|Luis")>
     Public Sub ATypedQueryKeepsItsOrderQualifyAndTopWindow(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Assert.Equal(expected, Rows(cat, New Query(cat, sql).SydadexSql))

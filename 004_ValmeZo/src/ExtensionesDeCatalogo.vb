@@ -187,7 +187,7 @@ Public Module ExtensionesDeCatalogo
     ''' <summary>
     ''' Writes every reference to a business item of the catalog as [Name]|[guid]. References
     ''' that already carry a guid, qualified names (alias.column), function names, aliases
-    ''' (AS name) and names shared by several items are left as they are.
+    ''' (AS name), an ORDER BY item's own ASC, DESC, NULLS, FIRST or LAST and names shared by several items are left as they are.
     ''' </summary>
     <Extension>
     Public Function AddGuids(cat As ICommonCatalog, sydadexSql As String) As String
@@ -204,6 +204,7 @@ Public Module ExtensionesDeCatalogo
             Dim previous = If(i > 0, tokens(i - 1), Nothing)
             Dim [next] = If(i + 1 < tokens.Count, tokens(i + 1), Nothing)
             If previous IsNot Nothing AndAlso (previous.IsSymbol(".") OrElse previous.IsSymbol("|") OrElse previous.IsWord("AS")) Then Continue For
+            If IsOrderWord(tokens, i) Then Continue For
             If [next] IsNot Nothing AndAlso ([next].IsSymbol(".") OrElse [next].IsSymbol("(") OrElse [next].IsSymbol("|")) Then Continue For
             Dim items As List(Of ICommonBusinessItem) = Nothing
             If byName.TryGetValue(Unbracket(tk.Text), items) AndAlso items.Count = 1 Then

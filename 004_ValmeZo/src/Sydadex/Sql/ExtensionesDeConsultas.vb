@@ -308,7 +308,7 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' The text with each bare name that is one of the aliases written between brackets, so
-        ''' that it names that column of the result whatever the dialect does with plain names.
+        ''' that it names that column of the result whatever the dialect does with plain names; an ORDER BY item's own words stay words.
         ''' </summary>
         Private Function BracketAliases(sql As String, aliases As List(Of String)) As String
             Dim tokens = SqlToken.TryTokenize(sql)
@@ -318,6 +318,7 @@ Namespace Global.Sydadex.Sql
                 Dim tk = tokens(i)
                 If tk.Kind <> SqlTokenKind.Word OrElse Not aliases.Contains(tk.Text, StringComparer.OrdinalIgnoreCase) Then Continue For
                 If (i > 0 AndAlso (tokens(i - 1).IsSymbol(".") OrElse tokens(i - 1).IsWord("AS"))) OrElse (i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("(")) Then Continue For
+                If IsOrderWord(tokens, i) Then Continue For
                 sb.Remove(tk.Start, tk.Length).Insert(tk.Start, $"[{tk.Text}]")
             Next
             Return sb.ToString
@@ -365,7 +366,7 @@ Namespace Global.Sydadex.Sql
         ''' <summary>
         ''' Replaces each reference to a business item ([Name], [Name]|[guid]) by its definition
         ''' between parentheses, down to the columns of the tables. Qualified names, function names,
-        ''' aliases and the FIRST or LAST of NULLS FIRST / LAST are left alone; an item met again inside itself is not expanded again.
+        ''' aliases and an ORDER BY item's own ASC, DESC, NULLS, FIRST or LAST are left alone; an item met again inside itself is not expanded again.
         ''' </summary>
         Private Function ExpandBusinessItems(items As List(Of ICommonBusinessItem), sql As String, expanding As HashSet(Of ICommonBusinessItem)) As String
             If String.IsNullOrEmpty(sql) Then Return sql
@@ -376,7 +377,8 @@ Namespace Global.Sydadex.Sql
             For i = 0 To tokens.Count - 1
                 Dim tk = tokens(i)
                 If Not tk.IsName Then Continue For
-                If i > 0 AndAlso (tokens(i - 1).IsSymbol(".") OrElse tokens(i - 1).IsSymbol("|") OrElse tokens(i - 1).IsWord("AS", "NULLS")) Then Continue For
+                If i > 0 AndAlso (tokens(i - 1).IsSymbol(".") OrElse tokens(i - 1).IsSymbol("|") OrElse tokens(i - 1).IsWord("AS")) Then Continue For
+                If IsOrderWord(tokens, i) Then Continue For
                 If i + 1 < tokens.Count AndAlso (tokens(i + 1).IsSymbol(".") OrElse tokens(i + 1).IsSymbol("(")) Then Continue For
                 Dim [end] = tk.End
                 Dim item As ICommonBusinessItem = Nothing
@@ -464,6 +466,18 @@ Namespace Global.Sydadex.Sql
         Friend Function OrderWords(item As List(Of SqlToken)) As Integer
             Dim n = If(item.Count > 2 AndAlso item(item.Count - 2).IsWord("NULLS"), 2, 0)
             Return If(item.Count > n + 1 AndAlso item(item.Count - n - 1).IsWord("ASC", "DESC"), n + 1, n)
+        End Function
+
+        ''' <summary>
+        ''' True when the token at i is an ORDER BY item's own word, not a name: ASC, DESC or NULLS after the item's expression
+        ''' (a bracketed name, a literal or a closing parenthesis) or NULLS after ASC or DESC, and the FIRST or LAST after NULLS.
+        ''' </summary>
+        Friend Function IsOrderWord(tokens As List(Of SqlToken), i As Integer) As Boolean
+            If i = 0 Then Return False
+            Dim previous = tokens(i - 1)
+            Dim afterItem = previous.IsSymbol(")") OrElse previous.IsWord("ASC", "DESC") OrElse
+                            previous.Kind <> SqlTokenKind.Word AndAlso previous.Kind <> SqlTokenKind.Symbol
+            Return previous.IsWord("NULLS") OrElse tokens(i).IsWord("ASC", "DESC", "NULLS") AndAlso afterItem
         End Function
 
         ''' <summary>
