@@ -23,6 +23,8 @@ Public Class TypedQueryTests
                 "Lyon|Eva|100.00 Madrid|Ana|30.00 Sevilla|Luis|60.00")>
     <InlineData("SELECT [Ciudad] AS [Lugar] FROM DATABASE [Ventas] ORDER BY [Lugar], [Ciudad] DESC", "Lyon Madrid Sevilla")>
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC,", "Sevilla Madrid Lyon")>
+    <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Desc] DESC) [Ciudad], [Cliente] AS [Desc] FROM DATABASE [Ventas] ORDER BY [Ciudad]",
+                "Lyon|Eva Madrid|Ana Sevilla|Luis")>
     Public Sub ATypedQueryKeepsItsOrderQualifyAndTopWindow(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Assert.Equal(expected, Rows(cat, New Query(cat, sql).SydadexSql))
