@@ -68,4 +68,19 @@ Public Class CatalogQueryOrderTests
         Assert.Equal("Sevilla Madrid Lyon", String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
 
+    ''' <summary>An item named Desc right after TOP n, TOP (n) or TOP n OVER (window) gets its guid, which finds the item renamed.</summary>
+    <Theory>
+    <InlineData("SELECT TOP 2 Desc FROM DATABASE [Ventas] ORDER BY 1", "Adela Alba")>
+    <InlineData("SELECT TOP (2) Desc FROM DATABASE [Ventas] ORDER BY 1", "Adela Alba")>
+    <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Importe]) Desc, [Ciudad] FROM DATABASE [Ventas] ORDER BY 2", "Eva Adela Amparo")>
+    Public Sub AnItemNamedDescAfterTheTopOfAQueryGetsItsGuid(sql As String, expected As String)
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim cliente = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Cliente")
+        cliente.Name = "Desc"
+        sql = cat.AddGuids(sql)
+        cliente.Name = "Cliente"
+        Dim dt = cat.ExecuteQuery(New SydadexSqlExecutionRequest(sql, cat.EngineContext))
+        Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
+    End Sub
+
 End Class

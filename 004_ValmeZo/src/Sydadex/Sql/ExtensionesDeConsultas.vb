@@ -470,14 +470,23 @@ Namespace Global.Sydadex.Sql
 
         ''' <summary>
         ''' True when the token at i is an ORDER BY item's own word, not a name: ASC, DESC or NULLS after the item's expression
-        ''' (a bracketed name, a literal or a closing parenthesis) or NULLS after ASC or DESC, and the FIRST or LAST after NULLS.
+        ''' (a bracketed name, a literal or a closing parenthesis) or NULLS after ASC or DESC, and the FIRST or LAST after NULLS;
+        ''' not the first column after TOP n, TOP (n) or TOP n [PERCENT] OVER (window), which is a name.
         ''' </summary>
         Friend Function IsOrderWord(tokens As List(Of SqlToken), i As Integer) As Boolean
             If i = 0 Then Return False
             Dim previous = tokens(i - 1)
             Dim afterItem = previous.IsSymbol(")") OrElse previous.IsWord("ASC", "DESC") OrElse
                             previous.Kind <> SqlTokenKind.Word AndAlso previous.Kind <> SqlTokenKind.Symbol
-            Return previous.IsWord("NULLS") OrElse tokens(i).IsWord("ASC", "DESC", "NULLS") AndAlso afterItem
+            If previous.IsWord("NULLS") Then Return True
+            If Not tokens(i).IsWord("ASC", "DESC", "NULLS") OrElse Not afterItem Then Return False
+            ' Back over what follows a TOP (its number, parentheses, PERCENT, OVER and its window): reaching the TOP, it is a name.
+            Dim k = i - 1, depth = 0
+            Do
+                depth += If(tokens(k).IsSymbol(")"), 1, If(tokens(k).IsSymbol("("), -1, 0))
+                k -= 1
+            Loop While k >= 0 AndAlso (depth > 0 OrElse tokens(k).IsWord("OVER", "PERCENT") OrElse tokens(k + 1).IsWord("OVER", "PERCENT"))
+            Return k < 0 OrElse Not tokens(k).IsWord("TOP")
         End Function
 
         ''' <summary>
