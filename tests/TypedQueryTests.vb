@@ -5,7 +5,7 @@ Imports ValmeZo
 ''' <summary>
 ''' Catalog queries typed as text and read into a query, as the designer opens them, run on the PostgreSQL
 ''' test database through ODBC: the query rebuilt from its parts keeps what the text asks (a column that two ORDER BY items
-''' name in the order of the first; an ORDER BY ending in a comma).
+''' name in the order of the first; an ORDER BY ending in a comma; an item in its guid form of a name two items share).
 ''' </summary>
 <Collection("ODBC database")>
 Public Class TypedQueryTests
@@ -28,6 +28,17 @@ Public Class TypedQueryTests
     Public Sub ATypedQueryKeepsItsOrderQualifyAndTopWindow(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Assert.Equal(expected, Rows(cat, New Query(cat, sql).SydadexSql))
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderByItemInTheGuidFormOfANameTwoItemsShareOrdersByTheColumnOfThatItem()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim cliente = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Cliente")
+        Dim pais = cat.AllBusinessItems.Single(Function(bi) bi.Name = "Pais")
+        pais.Name = "Cliente"
+        Dim sql = $"SELECT [Cliente]|[{cliente.Guid}] AS [Nombre], [Cliente]|[{pais.Guid}] AS [Pais] FROM DATABASE [Ventas] " &
+                  $"ORDER BY [Cliente]|[{pais.Guid}] DESC, [Cliente]|[{cliente.Guid}]"
+        Assert.Equal("Eva|Francia Adela|España Alba|España Amparo|España Ana|España Andrés|España Luis|España", Rows(cat, New Query(cat, sql).SydadexSql))
     End Sub
 
     <Fact>

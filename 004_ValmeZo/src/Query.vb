@@ -230,13 +230,14 @@ Public Class Query
             TopFilter = New TopFilter With {.IsEnabled = query.IsTop, .Limit = query.TopLimit, .IsPercent = query.IsPercent}
         End If
         ' The typed ORDER BY (of columns, by name, position or the expression of one not calculated), QUALIFY and TOP n OVER (window)
-        ' become the columns' order, the final filter and the top filter's groups and order, of which the text is rebuilt.
+        ' become the columns' order, the final filter and the top filter's groups and order, of which the text is rebuilt; an ORDER BY item
+        ' keeps the guid of a name several items share, so it names the column of that item only.
         Dim text = ExtensionesDeCatalogo.RemoveGuids(Nothing, query.SydadexSql)
-        For Each o In ByItems(ClauseOf(text, "ORDER", "QUALIFY")).Select(Function(item, k) (item, k))
+        For Each o In ByItems(ClauseOf(Catalog.RemoveUnnecessaryGuids(query.SydadexSql), "ORDER", "QUALIFY")).Select(Function(item, k) (item, k))
             Dim col = If(Val(o.item.Name) >= 1 AndAlso Val(o.item.Name) <= cols.Count, cols(CInt(Val(o.item.Name)) - 1),
                          If(cols.FirstOrDefault(Function(c) String.Equals(c.Alias, o.item.Name, StringComparison.OrdinalIgnoreCase)),
                             cols.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso String.Equals(o.item.Name, Identifier.Unbracket(
-                                ExtensionesDeCatalogo.RemoveGuids(Nothing, c.SydadexExpression?.SydadexSql)), StringComparison.OrdinalIgnoreCase))))
+                                Catalog.RemoveUnnecessaryGuids(c.SydadexExpression?.SydadexSql)), StringComparison.OrdinalIgnoreCase))))
             ' A column that an earlier item already orders keeps that order, as SQL does.
             If col IsNot Nothing AndAlso col.OrderByPosition = 0 Then
                 col.OrderByPosition = o.k + 1
