@@ -38,7 +38,8 @@ Public Class TypedQueryTests
         pais.Name = "Cliente"
         Dim sql = $"SELECT [Cliente]|[{cliente.Guid}] AS [Nombre], [Cliente]|[{pais.Guid}] AS [Pais] FROM DATABASE [Ventas] " &
                   $"ORDER BY [Cliente]|[{pais.Guid}] DESC, [Cliente]|[{cliente.Guid}]"
-        Assert.Equal("Eva|Francia Adela|España Alba|España Amparo|España Ana|España Andrés|España Luis|España", Rows(cat, New Query(cat, sql).SydadexSql))
+        Assert.Equal("Eva|Francia Adela|España Alba|España Amparo|España Ana|España Andrés|España Luis|España",
+                     Rows(cat, New Query(cat, sql).SydadexSql))
     End Sub
 
     <Fact>
