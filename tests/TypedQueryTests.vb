@@ -5,7 +5,8 @@ Imports ValmeZo
 ''' <summary>
 ''' Catalog queries typed as text and read into a query, as the designer opens them, run on the PostgreSQL
 ''' test database through ODBC: the query rebuilt from its parts keeps what the text asks (a column that two ORDER BY items
-''' name in the order of the first; an ORDER BY ending in a comma; an item in its guid form of a name two items share).
+''' name in the order of the first; an ORDER BY ending in a comma; an item in its guid form of a name two items share; an alias
+''' written with the guid of an item of its name not selected, once two items share that name).
 ''' </summary>
 <Collection("ODBC database")>
 Public Class TypedQueryTests
@@ -40,6 +41,14 @@ Public Class TypedQueryTests
                   $"ORDER BY [Cliente]|[{pais.Guid}] DESC, [Cliente]|[{cliente.Guid}]"
         Assert.Equal("Eva|Francia Adela|España Alba|España Amparo|España Ana|España Andrés|España Luis|España",
                      Rows(cat, New Query(cat, sql).SydadexSql))
+    End Sub
+
+    <Fact>
+    Public Sub AnOrderByAliasWrittenWithTheGuidOfAnItemOfItsNameNotSelectedOrdersByItsColumnOnceTwoItemsShareThatName()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim sql = New Query(cat, "SELECT [Ciudad] AS [Cliente], [Importe] AS [Total] FROM DATABASE [Ventas] ORDER BY [Cliente] DESC, [Total]").SydadexSql
+        cat.AllBusinessItems.Single(Function(bi) bi.Name = "Pais").Name = "Cliente"
+        Assert.Equal("Sevilla|87.00 Madrid|42.00 Lyon|100.00", Rows(cat, New Query(cat, sql).SydadexSql))
     End Sub
 
     <Fact>

@@ -231,13 +231,15 @@ Public Class Query
         End If
         ' The typed ORDER BY (of columns, by name, position or the expression of one not calculated), QUALIFY and TOP n OVER (window)
         ' become the columns' order, the final filter and the top filter's groups and order, of which the text is rebuilt; an ORDER BY item
-        ' keeps the guid of a name several items share, so it names the column of that item only.
+        ' keeps the guid of a name several items share, so it names the column of that item only; of no such column, the column its name aliases.
         Dim text = ExtensionesDeCatalogo.RemoveGuids(Nothing, query.SydadexSql)
+        Dim bare = ByItems(ClauseOf(text, "ORDER", "QUALIFY"))
         For Each o In ByItems(ClauseOf(Catalog.RemoveUnnecessaryGuids(query.SydadexSql), "ORDER", "QUALIFY")).Select(Function(item, k) (item, k))
             Dim col = If(Val(o.item.Name) >= 1 AndAlso Val(o.item.Name) <= cols.Count, cols(CInt(Val(o.item.Name)) - 1),
                          If(cols.FirstOrDefault(Function(c) String.Equals(c.Alias, o.item.Name, StringComparison.OrdinalIgnoreCase)),
-                            cols.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso String.Equals(o.item.Name, Identifier.Unbracket(
-                                Catalog.RemoveUnnecessaryGuids(c.SydadexExpression?.SydadexSql)), StringComparison.OrdinalIgnoreCase))))
+                            If(cols.FirstOrDefault(Function(c) Not c.IsCalculated AndAlso String.Equals(o.item.Name, Identifier.Unbracket(
+                                Catalog.RemoveUnnecessaryGuids(c.SydadexExpression?.SydadexSql)), StringComparison.OrdinalIgnoreCase)),
+                               cols.FirstOrDefault(Function(c) String.Equals(c.Alias, bare.ElementAtOrDefault(o.k).Name, StringComparison.OrdinalIgnoreCase)))))
             ' A column that an earlier item already orders keeps that order, as SQL does.
             If col IsNot Nothing AndAlso col.OrderByPosition = 0 Then
                 col.OrderByPosition = o.k + 1
