@@ -40,7 +40,7 @@ Public Class ReportProbeTests
     ''' <summary>
     ''' The panel after another shows the rows that panel keeps: its own OR filter and the filter before it each as one condition,
     ''' also an OR before it, unless its predicates narrow only their own panel; with a top filter or a QUALIFY before it, the customers of that panel's rows
-    ''' (a NULL among them too; all rows while a panel of measures alone shows its row).
+    ''' (a NULL among them too, per group with TOP n PERCENT OVER, or a comparison's; all rows while a panel of measures alone shows its row).
     ''' </summary>
     <Theory>
     <InlineData("SELECT [Cliente], [Importe] FROM DATABASE [Ventas] WHERE [Importe] > 14",
@@ -56,6 +56,10 @@ Public Class ReportProbeTests
     <InlineData("SELECT [Importe] FROM DATABASE [Ventas] QUALIFY [Importe] > 100", "SELECT [Ciudad] FROM DATABASE [Ventas]", "Lyon,Madrid,Sevilla")>
     <InlineData("SELECT TOP 1 [Ciudad] AS [Lugar] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC NULLS LAST",
         "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Amparo|Sevilla,Andrés|Sevilla,Luis|Sevilla")>
+    <InlineData("SELECT TOP 50 PERCENT OVER (PARTITION BY [Ciudad] ORDER BY [Importe] DESC) [Ciudad], [Cliente], [Importe] FROM DATABASE [Ventas]",
+        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Alba|Madrid,Ana|Madrid,Andrés|Sevilla,Eva|Lyon,Luis|Sevilla")>
+    <InlineData("SELECT TOP 1 ([Ciudad] = 'Madrid') AS [EsMadrid], [Importe] FROM DATABASE [Ventas] ORDER BY [Importe] DESC",
+        "SELECT [Cliente], [Ciudad] FROM DATABASE [Ventas]", "Amparo|Sevilla,Andrés|Sevilla,Eva|Lyon,Luis|Sevilla")>
     Public Sub ThePanelAfterAnotherShowsTheRowsThatPanelKeeps(first As String, second As String, expected As String,
                                                               Optional affects As PanelFilterMode = PanelFilterMode.NextPanels)
         Dim catalogFile = Catalogs.SavedCatalog()

@@ -193,7 +193,7 @@ Namespace Global.Sydadex.Sql
                 Dim name = $"[Q_In{subQueries.Count}]"
                 Dim matches = inner.Columns.Where(Function(c) Not c.IsCalculated AndAlso
                     Not IsAggregated(ExpandBusinessItems(items, c.Expression.SydadexSql, New HashSet(Of ICommonBusinessItem)))).
-                    Select(Function(c) String.Format("({0} = {1} OR {0} IS NULL AND {1} IS NULL)",
+                    Select(Function(c) String.Format("({0} = ({1}) OR {0} IS NULL AND ({1}) IS NULL)",
                         $"{name}.[{c.Alias.Replace("]", "]]")}]", c.Expression.SydadexSql))
                 withExists.Append(predicates, copied, tks(i).Start - copied)
                 withExists.Append($"{If(n = 1, "NOT ", "")}EXISTS (SELECT 1 FROM {name} WHERE {String.Join(" AND ", matches.DefaultIfEmpty("1 = 1"))})")
@@ -297,6 +297,7 @@ Namespace Global.Sydadex.Sql
                     If(topWindow Is Nothing, "",
                        If(query.IsPercent, $" WHERE ([Q_Top] - 1) * 100 < {query.TopLimit} * [Q_Rows]", $" WHERE [Q_Top] <= {query.TopLimit}"))
                 sb.Clear.AppendLine($"SELECT{top} {If(ordersInner, String.Join(", ", outer.Take(shown)), "*")} FROM ({calculatedSelect}) AS [F]")
+                orderBy = BracketAliases(orderBy, names)
                 If qualify IsNot Nothing Then sb.AppendLine("WHERE " & BracketAliases(forms(ExtensionesDeCatalogo.RemoveGuids(Nothing, qualify)), names))
             End If
             If Not String.IsNullOrWhiteSpace(orderBy) Then sb.AppendLine(orderBy)
@@ -538,12 +539,16 @@ Namespace Global.Sydadex.Sql
         Friend Function TopWindowOf(sql As String) As String
             Dim tokens = SqlToken.TryTokenize(sql)
             If tokens Is Nothing Then Return Nothing
-            Dim i = tokens.FindIndex(Function(t) t.IsWord("TOP"))
+            Dim depth = 0
+            Dim i = tokens.FindIndex(Function(t)
+                                         depth += If(t.IsSymbol("("), 1, If(t.IsSymbol(")"), -1, 0))
+                                         Return depth = 0 AndAlso t.IsWord("TOP")
+                                     End Function)
             If i < 1 OrElse Not tokens(i - 1).IsWord("SELECT", "DISTINCT", "ALL") Then Return Nothing
             i += If(i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("("), 4, 2)
             If i < tokens.Count AndAlso tokens(i).IsWord("PERCENT") Then i += 1
             If i + 1 >= tokens.Count OrElse Not tokens(i).IsWord("OVER") OrElse Not tokens(i + 1).IsSymbol("(") Then Return Nothing
-            Dim depth = 0
+            depth = 0
             For k = i + 1 To tokens.Count - 1
                 If tokens(k).IsSymbol("(") Then depth += 1
                 If tokens(k).IsSymbol(")") Then depth -= 1
