@@ -4,7 +4,7 @@ Imports ValmeZo
 ''' <summary>
 ''' The ORDER BY of catalog queries run on the PostgreSQL test database through ODBC: positions keep the query
 ''' DISTINCT, a measure that is not a column groups the query, and with a calculated column an item that is not
-''' a column (even one whose name a column's alias takes) orders the rows as it does without one, and so does a bare alias;
+''' a column (even one whose name a column's alias takes) orders the rows as it does without one, and so does a bare alias in any case;
 ''' a selected column written with its guid, as a Query orders it, with NULLS LAST, or as an item another column's alias names, keeps the query DISTINCT,
 ''' and an item written with its guid orders by that item even when a selected column's alias has its name, then by a calculated column after it.
 ''' </summary>
@@ -19,6 +19,9 @@ Public Class CatalogQueryOrderTests
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC NULLS LAST", "Sevilla Madrid Lyon")>
     <InlineData("SELECT [Ciudad] AS [Lugar], CALCULATE [Lugar] AS [Copia] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC", "Sevilla Madrid Lyon")>
     <InlineData("SELECT [Ciudad] AS [Lugar], CALCULATE [Lugar] || '!' AS [Marca] FROM DATABASE [Ventas] ORDER BY Lugar DESC", "Sevilla Madrid Lyon")>
+    <InlineData("SELECT [Ciudad] AS [lugar], CALCULATE [lugar] || '!' AS [Marca] FROM DATABASE [Ventas] ORDER BY Lugar DESC", "Sevilla Madrid Lyon")>
+    <InlineData("SELECT [Ciudad] AS [lugar], [Pais] AS [desc], CALCULATE 1 AS [U] FROM DATABASE [Ventas] ORDER BY lugar DESC", "Sevilla Madrid Lyon")>
+    <InlineData("SELECT [Ciudad] AS [Order], [Pais] AS [By], CALCULATE 1 AS [U] FROM DATABASE [Ventas] ORDER BY 1 DESC", "Sevilla Madrid Lyon")>
     <InlineData("SELECT [Pais], STRING_AGG([Ciudad], '' ORDER BY [Ciudad] DESC) AS [L], CALCULATE 1 AS [U] FROM DATABASE [Ventas]" &
         " ORDER BY STRING_AGG([Ciudad], '' ORDER BY [Ciudad] DESC)", "Francia España")>
     Public Sub ACatalogQueryOrdersByPositionsMeasuresAndItemsOutsideItsColumns(sql As String, expected As String)

@@ -308,8 +308,9 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>
-        ''' The text with each bare name that is one of the aliases written between brackets, so
-        ''' that it names that column of the result whatever the dialect does with plain names; an ORDER BY item's own words stay words.
+        ''' The text with each bare name that is one of the aliases written between brackets as that alias, so
+        ''' that it names that column of the result whatever the dialect does with plain names; an ORDER BY item's own words stay words,
+        ''' so do ASC, DESC or NULLS after a bare alias and the ORDER or PARTITION BY.
         ''' </summary>
         Private Function BracketAliases(sql As String, aliases As List(Of String)) As String
             Dim tokens = SqlToken.TryTokenize(sql)
@@ -319,8 +320,11 @@ Namespace Global.Sydadex.Sql
                 Dim tk = tokens(i)
                 If tk.Kind <> SqlTokenKind.Word OrElse Not aliases.Contains(tk.Text, StringComparer.OrdinalIgnoreCase) Then Continue For
                 If (i > 0 AndAlso (tokens(i - 1).IsSymbol(".") OrElse tokens(i - 1).IsWord("AS"))) OrElse (i + 1 < tokens.Count AndAlso tokens(i + 1).IsSymbol("(")) Then Continue For
-                If IsOrderWord(tokens, i) Then Continue For
-                sb.Remove(tk.Start, tk.Length).Insert(tk.Start, $"[{tk.Text}]")
+                If IsOrderWord(tokens, i) OrElse i + 1 < tokens.Count AndAlso tokens(i + 1).IsWord("BY") Then Continue For
+                If i > 0 AndAlso (tk.IsWord("BY") AndAlso tokens(i - 1).IsWord("ORDER", "PARTITION") OrElse
+                    tk.IsWord("ASC", "DESC", "NULLS") AndAlso aliases.Contains(tokens(i - 1).Text, StringComparer.OrdinalIgnoreCase)) Then Continue For
+                Dim [alias] = aliases.First(Function(a) String.Equals(a, tk.Text, StringComparison.OrdinalIgnoreCase))
+                sb.Remove(tk.Start, tk.Length).Insert(tk.Start, $"[{[alias]}]")
             Next
             Return sb.ToString
         End Function
