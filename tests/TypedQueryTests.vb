@@ -6,7 +6,8 @@ Imports ValmeZo
 ''' Catalog queries typed as text and read into a query, as the designer opens them, run on the PostgreSQL
 ''' test database through ODBC: the query rebuilt from its parts keeps what the text asks (a column that two ORDER BY items
 ''' name in the order of the first; an ORDER BY ending in a comma; an item in its guid form of a name two items share; an alias
-''' written with the guid of an item of its name not selected, once two items share that name).
+''' written with the guid of an item of its name not selected, once two items share that name; a bare alias
+''' of two that differ only in case, the one spelled as it).
 ''' </summary>
 <Collection("ODBC database")>
 Public Class TypedQueryTests
@@ -26,6 +27,7 @@ Public Class TypedQueryTests
     <InlineData("SELECT [Ciudad] FROM DATABASE [Ventas] ORDER BY [Ciudad] DESC,", "Sevilla Madrid Lyon")>
     <InlineData("SELECT TOP 1 OVER (PARTITION BY [Ciudad] ORDER BY [Desc] DESC) [Ciudad], [Cliente] AS [Desc] FROM DATABASE [Ventas] ORDER BY [Ciudad]",
                 "Lyon|Eva Madrid|Ana Sevilla|Luis")>
+    <InlineData("SELECT [Ciudad] AS [x], [Pais] AS [X] FROM DATABASE [Ventas] QUALIFY X = 'Francia'", "Lyon|Francia")>
     Public Sub ATypedQueryKeepsItsOrderQualifyAndTopWindow(sql As String, expected As String)
         Dim cat = CatalogQueryTests.Catalog()
         Assert.Equal(expected, Rows(cat, New Query(cat, sql).SydadexSql))

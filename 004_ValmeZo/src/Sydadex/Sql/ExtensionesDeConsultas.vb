@@ -308,7 +308,7 @@ Namespace Global.Sydadex.Sql
         End Function
 
         ''' <summary>
-        ''' The text with each bare name that is one of the aliases written between brackets as that alias, so
+        ''' The text with each bare name that is one of the aliases written between brackets as that alias (the one spelled as it first), so
         ''' that it names that column of the result whatever the dialect does with plain names; an ORDER BY item's own words stay words,
         ''' so do ASC, DESC or NULLS after a bare alias and the ORDER or PARTITION BY.
         ''' </summary>
@@ -323,7 +323,7 @@ Namespace Global.Sydadex.Sql
                 If IsOrderWord(tokens, i) OrElse i + 1 < tokens.Count AndAlso tokens(i + 1).IsWord("BY") Then Continue For
                 If i > 0 AndAlso (tk.IsWord("BY") AndAlso tokens(i - 1).IsWord("ORDER", "PARTITION") OrElse
                     tk.IsWord("ASC", "DESC", "NULLS") AndAlso aliases.Contains(tokens(i - 1).Text, StringComparer.OrdinalIgnoreCase)) Then Continue For
-                Dim [alias] = aliases.First(Function(a) String.Equals(a, tk.Text, StringComparison.OrdinalIgnoreCase))
+                Dim [alias] = If(aliases.Contains(tk.Text), tk.Text, aliases.First(Function(a) String.Equals(a, tk.Text, StringComparison.OrdinalIgnoreCase)))
                 sb.Remove(tk.Start, tk.Length).Insert(tk.Start, $"[{[alias]}]")
             Next
             Return sb.ToString
