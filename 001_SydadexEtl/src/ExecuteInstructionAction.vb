@@ -19,11 +19,12 @@ Friend Class ExecuteInstructionAction
             ds = ds.CloneWithoutDefaultDatabase
         End If
         Me.ExecuteNonQuery(ds, request, engine)
-        ' The clone is taken after execution, so it reflects the switch or creation, and it
-        ' replaces the connection for every later action.
+        ' The clone is taken after execution: after a USE it opens the database the USE names,
+        ' after a creation the same one again, and it replaces the connection for every later action.
         If Instruction.Type.IsIn({InstructionType.Use, InstructionType.CreateEtlProcess}) Then
             'Nueva conexión para que se conozca el esquema de la base de datos creada
-            engine.Connection = CType(engine.Connection.CloneConnection, IDataSource)
+            Dim db = If(Instruction.Type = InstructionType.Use, Instruction.MainIdentifier.Name, engine.Connection.SqlServerDatabaseName)
+            engine.Connection = CType(engine.Connection.CloneWithDefaultDatabase(db), IDataSource)
             engine.Connection.TestConnection
         End If
     End Sub
