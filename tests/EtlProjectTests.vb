@@ -201,6 +201,18 @@ Public Class EtlProjectTests
     End Sub
 
     <Fact>
+    Public Sub ReplacementsComeFromTheGivenEnvironmentAndRunOnce()
+        Dim p = Projects.DefaultProject()
+        Dim test = p.Entornos.NuevoEntorno(New Entorno With {
+            .Name = "Test",
+            .Datasource = New DatasourceSqlServer With {.Server = "testserver", .DatabaseName = "SydadexTest"},
+            .Variables = New List(Of Replacement) From {New Replacement With {.Key = "dwh", .Value = "dwh_test"}}})
+        Assert.Contains(p.Replacements(test), Function(r) r.Key = "ConnectionDatabaseName" AndAlso r.Value = "SydadexTest")
+        p.EntornoActivo = test
+        Assert.Equal("SELECT Id FROM dwh_test.Sales", p.TratarCodigoSinDefiniciones("SELECT Id FROM dwh.Sales"))
+    End Sub
+
+    <Fact>
     Public Sub FilesAreExcludedIncludedAndDeleted()
         Dim p = Projects.DefaultProject()
         Dim dimDates = p.SydadexFiles.Single(Function(f) f.FileInfo.Name = "dwh.DimDates.sql")

@@ -433,11 +433,11 @@ Partial Public Class Proyecto
 
     Public Function ActiveReplacements(entorno As EtlEnvironment) As IEnumerable(Of Replacement)
 
-        Dim databaseName = EntornoActivo?.Datasource.TryCast(Of DatasourceSqlServer)?.DatabaseName
+        Dim databaseName = entorno?.Datasource.TryCast(Of DatasourceSqlServer)?.DatabaseName
 
         Dim ents As New List(Of Replacement)
 
-        ' Added only when the active environment's data source is SQL Server and has a database
+        ' Added only when the given environment's data source is SQL Server and has a database
         ' name.
         If databaseName IsNot Nothing Then
             ents.Add(New Replacement() With {.Key = "ConnectionDatabaseName", .Value = databaseName})
@@ -509,7 +509,7 @@ Partial Public Class Proyecto
 
     Public Function TratarCodigoSinDefiniciones(codigo As String) As String
 
-        Dim replacements As List(Of Replacement) = ActiveReplacements().Concat(ActiveReplacements).ToList
+        Dim replacements As List(Of Replacement) = ActiveReplacements().ToList
 
         ' Replacements run in list order, each on the output of the previous one, ignoring case.
         ' With "A"→"B" and then "B"→"C", an "a" ends up as "C".
