@@ -18,16 +18,19 @@ Public MustInherit Class TableInstructionBase
         Get
             ' Checked twice, with a lock on the file, so the catalog scan runs once per
             ' instance even with concurrent readers.
-            If _CatalogsWithReference Is Nothing Then
+            Dim result = _CatalogsWithReference
+            If result Is Nothing Then
                 SyncLock Me.SydadexFile
-                    If _CatalogsWithReference Is Nothing Then
+                    result = _CatalogsWithReference
+                    If result Is Nothing Then
                         Dim start = Date.Now
                         Dim t = Me.CreateITable
-                        _CatalogsWithReference = Me.Project.Catalogs.Where(Function(cat) cat.UsesTable(t)).ToList
+                        result = Me.Project.Catalogs.Where(Function(cat) cat.UsesTable(t)).ToList
+                        _CatalogsWithReference = result
                     End If
                 End SyncLock
             End If
-            Return _CatalogsWithReference
+            Return result
         End Get
     End Property
 
