@@ -37,6 +37,12 @@ Public NotInheritable Class ListViewItemCommandBehavior
 											GetType(ListViewItemCommandBehavior),
 											New PropertyMetadata(Nothing))
 
+	Private Shared ReadOnly MouseDoubleClickHandlerProperty As DependencyProperty =
+		DependencyProperty.RegisterAttached("MouseDoubleClickHandler",
+											GetType([Delegate]),
+											GetType(ListViewItemCommandBehavior),
+											New PropertyMetadata(Nothing))
+
 	Private Shared Sub ListViewItemDoubleClickCommandPropertyChanged(ByVal lv As ListBox, ByVal e As DependencyPropertyChangedEventArgs)
 
 		If lv Is Nothing Then Exit Sub
@@ -49,10 +55,13 @@ Public NotInheritable Class ListViewItemCommandBehavior
 		' already handled.
 		If e.NewValue IsNot Nothing AndAlso e.OldValue Is Nothing Then
 			'adding handler
-			lv.AddHandler(Control.MouseDoubleClickEvent, h.GetNewMouseDoubleClickHandler, True)
+			Dim d = h.GetNewMouseDoubleClickHandler
+			lv.SetValue(MouseDoubleClickHandlerProperty, d)
+			lv.AddHandler(Control.MouseDoubleClickEvent, d, True)
 		ElseIf e.NewValue Is Nothing AndAlso e.OldValue IsNot Nothing Then
 			'removing handler
-			lv.RemoveHandler(Control.MouseDoubleClickEvent, h.GetNewMouseDoubleClickHandler)
+			lv.RemoveHandler(Control.MouseDoubleClickEvent, CType(lv.GetValue(MouseDoubleClickHandlerProperty), [Delegate]))
+			lv.ClearValue(MouseDoubleClickHandlerProperty)
 		End If
 
 	End Sub
@@ -77,7 +86,7 @@ Public NotInheritable Class ListViewItemCommandBehavior
 		Return CBool(lv.GetValue(ListViewItemDoubleClickUseDataContextAsCommandParameterProperty))
 	End Function
 
-	Public Shared Sub SetListViewItemDoubleClickUseDataContextAsCommandParameter(ByVal lv As ListBox, ByVal value As ICommand)
+	Public Shared Sub SetListViewItemDoubleClickUseDataContextAsCommandParameter(ByVal lv As ListBox, ByVal value As Boolean)
 		lv.SetValue(ListViewItemDoubleClickUseDataContextAsCommandParameterProperty, value)
 	End Sub
 
@@ -141,7 +150,7 @@ Public NotInheritable Class ListViewItemCommandBehavior
 
 			' A double-click outside any item gives Nothing here.
 			Dim lviSender = TryCast(e.OriginalSource, DependencyObject)?.VisualTreeAncestor(Of ListBoxItem)
-			Dim lvi = DirectCast(lviSender, ListViewItem)
+			Dim lvi As ListBoxItem = lviSender
 			' The fallback parameter is the item itself, or Nothing when no item was hit.
 			Dim commandParameter As Object = lvi
 
