@@ -140,6 +140,12 @@ Public NotInheritable Class TreeViewSelectionMultipleBehavior
         DependencyProperty.RegisterAttached("AnchorItem", GetType(TreeViewItem), GetType(TreeViewSelectionMultipleBehavior))
 
     ''' <summary>
+    ''' The TreeViewHandler whose handlers are currently attached, so they can be removed again.
+    ''' </summary>
+    Private Shared ReadOnly HandlerProperty As DependencyProperty =
+        DependencyProperty.RegisterAttached("Handler", GetType(Object), GetType(TreeViewSelectionMultipleBehavior))
+
+    ''' <summary>
     ''' A per-item flag. Each change repaints the item's background and adds the item to, or removes
     ''' it from, SelectedItems.
     ''' </summary>
@@ -212,21 +218,26 @@ Public NotInheritable Class TreeViewSelectionMultipleBehavior
     Private Shared Sub OnAllowMultipleSelectionPropertyChanged(obj As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim treeView = TryCast(obj, TreeView)
 
-        If treeView IsNot Nothing AndAlso CBool(e.NewValue) Then
-            ' An existing list, for example one supplied by a binding, is kept.
-            If GetSelectedItems(treeView) Is Nothing Then SetSelectedItems(treeView, New List(Of Object)())
-
-            'Añade los controladores
-            Dim th = New TreeViewHandler(treeView)
-
+        If treeView IsNot Nothing Then
             If CBool(e.NewValue) Then
+                ' An existing list, for example one supplied by a binding, is kept.
+                If GetSelectedItems(treeView) Is Nothing Then SetSelectedItems(treeView, New List(Of Object)())
+
+                'Añade los controladores
+                Dim th = New TreeViewHandler(treeView)
+                treeView.SetValue(HandlerProperty, th)
+
                 ' handledEventsToo is True so these handlers still run after the TreeView or its
                 ' items have marked the event as handled.
                 treeView.AddHandler(UIElement.MouseLeftButtonUpEvent, th.GetNewMouseHandler, True)
                 treeView.AddHandler(UIElement.KeyDownEvent, th.GetNewKeyboardHandler, True)
             Else
-                treeView.RemoveHandler(UIElement.MouseLeftButtonUpEvent, th.GetNewMouseHandler)
-                treeView.RemoveHandler(UIElement.KeyDownEvent, th.GetNewKeyboardHandler)
+                Dim th = TryCast(treeView.GetValue(HandlerProperty), TreeViewHandler)
+                If th IsNot Nothing Then
+                    treeView.RemoveHandler(UIElement.MouseLeftButtonUpEvent, th.GetNewMouseHandler)
+                    treeView.RemoveHandler(UIElement.KeyDownEvent, th.GetNewKeyboardHandler)
+                    treeView.ClearValue(HandlerProperty)
+                End If
             End If
 
         End If
@@ -250,6 +261,7 @@ Public NotInheritable Class TreeViewSelectionMultipleBehavior
         If treeViewItem.IsLoaded Then Return
 
         ' RaiseIsItemSelectedChangedOnItemLoaded removes this handler, so it runs once.
+        RemoveHandler treeViewItem.Loaded, AddressOf RaiseIsItemSelectedChangedOnItemLoaded
         AddHandler treeViewItem.Loaded, AddressOf RaiseIsItemSelectedChangedOnItemLoaded
     End Sub
 
@@ -334,7 +346,7 @@ Public NotInheritable Class TreeViewSelectionMultipleBehavior
                 'Start or stop selection
                 selection = Not selection
                 SetIsItemSelected(treeItem, True)
-            ElseIf selection AndAlso treeItem.Visibility = Visibility.Visible Then
+            ElseIf selection AndAlso treeItem.IsVisible Then
                 'Select the item if is was in between the first one and the
                 'last one.
                 'Only if the item is visible
@@ -447,7 +459,7 @@ Public NotInheritable Class TreeViewSelectionMultipleBehavior
         If item Is Nothing Then Throw New ArgumentNullException(NameOf(item))
 
         Dim retVal As T
-        Dim itemsRecursively = GetItemsRecursively(Of T)(tv)
+        Dim itemsRecursively = GetItemsRecursively(Of T)(tv).Where(Function(i) i.IsVisible).ToList()
         Dim actualIndex = itemsRecursively.IndexOf(item)
         If actualIndex >= 0 Then
             Dim nextIndex = actualIndex + relativePosition
