@@ -138,7 +138,9 @@ Public Class ClipboardHtmlTable
             Dim stylestr As New StringBuilder
             Dim tableHtml As XElement = TableElement
             ' Measures the table by rendering it. If no image results, 800 is assumed.
-            Dim withWidth As Integer? = (tableHtml.HtmlToImage?.Width).IfIsNull(800)
+            Dim measured = tableHtml.HtmlToImage
+            Dim withWidth As Integer? = (measured?.Width).IfIsNull(800)
+            measured?.Dispose()
             ' Tables narrower than 800 px are widened by 30%, e.g. 600 becomes 780px. At 800 or
             ' more no width is set.
             If withWidth < 800 Then
