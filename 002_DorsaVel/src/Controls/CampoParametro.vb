@@ -83,9 +83,11 @@ Public Class CampoParametro
       .Title = ValmeZo.Language.Literals.BusinessItem,
       .SelectionValidator = AddressOf ValidateSelectedBusinessItem,
       .DefaultSelected = selNodeToMatch}
-    ' When no node is returned, the value becomes an expression wrapping Nothing, replacing the
-    ' previous choice.
-    Parametro.Value = New SydadexExpression(PanelSeleccionNodo.SelectSingleNode(selNodoOptions)?.Objeto)
+    ' When no node is returned, the previous choice is kept.
+    Dim nodoSeleccionado = PanelSeleccionNodo.SelectSingleNode(selNodoOptions)
+    If nodoSeleccionado IsNot Nothing Then
+      Parametro.Value = New SydadexExpression(nodoSeleccionado.Objeto)
+    End If
   End Sub
 
   ''' <summary>
