@@ -67,7 +67,7 @@ Namespace Controls
 
         Protected Overrides Sub OnTextChanged(e As System.Windows.Controls.TextChangedEventArgs)
             MyBase.OnTextChanged(e)
-            If UpdateFileOnTextChange Then UpdateFileFromText()
+            If UpdateFileOnTextChange AndAlso Not IsUpdatingTextFromValue Then UpdateFileFromText()
         End Sub
 
         Protected Overrides Sub OnLostFocus(e As RoutedEventArgs)
