@@ -127,6 +127,20 @@ Public Class CampoSydadexExpression
     UpdateValueFromExpression()
   End Sub
 
+  Private Sub CampoSydadexExpression_Loaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Loaded
+    If Expresion IsNot Nothing Then
+      RemoveHandler Expresion.ExpressionChanged, AddressOf UpdateValueFromExpression
+      AddHandler Expresion.ExpressionChanged, AddressOf UpdateValueFromExpression
+      UpdateValueFromExpression()
+    End If
+  End Sub
+
+  Private Sub CampoSydadexExpression_Unloaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Unloaded
+    If Expresion IsNot Nothing Then
+      RemoveHandler Expresion.ExpressionChanged, AddressOf UpdateValueFromExpression
+    End If
+  End Sub
+
   Private _IsChangingValue As Boolean
 
   ''' <summary>
