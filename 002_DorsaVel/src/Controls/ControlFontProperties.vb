@@ -55,8 +55,7 @@ Namespace Controls
         Sub New()
 
             ButtonCommand = New Comando(Sub() OpenFontDialog())
-            ' Clearing assigns an empty FontProperties rather than Nothing, because
-            ' UpdateCurrentStyle calls IsEmpty without a null check.
+            ' Clearing assigns an empty FontProperties rather than Nothing.
             ClearValueCommand = New Comando(Sub() Value = New FontProperties)
             SetBinding(ShowClearValueButtonProperty, New Binding With {.Path = New PropertyPath("Text"), .Source = Me, .Converter = ConverterHandlerExtension.GetValueConverter(Of NullToBooleanConverter)()})
 
@@ -65,6 +64,7 @@ Namespace Controls
         Private Sub OpenFontDialog()
             ' Clears any application-wide cursor override before the modal font dialog opens.
             Mouse.OverrideCursor = Nothing
+            If FontProperties Is Nothing Then Value = New FontProperties
             ' Seeds the document's default character properties with the current font, so the
             ' dialog starts from it.
             RichEditControl.Document.DefaultCharacterProperties.LoadFrom(FontProperties)
@@ -81,7 +81,7 @@ Namespace Controls
         End Sub
         Private Sub UpdateCurrentStyle()
             ' An empty font removes any style and text.
-            If FontProperties.IsEmpty Then
+            If FontProperties Is Nothing OrElse FontProperties.IsEmpty Then
                 Style = Nothing
                 Text = Nothing
             Else
