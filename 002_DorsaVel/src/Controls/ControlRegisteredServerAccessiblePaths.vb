@@ -63,6 +63,7 @@ Public Class ControlRegisteredServerAccessiblePaths
         End Get
         Protected Set(value As Boolean)
             SetValue(IsUpdatingPropertyKey, value)
+            UpdateServerCommand.RaiseCanExecuteChanged()
         End Set
     End Property
 
