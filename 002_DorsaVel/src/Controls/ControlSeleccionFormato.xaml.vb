@@ -43,11 +43,11 @@ Namespace Controls
                 csf.IsUpdatingFormat = True
 
                 ' Holds True when the two serializations match, and the view model is updated only
-                ' when it is False. A Nothing view-model format yields Nothing, which also skips
-                ' the update.
+                ' when it is False. A Nothing view-model format yields Nothing, which is treated
+                ' as False so the update runs.
                 Dim csfIsDifferentFromFormat As Boolean? = csf.ViewModel.Format?.CronoSerialize.EsIgualA(csf.Format?.CronoSerialize)
 
-                If Not csfIsDifferentFromFormat Then
+                If Not csfIsDifferentFromFormat.GetValueOrDefault() Then
 
                     csf.ViewModel.Format = e.NewValue
 
