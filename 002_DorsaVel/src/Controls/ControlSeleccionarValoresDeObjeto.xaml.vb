@@ -92,6 +92,8 @@ Namespace Controls
 
             End If
 
+            OnOperatorChanged(csvo, e)
+
         End Sub
 
         Public Property [Operator] As Sql.OperatorType
