@@ -71,7 +71,7 @@ Public Class CronoChartControl
             LoadData()
             SetAxisData()
         Catch ex As Exception
-
+            Throw
         Finally
             _ChartControl.EndInit()
         End Try
@@ -302,6 +302,7 @@ Public Class CronoChartControl
     Private Sub ResetChart()
         _ChartControl.Diagram = Nothing
         _ChartControl.Legend = Nothing
+        _ChartControl.Titles.Clear()
     End Sub
 #End Region
 End Class
