@@ -99,7 +99,7 @@ Public Class CronoRibbonControl
         Dispatcher.BeginInvoke(New Action(Sub()
 
                                    Dim page As RibbonPageGroupControl
-                                   If TypeOf (child) Is RibbonPageGroup Then
+                                   If TypeOf (child) Is RibbonPageGroupControl Then
                                        page = child
                                    Else
                                        page = ExtensionesDeDependencyObject.VisualTreeAncestor(Of RibbonPageGroupControl)(child)
