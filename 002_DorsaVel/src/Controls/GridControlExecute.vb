@@ -11,7 +11,7 @@ Imports DevExpress.Xpf.Grid
 Namespace Controls
 ''' <summary>
 ''' Grid that runs CronoSql against Connection on a worker thread and shows the resulting DataTable.
-''' It keeps no more than MaxRows, default 500000.
+''' It keeps no more than MaxRows, default 500000; zero or less means no limit.
 ''' </summary>
 Public Class GridControlExecute
     Inherits GridControlFormatColumns
@@ -90,7 +90,8 @@ Public Class GridControlExecute
     ''' </summary>
     Private Shared Function Execute(engine As EngineContext, sql As String) As DataTable
         Try
-            Return engine.Connection.ExecuteQuery(sql, Literals.ShowValues)
+            engine.ParseOptions = New ParseOptions With {.SqlDialect = engine.Connection.ActualDialect}
+            Return engine.Connection.ExecuteQuery(New CronoSqlExecutionRequest(sql, engine) With {.Name = Literals.ShowValues})
         Catch ex As Exception
             UserInteraction.Box(ex)
             Return Nothing
@@ -103,9 +104,10 @@ Public Class GridControlExecute
             Dim dt As DataTable
             ' Dependency properties can only be read on the UI thread. The connection, limit and
             ' SQL are copied here so the background task never touches them.
-            Dim engine As New EngineContext With {.Connection = Connection, .MaxRows = MaxRows}
+            Dim engine As New EngineContext With {.Connection = Connection, .MaxRows = If(MaxRows > 0, MaxRows, New Integer?)}
             Dim sql As String = CronoSql
             Await Task.Run(Sub() dt = Execute(engine, sql))
+            ResultadosParciales = engine.MaxRows.HasValue AndAlso dt IsNot Nothing AndAlso dt.Rows.Count >= engine.MaxRows.Value
             ' This runs after the await, back on the UI thread. A failed query sets Nothing, which
             ' empties the grid.
             ItemsSource = dt
