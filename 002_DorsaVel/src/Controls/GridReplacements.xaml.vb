@@ -115,6 +115,7 @@ Partial Public Class GridReplacements
 
     Public Sub New()
         InitializeComponent()
+        Me.SetCurrentValue(ReplacementsProperty, New List(Of Replacement)())
         ' Headers are set in code so they come from the localized Literals.
         Me.ColumnaClave.Header = [Literals].Key
         Me.ColumnaValor.Header = [Literals].Value
