@@ -22,7 +22,7 @@ Namespace Controls
             Get
                 ' Falls back to Object when neither the editor type nor the property type gives an
                 ' element type.
-                If Type Is GetType(IEnumerable(Of )) Then
+                If Type.IsSpecificTypeOf(GetType(IEnumerable(Of ))) Then
                     Return Type.GenericArgumentType
                 ElseIf [Property]?.PropertyType?.GenericArgumentType IsNot Nothing Then
                     Return [Property].PropertyType.GenericArgumentType
@@ -39,7 +39,7 @@ Namespace Controls
                 If [Property]?.PropertyType?.GenericArgumentType?.CreatorClasses.IsNullOrEmpty = True Then
                     Return DisabledForeground
                 Else
-                    Return MyBase.ValueForeground
+                    Return MyBase.LabelForeground
                 End If
             End Get
         End Property
@@ -191,7 +191,11 @@ Namespace Controls
 
         Public Overrides Function Commands() As IEnumerable(Of Comando)
             ' Adds EditCommand so the line editor can be opened.
-            Return {AddCommand, EditCommand, ClearCommand}
+            If AddCommand IsNot Nothing Then
+                Return {AddCommand, EditCommand, ClearCommand}
+            Else
+                Return {EditCommand, ClearCommand}
+            End If
         End Function
     End Class
 End Namespace
