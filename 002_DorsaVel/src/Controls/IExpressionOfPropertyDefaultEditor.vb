@@ -116,10 +116,10 @@ Namespace Controls
                 End If
             End If
             Dim result As Object
-            If t Is GetType(IExpressionOfValue) OrElse ArgumentTypeEditor Is Nothing Then
-                result = PanelEditorDeExpresiones.EditarExpresion(e)
-            ElseIf t Is GetType(ICronoConsulta) Then
+            If t Is GetType(ICronoConsulta) Then
                 result = PanelEditorCronoSQL.EditExpression(e, EngineContext)
+            ElseIf t Is GetType(IExpressionOfValue) OrElse ArgumentTypeEditor Is Nothing Then
+                result = PanelEditorDeExpresiones.EditarExpresion(e)
             Else
                 result = ArgumentTypeEditor.ShowEditor(ArgumentTypeEditor.Type)
                 ' An unchanged result from the nested editor is mapped back to e, so the identity
@@ -147,11 +147,11 @@ Namespace Controls
                     End If
                     Return n
                 Catch ex As Exception
-                    ' Logged only outside development builds. The user is told, and Nothing is
-                    ' returned.
+                    ' Logged only outside development builds. The user is told, and the current
+                    ' Value is returned.
                     If EntryAssembly.IsDevelopment = False Then ex.LogException()
                     UserInteraction.Box(Literals.CouldNotAssignValue, ex)
-                    Return Nothing
+                    Return Value
                 End Try
             Else
                 Return Value
