@@ -274,10 +274,10 @@ Namespace Controls
 				' A null value removes the item from the owner and detaches this node from the
 				' tree.
 				If newValue Is Nothing Then
-					p.RemoveItemInEnumerableProperty(owner, Instance)
-					ParentNode.Items.Remove(Me)
+					If p IsNot Nothing Then p.RemoveItemInEnumerableProperty(owner, Instance)
+					ParentNode?.Items.Remove(Me)
 				Else
-					p.ReplaceItemInEnumerableProperty(owner, Instance, newValue)
+					If p IsNot Nothing Then p.ReplaceItemInEnumerableProperty(owner, Instance, newValue)
 					' Assigning Instance runs OnInstanceChanged, which rebuilds the editor and the
 					' children.
 					Instance = newValue
