@@ -43,9 +43,9 @@ Namespace Controls
 
 			' Nothing is returned when the panel is cancelled.
 			If Paneles.PanelNetworkCredential.Show(item) Then
-				' A duplicate only raises a warning and the item is still returned. More than one
-				' match in DataTarget means another entry shares this host name.
-				If DataTarget.Where(Function(credential) credential?.Host?.Host = item.Host.Host).Count > 1 Then
+				' A duplicate only raises a warning and the item is still returned. A match among the
+				' other entries in DataTarget means another entry shares this host name.
+				If DataTarget.Where(Function(credential) credential IsNot item AndAlso credential?.Host?.Host = item.Host.Host).Count > 0 Then
 					UserInteraction.Box(String.Format(ValmeZo.Language.Literals.ItExistsMoreThanOneCredentialForHostParameter, item.Host.Host))
 				End If
 				Return item
