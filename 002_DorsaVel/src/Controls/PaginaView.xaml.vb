@@ -114,6 +114,8 @@ Namespace Controls
 
 			ActualItems.Clear()
 
+			If Not CustomItemsControl Is Nothing Then CustomItemsControl.Children.Clear()
+
 			For Each item In Me.Items
 				If TypeOf item Is PaginaViewGroupItem Then
 					' Before the template is applied the groups are skipped. OnApplyTemplate calls
@@ -161,6 +163,11 @@ Namespace Controls
 				ActualItems.Remove(item)
 
 			Next
+
+			' Later groups may already have inserted their pages while earlier groups have not, so
+			' the position counts only pages already present whose owner comes before this group.
+			Dim groupPosition = Items.IndexOf(group.SourceGroup)
+			displayIndex = ActualItems.Where(Function(pvi) Items.IndexOf(If(Items.Contains(pvi), CObj(pvi), CObj(pvi.SourceGroup))) < groupPosition).Count()
 
 			' While some pages of the group are not yet generated, the group is rebuilt instead of
 			' inserting a partial list.
