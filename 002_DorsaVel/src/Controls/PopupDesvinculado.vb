@@ -69,11 +69,14 @@ Namespace Controls
                 AddHandler newElement.LostFocus, AddressOf popupControl.CloseOnLostFocus
             End If
 
-            ' The old element's window and focus handlers are detached only when the old element
-            ' is still loaded, because its window is looked up through it.
-            If e.OldValue IsNot Nothing AndAlso CType(e.OldValue, FrameworkElement).IsLoaded Then
-                RemoveHandler CType(e.OldValue, FrameworkElement).VisualTreeAncestor(Of Window).Deactivated, AddressOf popupControl.CloseOnLostFocus
+            ' The old element's focus and Loaded handlers are always detached; its window handler
+            ' is detached only when the old element is still loaded, because its window is looked up through it.
+            If e.OldValue IsNot Nothing Then
                 RemoveHandler CType(e.OldValue, FrameworkElement).LostFocus, AddressOf popupControl.CloseOnLostFocus
+                RemoveHandler CType(e.OldValue, FrameworkElement).Loaded, AddressOf popupControl.VinCularEventosDeVentana
+                If CType(e.OldValue, FrameworkElement).IsLoaded Then
+                    RemoveHandler CType(e.OldValue, FrameworkElement).VisualTreeAncestor(Of Window).Deactivated, AddressOf popupControl.CloseOnLostFocus
+                End If
             End If
         End Sub
 
