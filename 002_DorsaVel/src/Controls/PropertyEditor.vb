@@ -12,8 +12,7 @@ Namespace Controls
         Implements IPropertyEditor, INotifyPropertyChanged
 
         ''' <summary>
-        ''' This constructor leaves Node and ClearCommand unset. SetValue and StartEditMode both
-        ''' rely on them.
+        ''' This constructor leaves Node and ClearCommand unset. StartEditMode relies on Node.
         ''' </summary>
         Public Sub New(obj As Object)
             Me.Item = obj
@@ -76,7 +75,7 @@ Namespace Controls
 
         Protected Overridable Sub RaiseValueChanged()
             RaisePropertyChanged(NameOf(IPropertyEditor.Text))
-            Me.ClearCommand.RaiseCanExecuteChanged()
+            Me.ClearCommand?.RaiseCanExecuteChanged()
         End Sub
 
         Public ReadOnly Property Actions As IEnumerable(Of DevExpress.Xpf.Bars.BarItem) Implements IPropertyEditor.Actions
