@@ -123,7 +123,7 @@ Public Class RibbonBackstageSaveAsTab
         ' Taken before saving so the location after the save can be compared with it.
         Dim previousLocation = Document.ActualLocation()
         If Document.SaveAsWpf(mode) Then
-            If Document.ActualLocation.IsSameLocation(previousLocation) Then
+            If Not Document.ActualLocation.IsSameLocation(previousLocation) Then
                 Instances.Current.Location = Document.ActualLocation
                 ' LockFileAfterSave defaults to True.
                 If LockFileAfterSave Then
