@@ -40,7 +40,7 @@ Public Class RibbonGroupRegisteredServers
     End Property
 
     Private Shared Sub OnAllowUncheckInGroupPropertyChanged(rgrs As RibbonGroupRegisteredServers, e As DependencyPropertyChangedEventArgs)
-        If CType(e.NewValue, Boolean) AndAlso rgrs.SelectedServer Is Nothing Then
+        If Not CType(e.NewValue, Boolean) AndAlso rgrs.SelectedServer Is Nothing Then
             rgrs.RefreshDefaultSelected()
         End If
     End Sub
