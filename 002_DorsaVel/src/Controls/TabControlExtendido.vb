@@ -201,7 +201,7 @@ Namespace Controls
                     Target = DirectCast(e.Source, DependencyObject).VisualTreeAncestor(Of DXTabItem)()
                 End If
 
-                If Target IsNot Nothing AndAlso sourceItem IsNot Nothing AndAlso (Not sourceItem.Equals(Target)) Then
+                If Target IsNot Nothing AndAlso sourceItem IsNot Nothing AndAlso (Not sourceItem.Equals(Target)) AndAlso Items.Contains(sourceItem) Then
                     Dim sourceIndex As Integer = Items.IndexOf(sourceItem)
                     Dim targetIndex As Integer = Items.IndexOf(Target)
 
