@@ -67,7 +67,7 @@ Namespace Controls
     Protected Overrides Function TextoDelValue() As String
       If Value Is Nothing Then Return String.Empty
       If Not TypeOf Value Is IExpression Then Throw New CronoException(String.Format(Literals.NotAllowedValueInParameter, "TextBoxIExpression"))
-      If Expression.IsConstant Then Return Expression.ConstantValue.ToString
+      If Expression.IsConstant AndAlso Expression.ConstantValue IsNot Nothing Then Return Expression.ConstantValue.ToString
       If Expression.IsStringInterpolation() Then Return Expression.StringInterpolation
       Return Expression.ToFriendlyString
     End Function
