@@ -88,7 +88,9 @@ Namespace Controls
         Else
           Dim p = Value.GetType().GetProperty(DisplayMemberPath)
           If p IsNot Nothing Then
-            Return p.GetMethod.Invoke(Value, Nothing)
+            Dim v = p.GetMethod.Invoke(Value, Nothing)
+            If TypeOf v Is IConvertible Then Return CStr(v)
+            Return If(v Is Nothing, Nothing, v.ToString())
           Else
             Return Nothing
           End If
