@@ -109,7 +109,7 @@ Public Class TreeViewExtendido
                 cond = Function(n)
                            Dim prop = n?.GetType.GetProperty(SelectedValuePath)
                            If prop IsNot Nothing Then
-                               Return prop.GetValue(n) Is BindableSelectedValue
+                               Return Object.Equals(prop.GetValue(n), BindableSelectedValue)
                            Else
                                Return False
                            End If
@@ -325,7 +325,7 @@ Public Class TreeViewExtendido
             If NodoPadreDinamico Is Nothing Then
                 miparametros = Nothing
             ElseIf NodoPadreDinamico.GetType.IsArray Then
-                miparametros = DirectCast(NodoPadreDinamico, Object())
+                miparametros = DirectCast(NodoPadreDinamico, Array).Cast(Of Object).ToArray
             Else
                 miparametros = New Object() {NodoPadreDinamico}
             End If
@@ -405,7 +405,7 @@ Public Class TreeViewExtendido
             RaisingDropOnChildren = False
             ' Nodes the root received are then moved into the tree, since its children are shown
             ' as the tree's own items.
-            If NodoPadre.Items.Count > 0 Then ExtraerNodos()
+            If Not NodoPadre.MostrarComoPadre AndAlso NodoPadre.Items.Count > 0 Then ExtraerNodos()
         End If
     End Sub
 
