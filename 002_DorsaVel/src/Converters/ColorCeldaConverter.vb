@@ -19,7 +19,7 @@ Namespace Converters
                     Return New SolidColorBrush(System.Windows.Media.Colors.Gray)
                 End If
             End If
-            Return SystemColors.AppWorkspaceColor
+            Return SystemColors.AppWorkspaceBrush
         End Function
 
         Public Function ConvertBack(value As Object, targetTypes() As Type, parameter As Object, culture As Globalization.CultureInfo) As Object() Implements IMultiValueConverter.ConvertBack
