@@ -81,7 +81,7 @@ Public Class NullToVisibilityConverter
             tieneValor = Not String.IsNullOrEmpty(CType(value, String))
         Else
             ' Campos de texto o IsNullable
-            tieneValor = value IsNot Nothing
+            tieneValor = value IsNot Nothing AndAlso value IsNot DBNull.Value
         End If
 
         ' BooleanToVisibilityConverter maps True to Visible and False to Collapsed.
@@ -127,8 +127,10 @@ Public Class NumericConverter
             Return System.Convert.ChangeType(value, target)
         ElseIf targetType Is GetType(String) Then
             Return value?.ToString()
+        ElseIf TypeOf parameter Is Type Then
+            Return value
         End If
-        ' Also reached when the value already has the parameter type and the target is not String.
+        ' Reached when no parameter Type is given and the target is not String.
         Return Nothing
     End Function
 
@@ -290,9 +292,10 @@ Public Class StringToIEnumerable
         If value Is Nothing Then
             Return String.Empty
         Else
-            ' All spaces are removed before splitting. With "," the text "car, house, mouse" gives
+            ' Unless the separator is a space, all spaces are removed before splitting. With "," the text "car, house, mouse" gives
             ' "car", "house" and "mouse".
-            Return value.ToString.Replace(" ", String.Empty).Split(parameter.ToString, StringSplitOptions.None).ToList
+            Dim texto = If(parameter.ToString = " ", value.ToString, value.ToString.Replace(" ", String.Empty))
+            Return texto.Split(parameter.ToString, StringSplitOptions.None).ToList
         End If
     End Function
 
