@@ -39,7 +39,8 @@ Namespace Converters
                 Else
                     ' Properties are read with no target object, so they must be static. The
                     ' result is a lazy query, evaluated when the binding enumerates it.
-                    Return val.GetProperties.Where(Function(prop As PropertyInfo) prop.PropertyType Is param).Select(Function(prop As PropertyInfo) New EnumItem(Of Object)(prop.GetValue(Nothing, Nothing), prop.Name))
+                    Return val.GetProperties(BindingFlags.Public Or BindingFlags.Static).Where(Function(prop As PropertyInfo) prop.PropertyType Is param).
+                        Select(Function(prop As PropertyInfo) New EnumItem(Of Object)(prop.GetValue(Nothing, Nothing), prop.Name))
                 End If
             End If
         End Function
