@@ -190,8 +190,10 @@ Public Module DXFunctions
     ''' </summary>
     Public Iterator Function CreateBarItemsIsEnabledBindedToCommand(items As IEnumerable(Of Comando)) As IEnumerable(Of BarItem)
         For Each l In items.Select(Function(c) CrearBarItem(c))
-            l.Command.CanExecute(l.CommandParameter)
-            l.SetBinding(ContentElement.IsEnabledProperty, New Binding("Command" + "." + "IsEnabled") With {.RelativeSource = RelativeSource.Self})
+            If l.Command IsNot Nothing Then
+                l.Command.CanExecute(l.CommandParameter)
+                l.SetBinding(ContentElement.IsEnabledProperty, New Binding("Command" + "." + "IsEnabled") With {.RelativeSource = RelativeSource.Self})
+            End If
             Yield l
         Next
     End Function
