@@ -145,7 +145,9 @@ Public Class DiagramNodeBase
         For Each subDiagram In SqlDiagram.Paths
             ' A path whose join object is already drawn, compared by reference, is skipped.
             ' Reloading children therefore adds no duplicate arrows.
-            If Not Diagram.Nodes.Any(Function(n) DirectCast(n, DiagramNodeBase).SqlDiagram.Join Is subDiagram.Join) Then
+            Dim subJoin As JoinBase = PathJoin(subDiagram)
+            If Not Diagram.Nodes.Any(Function(n) DirectCast(n, DiagramNodeBase).SqlDiagram.Join Is subDiagram.Join) AndAlso
+                Not Diagram.Links.Any(Function(l) l.Tag Is subJoin) Then
                 Dim todrawNode As DiagramNodeBase = Diagram.Nodes.FirstOrDefault(Function(n) DirectCast(n, DiagramNodeBase).Table Is subDiagram.Table)
 
                 ' With AvoidRepeatTables, an existing node for the same table gets the new arrow.
@@ -160,11 +162,28 @@ Public Class DiagramNodeBase
                 ' drawn.
                 If Not subDiagram.IsReachableFromCenter AndAlso Not Diagram.AvoidRepeatTables Then todrawNode.Brush = RepeatedChildBrush
 
-                Dim link = CrearEnlaceCon(todrawNode, todrawNode.ValmeZoJoin)
-                CustomizarLink(link, todrawNode.ValmeZoJoin)
+                If todrawNode.SqlDiagram Is subDiagram Then subJoin = todrawNode.ValmeZoJoin
+
+                Dim link = CrearEnlaceCon(todrawNode, subJoin)
+                CustomizarLink(link, subJoin)
             End If
         Next
     End Sub
+
+    Private ReadOnly _PathJoins As New Dictionary(Of IJoin, JoinBase)
+    Private Function PathJoin(subDiagram As IDiagram) As JoinBase
+        Dim join As JoinBase = Nothing
+        If Not _PathJoins.TryGetValue(subDiagram.Join, join) Then
+            If TypeOf subDiagram.Join Is JoinBase Then
+                join = DirectCast(subDiagram.Join, JoinBase)
+            Else
+                join = subDiagram.Join.CronoClone
+                join.Catalog = subDiagram.Join.Catalog
+            End If
+            _PathJoins(subDiagram.Join) = join
+        End If
+        Return join
+    End Function
 
     Private Function NewSubNode(subDiagram As IDiagram) As DiagramNodeBase
         Dim subNodo = ConstructorHijos(subDiagram)
