@@ -44,6 +44,7 @@ Public Class DragDropHelper
     Private Ventana As Window
     Private ReadOnly GetAdornerElement As Func(Of UIElement)
     Private Adorner As PositionedAdornerContainer
+    Private VentanaAllowDrop As Boolean
 #End Region
 
 #Region "Constructor"
@@ -205,6 +206,7 @@ Public Class DragDropHelper
 
             ' The window must accept drops, or PreviewDragOver does not fire over it and the
             ' preview stops following the mouse.
+            VentanaAllowDrop = Ventana.AllowDrop
             Ventana.AllowDrop = True
             AddHandler Ventana.PreviewDragOver, AddressOf DragOverHandler
         End If
@@ -214,7 +216,7 @@ Public Class DragDropHelper
         ' skip this.
         If Adorner IsNot Nothing Then
             Documents.AdornerLayer.GetAdornerLayer(Ventana.Content).Remove(Adorner)
-            Ventana.AllowDrop = False
+            Ventana.AllowDrop = VentanaAllowDrop
             RemoveHandler Ventana.PreviewDragOver, AddressOf DragOverHandler
         End If
     End Sub
