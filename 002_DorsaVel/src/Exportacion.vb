@@ -35,7 +35,7 @@ Public Module Exportacion
             If TypeOf controlToExport Is IPrintable Then
                 print = DirectCast(controlToExport, IPrintable).PrintableLink
             Else
-                print = CrearImagePrintableLink(controlToExport)
+                print = CrearImagePrintableLink(controlToExport, documentName, True)
             End If
             print.PaperKind = System.Drawing.Printing.PaperKind.A4
             print.DocumentName = documentName
@@ -48,6 +48,11 @@ Public Module Exportacion
     End Function
 
     Public Function CrearImagePrintableLink(controlToExport As FrameworkElement) As DevExpress.Xpf.Printing.SimpleLink
+        Return CrearImagePrintableLink(controlToExport, Nothing, False)
+    End Function
+
+    Private Function CrearImagePrintableLink(controlToExport As FrameworkElement, documentName As String,
+                                             configurarDocumento As Boolean) As DevExpress.Xpf.Printing.SimpleLink
         Dim print As New DevExpress.Xpf.Printing.SimpleLink(Exportacion.DefaultPrintTemplate, 1)
         ' A ScrollViewer prints its content rather than its visible viewport, so the content must
         ' be a FrameworkElement.
@@ -86,6 +91,10 @@ Public Module Exportacion
                                                          controlToExport.SetBinding(FrameworkElement.HeightProperty, bH.ParentBindingBase)
                                                      End If
                                                  End Sub
+        If configurarDocumento Then
+            print.PaperKind = System.Drawing.Printing.PaperKind.A4
+            print.DocumentName = documentName
+        End If
         ' The handlers must be attached before this call or the detail and the restore never run.
         print.CreateDocument(True)
         Return print
@@ -134,6 +143,9 @@ Public Module Exportacion
 
         ' Nothing, when no file is chosen, skips the export and is returned as is.
         If archivo IsNot Nothing Then
+            If archivo.ExistsNow AndAlso archivo.IsReadOnly Then
+                archivo.IsReadOnly = False
+            End If
             ' Controls with their own export for this type bypass the printing link entirely.
             If TypeOf ele Is IPrintableWithCustomExport AndAlso DirectCast(ele, IPrintableWithCustomExport).IsCustomPrintableForType(ext) Then
                 DirectCast(ele, IPrintableWithCustomExport).CustomExport(ext, archivo)
