@@ -13,6 +13,8 @@ Public Module ExtensionesDeFileInfo
     ''' </summary>
     Private ReadOnly ExtensionsIcons As New StringDictionary(Of ImageSource)
 
+    Private Declare Function DeleteObject Lib "gdi32.dll" (hObject As IntPtr) As Boolean
+
     <Runtime.CompilerServices.Extension()>
     Public Sub TryDelete(file As FileInfo)
         Try
@@ -62,10 +64,19 @@ Public Module ExtensionesDeFileInfo
             Return ExtensionsIcons(fileinfo.Extension)
         ElseIf fileinfo.ExistsNow Then
             Try
-                Dim fileIcon As System.Drawing.Icon = System.Drawing.Icon.ExtractAssociatedIcon(fileinfo.FullName)
-                Dim iconSource As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(fileIcon.ToBitmap.GetHbitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions)
-                ExtensionsIcons.Add(fileinfo.Extension, iconSource)
-                Return iconSource
+                Using fileIcon As System.Drawing.Icon = System.Drawing.Icon.ExtractAssociatedIcon(fileinfo.FullName)
+                    Using iconBitmap As System.Drawing.Bitmap = fileIcon.ToBitmap
+                        Dim hBitmap As IntPtr = iconBitmap.GetHbitmap
+                        Try
+                            Dim iconSource As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty,
+                                BitmapSizeOptions.FromEmptyOptions)
+                            ExtensionsIcons.Add(fileinfo.Extension, iconSource)
+                            Return iconSource
+                        Finally
+                            DeleteObject(hBitmap)
+                        End Try
+                    End Using
+                End Using
             Catch ex As Exception
                 ex.ExcepcionSilenciosa()
                 Return Nothing
@@ -87,8 +98,11 @@ Public Module ExtensionesDeFileInfo
         Dim bi3 As New BitmapImage()
         bi3.BeginInit()
         ' The file is opened read-only. Freeze makes the image usable from other threads.
-        bi3.StreamSource = New FileStream(File.ToString, FileMode.Open, FileAccess.Read)
-        bi3.EndInit()
+        Using stream As New FileStream(File.ToString, FileMode.Open, FileAccess.Read)
+            bi3.CacheOption = BitmapCacheOption.OnLoad
+            bi3.StreamSource = stream
+            bi3.EndInit()
+        End Using
         bi3.Freeze()
         Return bi3
     End Function
