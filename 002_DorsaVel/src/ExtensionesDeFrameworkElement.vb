@@ -54,7 +54,7 @@ Public Module ExtensionesDeFrameworkElement
                 ' Only newly realized containers are prepared and have their templates loaded.
                 If known Then
                     generator.PrepareItemContainer(container)
-                    If TypeOf container Is ContentControl Then
+                    If TypeOf container Is ContentControl AndAlso DirectCast(container, ContentControl).ContentTemplate IsNot Nothing Then
                         Dim itemControl = DirectCast(container, ContentControl)
                         ' The item template is loaded as a detached element with the item as
                         ' DataContext, then its bindings are forced recursively.
@@ -90,6 +90,13 @@ Public Module ExtensionesDeFrameworkElement
 
         Dim elementWidth = If(element.ActualWidth > 0, element.ActualWidth, element.Width)
         Dim elementHeight = If(element.ActualHeight > 0, element.ActualHeight, element.Height)
+        ' Automatic sizes are taken from a measure pass when the element has no layout yet.
+        If Double.IsNaN(elementWidth) OrElse Double.IsNaN(elementHeight) Then
+            element.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
+            element.Arrange(New Rect(element.DesiredSize))
+            If Double.IsNaN(elementWidth) Then elementWidth = element.DesiredSize.Width
+            If Double.IsNaN(elementHeight) Then elementHeight = element.DesiredSize.Height
+        End If
 
         ' Draw a white background
         context.DrawRectangle(Media.Brushes.White, Nothing, New Rect(0, 0, elementWidth, elementHeight))
