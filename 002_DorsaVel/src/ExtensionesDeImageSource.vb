@@ -60,7 +60,10 @@ Public Module ExtensionesDeImageSource
             pngEncoder.Frames.Add(BitmapFrame.Create(DirectCast(img, BitmapSource)))
             pngEncoder.Save(ms)
             ms.Flush()
-            Return CType(System.Drawing.Image.FromStream(ms), System.Drawing.Bitmap)
+            ms.Position = 0
+            Using fromStream As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
+                Return New System.Drawing.Bitmap(fromStream)
+            End Using
         End Using
     End Function
 
