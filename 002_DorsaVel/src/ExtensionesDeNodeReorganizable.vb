@@ -175,7 +175,9 @@ Public Module ExtensionesDeNodeReorganizable
         End If
 
         For Each obj In objects
-            node.DropItem(obj)
+            If node IsNot obj AndAlso Not node.IsMyItem(obj) AndAlso Not node.ImDescendantItemOf(obj) Then
+                node.DropItem(obj)
+            End If
         Next
     End Sub
 
