@@ -19,7 +19,13 @@ Public Module ExtensionesDePanelAbrir
     If CType(op, FrameworkElement).IsLoaded = True Then
       RegisterOnItemsLoaded(Of T)(op)
     Else
-      AddHandler CType(op, FrameworkElement).Loaded, Sub() RegisterOnItemsLoaded(Of T)(op)
+      Dim fe As FrameworkElement = CType(op, FrameworkElement)
+      Dim onLoaded As RoutedEventHandler = Nothing
+      onLoaded = Sub(sender As Object, e As RoutedEventArgs)
+                   RemoveHandler fe.Loaded, onLoaded
+                   RegisterOnItemsLoaded(Of T)(op)
+                 End Sub
+      AddHandler fe.Loaded, onLoaded
     End If
   End Sub
 
