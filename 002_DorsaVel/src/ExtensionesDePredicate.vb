@@ -96,7 +96,7 @@ Public Module ExtensionesDePredicate
     <Runtime.CompilerServices.Extension>
     Function CreatePopupMenu(pred As Predicate, isReadOnly As Boolean, panel As IPanel, view As DependencyObject) As DevExpress.Xpf.Bars.PopupMenu
         Dim items As IEnumerable(Of DevExpress.Xpf.Bars.BarItem) = {}
-        If Not isReadOnly Then
+        If Not isReadOnly AndAlso panel IsNot Nothing Then
             items = CreateBarItems(NewAppliesToCommands(pred, panel))
             items = items.Concat({New DevExpress.Xpf.Bars.BarItemSeparator})
         End If
@@ -297,7 +297,7 @@ Public Module ExtensionesDePredicate
         If value Is SelectAll.Value Then
             pred.Expresiones.AsignarExpresiones({value})
         ElseIf pred.Operator.EsLista AndAlso pred.Expresiones.Valores.Contains(value) Then
-            pred.Expresiones.Remove(pred.Expresiones.First(Function(exp) exp.Value Is value))
+            pred.Expresiones.Remove(pred.Expresiones.First(Function(exp) Object.Equals(exp.Value, value)))
         Else
             pred.Expresiones.AddNewExpression(value)
         End If
@@ -378,7 +378,7 @@ Public Module ExtensionesDePredicate
     <Runtime.CompilerServices.Extension>
     Function SwitchIsContainedIn(panel As IPanel, panelsGuids As IEnumerable(Of String)) As IEnumerable(Of String)
         If panelsGuids.Contains(panel.Guid) Then
-            Return panelsGuids.Where(Function(s) s IsNot panel.Guid).ToList
+            Return panelsGuids.Where(Function(s) Not String.Equals(s, panel.Guid)).ToList
         Else
             Return panelsGuids.Concat({panel.Guid}).ToList
         End If
@@ -439,6 +439,7 @@ Public Module ExtensionesDePredicate
     <Runtime.CompilerServices.Extension>
     Iterator Function NewAppliesToCommands(pred As PredicateBase, sheet As ISheet) As IEnumerable(Of Comando)
         Yield pred.NewFilterAllSheetsCommand
+        If sheet Is Nothing Then Return
         ' Checked only when the filter lists exactly this one sheet.
         Yield New Comando(ValmeZo.Language.Literals.FilterOnlyOnThisSheet, Function() pred.SheetFilterMode = SheetFilterMode.NotGlobal AndAlso
                                                       pred.SheetsFiltered.Contains(sheet.Guid) AndAlso pred.SheetsFiltered.Count = 1,
