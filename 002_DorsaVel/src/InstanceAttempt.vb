@@ -38,9 +38,7 @@ Public Class InstanceAttempt
     Public Shared Sub CreateNewInstanceAttempt(params As IEnumerable(Of String))
         Dim NewAttempt As New InstanceAttempt(params)
 
-        LockFileAndRead()
-
-        If AttemptsList IsNot Nothing Then
+        If LockFileAndRead() IsNot Nothing Then
             AttemptsList.Add(New InstanceAttempt(params))
             SaveAndUnlockFile()
         End If
@@ -75,7 +73,12 @@ Public Class InstanceAttempt
     ''' </summary>
     Private Shared Function LockAttemptsFile() As Boolean
         If LockFile.ExistsNow() = False Then
-            LockFile.WriteText(String.Empty)
+            Try
+                Using LockFile.Open(IO.FileMode.CreateNew)
+                End Using
+            Catch ex As IO.IOException When LockFile.ExistsNow()
+                Return False
+            End Try
             ImLockingFile = True
             Return True
         End If
@@ -91,6 +94,7 @@ Public Class InstanceAttempt
         If ImLockingFile Then
             File.WriteText(AttemptsList.CronoSerialize())
             LockFile.Delete()
+            ImLockingFile = False
         End If
     End Sub
 
