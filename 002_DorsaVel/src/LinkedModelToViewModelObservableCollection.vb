@@ -53,6 +53,9 @@ Public Class LinkedModelToViewModelObservableCollection(Of TModel, TViewModel As
                 Next
 
             Case NotifyCollectionChangedAction.Reset
+                For Each vm In Me
+                    vm.Dispose()
+                Next
                 MyBase.Clear()
 
                 For Each model As TModel In Me.Models
