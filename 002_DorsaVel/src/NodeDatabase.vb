@@ -179,6 +179,7 @@ Public Class NodeDatabaseTable
     ' The children are already nodes, so they are passed through unchanged.
     ConstructorNodos = Function(n) n
     Dropable = True
+    RefreshIcon()
 
   End Sub
 
