@@ -143,17 +143,21 @@ Partial Public MustInherit Class Nodo
                                   If Avisos.Count > 0 AndAlso Foreground Is Brushes.Red Then Foreground = Brushes.Black
                               End Sub)
 
-            Avisos.Clear()
             Dim avs As IEnumerable(Of Aviso)
             Try
                 ' A failing provider becomes one warning holding the exception message, so the
                 ' node still turns red. The provider must return a sequence, not Nothing, because
-                ' AddRange sits outside the Try.
+                ' ToList sits outside the Try.
                 avs = ObtenedorAvisos.Invoke(Nothing)
             Catch ex As Exception
                 avs = {New Aviso(ex.Message)}
             End Try
-            Avisos.AddRange(avs)
+            ' A lazy provider is read here, on the calling thread, not inside the dispatcher call.
+            Dim lista = avs.ToList()
+            Dispatcher.Invoke(Sub()
+                                  Avisos.Clear()
+                                  Avisos.AddRange(lista)
+                              End Sub)
 
             If Comandos IsNot Nothing AndAlso Comandos.Contains(MostrarAvisosCommand) Then
 
@@ -180,7 +184,7 @@ Partial Public MustInherit Class Nodo
                                                   End If
                                               End Sub)
         ' Dropping the cached menu makes the next PopUpMenu access rebuild it.
-        _PopUpMenu = Nothing
+        Dispatcher.Invoke(Sub() _PopUpMenu = Nothing)
     End Sub
 
     Public Async Function VerificarAvisosAsync() As Task
