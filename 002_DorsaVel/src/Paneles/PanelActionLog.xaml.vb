@@ -34,7 +34,7 @@ Public Class PanelActionLog : Inherits PanelBase
 		Dim opc = NEW SaveFileDialogOptions With {.DefaultFileName = Action.ToString, .Extensions = {FileExtensions.Html}}
 		Dim archivo = SaveFileDialog.SelectFile(opc)
 		' Nothing means the dialog was cancelled, so no file is written.
-		If archivo IsNot Nothing Then archivo.WriteText(Action.AllLogMessages.CronoSerialize)
+		If archivo IsNot Nothing Then archivo.WriteText(Action.TextLog(EngineContext.Default, True))
 	End Sub
 
 	Private Sub ShowError()
