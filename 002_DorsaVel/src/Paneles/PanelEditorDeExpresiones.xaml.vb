@@ -54,6 +54,7 @@ Namespace Paneles
             Dim pa As New PanelEditorDeExpresiones(exp?.CronoSql(), pd, cat)
             Dim mostrado = VentanaBase.MostrarVentana(pa)
             If mostrado Then
+                If pa.SQL.IsNullOrEmpty Then Return Nothing
                 Return pa.SQL.ToExpression(cat)
             End If
             Return exp
