@@ -206,8 +206,8 @@ Public Partial Class PanelEjecucion
             RemoveHandler Timer.Tick, AddressOf ActualizarDuracion
             Me.Log = LogText
             Me.NotifySomePropertiesMightHaveChanged()
+            If Me.CloseOnFinish Then Me.Close()
         End If
-        If Me.CloseOnFinish Then Me.Close()
     End Sub
 
 End Class
