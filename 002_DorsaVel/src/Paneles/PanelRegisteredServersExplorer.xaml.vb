@@ -20,6 +20,11 @@ Partial Public Class PanelRegisteredServersExplorer : Inherits PanelBase
 
         ' Rebuilds the server list whenever the common configuration changes.
         AddHandler CommonConfiguration.ConfigurationChanged, AddressOf OnCommonConfigurationChanged
+        AddHandler Unloaded, Sub() RemoveHandler CommonConfiguration.ConfigurationChanged, AddressOf OnCommonConfigurationChanged
+        AddHandler Loaded, Sub()
+                               RemoveHandler CommonConfiguration.ConfigurationChanged, AddressOf OnCommonConfigurationChanged
+                               AddHandler CommonConfiguration.ConfigurationChanged, AddressOf OnCommonConfigurationChanged
+                           End Sub
     End Sub
 
     Private Sub UpdateServers()
