@@ -20,7 +20,8 @@ Public Class PanelSelectDefaultConnection
     Public Property DefaultConnection As DatasourceSqlServer
         Get
             Dim Source As New DatasourceSqlServer With {
-                .Server = ServerName
+                .Server = ServerName,
+                .IntegratedSecurity = IntegratedSecurity
             }
             If Not Source.IntegratedSecurity Then
                 Source.Username = UserName
