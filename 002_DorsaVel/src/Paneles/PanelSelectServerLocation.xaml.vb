@@ -159,6 +159,7 @@ Namespace Paneles
 
     Private Shared Function SelectLocation(location As ILocation, fileName As String, fileExtension As FileExtensions, allowChangeName As Boolean, mode As PanelSelectServerLocationMode, type As PanelSelectServerLocationType) As ILocation
       Dim panelCarga = New PanelSelectServerLocation(location?.FindRegisteredServer, location, fileName, fileExtension, allowChangeName, mode, type)
+      Try
       ' AvailableServers is rebuilt only by UpdateServers, so the loop ends when the user declines
       ' or a publishing server appears.
       While panelCarga.AvailableServers.Count = 0 AndAlso UserInteraction.Question(ValmeZo.Language.Literals.YouHaveNoRegisteredServerThatSupportsPublishingAskWantToAddOneNow)
@@ -187,6 +188,9 @@ Namespace Paneles
       Else
         Return location
       End If
+      Finally
+        RemoveHandler CommonConfiguration.ConfigurationChanged, AddressOf panelCarga.OnCommonConfigurationChanged
+      End Try
     End Function
 
     Public Overloads Shared Function OpenDialog(location As IFileLocation, fileName As String, fileExtension As FileExtensions, allowChangeName As Boolean) As IFileLocation
