@@ -69,6 +69,7 @@ Namespace Paneles
         End Sub
 
         Private Sub CopyAsText()
+            If Not SessionInformation.AllItems.Any() Then Return
             Dim mainThreadId = SessionInformation.AllItems.First().ThreadId
             ' One line per item: time, thread mark, tab, four spaces per level, description, and
             ' the duration only once EndTime is set. For example, level 2 gives 8 spaces before
