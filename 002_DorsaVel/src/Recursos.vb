@@ -102,8 +102,9 @@ Public Module Recursos
 
     Public Function ReadTextFile(absoluteUri As Uri) As String
 
-        Dim reader As New StreamReader(GetResourceStream(absoluteUri), Encoding.UTF8)
-        Return reader.ReadToEnd
+        Using reader As New StreamReader(GetResourceStream(absoluteUri), Encoding.UTF8)
+            Return reader.ReadToEnd
+        End Using
     End Function
 
     Public Function GetResourceStream(absoluteUri As ResourcePathString) As Stream
