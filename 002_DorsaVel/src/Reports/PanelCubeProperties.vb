@@ -106,6 +106,9 @@ Namespace Reports
                 ViewModelClon.NotifyPropertyChanged(NameOf(SelectedAtomicQuery))
             Catch ex As Exception
                 _AtomicQueries = Nothing
+                ViewModelClon.NotifyPropertyChanged(NameOf(AtomicQueries))
+                ViewModelClon.NotifyPropertyChanged(NameOf(SelectedAtomicQuery))
+                UserInteraction.Box(ex)
             End Try
         End Sub
 
