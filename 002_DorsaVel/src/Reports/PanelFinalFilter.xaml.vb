@@ -16,7 +16,7 @@ Public Class PanelFinalFilter
     Implements IPanelFormula
     ''' <summary>
     ''' filterToAppend is joined to any existing formula with AND. For example, "A = 1" plus "B = 2"
-    ''' gives "A = 1 AND B = 2". The use-filter switch starts on only when the result is non-empty.
+    ''' gives "(A = 1) AND B = 2". The use-filter switch starts on only when the result is non-empty.
     ''' </summary>
     Private Sub New(query As Query, filterToAppend As String)
         MyBase.New(Literals.FinalFilter)
@@ -30,7 +30,7 @@ Public Class PanelFinalFilter
             If SQL.IsNullOrEmpty Then
                 SQL = filterToAppend
             Else
-                SQL &= " AND " & filterToAppend
+                SQL = "(" & SQL & ") AND " & filterToAppend
             End If
         End If
         UseFinalFilter = SQL.IsNotNullOrEmpty
