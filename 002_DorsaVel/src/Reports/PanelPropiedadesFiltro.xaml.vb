@@ -228,6 +228,7 @@ Partial Public Class PanelPropiedadesFiltro
     Friend Shared Sub ModificarFiltro(source As PredicateBase, newPredicate As PredicateBase)
 
         source.BeginUpdate()
+        Try
 
         If TypeOf source Is MultiPredicate Then
             ModificarMultipredicado(source, newPredicate)
@@ -240,7 +241,9 @@ Partial Public Class PanelPropiedadesFiltro
         ' The chosen view is copied after the content, so it is kept whichever branch ran.
         source.EditView = newPredicate.EditView
 
-        source.EndUpdate()
+        Finally
+            source.EndUpdate()
+        End Try
 
     End Sub
 
@@ -683,7 +686,7 @@ Partial Public Class PanelPropiedadesFiltro
 
                 _Name = value
 
-                CurrentPredicate.Name = value
+                If CurrentPredicate IsNot Nothing Then CurrentPredicate.Name = value
 
                 RaisePropertyChanged()
                 RaisePropertyChanged(NameOf(ShowChangeName))
