@@ -187,6 +187,7 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
         If VentanaBase.MostrarVentana(p) Then
             Catalogo = p.Catalog
             CatalogLocation = p.SelectedCatalogLocation
+            CatalogGuid = {Catalogo?.Guid, CatalogGuid}.FirstNotNull
             Query.Catalog = Catalogo
             CType(Me.DataContext, Clon).NotifySomePropertiesMightHaveChanged
             ActualizarSQL(Nothing, Nothing)
@@ -277,12 +278,13 @@ Public Class PanelQueryProperties : Inherits PanelBase : Implements IExpressionR
             cargando.DeferedVisibility = True
             Dim resultado As DataTable = Nothing
             Try
-                ' Rows are cleared first, so with no columns or invalid SQL the grid stays empty.
-                DataTable.Clear()
+                ' Rows and columns are cleared first, so with no columns or invalid SQL the grid stays empty.
+                DataTable.Reset()
                 If Query.Columns.Count > 0 AndAlso IsValidSQL Then
                     ' Runs off the UI thread. The merge after Await runs back on the caller's
                     ' context.
-                    Await Task.Run(Sub() resultado = Catalogo.ExecuteQuery(cronoSQL.Text))
+                    Dim textoConsulta As String = cronoSQL.Text
+                    Await Task.Run(Sub() resultado = Catalogo.ExecuteQuery(textoConsulta))
                     DataTable.Merge(resultado)
                 End If
                 UltimaQueryEjecutada = cronoSQL.Text
