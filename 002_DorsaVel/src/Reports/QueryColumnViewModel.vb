@@ -501,7 +501,7 @@ Public Class QueryColumnViewModel
 
     Public ReadOnly Property TextDecorations As TextDecorationCollection
         Get
-            Return If(FontProperties?.TextDecorations IsNot Nothing, New TextDecorationCollection(Column.FontProperties.TextDecorations), Nothing)
+            Return If(FontProperties?.TextDecorations IsNot Nothing, New TextDecorationCollection(FontProperties.TextDecorations), Nothing)
         End Get
     End Property
 
