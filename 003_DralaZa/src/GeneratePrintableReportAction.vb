@@ -65,7 +65,7 @@ Public Class GeneratePrintableReportAction
 
     Private Sub GenerateReport(engine As Common.EngineContext)
         Dim printable_report = PrintableReport.Open(SourceFile.ToFileLocation)
-        Dim report = printable_report.CreateXtraReport(True, True)
+        Using report = printable_report.CreateXtraReport(True, True)
         Using ms As New MemoryStream
             Select Case Extension
                 Case FileExtensions.Pdf
@@ -87,6 +87,7 @@ Public Class GeneratePrintableReportAction
             ' The output directory may not exist yet, so it is created before writing.
             OutputFile.Directory.CreateIfNotExists()
             OutputFile.WriteBytes(ms.ToByteArray)
+        End Using
         End Using
     End Sub
 
