@@ -304,6 +304,29 @@ Public Class ReleaseJobsTests
     End Sub
 
     <Fact>
+    Public Sub PushSendsTheBranchThatIsCheckedOut()
+        Dim remote = Path.Combine(Work.FullName, "branch-remote.git")
+        Git.Repository.Init(remote, True)
+        Dim local = Directory.CreateDirectory(Path.Combine(Work.FullName, "branch-local"))
+        Git.Repository.Init(local.FullName)
+        Using repo As New Git.Repository(local.FullName)
+            IO.File.WriteAllText(Path.Combine(local.FullName, "version.txt"), "1.2.0")
+            Git.Commands.Stage(repo, "*")
+            Dim who As New Git.Signature("release", "release@example.com", DateTimeOffset.Now)
+            repo.Commit("first", who, who, New Git.CommitOptions)
+            Git.Commands.Checkout(repo, repo.Branches.Add("release", repo.Head.Tip))
+            repo.Network.Remotes.Add("origin", remote)
+        End Using
+
+        Using folder As New GitDirectory(local)
+            folder.Push(New GitHubToken)
+        End Using
+        Using bare As New Git.Repository(remote)
+            Assert.NotNull(bare.Branches("release"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MarkdownConverterFromTheLocator()
         Dim converter = Statics.MarkdownConverter
         Dim html = converter.MarkDownTransform("# Release" & vbLf & vbLf & "See [notes](notes.md).", Function(u) u.Replace(".md", ".html"))

@@ -130,8 +130,8 @@ Public Class GitDirectory
         Dim remote = Repository.Network.Remotes(remoteName)
         If remote Is Nothing Then Throw New SydadexException(String.Format(Literals.BranchNotFoundColonParameter, remoteName))
 
-        ' Always pushes master, whatever branch is checked out.
-        Dim pushRefSpec = "refs/heads/master"
+        ' Pushes the branch that is currently checked out.
+        Dim pushRefSpec = Repository.Head.CanonicalName
         Repository.Network.Push(remote, pushRefSpec, credentials.PushOptions())
 
     End Sub
@@ -173,7 +173,7 @@ Public Class GitDirectory
         Dim logMessage = String.Empty
 
         Dim ro = repo.Network.Remotes(RemoteName)
-        Commands.Fetch(repo, ro.Name, ro.FetchRefSpecs.Select(Function(x) x.Specification), Nothing, logMessage)
+        Commands.Fetch(repo, ro.Name, ro.FetchRefSpecs.Select(Function(x) x.Specification), credentials.PullOptions().FetchOptions, logMessage)
 
         ' Discards local commits and working changes by moving to the newest fetched commit of the
         ' tracked branch.
@@ -233,7 +233,7 @@ Public Class GitDirectory
         Dim repo = Repository
         Dim remote = Repository.Network.Remotes(RemoteName)
         Dim refSpecs = remote.FetchRefSpecs.Select(Function(x) x.Specification)
-        Commands.Fetch(repo, remote.Name, refSpecs, Nothing, logMessage)
+        Commands.Fetch(repo, remote.Name, refSpecs, credentials.PullOptions().FetchOptions, logMessage)
 
     End Sub
 
