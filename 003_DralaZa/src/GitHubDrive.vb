@@ -176,12 +176,12 @@ Public Class GitHubDrive
         ' A tree is kind of like a directory in git terms and allows you to specify the path for your blob
         ' https://developer.github.com/v3/git/trees/
         Dim newTree = New Octokit.NewTree With {
-            .BaseTree = baseTreeCommit.Sha
+            .BaseTree = baseTreeCommit.Tree.Sha
         }
         ' Only this path is replaced. Every other file is carried over from the base tree.
         newTree.Tree.Add(New Octokit.NewTreeItem With {
             .Path = path,
-            .Mode = "100755",
+            .Mode = "100644",
             .Type = Octokit.TreeType.Blob,
             .Sha = blobRef.Sha
         })
