@@ -19,8 +19,9 @@ Public Class OperatingSystem
                                 Try
                                     ' The extension is used as the subkey name, so it needs its
                                     ' leading dot, as in ".pdf".
-                                    Dim key = Registry.ClassesRoot.OpenSubKey(extension)
-                                    Return If(key?.GetValue("Content Type")?.ToString, DefaultMime)
+                                    Using key = Registry.ClassesRoot.OpenSubKey(extension)
+                                        Return If(key?.GetValue("Content Type")?.ToString, DefaultMime)
+                                    End Using
                                 Catch ex As Exception
                                     Return DefaultMime
                                 End Try
@@ -81,7 +82,7 @@ Public Class OperatingSystem
             sb.AppendLine(Underlined("SYSTEM INFO").AddCrLf())
             sb.AppendLine($"DateTime: {Date.Now.ToIsoFormatWithTime()}")
             sb.AppendLine($"Username: {Environment.UserName}")
-            sb.AppendLine($"MachineName: {Environment.UserDomainName}")
+            sb.AppendLine($"MachineName: {Environment.MachineName}")
             sb.AppendLine($"ReleaseVersion: {EntryAssemblyInfo.VersionDisplayString}")
             sb.AppendLine($"SO: {FullName}")
             sb.AppendLine(String.Format(Language.Literals.FrameworkDotNetColonParameter, NetFrameworkVersion))
