@@ -17,7 +17,9 @@ Public MustInherit Class RegisterKey(Of T)
     Shared ReadOnly Property Seed As StringGuid = New StringGuid
 
     Private Shared Function OpenKey() As RegistryKey
-        Return OpenBase.OpenSubKey(Key)
+        Using baseKey = OpenBase()
+            Return baseKey.OpenSubKey(Key)
+        End Using
     End Function
 
     Private Shared Function OpenBase() As RegistryKey
@@ -29,7 +31,8 @@ Public MustInherit Class RegisterKey(Of T)
     ''' </summary>
     Public Shared Sub CreateIfNotExists()
         If Not Exists() Then
-            OpenBase.CreateSubKey(Key)
+            Using baseKey = OpenBase(), createdKey = baseKey.CreateSubKey(Key)
+            End Using
         End If
     End Sub
 
