@@ -302,11 +302,11 @@ Public Class ReleaseProjectAction
 
     Public ReadOnly Property LastReleasedVersion As Version
         Get
-            ' Any exception from the database lookup returns Nothing, which VerifyInitialState
-            ' rejects unless IsInitialRelease is set.
+            ' A missing release returns Nothing, which VerifyInitialState rejects unless
+            ' IsInitialRelease is set; lookup exceptions are only swallowed for an initial release.
             Try
-                Return Audit.GetLastReleaseItemFromDatabase(Name).SystemVersion
-            Catch ex As Exception
+                Return Audit.GetLastReleaseItemFromDatabase(Name)?.SystemVersion
+            Catch ex As Exception When IsInitialRelease
                 Return Nothing
             End Try
         End Get
@@ -435,8 +435,9 @@ Public Class ReleaseProjectAction
     Public Function NeutralActionDescription() As String
         ' Each Replace works on the result of the previous one, so the three-part version text is
         ' replaced before the display string.
-        Return ActionDescription.
-            Replace(InitialVersion.DisplayString, "X0.X0.X0").
+        Dim r As String = ActionDescription
+        If InitialVersion IsNot Nothing Then r = r.Replace(InitialVersion.DisplayString, "X0.X0.X0")
+        Return r.
             Replace(Version.Version3, "X1.X1.X1").
             Replace(Version.DisplayString, "X1.X1.X1")
     End Function
