@@ -291,6 +291,18 @@ Public Class ReleaseJobsBuildStepsTests
     End Sub
 
     <Fact>
+    Public Sub AssemblyCopyrightWithACommaAndAHyphenIsWrittenAndReadBack()
+        Dim file = NewFile("src/Legacy/Legacy.vbproj", "<Project ToolsVersion=""15.0""><PropertyGroup><AssemblyName>Legacy</AssemblyName></PropertyGroup></Project>")
+        NewFile("src/Legacy/My Project/AssemblyInfo.vb", "<Assembly: AssemblyCopyright(""Copyright Acme 2020"")>" & vbLf &
+            "' <Assembly: AssemblyVersion(""1.0.*"")>" & vbLf & "<Assembly: AssemblyVersion(""1.0.0.0"")>" & vbLf)
+        Dim project As New VisualStudioProject(file)
+        project.Copyright = "Copyright Acme, 2020-2026"
+        Assert.Equal("Copyright Acme, 2020-2026", project.Copyright)
+        ' The template's commented-out version line is not read.
+        Assert.Equal(New Version(1, 0, 0, 0), project.AssemblyVersion)
+    End Sub
+
+    <Fact>
     Public Sub SignPushAndReleasifyCommands()
         Dim release = NewRelease(Of ReleaseProjectAction)(ReleaseMode.Squirrel, "Exe")
         release.IsInitialRelease = True

@@ -107,9 +107,9 @@ Public Class VisualStudioAssembly
         Dim rx = RegExFor(name)
         Dim contenido = File.ReadAllText
         If rx.Matches(contenido).Count = 1 Then
-            ' value is used as a Regex replacement string, so "$" sequences in it are treated as
-            ' substitutions.
-            contenido = rx.Replace(contenido, String.Format("{0}(""{1}"")", name, value))
+            ' value is used as a Regex replacement string, so "$" in it is doubled to be written
+            ' literally.
+            contenido = rx.Replace(contenido, String.Format("{0}(""{1}"")", name, value?.Replace("$", "$$")))
             File.WriteText(contenido)
             ' The file is already written when this read-back check runs. A value with characters
             ' outside the capture class cannot be read back and throws.
@@ -138,9 +138,10 @@ Public Class VisualStudioAssembly
     Private Function RegExFor(name As String) As Regex
         Dim format As String = String.Format("{0}(""{{0}}"")", name)
         format = format.Replace("(", "\(").Replace(")", "\)")
-        ' For example, AssemblyVersion gives AssemblyVersion\("([©#\w\s\.]*)"\), capturing
-        ' 1.0.0.0. A value like 1.0.* does not match.
-        Return New Regex(String.Format(format, "([©#\w\s\.]*)"))
+        ' For example, AssemblyVersion gives AssemblyVersion\("([^"]*)"\), capturing
+        ' 1.0.0.0. A value containing a double quote does not match, nor does a line commented
+        ' out with ' or //, as the template's ' <Assembly: AssemblyVersion("1.0.*")>.
+        Return New Regex("(?<!^[ \t]*(?:'|//).*)" & String.Format(format, "([^""]*)"), RegexOptions.Multiline)
     End Function
 
     ''' <exception cref="Sydadex.Sql.SydadexException">Propiedad no encontrada o más de una encontrada</exception>
