@@ -291,6 +291,14 @@ Public Class ReleaseJobsBuildStepsTests
     End Sub
 
     <Fact>
+    Public Sub CopyrightOfAnSdkProjectForNet48IsWrittenToTheProjectFile()
+        Dim project As New VisualStudioProject(NewFile("src/Old/Old.csproj", "<Project Sdk=""Microsoft.NET.Sdk""><PropertyGroup>" &
+            "<TargetFramework>net48</TargetFramework><Copyright>Copyright Acme 2020</Copyright></PropertyGroup></Project>"))
+        project.Copyright = "Copyright Acme 2026"
+        Assert.Equal("Copyright Acme 2026", project.Copyright)
+    End Sub
+
+    <Fact>
     Public Sub AssemblyCopyrightWithACommaAndAHyphenIsWrittenAndReadBack()
         Dim file = NewFile("src/Legacy/Legacy.vbproj", "<Project ToolsVersion=""15.0""><PropertyGroup><AssemblyName>Legacy</AssemblyName></PropertyGroup></Project>")
         NewFile("src/Legacy/My Project/AssemblyInfo.vb", "<Assembly: AssemblyCopyright(""Copyright Acme 2020"")>" & vbLf &

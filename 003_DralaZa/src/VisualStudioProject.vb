@@ -137,7 +137,7 @@ Public Class VisualStudioProject
             End If
         End Get
         Set(ByVal value As String)
-            If IsNetFramework Then
+            If Not IsSdkFormat Then
                 VisualStudioAssembly.AssemblyCopyright = value
             Else
                 SetProperty("Copyright", value)
@@ -459,7 +459,6 @@ Public Class VisualStudioProject
             sb.AppendLine($"Copyright: {Copyright}")
             sb.AppendLine($"ApplicationIcon: {ApplicationIcon}")
             sb.AppendLine($"Type: {ProjectType.DescriptionAttribute}")
-            sb.AppendLine($"RootNamespace: {RootNamespace}")
             sb.AppendLine("References:")
             For Each reference In AllReferences
                 sb.AppendLine($"{reference.AssembyFileName} ({reference.ProjectType.DescriptionAttribute})".Tabulado)
