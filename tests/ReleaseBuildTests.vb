@@ -281,6 +281,8 @@ Public Class ReleaseJobsBuildStepsTests
         Assert.Equal(output.GetFiles("*", SearchOption.AllDirectories).Select(Function(f) f.FullName).OrderBy(Function(f) f), files)
         Dim components = product.Descendants(wi + "Component").Select(Function(c) c.Attribute("Id").Value).ToList
         Assert.All(product.Element(wi + "Feature").Elements(wi + "ComponentRef"), Sub(r) Assert.Contains(r.Attribute("Id").Value, components))
+        ' The start menu folder the shortcuts go in is removed on uninstall, as installer validation asks.
+        Assert.Single(product.Descendants(wi + "Component").Single(Function(c) c.Attribute("Id").Value = "StartMenuShortcuts").Elements(wi + "RemoveFolder"))
         Assert.True(IO.File.Exists(Path.Combine(msi.MsiFile.DirectoryName, "eula.rtf")))
 
         ' candle compiles it, light links the MSI.

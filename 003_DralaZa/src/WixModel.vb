@@ -129,6 +129,7 @@ Public Class WixModel
             component.AddElement(<Shortcut Id=<%= String.Format("startmenu_{0}", shortcut.Executable.Hash) %> Directory="ProgramMenuDir" Name=<%= shortcut.ProductName %> Target=<%= String.Format("[#{0}]", shortcut.Executable.Id) %> WorkingDirectory="INSTALLDIR" Icon=<%= shortcut.Executable.Name %> IconIndex="0"/>, ns)
         Next
 
+        component.AddElement(<RemoveFolder Id="ProgramMenuDir" On="uninstall"/>, ns)
         component.AddElement(<RegistryValue Root="HKCU" Key="Software\[Manufacturer]\[ProductName]\StartMenuShortcuts" Type="string" Value="1" KeyPath="yes"/>, ns)
 
         component = product.AddElement(<DirectoryRef Id="DesktopFolder"/>, ns).AddElement(<Component Id="DesktopShortcuts" Guid="*" NeverOverwrite="no"/>, ns)
