@@ -43,8 +43,8 @@ Public MustInherit Class ActiveDirectory
 
     Public Shared ReadOnly Property ForestDomains As IEnumerable(Of String)
         Get
-            ' Requires a forest. Forest is Nothing when the lookup failed.
-            Return Forest.Domains.
+            ' Returns Nothing when Forest is Nothing, which happens when the lookup failed.
+            Return Forest?.Domains.
                 Cast(Of Domain).
                 Select(Function(d) d.Name)
         End Get
@@ -52,7 +52,10 @@ Public MustInherit Class ActiveDirectory
 
     Public Shared Function GetFullyQualifiedName(friendlyDomainName As String) As String
         ' Queries the domain on every call. Returns Nothing when the machine is not domain-joined.
-        Return If(ComputerDomain Is Nothing, Nothing, Domain.GetDomain(New DirectoryContext(DirectoryContextType.Domain, friendlyDomainName)).Name)
+        If ComputerDomain Is Nothing Then Return Nothing
+        Using D = Domain.GetDomain(New DirectoryContext(DirectoryContextType.Domain, friendlyDomainName))
+            Return D.Name
+        End Using
     End Function
 
     Public Shared Function GetLdapPath(friendlyDomainName As String) As String
