@@ -17,12 +17,13 @@ Public Class ActiveDirectoryGroup
 
 	Public Sub New(de As DirectoryEntry)
 		MyBase.New(de)
+		Path = de.Path
 	End Sub
 
 	Public Sub New(miPath As String)
 		Me.New(New DirectoryEntry(miPath))
 		' Path must be set before IsInActiveDirectory is read below. The constructor taking a
-		' DirectoryEntry leaves Path as Nothing.
+		' DirectoryEntry sets Path from the entry.
 		Path = miPath
 		' For a non-LDAP path, lookups go through PrincipalSearcher on the local machine, so
 		' its slow first use is paid here rather than at the first real lookup.
@@ -245,22 +246,27 @@ Public Class ActiveDirectoryGroup
 			' The escaping keeps filter syntax in the account name from changing the query,
 			' e.g. "a*b" becomes "a\2ab" and matches only literally.
 			Dim filter As String = String.Format("(&(objectCategory={0})(samAccountName={1}))", objectCategory, EscapeLdapFilterValue(accountName))
-			Dim searchResult As SearchResult = New DirectorySearcher(DirEntry, filter).FindOne
-			If searchResult IsNot Nothing Then
-				' memberOf comes back as a String for one group and as an array for several.
-				Dim member As Object = searchResult.GetDirectoryEntry.Properties("memberof").Value
-				Dim lst As New List(Of String)
+			Using searcher As New DirectorySearcher(DirEntry, filter)
+				Dim searchResult As SearchResult = searcher.FindOne
+				If searchResult IsNot Nothing Then
+					' memberOf comes back as a String for one group and as an array for several.
+					Dim member As Object
+					Using resultEntry As DirectoryEntry = searchResult.GetDirectoryEntry
+						member = resultEntry.Properties("memberof").Value
+					End Using
+					Dim lst As New List(Of String)
 
-				If TypeOf member Is String Then
-					lst.Add(CStr(member))
-				ElseIf TypeOf member Is IEnumerable Then
-					lst.AddRange(CType(member, IEnumerable))
+					If TypeOf member Is String Then
+						lst.Add(CStr(member))
+					ElseIf TypeOf member Is IEnumerable Then
+						lst.AddRange(CType(member, IEnumerable).Cast(Of String))
+					End If
+
+					' Reduces each distinguished name to its CN and unescapes it, e.g.
+					' "CN=R\+D,OU=Teams,DC=corp" gives "R+D".
+					Return lst.Select(Function(g) NormalizeActiveDirectoryName(g)).ToList
 				End If
-
-				' Reduces each distinguished name to its CN and unescapes it, e.g.
-				' "CN=R\+D,OU=Teams,DC=corp" gives "R+D".
-				Return lst.Select(Function(g) NormalizeActiveDirectoryName(g)).ToList
-			End If
+			End Using
 		Catch ex As Exception
 			' Without thowifFail, any directory error yields an empty list.
 			If thowifFail Then Throw
@@ -291,7 +297,7 @@ Public Class ActiveDirectoryGroup
 	End Function
 
 	Public Shared Function NormalizeActiveDirectoryName(adName As String) As String
-		Dim ret As String = Regex.Replace(adName, "^CN=([^,]+).+$", "$1")
+		Dim ret As String = Regex.Replace(adName, "^CN=((?:\\.|[^,\\])+).+$", "$1")
 		For Each c In ActiveDirectoryScapedCharacters
 			ret = ret.Replace(String.Format("\{0}", c), c)
 		Next
