@@ -56,6 +56,7 @@ Public Class ApiContext
             Return EvaluateDictionary(data)
 
         ElseIf directoryKind = ApiDirectoryKind.ObjectArray Then
+            If dr Is Nothing Then Return New List(Of ObjectDictionary) From {EvaluateObject(data, Nothing)}
             Return dr.Select(Function(row) EvaluateObject(data, row)).ToList()
 
         ElseIf directoryKind = ApiDirectoryKind.Array Then
