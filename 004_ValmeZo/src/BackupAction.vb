@@ -28,14 +28,14 @@ Public Class BackupAction
 
     ''' <summary>
     ''' The default path is BakDirectory\machine\instance, keeping only the part of InstanceName
-    ''' before the first "#". For example, "SQL01#2" gives "SQL01". This reads Connection directly,
-    ''' so Connection must be set.
+    ''' before the first "#". For example, "SQL01#2" gives "SQL01". This reads ActualConnection,
+    ''' so the engine's connection is used when Connection is not set.
     ''' </summary>
     Public Function ActualOutputDirectory(engine As EngineContext) As IO.DirectoryInfo
         If OutDirectory Is Nothing Then
-            Dim db = Connection.InstanceName.Split("#").First
+            Dim db = Me(engine).InstanceName.Split("#").First
             Dim originalBase = engine.BakDirectory
-            Dim machine As String = Connection.MachineName
+            Dim machine As String = Me(engine).MachineName
             Return originalBase.CombineDirectory(machine).CombineDirectory(db)
         Else
             Return OutDirectory
