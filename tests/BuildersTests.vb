@@ -92,6 +92,15 @@ Public Class BuildersTests
     End Sub
 
     <Fact>
+    Public Sub AQueryOrderedByTwoColumnsListsThemWithACommaInItsOrderBy()
+        Dim query As New QueryBuilder
+        query.AddColumn("Name", "[Author Name]")
+        query.AddOrderBy("Name")
+        query.AddOrderBy("Id", True)
+        Assert.EndsWith("ORDER BY [Name], [Id] DESC", Text.RegularExpressions.Regex.Replace(query.SydadexSql, "\s+", " ").Trim())
+    End Sub
+
+    <Fact>
     Public Sub DateAndCustomFormatsGiveTheirGridFormat()
         Dim grid As New DxGrid With {
             .Columns = New List(Of GridColumnElement) From {New GridColumnElement With {.Name = "Fecha", .Format = "d"}, New GridColumnElement With {.Name = "Dia", .Format = "dd.MM.yyyy"}},

@@ -177,7 +177,7 @@ Public Class QueryBuilder
                 ' A True value means descending. Names are always wrapped in square brackets here,
                 ' e.g. ("Date", True) gives "[Date] DESC".
                 Dim ol = Me.OrderBy.Select(Function(p) If(p.Value, $"[{p.Key}] DESC", $"[{p.Key}]"))
-                str.AppendLine(ol.JoinANDLines.Tabulado)
+                str.AppendLine(ol.JoinCommaLines.Tabulado)
             End If
 
             Return str.ToString
