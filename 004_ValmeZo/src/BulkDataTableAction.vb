@@ -49,7 +49,7 @@ Public Class BulkDataTableAction
     Using tReader As New System.Data.DataTableReader(Data)
       ' Built from a connection string, the bulk copy opens its own connection, separate from
       ' the one used for the create statement.
-      Dim bulk As New SqlBulkCopy(datasource.ActualConnectionString, SqlBulkCopyOptions.Default)
+      Using bulk As New SqlBulkCopy(datasource.ActualConnectionString, SqlBulkCopyOptions.Default)
       ' A BatchSize of 0 keeps the SqlBulkCopy default, which sends all rows as one batch.
       If Not Me.BatchSize = 0 Then
         bulk.BatchSize = Me.BatchSize
@@ -70,6 +70,7 @@ Public Class BulkDataTableAction
         ' The log names the target table. The original exception is then rethrown unchanged.
         Throw
       End Try
+      End Using
     End Using
 
     Logger.WriteLine(String.Format(Language.Literals.PerformedBulkInsertOnParameter, TargetTable.FullName))
