@@ -46,7 +46,7 @@ Public Class BulkInsertTableAction
 				Using lector = command.ExecuteReader()
 					' This opens its own connection, apart from the pre-step commands. A timeout
 					' of 0 means no limit.
-					Dim bulk = New SqlBulkCopy(recipient.ActualConnectionString, SqlBulkCopyOptions.Default)
+					Using bulk = New SqlBulkCopy(recipient.ActualConnectionString, SqlBulkCopyOptions.Default)
 					bulk.BulkCopyTimeout = 0
 					' Columns map by alias to same-named target columns, and unmapped reader
 					' columns are not copied.
@@ -55,6 +55,7 @@ Public Class BulkInsertTableAction
 					Next
 					bulk.DestinationTableName = TargetTable.FullName
 					bulk.WriteToServer(lector)
+					End Using
 				End Using
 			End Using
 		End Using
