@@ -28,6 +28,22 @@ Public Class ExportDatasetProbeTests
     End Sub
 
     <Fact>
+    Public Sub AChartWithTwoXAxesTakesTheSecondAsItsSecondaryXAxis()
+        Dim chart = New ChartAction(DirectCast(
+            "CHART X AXIS (NAME 'Ciudad') X AXIS (NAME 'Otra') SELECT ciudad, count(*) AS n FROM odbc_jobs.clientes GROUP BY ciudad".ToInstructions().Single(), ChartStatement))
+        Assert.Equal("Ciudad", chart.XAxis.Name)
+        Assert.Equal("Otra", chart.XSecondaryAxis.Name)
+    End Sub
+
+    <Fact>
+    Public Sub AChartWithoutArgumentNorDimensionsRuns()
+        Dim chart = New ChartAction(DirectCast("CHART SELECT count(*) AS n FROM odbc_jobs.clientes".ToInstructions().Single(), ChartStatement))
+        Engine().Execute(chart)
+        Assert.Equal(ActionStatus.Correct, chart.Status)
+        Assert.Equal(3L, Convert.ToInt64(chart.Chart.Data.Single()("n")))
+    End Sub
+
+    <Fact>
     Public Sub AnExportJobWhoseCatalogFileIsMissingStopsWithCatalogNotFound()
         Dim query As New ExportQuery With {.Name = "Madrid", .CatalogGuid = "ventas-guid",
             .Query = New Query(CatalogQueryTests.Catalog(), "SELECT [Cliente] FROM DATABASE [Ventas]")}

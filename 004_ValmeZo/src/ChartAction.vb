@@ -26,10 +26,10 @@ Public Class ChartAction
         Dim el = stm.Elements.EmptyIfNull
 
         ' SingleOrDefault throws if the statement holds more than one element of that type.
-        ' The Y axes use FirstOrDefault and Skip(1), so two are accepted.
+        ' The X and Y axes use FirstOrDefault and Skip(1), so two are accepted.
         Me.Header = el.OfType(Of ChartHeaderElement).SingleOrDefault
         Me.Legend = el.OfType(Of ChartLegendElement).SingleOrDefault
-        Me.XAxis = el.OfType(Of ChartXAxisElement).SingleOrDefault
+        Me.XAxis = el.OfType(Of ChartXAxisElement).FirstOrDefault
         Me.XSecondaryAxis = el.OfType(Of ChartXAxisElement).Skip(1).FirstOrDefault
         Me.YAxis = el.OfType(Of ChartYAxisElement).FirstOrDefault
         Me.YSecondaryAxis = el.OfType(Of ChartYAxisElement).Skip(1).FirstOrDefault
@@ -100,7 +100,7 @@ Public Class ChartAction
         ' alias.
         If Me.Argument Is Nothing AndAlso Not cronoConsulta.DimensionsColumns.IsEmpty Then
             Me.Argument = New ChartArgumentElement(cronoConsulta.DimensionsColumns.First)
-        ElseIf Me.Argument.Name Is Nothing Then
+        ElseIf Me.Argument IsNot Nothing AndAlso Me.Argument.Name Is Nothing Then
             Me.Argument.Name = Me.Argument.Value?.CronoSql
         End If
 
@@ -125,10 +125,10 @@ Public Class ChartAction
     Function CreateData(row As DataRow, engine As EngineContext) As Dictionary(Of String, Object)
         Dim dic As New Dictionary(Of String, Object)
 
-        ' Dictionary.Add throws on a null or repeated key. The argument name and all series
-        ' names must be set and distinct, e.g. an argument and a series both named "Total"
-        ' fail on the first row.
-        dic.Add(Me.Argument.Name, Me.Argument.Value.Evaluate(Of Object)(row, engine))
+        ' Dictionary.Add throws on a null or repeated key. The argument name, when there is an
+        ' argument, and all series names must be set and distinct, e.g. an argument and a series
+        ' both named "Total" fail on the first row.
+        If Me.Argument IsNot Nothing Then dic.Add(Me.Argument.Name, Me.Argument.Value.Evaluate(Of Object)(row, engine))
 
         For Each s In Me.Series
             dic.Add(s.Name, s.Value.Evaluate(Of Object)(row, engine))
