@@ -256,7 +256,7 @@ Public Class CmlChartConverter
         Dim dataTableJson As String
         dataTableJson = dt.ToJsonArray
 
-        Dim policeJs = String.Empty
+        Dim policeJs = root.JsonSerialize
 
         ' Every chart type above must set loadString. A type that matches no branch leaves it
         ' Nothing, and this call throws.
