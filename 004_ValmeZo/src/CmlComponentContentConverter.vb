@@ -12,7 +12,7 @@ Public Class CmlComponentContentConverter
     Public Property Name As IExpression(Of String)
 
     Public Overrides Function Evaluate(ByVal engine As EngineContext) As IEnumerable(Of XNode)
-        Dim strName As String = Name.Evaluate(engine)
+        Dim strName As String = Name?.Evaluate(engine)
 
         ' Content comes from the items of the reference that uses the enclosing component, and
         ' is Nothing when there is no such component.
