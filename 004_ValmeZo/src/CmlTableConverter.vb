@@ -80,7 +80,7 @@ Public Class CmlTableConverter
         Dim columnElements = tableColumns.Select(Function(tc) DirectCast(GetConverter(tc, engine), CmlTableColumnConverter)).ToList()
         Dim tr = head.AddElement(<tr/>)
         For Each c In columnElements
-            Dim headerValue As String = c.Header.Evaluate(engine)
+            Dim headerValue As String = c.Header?.Evaluate(engine)
             Dim th = tr.AddElement(<th/>)
             c.THead = th
             If headerValue IsNot Nothing Then
