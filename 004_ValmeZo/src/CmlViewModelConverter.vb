@@ -126,7 +126,7 @@ Public Class CmlViewModelConverter
 
         Public Sub New(div As XElement)
             ' Names are split on commas and trimmed, so "a, b" yields a and b.
-            _DependsOn = div.GetAttribute(dependsAtt).Split(",").Select(Function(n) n.Trim).ToList
+            _DependsOn = div.GetAttribute(dependsAtt).Split(",").Select(Function(n) n.Trim).Where(Function(n) n.Length > 0).ToList
             _Id = CType(div.GetAttributeByName("id"), String)
             _Div = div
         End Sub
