@@ -160,7 +160,7 @@ Public Class CommonConfiguration
     Public Sub ImportRegisteredServersFromCalendas(calendasData As HomeData)
         Dim updated = False
 
-        For Each p In calendasData?.Projects.EmptyIfNull
+        For Each p In (calendasData?.Projects).EmptyIfNull
             Dim server = RegisteredServer.Decrypt(p?.Server)
             If server IsNot Nothing Then
                 Dim configServer = FindServerByName(server.Name)
