@@ -25,6 +25,7 @@ Public MustInherit Class ConsoleProgram
         Try
             result = Execute(args)
         Catch ex As Exception
+            ConsoleOutput.WriteLineError(ex.EfectiveMessage)
             result = 1
         Finally
             If Not EntryAssembly.IsDevelopment Then
@@ -193,6 +194,7 @@ Public MustInherit Class ConsoleProgram
                 Dim p As New Process With {
                     .StartInfo = info
                 }: p.Start()
+                p.Dispose()
             End If
         End If
     End Sub
