@@ -51,7 +51,7 @@ Public Module Constants
                                   "")
 
         Dim d3 = New XElement(XName.Get("script"),
-                                        New XAttribute(XName.Get("src"), "http://cdnjs.cloudflare.com/ajax/libs/d3/3.2.2/d3.v3.min.js"),
+                                        New XAttribute(XName.Get("src"), "https://cdnjs.cloudflare.com/ajax/libs/d3/3.2.2/d3.v3.min.js"),
                                   "")
 
 
@@ -60,7 +60,7 @@ Public Module Constants
                                   "")
 
         Dim dataTablesJs = New XElement(XName.Get("script"),
-                                        New XAttribute(XName.Get("src"), "http://cdn.datatables.net/1.10.10/js/jquery.dataTables.min.js"),
+                                        New XAttribute(XName.Get("src"), "https://cdn.datatables.net/1.10.10/js/jquery.dataTables.min.js"),
                                   "")
         Dim dataTablesBfJs = New XElement(XName.Get("script"),
                                         New XAttribute(XName.Get("src"), "https://cdn.datatables.net/1.10.10/js/dataTables.bootstrap.min.js"),
