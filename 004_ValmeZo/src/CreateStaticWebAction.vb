@@ -250,7 +250,7 @@ Public Class CreateStaticWebAction
                     sb.AppendLine("# External links (images)")
                     sb.AppendLine()
                     For Each link In imagenes.Distinct.OrderBy(Function(u) u.ToString)
-                        Dim count = imagenes.Where(Function(u) u.ToString = link.ToString).Count
+                        Dim count = ExternalLinks.Where(Function(u) u.ToString = link.ToString).Count
                         sb.AppendLine($"- {link.ToString} ({count})")
                     Next
                 End If
