@@ -76,7 +76,7 @@ Public MustInherit Class Database
 	End Function
 
 	Friend Sub AddEntityToDictionary(key As String, entity As Entity)
-		If DicEntities.Contains(key) Then Throw New CronoException("PK repetida.")
+		If DicEntities.ContainsKey(key) Then Throw New CronoException("PK repetida.")
 		DicEntities.Add(key, entity)
 	End Sub
 
