@@ -21,6 +21,14 @@ Public Class OdbcJobsProbeTests
     End Sub
 
     <Fact>
+    Public Sub TheCurrentUserReachesAStatementThatHasNoOtherVariable()
+        Dim eng = Engine()
+        Scalar("DROP TABLE IF EXISTS odbc_jobs.firmas; CREATE TABLE odbc_jobs.firmas (usuario varchar(100)); SELECT 1")
+        eng.Execute("EXECUTE SQL (CODE ('INSERT INTO odbc_jobs.firmas VALUES (@CurrentUser)'))".SydadexDeserialize(Of EngineAction))
+        Assert.Equal(1L, Convert.ToInt64(Scalar("SELECT count(*) FROM odbc_jobs.firmas WHERE usuario IS NOT NULL")))
+    End Sub
+
+    <Fact>
     Public Sub ABooleanVariableReachesAnAnsiSourceAsTrueOrFalse()
         Scalar("DROP TABLE IF EXISTS odbc_jobs.tareas; CREATE TABLE odbc_jobs.tareas (id integer, hecha boolean); INSERT INTO odbc_jobs.tareas VALUES (1, false); SELECT 1")
         Dim eng = Engine()

@@ -355,7 +355,7 @@ Public Class EngineContext
     ''' <param name="query">Consulta</param>
     Public Function ApplyValues(query As ScriptNode) As IStatement Implements IExpressionProvider.ApplyValues
 
-        If Keys.Count <> 1 Then
+        If ExpressionStack IsNot Nothing Then
             query = ExpressionStack.Dictionary.ApplyValues(query, Connection.ActualDialect).ToInstruction
         End If
 
