@@ -40,7 +40,7 @@ Public MustInherit Class Entity : Implements IEntity
             ' Without a database the entity is Detached, whatever state was recorded.
             If Me.Database Is Nothing Then
                 Return DataRowState.Detached
-            ElseIf Me.LastKnownState = DataRowState.Unchanged AndAlso OriginalState <> Me.UpdateSentence Then
+            ElseIf Me.LastKnownState = DataRowState.Unchanged AndAlso Not Me.Database.IsReadOnly AndAlso OriginalState <> Me.UpdateSentence Then
                 Return DataRowState.Modified
             Else
                 Return Me.LastKnownState
@@ -111,13 +111,13 @@ Public MustInherit Class Entity : Implements IEntity
     Public Sub AcceptChanges()
         Dim originalValue = Me.State
 
-        If Me.Database.IsReadOnly Then Throw New NotImplementedException("IsReadOnly")
         If originalValue = DataRowState.Detached Then Throw New NotImplementedException(Literals.EntityNotAssociatedWithDatabase)
+        If Me.Database.IsReadOnly Then Throw New NotImplementedException("IsReadOnly")
 
         If originalValue = DataRowState.Deleted Then
             ' Loaded children are saved before this row, so their deletes run before the
             ' parent's.
-            LoadedChildren.ForEach(Sub(entity) entity.AcceptChanges())
+            LoadedChildren.ToList().ForEach(Sub(entity) entity.AcceptChanges())
             SaveRowChanges()
         Else
             ' Referenced entities still pending insert are saved first. Their keys, including
