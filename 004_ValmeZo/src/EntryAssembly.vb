@@ -201,7 +201,7 @@ Public MustInherit Class EntryAssembly
             s.AppendLine(Language.Literals.ThisVersionOfSydadexAnalysisIsTooOldToConnectToThisServer)
             s.AppendLine()
             s.AppendLine(String.Format("{0} {1}", Language.Literals.CurrentVersionColon, EntryAssembly.CurrentVersion.ToString))
-            s.AppendLine(String.Format("{0}: {1}", Language.Literals.MinimumVersionSupportedColon, minimumVersion?.ToString))
+            s.AppendLine(String.Format("{0} {1}", Language.Literals.MinimumVersionSupportedColon, minimumVersion?.ToString))
             Throw New Exception(s.ToString)
         End If
     End Sub
