@@ -111,7 +111,7 @@ Public Class ExecuteWorkflowAction
                     For Each parallel In parallels
                         ' Items must be a List(Of Workflow), or the cast throws
                         ' InvalidCastException.
-                        sub_wf.WorkflowItems.Add(CreateSubWorkflow(wf.Name, CType(parallel.Items, List(Of Workflow))))
+                        sub_wf.WorkflowItems.Add(CreateSubWorkflow(parallel.Name, CType(parallel.Items, List(Of Workflow))))
                     Next
                     If Not remaining.IsEmpty Then
                         sub_wf.WorkflowItems.Add(CreateSubWorkflow(String.Empty, remaining))
