@@ -112,7 +112,7 @@ Public Module ExtensionesDeNameValueCollection
 		End If
 
 		Dim pairs As New Sydadex.Sql.ExpressionDictionary
-		For Each strKey As String In nvc.AllKeys
+		For Each strKey As String In nvc.AllKeys.SkipNulls
 			Dim expKey = ExtensionesDeString.DecodeExpression(nvc(strKey))
 			pairs.AddOrUpdate(strKey, expKey)
 		Next
