@@ -3,7 +3,7 @@ Imports System.Globalization
 Public Module ExtensionesDeNumberFormatInfo
 
 	'http://msdn.microsoft.com/en-us/library/system.globalization.numberformatinfo.currencypositivepattern(v=vs.110).aspx
-	Private ReadOnly NegativePatternStrings As String() = {"($n)", "-$n", "$-n", "$n-", "(n$)", "-n$", "n-$", "n$-", "-n $", "-$ n", "n $-", "$ n-", "$ -n", "n- $", "($ n)", "(n $)", "(n $)", "(n $)", "(n $)", "(n $)", "(n $)"}
+	Private ReadOnly NegativePatternStrings As String() = {"($n)", "-$n", "$-n", "$n-", "(n$)", "-n$", "n-$", "n$-", "-n $", "-$ n", "n $-", "$ n-", "$ -n", "n- $", "($ n)", "(n $)", "$- n", "(n $)", "(n $)", "(n $)", "(n $)"}
 	Private ReadOnly PositivePatterns As String() = {"$n", "n$", "$ n", "n $"}
 
 	''' <summary>
