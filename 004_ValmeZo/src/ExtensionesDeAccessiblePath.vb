@@ -46,7 +46,7 @@ Public Module ExtensionesDeAccessiblePath
     <Extension> Public Function AsList(accessiblePath As AccessiblePath) As IEnumerable(Of AccessiblePath)
         ' A node is returned as a one-element sequence only when it has children; otherwise the
         ' sequence is empty.
-        Return If(accessiblePath IsNot Nothing AndAlso accessiblePath.Items.Count > 0, {accessiblePath}, {})
+        Return If(accessiblePath IsNot Nothing AndAlso accessiblePath.Items.EmptyIfNull.Count > 0, {accessiblePath}, {})
     End Function
 
 #Region " Instructions "
