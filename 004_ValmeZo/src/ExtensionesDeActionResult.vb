@@ -63,8 +63,8 @@ Public Module ExtensionesDeActionResult
     End Function
 
     <Extension> Public Function ToHtml(results As IEnumerable(Of ActionResult)) As XDocument
-        ' An empty sequence throws here. The Nothing check only covers a null last element.
-        Dim lastResult = results.Last
+        ' An empty sequence or a null last element gives Nothing.
+        Dim lastResult = results.LastOrDefault
         If lastResult Is Nothing Then Return Nothing
         ' Only the last result counts; an earlier HTML result followed by a non-HTML one gives
         ' Nothing.
