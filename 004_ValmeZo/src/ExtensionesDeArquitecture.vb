@@ -7,9 +7,9 @@ Public Module ExtensionesDeArquitecture
     ''' <summary> Equivale a la cadena de caracteres en la que se indica la propiedad 
     ''' "Platform" en el archvio *.csproj de un proyecto.</summary>
     <Extension()> Public Function Platform(ByVal arch As Architectures) As String
-        ' Only AnyCPU takes its text from the description attribute; every other architecture
-        ' yields the literal "AnyCPU".
-        If arch = Architectures.AnyCPU Then Return arch.DescriptionAttribute Else Return "AnyCPU"
+        ' AnyCPU yields the literal "AnyCPU"; every other architecture takes its text from
+        ' the description attribute.
+        If arch = Architectures.AnyCPU Then Return "AnyCPU" Else Return arch.DescriptionAttribute
     End Function
 #End Region
 
