@@ -56,7 +56,12 @@ Partial Public Module ExtensionesDeCatalogLoader
       If catalogStringBefore = loader.CatalogString AndAlso catalogBefore.User?.Username = loader.UserCatalog Then Return
 
       SessionInformation.Add("Recargar catálogo",
-        Sub() loader.ReloadCatalog())
+        Sub()
+          If Not loader.ReloadCatalog() Then
+            loader.CatalogString = catalogStringBefore
+            loader.OnReloadIfNeededError()
+          End If
+        End Sub)
 
     Catch ex As Exception
       ' Restore both so the next check compares against the last good state.
