@@ -36,4 +36,17 @@ Public Class CatalogModelProbeTests
         Assert.Contains("Importe", IO.File.ReadAllText(page.FullName))
     End Sub
 
+    <Fact>
+    Public Sub ClearingTheDocumentationOfAnItemKeepsThatOfItsFolder()
+        Dim cat = CatalogQueryTests.Catalog()
+        Dim docs = Directory.CreateTempSubdirectory("catalog-docs")
+        cat.DocumentationLocation = docs.ToDirectoryLocation
+        cat.GetBusinessItemByName("Clientes").WriteDocumentation("Quien compra")
+        cat.GetBusinessItemByName("Cliente").WriteDocumentation("Nombre del cliente")
+        cat.GetBusinessItemByName("Cliente").WriteDocumentation("")
+        Dim folderText = cat.ReadDocumentationOf(CType(cat.GetBusinessItemByName("Clientes"), IDocumentableTreeItem))
+        docs.Delete(True)
+        Assert.Equal("Quien compra", folderText)
+    End Sub
+
 End Class

@@ -37,7 +37,7 @@ Public Module ExtensionesDeCatalogos
     Public Sub SetSelectedLanguage(ByVal cat As ICommonCatalog, ByVal lang As Languages)
         ' Compared with the effective language, so setting the language a catalog already
         ' shows, including its default, stores nothing and raises no event.
-        If lang <> cat.GetSelectedLanguage Then
+        If cat.Guid IsNot Nothing AndAlso lang <> cat.GetSelectedLanguage Then
             SetSelectedCatalogLanguage(cat.Guid, lang)
             RaiseEvent CatalogSelectedLanguageChanged(cat, lang)
         End If
@@ -569,10 +569,11 @@ Public Module ExtensionesDeCatalogos
     <Runtime.CompilerServices.Extension()> _
     Private Sub DeleteParentDocumentationIfNeeded(ByVal cat As ICommonCatalog, ByVal doc As IDocumentableTreeItem)
         ' Deletes the item's files, then recurses into its parent; recursion stops at the
-        ' first item without a parent, whose files are kept. Example: for C under B under root
-        ' A, the files of C and B are deleted and A's are kept.
+        ' first item without a parent or with documentation text, whose files are kept.
+        ' Example: for C under undocumented B under root A, the files of C and B are deleted
+        ' and A's are kept.
         Dim parent = doc?.DocumentationParent
-        If parent IsNot Nothing Then
+        If parent IsNot Nothing AndAlso cat.ReadDocumentationOf(doc).EmptyIfNull.TrimAllWhitespace.IsNullOrEmpty Then
             Dim loadedFile = cat.LoadedDocumentationFileOf(doc)
             Dim actualFile = cat.ActualDocumentationFileOf(doc)
 
