@@ -27,6 +27,7 @@ Public Module ExtensionesDeCmlElement
 			Dim element = GetCmlElementById(stack, id, components)
 			If element IsNot Nothing Then
 				elementConv = element.GetCmlConverter(engine)
+				stack.Pop()
 				Dim converter = elementConv
 				' Pops the path upward so each popped element's converter becomes the parent of
 				' the one before it.
