@@ -101,6 +101,18 @@ Public Class BuildersTests
     End Sub
 
     <Fact>
+    Public Sub ARowWhoseKeyChangedIsUpdatedWhereItsOldKeyWas()
+        Dim dt As New DataTable("notas")
+        dt.Columns.Add("id", GetType(Integer))
+        dt.Columns.Add("texto", GetType(String))
+        dt.PrimaryKey = {dt.Columns("id")}
+        dt.Rows.Add(1, "uno")
+        dt.AcceptChanges()
+        dt.Rows(0)("id") = 2
+        Assert.Equal("UPDATE notas SET texto='uno' WHERE id=1", dt.DataAdapterSentence(SqlDialect.Ansi).Trim())
+    End Sub
+
+    <Fact>
     Public Sub DateAndCustomFormatsGiveTheirGridFormat()
         Dim grid As New DxGrid With {
             .Columns = New List(Of GridColumnElement) From {New GridColumnElement With {.Name = "Fecha", .Format = "d"}, New GridColumnElement With {.Name = "Dia", .Format = "dd.MM.yyyy"}},

@@ -38,9 +38,10 @@ Public Module ExtensionesDeDataRow
 
     <Extension>
     Private Function PrimeryKeyFilter(ByVal row As DataRow, ByVal dialect As SqlDialect) As String
-        ' Key columns are joined with AND. Deleted rows take their key values from the Original
-        ' version.
-        Return String.Join(" AND ", row.PrimaryKeyColumns().Select(Function(dc) $"{dc.ColumnName.EncorchetaSiToca}={row.ToSQL(dc, dialect)}"))
+        ' Key columns are joined with AND. Rows that have an Original version take their key
+        ' values from it.
+        Dim keyVersion = If(row.HasVersion(DataRowVersion.Original), DataRowVersion.Original, DataRowVersion.Current)
+        Return String.Join(" AND ", row.PrimaryKeyColumns().Select(Function(dc) $"{dc.ColumnName.EncorchetaSiToca}={SydadexConvert.ToSQL(row(dc, keyVersion), dialect)}"))
     End Function
 
     <Extension>
