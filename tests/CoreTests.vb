@@ -41,4 +41,15 @@ Public Class CoreTests
         file.Delete()
     End Sub
 
+    <Fact>
+    Public Sub APivotWithoutAColumnKeepsEachValueBesideItsColumnName()
+        Dim dt As New DataTable
+        dt.Columns.Add("Ventas", GetType(Decimal))
+        dt.Columns.Add("Coste", GetType(Decimal))
+        dt.Columns.Add("Margen", GetType(Decimal))
+        dt.Rows.Add(DBNull.Value, 4D, 6D)
+        Dim pivot = dt.PivotTable(Nothing)
+        Assert.Equal({"Ventas|", "Coste|4", "Margen|6"}, pivot.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+    End Sub
+
 End Class

@@ -289,20 +289,22 @@ Partial Public Module ExtensionesDeDataTable
         newTable.BeginInit()
         Dim firstColumnName As String = columnX
         Dim pivotRow As Action(Of DataRow)
+        Dim valuesColumn As Integer = 0
         If String.IsNullOrEmpty(firstColumnName) Then
             ' Without columnX, the source columns become rows and the values are placed in a
             ' single values column.
             firstColumnName = Language.Literals.Columns
             pivotRow = Sub(originRow As DataRow)
                            Dim index = 0
+                           valuesColumn += 1
+                           If newTable.Columns.Count <= valuesColumn Then newTable.Columns.Add(String.Empty, GetType(Object))
                            For Each col As DataColumn In table.Columns
                                If Not originRow.IsNull(col) Then
-                                   ' Every source row writes into column 1, so only the last row's
-                                   ' values remain. The index skips null cells, so later values
-                                   ' move up into earlier rows.
-                                   newTable.Rows(index).Item(1) = originRow.Item(col).ToString
-                                   index += 1
+                                   ' Each source row writes into its own values column. The index
+                                   ' advances for null cells too, so values stay in their label rows.
+                                   newTable.Rows(index).Item(valuesColumn) = originRow.Item(col).ToString
                                End If
+                               index += 1
                            Next
                        End Sub
         Else
@@ -598,7 +600,7 @@ Partial Public Module ExtensionesDeDataTable
             _AreUniqueCandidates = True
             _DistinctValuesCount = 0
             ' An empty table counts as unique, with DistinctValuesCount 0.
-            If DataTable.Rows.Count > 0 Then
+            If dv.Count > 0 Then
                 ' After sorting, equal key tuples sit next to each other, so comparing each row
                 ' only with the last distinct one is enough. For keys 3, 1, 3 the order is 1, 3,
                 ' 3, giving DistinctValuesCount 2 and AreUniqueCandidates False.
