@@ -75,6 +75,22 @@ Public Class OdbcQueryTests
     End Sub
 
     <Fact>
+    Public Sub AQueryWithARowLimitReadsTwoColumnsOfTheSameName()
+        Dim eng = Engine()
+        eng.MaxRows = 2
+        Dim dt = "SELECT c.id, p.id FROM odbc_jobs.clientes c JOIN odbc_jobs.pedidos p ON p.cliente = c.id ORDER BY p.id".ExecuteQuery(eng)
+        Assert.Equal({"1|10", "1|11"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+    End Sub
+
+    <Fact>
+    Public Sub AQueryWithARowLimitNamesEachRepeatedColumnAfterItsPosition()
+        Dim eng = Engine()
+        eng.MaxRows = 1
+        Dim dt = "SELECT c.id, c.nombre, p.id, p.cliente AS nombre FROM odbc_jobs.clientes c JOIN odbc_jobs.pedidos p ON p.cliente = c.id".ExecuteQuery(eng)
+        Assert.Equal({"id", "nombre", "column_3", "column_4"}, dt.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
+    End Sub
+
+    <Fact>
     Public Sub ReadTableNamesTheTableAfterItsLastPart()
         Dim dt = Source().ReadTable("odbc_jobs.pedidos")
         Assert.Equal("pedidos", dt.TableName)

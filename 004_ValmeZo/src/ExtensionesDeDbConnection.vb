@@ -139,10 +139,10 @@ Public Module ExtensionesDeDbConnection
                         schema.Columns("ColumnName").ReadOnly = False
                         For Each row In schema.DataRows
                             Dim name As String = row.GetItem(Of String)("ColumnName")
-                            If name.IsNullOrEmpty Then
-                                ' Unnamed columns get 1-based ordinal names: the third column
+                            If name.IsNullOrEmpty OrElse r.DataColumns.Any(Function(c) c.ColumnName = name) Then
+                                ' Unnamed or repeated columns get 1-based ordinal names: the third column
                                 ' becomes column_3.
-                                name = $"column_{schema.DataRows.IndexOf(row) + 1}"
+                                name = $"column_{schema.Rows.IndexOf(row) + 1}"
                                 row("ColumnName") = name
                             End If
                             '2023-06-01. Cuando hay un join externo los tipos de campos se convierten en object porque
@@ -167,7 +167,7 @@ Public Module ExtensionesDeDbConnection
                             Dim fila(reader.FieldCount - 1) As Object
                             reader.GetValues(fila)
                             '2023-01-16. Cuando la columna es rowversion siempre viene como array de bytes y hay que pasarlo en ese caso a long que es el tipo que tiene en T-SQL.
-                            If rowversion IsNot Nothing Then fila(ordinal_rowverion) = CType(fila(ordinal_rowverion), Byte()).ToLong
+                            If rowversion IsNot Nothing AndAlso TypeOf fila(ordinal_rowverion) Is Byte() Then fila(ordinal_rowverion) = CType(fila(ordinal_rowverion), Byte()).ToLong
                             ' False leaves loaded rows in the Added state, without AcceptChanges.
                             r.LoadDataRow(fila, False)
                         Loop
