@@ -35,6 +35,7 @@ Public Module ExtensionesDeDirectoryLocation
     Public Function WriteHeaderProperty(Of T)(dir As IDirectoryLocation, name As String, value As T) As T
         dir.ConfigFile.CreateIfNotExists
         dir.ConfigFile.WriteHeaderProperty(name, value)
+        Return value
     End Function
 
     <Runtime.CompilerServices.Extension>
@@ -121,12 +122,19 @@ Public Module ExtensionesDeDirectoryLocation
 
     <Runtime.CompilerServices.Extension>
     Public Function RelativePathOrNothing(dir As IDirectoryLocation, location As ILocation) As String
-        ' Only a location whose path starts with this directory's path gets a relative path, with
-        ' the leading slash trimmed; "/a/b/c.txt" under "/a" gives "b/c.txt". Any other location
-        ' gives Nothing.
-        Return If(location.Localizator.StartsWith(dir.Localizator),
+        ' Only a location whose path lies inside this directory's path gets a relative path, with
+        ' the leading slash trimmed; "/a/b/c.txt" under "/a" gives "b/c.txt". Any other location,
+        ' such as "/ab/c.txt", gives Nothing.
+        Return If(IsWithinPath(dir.Localizator, location.Localizator),
                   location.Localizator.Substring(dir.Localizator.Length).TrimStartingSlash,
                   Nothing)
+    End Function
+
+    Private Function IsWithinPath(dirPath As String, path As String) As Boolean
+        If Not path.StartsWith(dirPath) Then Return False
+        Dim rest = path.Substring(dirPath.Length)
+        If rest.Length = 0 OrElse dirPath.Length = 0 OrElse rest.TrimStartingSlash.Length < rest.Length Then Return True
+        Return dirPath.Substring(dirPath.Length - 1).TrimStartingSlash.Length = 0
     End Function
 
     <System.Runtime.CompilerServices.Extension>
