@@ -42,6 +42,7 @@ Public Module ExtensionesDeFileLocation
     Public Function FileNameWithoutExtension(location As IReadableFileLocation) As String
         ' Only the last dot-separated part is dropped, so "report.v2.rep" gives "report.v2".
         Dim items As String() = location.FileName.Split(".", StringSplitOptions.None)
+        If items.Count < 2 Then Return location.FileName
         Return String.Join(".", items.Take(items.Count - 1))
     End Function
 
@@ -262,7 +263,7 @@ Public Module ExtensionesDeFileLocation
     <System.Runtime.CompilerServices.Extension()>
     Public Function ReadObject(Of T)(file As IReadableFileLocation) As T 'De Documentation y RepositoryFile
         Dim obj As Object = GetType(T).Create(Nothing)
-        Dim expressionDictionary As ExpressionDictionary = file.SydadexXmlHeader
+        Dim expressionDictionary As ExpressionDictionary = file.SydadexXmlHeader.IfIsNull(New ExpressionDictionary)
 
         For Each pName As String In expressionDictionary.Keys
             ' Lookup uses T itself, not SerializationType. Header keys with no matching property
