@@ -163,7 +163,7 @@ Public Module ExtensionesDeFileSystemInfo
 
     <Extension> Public Function AllDataContextVariables(fileOrDir As FileSystemInfo) As IEnumerable(Of ISydadexConsulta)
         ' Queries come outermost folder first.
-        Return fileOrDir.ParentWebDirectories.SelectMany(Function(f) f.DataContextVariables).SkipNulls
+        Return fileOrDir.ParentWebDirectories.SelectMany(Function(f) f.DataContextVariables.EmptyIfNull).SkipNulls
     End Function
 
     <Extension> Public Function CmlComponentsGroups(file As FileSystemInfo) As IEnumerable(Of CmlComponentGroup)
