@@ -24,7 +24,7 @@ Public Module ExtensionesDeHttpResponse
         ElseIf msg.Headers.Contains("X-SydadexWebException") Then
             response.Headers.SetSydadexWebException()
         End If
-        response.Headers.SetContentDisposition(msg.Content.Headers?.ContentDisposition)
+        response.Headers.SetContentDisposition(msg.Content?.Headers?.ContentDisposition)
         'Body
         If TypeOf content Is StringContent Then
             ' String content is written as text and the method returns, so the byte copy below is
