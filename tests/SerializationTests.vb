@@ -33,6 +33,12 @@ Public Class SerializationTests
     End Sub
 
     <Fact>
+    Public Sub JsonDataWithALargeNumberInExponentFormReadsIntoADataset()
+        Dim ds = "{""Ventas"":[{""Id"":1,""Importe"":3.0e9}]}".JsonToDataset
+        Assert.Equal(3000000000L, Convert.ToInt64(ds.Tables("Ventas").Rows(0)("Importe")))
+    End Sub
+
+    <Fact>
     Public Sub UnknownKeywordIsASyntaxError()
         Assert.ThrowsAny(Of SydadexException)(Function() "NO SUCH ACTION 'x'".SydadexDeserialize(Of EngineAction)())
     End Sub

@@ -138,11 +138,16 @@ Public Module ExtensionesDeJsonElement
 			If Not ExtensionesDeDouble.IsInteger(d) Then
 				Return d
 			End If
-			' Integral values above Int32 range come back as Int64, e.g. 3000000000. Values
+			' Integral values above Int32 range that Int64 can read come back as Int64, e.g.
+			' 3000000000; the rest stay Double. Values
 			' below Int32.MinValue fail GetInt32 and fall to the catch, so -3000000000 comes
 			' back as the Double.
 			If d > Integer.MaxValue Then
-				Return element.GetInt64
+				Dim l As Long
+				If element.TryGetInt64(l) Then
+					Return l
+				End If
+				Return d
 			End If
 			Try
 				Return element.GetInt32
