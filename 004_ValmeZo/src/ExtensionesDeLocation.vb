@@ -137,7 +137,7 @@ Public Module ExtensionesDeLocation
     ''' </summary>
     <Extension()> Public Function Template(location As ILocation) As ComponentsLocation
         Dim header As IFileLocation = HeaderFile(location)
-        If header.Exists Then
+        If header IsNot Nothing AndAlso header.Exists Then
             Dim componentsTemplate = header.TryReadHeaderProperty(Of ComponentsLocation)("Template")
             If componentsTemplate IsNot Nothing Then Return componentsTemplate
         End If
@@ -154,7 +154,7 @@ Public Module ExtensionesDeLocation
         If TypeOf location Is IFileLocation Then
             Return CType(location, IFileLocation)
         End If
-        Return location.[TryCast](Of IDirectoryLocation).ConfigFile
+        Return location.[TryCast](Of IDirectoryLocation)?.ConfigFile
     End Function
 
     <Extension()>
