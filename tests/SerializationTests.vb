@@ -39,6 +39,12 @@ Public Class SerializationTests
     End Sub
 
     <Fact>
+    Public Sub AListWithAnEmptyEntryIsWrittenAsJson()
+        Dim json = New String() {"a", Nothing}.JsonSydadexSerialize
+        Assert.Equal("[""a"",null]", String.Concat(json.Where(Function(c) Not Char.IsWhiteSpace(c))))
+    End Sub
+
+    <Fact>
     Public Sub UnknownKeywordIsASyntaxError()
         Assert.ThrowsAny(Of SydadexException)(Function() "NO SUCH ACTION 'x'".SydadexDeserialize(Of EngineAction)())
     End Sub

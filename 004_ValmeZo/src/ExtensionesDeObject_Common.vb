@@ -96,7 +96,8 @@ Public Module ExtensionesDeObject_Common
 
     ' Implementación auxiliar de JsonSydadexSerialize.
     Private Function JsonSerializableObject(item As Object) As Object
-        ' item must not be Nothing, because GetType is called before any branch.
+        ' Nothing reduces to Nothing, before GetType is called.
+        If item Is Nothing Then Return Nothing
         Dim baseType As Type = item.GetType.SerializationType
 
         ' Checked first so that the replacement from SerializeAs wins over the type's own
