@@ -58,9 +58,12 @@ Public Module ExtensionesDeRouteAttribute
 
         ' A Nothing route gives an empty dictionary.
         If route IsNot Nothing Then
-            For Each item In route.GetDictionary(path)
-                dicValues.Add(item.Key, item.Value)
-            Next
+            Dim dicRoute As StringDictionary(Of String) = route.GetDictionary(path)
+            If dicRoute IsNot Nothing Then
+                For Each item In dicRoute
+                    dicValues.Add(item.Key, item.Value)
+                Next
+            End If
         End If
 
         Return dicValues
