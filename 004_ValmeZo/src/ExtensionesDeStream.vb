@@ -7,7 +7,9 @@ Public Module ExtensionesDeStream
     Public Function InferDataset(xml As Stream, schema As FileInfo) As DataSet
         ' A null FileInfo passes a null schema stream, so the overload below falls back to
         ' inferring types from the XML.
-        Return xml.InferDataset(schema?.ToStream)
+        Using schemaStream As Stream = schema?.ToStream
+            Return xml.InferDataset(schemaStream)
+        End Using
     End Function
 
     <Runtime.CompilerServices.Extension>
