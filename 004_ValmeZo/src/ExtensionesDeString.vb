@@ -588,7 +588,7 @@ Public Module ExtensionesDeString
                 Dim c As Char = texto.ElementAt(i)
                 If (c = "]"c) Then
                     result = LeerPalabraEncorchetadaEn(texto, i) & result
-                    i = pos - result.Length - 1
+                    i = pos - result.Length + 1
                 Else
                     result = c & result
                 End If
@@ -1091,7 +1091,7 @@ Public Module ExtensionesDeString
         header.AppendLine("EndFragment:<<<<<<<4")
         'reconocemos también el formato de Excel 2013
         header.AppendLine("StartSelection:<<<<<<<3")
-        header.AppendLine("EndSelection:<<<<<<<3")
+        header.AppendLine("EndSelection:<<<<<<<4")
         result.AppendLine(header.ToString)
         ' CF_HTML offsets are counted in UTF-8 bytes, not characters, so accented text in the
         ' style or fragment moves the offsets by more than its character count.
@@ -1312,6 +1312,8 @@ Public Module ExtensionesDeString
     ''' <remarks></remarks>
     <Extension()>
     Public Function BodyMarkdownTransform(md As String, Optional engine As EngineContext = Nothing) As XElement
+        If (engine Is Nothing) Then engine = New EngineContext With {.MarkdownOptions = New MarkdownOptions}
+        If (engine.MarkdownOptions Is Nothing) Then engine.MarkdownOptions = New MarkdownOptions()
         Dim result As XElement = <div/>
         result.AddMarkdownTransform(md, engine)
         Return result
