@@ -73,6 +73,14 @@ Partial Public Class CatalogQueryTests
     End Sub
 
     <Fact>
+    Public Sub AQueryOverJoinsDeclaredBothWaysFindsItsStartingTable()
+        Dim cat = Catalog()
+        cat.Joins.Add(Join("c", "id", "p", "cliente"))
+        cat.Initialize()
+        Assert.Equal({"Ana|6", "Eva|5", "Luis|1"}, Rows(cat, New Query(cat, "SELECT [Cliente], [Cantidad] FROM DATABASE [Ventas]").SydadexSql).Order)
+    End Sub
+
+    <Fact>
     Public Sub AnEntityFilterWithABooleanValueRunsAndIsValidTSql()
         Assert.True(Schema.Value)
         Scalar("DROP TABLE IF EXISTS catalog_q.tareas; CREATE TABLE catalog_q.tareas (""Codigo"" varchar(10) PRIMARY KEY, ""Hecha"" boolean);

@@ -31,9 +31,14 @@ Public Module ExtensionesDeTable
     Function JoinsWithPathTo(table As ITable, tableToFind As ITable) As IEnumerable(Of IJoin)
         ' A join is kept if it reaches tableToFind directly or through further joins. The check
         ' stops at the first match found down each branch.
+        Return table.JoinsWithPathTo(tableToFind, New HashSet(Of ITable) From {table})
+    End Function
+    <Extension()>
+    Private Function JoinsWithPathTo(table As ITable, tableToFind As ITable, path As HashSet(Of ITable)) As IEnumerable(Of IJoin)
         Return table.Catalog.JoinsFrom(table).
                Where(Function(join) join.Table2 Is tableToFind OrElse _
-                                    join.Table2.JoinsWithPathTo(tableToFind).FirstOrDefault IsNot Nothing)
+                                    (Not path.Contains(join.Table2) AndAlso
+                                     join.Table2.JoinsWithPathTo(tableToFind, New HashSet(Of ITable)(path) From {join.Table2}).FirstOrDefault IsNot Nothing))
     End Function
 
     <Extension()>
@@ -125,7 +130,7 @@ Public Module ExtensionesDeTable
         Dim result = (table?.PkColumns).EmptyIfNull.Select(Function(pk) table.FindColumn(pk)).SkipNulls.ToList
         ' A list is returned only if every key name resolved. Otherwise the function falls through
         ' and returns Nothing.
-        If result.Count = table.PkColumns.Count Then Return result
+        If result.Count = (table?.PkColumns).EmptyIfNull.Count Then Return result
     End Function
 
 #End Region
