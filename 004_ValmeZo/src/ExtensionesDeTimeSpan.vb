@@ -14,7 +14,7 @@ Public Module ExtensionesDeTimeSpan
         End If
 
         ' 'F' digits drop trailing zeros, so 1.5 s with 3 digits shows "00:01.5".
-        If numberOfMilliseconds > 0 AndAlso timeSpan.Milliseconds / 1 ^ numberOfMilliseconds > 0 Then
+        If numberOfMilliseconds > 0 AndAlso Math.Floor(timeSpan.Milliseconds / 10 ^ (3 - numberOfMilliseconds)) > 0 Then
             format += "'.'" & New String("F"c, numberOfMilliseconds)
         End If
 
