@@ -38,7 +38,7 @@ Public Module ExtensionesDeType
 
     <System.Runtime.CompilerServices.Extension>
     Public Function IsDate(tipo As SqlDbType) As Boolean
-        Return New SqlDbType() {System.Data.SqlDbType.Date, System.Data.SqlDbType.DateTime, System.Data.SqlDbType.DateTime2, System.Data.SqlDbType.DateTimeOffset, System.Data.SqlDbType.SmallDateTime, System.Data.SqlDbType.Time, System.Data.SqlDbType.Timestamp}.Contains(tipo)
+        Return New SqlDbType() {System.Data.SqlDbType.Date, System.Data.SqlDbType.DateTime, System.Data.SqlDbType.DateTime2, System.Data.SqlDbType.DateTimeOffset, System.Data.SqlDbType.SmallDateTime, System.Data.SqlDbType.Time}.Contains(tipo)
     End Function
 
     <System.Runtime.CompilerServices.Extension>
@@ -147,7 +147,7 @@ Public Module ExtensionesDeType
             Case GetType(Int32)
                 Return SqlDbType.Int
             Case GetType(UInteger)
-                Return SqlDbType.Int
+                Return SqlDbType.BigInt
             Case GetType(UInt16)
                 Return SqlDbType.Int
             Case GetType(Int16)
@@ -282,10 +282,11 @@ Public Module ExtensionesDeType
             If ctorParams.Count = parameters.Count Then
                 For i As Integer = 0 To ctorParams.Count - 1
                     ' A parameter matches if it is assignable from the argument's runtime
-                    ' type, or the argument is Nothing, or the parameter is any value type.
+                    ' type, or the argument is Nothing, or both parameter and argument are value types.
                     ' The first constructor in GetConstructors order that has the same count
                     ' and matches this way is invoked.
-                    allParamsMatch = allParamsMatch AndAlso (ctorParams(i).ParameterType.IsAssignableFrom(If(parameters(i)?.GetType(), Nothing)) OrElse parameters(i) Is Nothing OrElse ctorParams(i).ParameterType.IsValueType)
+                    allParamsMatch = allParamsMatch AndAlso (ctorParams(i).ParameterType.IsAssignableFrom(If(parameters(i)?.GetType(), Nothing)) OrElse
+                        parameters(i) Is Nothing OrElse (ctorParams(i).ParameterType.IsValueType AndAlso parameters(i).GetType().IsValueType))
                     If Not allParamsMatch Then Exit For
                 Next
             Else
