@@ -290,7 +290,7 @@ Public Module ExtensionesDeXDocument
     ''' </summary>
     <Extension>
     Function AttributeValue(element As XElement, name As CommonAttributeNames) As String
-        Return element.GetAttributeValue(name.ToString)
+        Return element.GetAttributeValue(AttributeName(name))
     End Function
 
     <Extension>
