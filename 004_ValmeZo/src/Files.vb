@@ -157,7 +157,7 @@ Public MustInherit Class Files
             If f Is Nothing OrElse Not f.Exists Then
                 Return Nothing
             End If
-            Return f.ParentDirectory.FindFilesTopDirectory("Code.exe").SingleOrDefault
+            Return f.Directory.Parent.FindFilesTopDirectory("Code.exe").SingleOrDefault
         End Get
     End Property
 
