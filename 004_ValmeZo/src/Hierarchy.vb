@@ -76,7 +76,8 @@ Public Class Hierarchy
                 .Name = item.Name,
                 .Tooltip = item.Tooltip,
                 .Items = CreateParentChildHierarchy(item.Items, dt).ToList(),
-                .Rows = dt.DataRows().Where(Function(r) r.MatchColumn(idAlias, id)).ToList()
+                .Rows = dt.DataRows().Where(Function(r) r.MatchColumn(idAlias, id)).ToList(),
+                .IdValues = New Object() {id}
             }
             ' Nodes with no rows in the new table are dropped, so the copy keeps only the
             ' branches this data reaches.
