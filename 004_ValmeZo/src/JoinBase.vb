@@ -80,13 +80,13 @@ Public Class JoinBase
 
 
     ''' <summary>
-    ''' The forward key is always tried first. The inverse direction is searched only when
-    ''' AvoidVerification is True.
+    ''' The forward key is always tried first. The inverse direction is searched when no
+    ''' forward key is found.
     ''' </summary>
     Public Function GetFKAnyDirection() As IForeignKey Implements ICommonJoin.GetFKAnyDirection
         Dim Fwd = GetFK()
         If Fwd IsNot Nothing Then Return Fwd
-        If AvoidVerification Then Return GetInverseFK() Else Return Nothing
+        Return GetInverseFK()
     End Function
     Public Function IsUsingForeignKey() As Boolean Implements ICommonJoin.IsUsingForeignKey
         Return GetFKAnyDirection() IsNot Nothing
