@@ -1,4 +1,3 @@
-Imports System.Collections.Concurrent
 Imports Microsoft.IdentityModel.Tokens
 Imports System.IdentityModel.Tokens.Jwt
 Imports System.Security.Claims
@@ -13,12 +12,6 @@ Public MustInherit Class JsonWebTokens : Implements Sydadex.Sql.IStatic
     ''' One token handler is shared by every validation call.
     ''' </summary>
     Private Shared Handler As New JwtSecurityTokenHandler
-
-    ''' <summary>
-    ''' Cache of decoded payloads keyed by the whole token string. This class never removes entries,
-    ''' so each distinct token stays cached for the life of the process.
-    ''' </summary>
-    Private Shared Dic As New ConcurrentDictionary(Of String, ObjectDictionary)
 
     ''' <summary>
     ''' Compara el algorithmo 
@@ -105,7 +98,7 @@ Public MustInherit Class JsonWebTokens : Implements Sydadex.Sql.IStatic
     ''' matters.
     ''' </summary>
     Public Shared Function GetPayload(token As String) As ObjectDictionary
-        ' Nothing gives an empty dictionary and is not cached.
+        ' Nothing gives an empty dictionary.
         If token Is Nothing Then Return New ObjectDictionary
 
         Dim OnlyPayload = Function() As ObjectDictionary
@@ -119,9 +112,9 @@ Public MustInherit Class JsonWebTokens : Implements Sydadex.Sql.IStatic
                               End Try
                           End Function
 
-        ' Failed decodes are cached as an empty dictionary too. Under concurrent calls for one
-        ' token the factory may run more than once, but only one result is stored.
-        Return Dic.GetOrAdd(token, Function() OnlyPayload())
+        ' Failed decodes give an empty dictionary too. Each call decodes afresh and stores nothing,
+        ' so memory does not grow with the number of distinct tokens seen.
+        Return OnlyPayload()
 
     End Function
 
