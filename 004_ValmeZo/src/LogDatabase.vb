@@ -32,7 +32,7 @@ Public Class LogDatabase
     Public ReadOnly Property Status As String
         Get
             Dim Conn As IDataSource = Connection
-            Dim Tmp As String = Conn.ConnectionError
+            Dim Tmp As String = Conn?.ConnectionError
             ' A connection error is reported before any structure check. The structure check reads
             ' from the database.
             If Not ReferenceEquals(Conn, Nothing) Then
