@@ -56,16 +56,16 @@ Public Class MailConfiguration
 
             Else
                 Try
-                    Dim client = Me.SmtpClient
-                    Dim message = New MailMessage()
-                    ' The test mail is sent from the username to itself, so the username must be a
-                    ' mail address.
-                    message.From = Username.ToMailAddress(Nothing)
-                    message.Subject = "Test email"
-                    message.Body = "Test email body"
-                    message.To.Add(Username)
-                    client.Send(message)
-                    Return New ExecutionResult(Language.Literals.AllAccountDataCorrectlyEvaluated, ExecutionResultType.Correct)
+                    Using client = Me.SmtpClient, message = New MailMessage()
+                        ' The test mail is sent from the username to itself, so the username must be a
+                        ' mail address.
+                        message.From = Username.ToMailAddress(Nothing)
+                        message.Subject = "Test email"
+                        message.Body = "Test email body"
+                        message.To.Add(Username)
+                        client.Send(message)
+                        Return New ExecutionResult(Language.Literals.AllAccountDataCorrectlyEvaluated, ExecutionResultType.Correct)
+                    End Using
                 Catch ex As SmtpException
                     ' This status code is reported as a warning about credentials rather than as
                     ' an error.
