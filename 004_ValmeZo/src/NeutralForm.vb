@@ -11,7 +11,7 @@ Public MustInherit Class NeutralForm : Implements Sydadex.Sql.IStatic
             Return DirectCast(obj, IEnumerable).Cast(Of Object).
                   Select(Function(item) SerializeForJavascript(item)).JoinComma.AddBrackets
         ElseIf TypeOf obj Is String Then
-            Return String.Format("'{0}'", obj)
+            Return String.Format("'{0}'", DirectCast(obj, String).Replace("\", "\\").Replace("'", "\'"))
         ElseIf obj.GetType.IsNumericType Then
             Return ToNeutralForm(obj)
         Else
