@@ -64,6 +64,24 @@ Partial Public Class CatalogQueryTests
     End Sub
 
     <Fact>
+    Public Sub APredicateTakenOutOfAGroupNoLongerAsksItToUpdate()
+        Dim items = Catalog().AllBusinessItems.ToDictionary(Function(bi) bi.Name)
+        Dim group As New MultiPredicate
+        group.Predicados.AddPredicate(items("Madrileños"))
+        Dim old = group.Predicados.Single
+        group.Predicados.Replace(old, Predicate.CreatePredicate(items("DesdeFebrero")))
+        Dim asked = 0
+        AddHandler group.Predicados.SolicitudActualizarEvent, Sub(sender, e) asked += 1
+        old.IsEnabled = False
+        Assert.Equal(0, asked)
+        ' Predicates moved into a group of their own, as FilterColumn does with an OR group, are deleted from that group.
+        Dim inner As New MultiPredicate(group.Predicados)
+        group.SubPredicates = {inner}
+        inner.Predicados.Single.Delete()
+        Assert.Empty(inner.Predicados)
+    End Sub
+
+    <Fact>
     Public Sub ACalculatedColumnNamingAnUnknownItemIsDisabled()
         Dim cat = Catalog()
         Dim query As New Query(cat, "SELECT [Ciudad], [Importe] AS [Total], CALCULATE [Total] * 2 AS [Doble], CALCULATE [Totl] * 2 AS [Mal] FROM DATABASE [Ventas]")

@@ -31,6 +31,7 @@ Public MustInherit Class PredicateCollection
     ''' single Replace notification instead of separate Add and Remove ones.
     ''' </summary>
     Public Sub Replace(ByVal oldPredicate As PredicateBase, ByVal newPredicate As PredicateBase)
+        DescribirseAEventosPredicado(oldPredicate)
         Items.Insert(IndexOf(oldPredicate), newPredicate)
         SuscribirseAEventosPredicado(newPredicate)
         Items.Remove(oldPredicate)
@@ -39,6 +40,7 @@ Public MustInherit Class PredicateCollection
 
     Public Sub ReplaceForRange(ByVal oldPredicate As PredicateBase, ByVal newPredicates As IEnumerable(Of PredicateBase))
         Dim indice = IndexOf(oldPredicate)
+        DescribirseAEventosPredicado(oldPredicate)
         ' Inserting in reverse at one index keeps the given order: new [A, B] at index 2 puts B at
         ' 2, then A at 2, giving A, B.
         For Each predicado In newPredicates.Reverse
@@ -52,6 +54,9 @@ Public MustInherit Class PredicateCollection
 
 #Region "AddRange"
     Friend Sub ReplacePredicates(ByVal predicate As Sql.IExpression)
+        For Each p In Items
+            DescribirseAEventosPredicado(p)
+        Next
         Items.Clear()
         Dim predicadoBase = TryNewPredicateFrom(predicate)
         ' A multi-predicate is split into its parts; when nothing can be built, the list is left
@@ -66,6 +71,9 @@ Public MustInherit Class PredicateCollection
     Protected MustOverride Function TryNewPredicateFrom(ByVal obj As Object) As PredicateBase
 
     Public Sub ReplacePredicates(ByVal predicates As IEnumerable(Of PredicateBase))
+        For Each p In Items
+            DescribirseAEventosPredicado(p)
+        Next
         Items.Clear()
         AddRange(predicates)
     End Sub
@@ -110,7 +118,7 @@ Public MustInherit Class PredicateCollection
     End Sub
 
     Private Sub DescribirseAEventosPredicado(ByVal p As PredicateBase)
-        p.Padre = Nothing
+        If p.Padre Is Me Then p.Padre = Nothing
         RemoveHandler p.RequestUpdateEvent, AddressOf LanzarSolicitudActualizar
     End Sub
 
