@@ -641,9 +641,9 @@ Public Class QueryColumn
         End Get
         Set(value As BundleColumn)
             ' This is evaluated before the assignment, so it reflects the query before this
-            ' change. The query is switched to bundled only when it is neither bundled nor
-            ' hiding bundled columns.
-            Dim mustSetBundledOnQuery = Query IsNot Nothing AndAlso Not Query.HasBundledColumnsHidden AndAlso Not Query.IsBundled
+            ' change. The query is switched to bundled only when a bundle is assigned and the
+            ' query is neither bundled nor hiding bundled columns.
+            Dim mustSetBundledOnQuery = value IsNot Nothing AndAlso Query IsNot Nothing AndAlso Not Query.HasBundledColumnsHidden AndAlso Not Query.IsBundled
             _Bundle = value
             RaiseBundleChanged()
             If mustSetBundledOnQuery Then Query.IsBundled = True
@@ -715,7 +715,7 @@ Public Class QueryColumn
         ' Alias returns the stored server alias here because assigning it cleared the
         ' automatic flag. The column counts as automatic only if that alias equals the
         ' generated name.
-        IsAutomaticAlias = [Alias] = NombreAutomatico()
+        IsAutomaticAlias = SydadexExpression IsNot Nothing AndAlso [Alias] = NombreAutomatico()
     End Sub
 #End Region
 
@@ -949,6 +949,7 @@ Public Class QueryColumn
     End Function
 
     Public Function EsCompatibleCon(bi As ICommonBusinessItem) As Boolean
+        If bi Is Nothing Then Return False
         Return EsCompatibleCon(bi?.Definition)
     End Function
 #End Region
@@ -1026,6 +1027,7 @@ Public Class QueryColumn
                 dic.SetItemOrNull(var, value)
             Next
             Dim res = ExtensionesDeExpression.TryEvaluate(atom.ToExpression, dic)
+            If res Is Undefined.Value Then Return Nothing
             Return res
         Else
 
