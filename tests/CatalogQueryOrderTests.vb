@@ -87,4 +87,14 @@ Public Class CatalogQueryOrderTests
         Assert.Equal(expected, String.Join(" ", dt.Rows.Cast(Of DataRow).Select(Function(r) r(0))))
     End Sub
 
+    ''' <summary>Visible columns put in a new order leave the hidden columns before them where they are.</summary>
+    <Fact>
+    Public Sub VisibleColumnsPutInANewOrderLeaveTheHiddenOnesInPlace()
+        Dim query As New Query(CatalogQueryTests.Catalog(), "SELECT [Pais], [Cliente], [Ciudad], [Pedido] FROM DATABASE [Ventas]")
+        query.Columns(0).IsVisible = False
+        query.Columns(1).IsVisible = False
+        query.Columns.EnsureSameVisibleOrder({query.Columns(3), query.Columns(2)})
+        Assert.Equal({"Pais", "Cliente", "Pedido", "Ciudad"}, query.Columns.Select(Function(c) c.Alias))
+    End Sub
+
 End Class

@@ -408,11 +408,13 @@ Public Class QueryColumnCollection
         ' ones. Example: with [A, hidden H, B], visible position 1 gives 2. A position at or
         ' past Count throws.
         Dim resultado As Integer = posicionDeseada
-        For i As Integer = 0 To posicionDeseada
+        Dim i As Integer = 0
+        Do While i <= resultado
             If Not Item(i).IsVisible Then
                 resultado += 1
             End If
-        Next
+            i += 1
+        Loop
         Return resultado
     End Function
 
@@ -462,7 +464,7 @@ Public Class QueryColumnCollection
             ' Visible positions are recomputed on each pass because earlier moves shift them.
             Dim newVisibleIndex As Integer = ColumnasVisibles.IndexOf(col)
             If newVisibleIndex <> indexInVisible Then
-                Move(newVisibleIndex, NuevoIndexVisible(indexInVisible))
+                Move(IndexOf(col), NuevoIndexVisible(indexInVisible))
                 orderChanged = True
             End If
             indexInVisible += 1
