@@ -24,7 +24,7 @@ Public Class ReadingCatalogException
             ' IOException, so it must be checked before the IOException branch.
             If TypeOf ex Is Sydadex.Sql.DownloadingException OrElse TypeOf ex Is Net.WebException Then
                 Dim uri = locator.TryToUri
-                Dim server = locator.Replace(EmptyIfNull(uri?.PathAndQuery), String.Empty)
+                Dim server = If(String.IsNullOrEmpty(uri?.PathAndQuery), locator, locator.Replace(uri.PathAndQuery, String.Empty))
                 sb.AppendLine(String.Format(Language.Literals.CouldNotOpenTheCatalogParameterBetweenQuotesOnTheServerParameter, Me.FileName, server).AddCrLf)
                 sb.AppendLine(Language.Literals.CheckTheInternetConnectionAndThatTheServerIsWorkingProperly)
             ElseIf TypeOf ex Is SydadexWebException Then
