@@ -576,6 +576,11 @@ Public Class EngineJobsTests
         Assert.Equal({"pinned.cat", "new.cat", "old.cat"}, back.Select(Function(r) Path.GetFileName(r.Location.Localizator)).ToArray())
         older.Date = New Date(2026, 3, 1)
         Assert.Equal({"pinned.cat", "old.cat", "new.cat"}, list.Select(Function(r) Path.GetFileName(r.Location.Localizator)).ToArray())
+        ' Pinning an item again leaves it once in the pinned list, and clearing the list empties both segments.
+        pinned.Pinned = True
+        Assert.Equal({"pinned.cat"}, list.PinnedCollection.Select(Function(r) Path.GetFileName(r.Location.Localizator)).ToArray())
+        list.Clear()
+        Assert.Empty(list.UnpinnedCollection)
     End Sub
 
     ' ---- localisation ----

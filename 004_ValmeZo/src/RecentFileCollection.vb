@@ -47,8 +47,19 @@ Public Class RecentFileCollection(Of T As RecentFile)
     RemoveHandler item.FechaCambiada, AddressOf OnRecienteFechaCambiada
   End Sub
 
+  Protected Overrides Sub ClearItems()
+    For Each item As T In MyBase.Items
+      RemoveHandler item.AncladoCambiado, AddressOf OnRecienteAncladoCambiado
+      RemoveHandler item.FechaCambiada, AddressOf OnRecienteFechaCambiada
+    Next
+    MyBase.ClearItems()
+    Me.PinnedCollection.Clear()
+    Me.UnpinnedCollection.Clear()
+  End Sub
+
   Private Sub OnRecienteAncladoCambiado(ar As RecentFile)
     Dim arIdx = MyBase.IndexOf(ar)
+    If ar.Pinned = Me.PinnedCollection.Contains(ar) Then Return
     If ar.Pinned Then
       ' Moves before PinnedCollection grows, so Count still marks the end of the pinned segment.
       Me.Move(arIdx, Me.PinnedCollection.Count)
