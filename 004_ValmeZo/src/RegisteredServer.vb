@@ -232,6 +232,8 @@ Public Class RegisteredServer
         ' kept.
         Me.Reports = Nothing
         Me.Catalogs = Nothing
+        Me.LastTimeReportsUpdated = Nothing
+        Me.LastTimeCatalogsUpdated = Nothing
         Return True
     End Function
 
