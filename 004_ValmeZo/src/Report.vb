@@ -173,7 +173,7 @@ Public Class Report
   End Sub
 
   Friend Sub ForgetColumnExpresionsInformation()
-    For Each col In Panels.SelectMany(Function(p) p.Consulta?.Columns)
+    For Each col In Panels.Where(Function(p) p.Consulta IsNot Nothing).SelectMany(Function(p) p.Consulta.Columns)
       col.ForgetExpressionInformation()
     Next
   End Sub
