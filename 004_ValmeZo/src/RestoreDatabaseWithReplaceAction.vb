@@ -33,6 +33,7 @@ Public Class RestoreDatabaseWithReplaceAction
     Public Function GetDatabaseBakFile(engine As EngineContext) As FileInfo
         ' An explicit BakFile skips the date search and any unzipping.
         If BakFile IsNot Nothing Then Return BakFile
+        If Source Is Nothing Then Throw New CronoException(Language.Literals.SourceDirectoryNotSpecified)
         Dim bak = Source.LastBackupFile(Me)
         Dim file As FileInfo
         If bak.IsZip Then
