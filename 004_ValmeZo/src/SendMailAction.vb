@@ -51,6 +51,8 @@ Public Class SendMailAction
                 ' The inner exception's message is reported when there is one.
                 Dim inner = If(ex.InnerException, ex)
                 Throw New CronoException(String.Format(Language.Literals.ErrorWhileSendingEmailParameterBetweenParentheses_, inner.Message), inner, False)
+            Finally
+                If SentMessage IsNot mensaje Then mensaje.Dispose()
             End Try
         End If
     End Sub
