@@ -59,11 +59,11 @@ Public Class ServerRequest
         _RequestedUri = uri
         QueryString = uri.QueryString
         Me.PostData = postData
-        If Not postData Is Nothing Then Me.Method = HttpMethod.Post
+        Me.Method = method
+        If Not postData Is Nothing AndAlso method = HttpMethod.Get Then Me.Method = HttpMethod.Post
         Me.RequestTime = Date.Now
 
         _Path = RequestedUri.AbsolutePathString
-        Me.Method = method
         CurrentUser = user
 
     End Sub
