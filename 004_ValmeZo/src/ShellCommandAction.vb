@@ -21,7 +21,7 @@ Public Class ShellCommandAction
     Public Overrides Sub Invoke(engine As EngineContext)
         ' Checked up front so the error names the missing executable's path.
         If Not Executable.ExistsNow Then Throw New FileNotFoundException(Executable.FullName)
-        Dim proc As New Process()
+        Using proc As New Process()
         proc.StartInfo.UseShellExecute = False
         proc.StartInfo.RedirectStandardOutput = True
         ' Standard error is not captured, so it never reaches the logger.
@@ -47,6 +47,7 @@ Public Class ShellCommandAction
             Logger.WriteLine($"Process ExpectedExitCode: {ExpectedExitCode}", MessageStyleEnum.Error)
             Logger.WriteLine(Language.Literals.ExecutionCompleteWithUnexpectedExitCode, MessageStyleEnum.Error)
         End If
+        End Using
     End Sub
 
     Public Overrides Function ToString() As String
