@@ -67,6 +67,11 @@ Public Class BuildersTests
         delete.AddWhere("id = 1")
         delete.ExecuteNonQuery(ds)
         Assert.Equal("2:dos", Rows())
+        ' A list of no values matches no row.
+        delete = New DeleteBuilder("builders.notas")
+        delete.AddWhere(New SqlColumn(Of Integer)("id"), New Integer() {})
+        delete.ExecuteNonQuery(ds)
+        Assert.Equal("2:dos", Rows())
     End Sub
 
     <Fact>

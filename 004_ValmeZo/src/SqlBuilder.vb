@@ -107,9 +107,9 @@ Public MustInherit Class SqlBuilder
   ''' Each value is serialized as a literal, and a row matches when the column equals any of them.
   ''' </summary>
   Public Sub AddWhere(Of T)(ByVal sqlColumn As SqlColumn(Of T), ByVal values As IEnumerable(Of T))
-    Dim strs As IEnumerable(Of String) = values.Select(Function(v) v.SydadexSerialize)
+    Dim strs As IEnumerable(Of String) = values.Select(Function(v) v.SydadexSerialize).ToList
 
-    Dim expression As String = $"{sqlColumn.ColumnName.EncorchetaSiToca} IN ({strs.JoinComma})".NoTranslate
+    Dim expression As String = If(strs.Any, $"{sqlColumn.ColumnName.EncorchetaSiToca} IN ({strs.JoinComma})", "1=0").NoTranslate
     Me.AddWhere(New BuilderPredicate(expression))
   End Sub
 
