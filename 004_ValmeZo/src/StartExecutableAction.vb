@@ -32,7 +32,7 @@ Public Class StartExecutableAction
         Dim s = $"{app.EntrecomillaDoble} {par}"
         Logger.WriteLine(s)
         Trace.WriteLine(s)
-        Dim p As New Process
+        Using p As New Process
         p.StartInfo.UseShellExecute = False
         p.StartInfo.RedirectStandardOutput = True
         p.StartInfo.CreateNoWindow = True
@@ -53,6 +53,7 @@ Public Class StartExecutableAction
         p.WaitForExit()
 
         Me.Result = err
+        End Using
 
 
     End Sub
