@@ -46,6 +46,13 @@ Public Class SitePagesTests
     End Sub
 
     <Fact>
+    Public Sub ATransformReplacesTheWholeContentOfItsTarget()
+        Dim body = "<div><p id=""x"">old <i>text</i></p><transform selector=""#x"" type=""ReplaceChildren""><b>new</b></transform></div>"
+        Dim page = XElement.Parse(GetPage("transform", "Title='t'", body).Content.ReadAsStringAsync.Result)
+        Assert.Equal("<p id=""x""><b>new</b></p>", page.Element("p").ToString(SaveOptions.DisableFormatting))
+    End Sub
+
+    <Fact>
     Public Sub APageHeaderGrantsThePageToItsUsersOnly()
         ' The rule as the program writes it in headers (SaveObject of an Auth list).
         Dim user = Function(name As String) New AuthenticatedUser(SydadexAuthenticationMode.Sydadex, name, Nothing)

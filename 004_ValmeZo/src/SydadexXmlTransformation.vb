@@ -44,7 +44,7 @@ Public MustInherit Class SydadexXmlTransformation
             For Each element In xdoc.SelectWithCss(selector)
                 Select Case transformationType
                     Case TransformationTypes.ReplaceChildren
-                        element.Descendants.Remove()
+                        element.RemoveNodes()
                         element.Add(children)
                     Case TransformationTypes.Replace
                         ' Inserts before removing, so the replacement keeps the element's
