@@ -17,9 +17,11 @@ Namespace Converters
 
         Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
             If parameter Is Nothing Then parameter = " "
-            ' Spaces are removed before splitting. For example, "Red, Green" with parameter ","
-            ' gives the list {"Red", "Green"}. A null value gives an empty string, not a list.
-            Return If(value Is Nothing, [String].Empty, DirectCast(value.ToString.Replace(" ", [String].Empty).Split(parameter.ToString), IEnumerable(Of String)).ToList)
+            ' Unless the separator is a space, spaces are removed before splitting. For example,
+            ' "Red, Green" with parameter "," gives the list {"Red", "Green"}. A null value gives
+            ' an empty string, not a list.
+            Dim texto = If(parameter.ToString = " ", value?.ToString, value?.ToString.Replace(" ", [String].Empty))
+            Return If(value Is Nothing, [String].Empty, DirectCast(texto.Split(parameter.ToString), IEnumerable(Of String)).ToList)
         End Function
 
     End Class
