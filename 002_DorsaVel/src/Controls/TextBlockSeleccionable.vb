@@ -158,7 +158,9 @@ Namespace Controls
       Else
         Dim p = ele.GetType().GetProperty(DisplayMemberPath)
         If p IsNot Nothing Then
-          Return p.GetMethod.Invoke(ele, Nothing)
+          Dim v = p.GetMethod.Invoke(ele, Nothing)
+          If TypeOf v Is IConvertible Then Return CStr(v)
+          Return If(v Is Nothing, Nothing, v.ToString())
         Else
           Return Nothing
         End If
