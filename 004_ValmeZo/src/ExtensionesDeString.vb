@@ -1331,6 +1331,7 @@ Public Module ExtensionesDeString
         ' A fresh engine with default options is created here because AddMarkdownTransform needs
         ' MarkdownOptions.
         If (engine Is Nothing) Then engine = New EngineContext With {.MarkdownOptions = New MarkdownOptions}
+        If (engine.MarkdownOptions Is Nothing) Then engine.MarkdownOptions = New MarkdownOptions()
         Dim result = CommonResources.DefaultMarkdownTemplateHtml
         ' The template must hold exactly one head and, below, exactly one div in its body, or
         ' Single throws.
