@@ -14,22 +14,25 @@ Public MustInherit Class TableOrViewStatementInfo
 
 			' Double-checked lock on the file. The list is built once and kept until
 			' ForgetCatalogReferences clears it.
-			If _CatalogsWithReference Is Nothing Then
+			Dim result = _CatalogsWithReference
+			If result Is Nothing Then
 				SyncLock SydadexFile
-					If _CatalogsWithReference Is Nothing Then
+					result = _CatalogsWithReference
+					If result Is Nothing Then
 						Dim time = Date.Now
 						Dim thisTable = CreateITable()
 
-						_CatalogsWithReference =
+						result =
 								Project.Catalogs.
 								   Where(Function(cat) cat.UsesTable(thisTable)).
 								   ToList
+						_CatalogsWithReference = result
 					End If
 				End SyncLock
 
 			End If
 
-			Return _CatalogsWithReference
+			Return result
 		End Get
 	End Property
 
