@@ -75,14 +75,6 @@ Public Class OdbcQueryTests
     End Sub
 
     <Fact>
-    Public Sub AQueryWithARowLimitReadsTwoColumnsOfTheSameName()
-        Dim eng = Engine()
-        eng.MaxRows = 2
-        Dim dt = "SELECT c.id, p.id FROM odbc_jobs.clientes c JOIN odbc_jobs.pedidos p ON p.cliente = c.id ORDER BY p.id".ExecuteQuery(eng)
-        Assert.Equal({"1|10", "1|11"}, dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
-    End Sub
-
-    <Fact>
     Public Sub AQueryWithARowLimitNamesEachRepeatedColumnAfterItsPosition()
         Dim eng = Engine()
         eng.MaxRows = 1

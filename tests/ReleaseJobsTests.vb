@@ -285,46 +285,41 @@ Public Class ReleaseJobsTests
 
     <Fact>
     Public Sub GitTagIsAppliedAndPushed()
-        Dim remote = Path.Combine(Work.FullName, "remote.git")
-        Git.Repository.Init(remote, True)
-        Dim local = Directory.CreateDirectory(Path.Combine(Work.FullName, "local"))
-        Git.Repository.Init(local.FullName)
-        Using repo As New Git.Repository(local.FullName)
-            IO.File.WriteAllText(Path.Combine(local.FullName, "version.txt"), "1.2.0")
-            Git.Commands.Stage(repo, "*")
-            Dim who As New Git.Signature("release", "release@example.com", DateTimeOffset.Now)
-            repo.Commit("first", who, who, New Git.CommitOptions)
-            repo.Network.Remotes.Add("origin", remote)
-        End Using
+        Dim local = CommittedRepositoryWithRemote("local")
 
         local.CreateSubdirectory("src").ApplyAndPushGitTag("v1.2.0", New GitHubToken)
-        Using bare As New Git.Repository(remote)
+        Using bare As New Git.Repository(local.FullName & ".git")
             Assert.NotNull(bare.Tags("v1.2.0"))
         End Using
     End Sub
 
     <Fact>
     Public Sub PushSendsTheBranchThatIsCheckedOut()
-        Dim remote = Path.Combine(Work.FullName, "branch-remote.git")
-        Git.Repository.Init(remote, True)
-        Dim local = Directory.CreateDirectory(Path.Combine(Work.FullName, "branch-local"))
+        Dim local = CommittedRepositoryWithRemote("branch-local", "release")
+
+        Using folder As New GitDirectory(local)
+            folder.Push(New GitHubToken)
+        End Using
+        Using bare As New Git.Repository(local.FullName & ".git")
+            Assert.NotNull(bare.Branches("release"))
+        End Using
+    End Sub
+
+    ' A repository with one commit, on the given branch if any, whose origin is a bare repository beside it named as it plus ".git".
+    Private Function CommittedRepositoryWithRemote(name As String, Optional branch As String = Nothing) As DirectoryInfo
+        Dim local = Directory.CreateDirectory(Path.Combine(Work.FullName, name))
+        Git.Repository.Init(local.FullName & ".git", True)
         Git.Repository.Init(local.FullName)
         Using repo As New Git.Repository(local.FullName)
             IO.File.WriteAllText(Path.Combine(local.FullName, "version.txt"), "1.2.0")
             Git.Commands.Stage(repo, "*")
             Dim who As New Git.Signature("release", "release@example.com", DateTimeOffset.Now)
             repo.Commit("first", who, who, New Git.CommitOptions)
-            Git.Commands.Checkout(repo, repo.Branches.Add("release", repo.Head.Tip))
-            repo.Network.Remotes.Add("origin", remote)
+            If branch IsNot Nothing Then Git.Commands.Checkout(repo, repo.Branches.Add(branch, repo.Head.Tip))
+            repo.Network.Remotes.Add("origin", local.FullName & ".git")
         End Using
-
-        Using folder As New GitDirectory(local)
-            folder.Push(New GitHubToken)
-        End Using
-        Using bare As New Git.Repository(remote)
-            Assert.NotNull(bare.Branches("release"))
-        End Using
-    End Sub
+        Return local
+    End Function
 
     <Fact>
     Public Sub MarkdownConverterFromTheLocator()
