@@ -312,7 +312,7 @@ Partial Public Class TableInfo
                         If c.DefaultValue IsNot Nothing Then
                             ' The default dropped above is re-created after the column has its
                             ' new type.
-                            sb.AppendLine($"ALTER TABLE {tbl.FullName } ADD CONSTRAINT DEFAULT {c.DefaultValue } FOR [{c.Name }]")
+                            sb.AppendLine($"ALTER TABLE {tbl.FullName } ADD DEFAULT {c.DefaultValue } FOR [{c.Name }]")
                         End If
 
                     End If
