@@ -102,4 +102,21 @@ Public Class ApiClientNamesTests
         root.Delete(True)
     End Sub
 
+    ''' <summary>A node of a tree, whose parent is a node too.</summary>
+    Public Class TreeNode
+        Public Property Name As String
+        Public Property Parent As TreeNode
+    End Class
+
+    Public Class Tree
+        Public Property Root As TreeNode
+    End Class
+
+    ''' <summary>A type that holds itself is written by its name in its own interface, and as any where another type holds it.</summary>
+    <Fact>
+    Public Sub ATypeThatHoldsItselfEndsInTheTypeScriptInterface()
+        Assert.Contains("Parent: TreeNode", LanguageGenerator.Create(GeneratorLanguages.TypeScript).GetClassDefinition(GetType(TreeNode)))
+        Assert.Contains("Parent: any", LanguageGenerator.Create(GeneratorLanguages.TypeScript).GetClassDefinition(GetType(Tree)))
+    End Sub
+
 End Class

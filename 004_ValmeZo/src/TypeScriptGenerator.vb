@@ -36,6 +36,7 @@ Partial Public Class TypeScriptGenerator
     Public Overrides Function GetClassDefinition(t As Type) As String
         Dim classDefinition As New StringBuilder
         classDefinition.AppendLine($"export interface {t.Name}" & "{")
+        definedType = t
         For Each item In t.GetSerializableProperties
             ' A List of the type itself is written as Array<Name>, because GetLanguageType would
             ' otherwise expand the type inline again for each nesting level, without end.
@@ -79,6 +80,11 @@ Partial Public Class TypeScriptGenerator
         Return $"Array<{typeName}>"
     End Function
 
+    ' Types whose inline expansion is in progress; a type met again while expanding is written as any.
+    Private ReadOnly expandingTypes As New HashSet(Of Type)
+    ' The type whose interface GetClassDefinition writes; met inside it, it is written by its name.
+    Private definedType As Type
+
     Public Overrides Function GetLanguageType(t As Type) As String
         If t Is Nothing Then
             Return "any"
@@ -104,20 +110,26 @@ Partial Public Class TypeScriptGenerator
             Dim keytype = t.GetGenericArguments.First
             Dim valueType = t.GetGenericArguments.ElementAt(1)
             'For Typescript
-            Return $"Record<{GetLanguageType(keytype)},{valueType.Name}>"
+            Return $"Record<{GetLanguageType(keytype)},{GetLanguageType(valueType)}>"
         ElseIf t.IsGenericEnumerableType Then
             Dim argType = t.GenericArgumentType
             Return $"Array<{GetLanguageType(argType)}>"
         Else
             ' Any other type is written inline as an object literal of its serializable
             ' properties, mapped recursively.
-            Dim classDefinition As New StringBuilder
-            classDefinition.AppendLine("{")
-            For Each item In t.GetSerializableProperties
-                classDefinition.AppendLine($"{ValidIdentifier(item.Name)}: {GetLanguageType(item.PropertyType)}".Tab4)
-            Next
-            classDefinition.Append("}")
-            Return classDefinition.ToString
+            If t Is definedType Then Return t.Name
+            If Not expandingTypes.Add(t) Then Return "any"
+            Try
+                Dim classDefinition As New StringBuilder
+                classDefinition.AppendLine("{")
+                For Each item In t.GetSerializableProperties
+                    classDefinition.AppendLine($"{ValidIdentifier(item.Name)}: {GetLanguageType(item.PropertyType)}".Tab4)
+                Next
+                classDefinition.Append("}")
+                Return classDefinition.ToString
+            Finally
+                expandingTypes.Remove(t)
+            End Try
         End If
     End Function
 
