@@ -128,6 +128,9 @@ Public MustInherit Class CognitoApplicationClient
 		Dim d As New Dictionary(Of String, String) From {
 			{"grant_type", "refresh_token"}, {"client_id", ClientId}, {"refresh_token", refreshToken}
 		}
+		If ClientSecret IsNot Nothing Then
+			d.Add("client_secret", ClientSecret)
+		End If
 		Dim json = url.PostFormUrlEncoded(Of JsonElement)(d)
 		Return New WebToken(json)
 	End Function
