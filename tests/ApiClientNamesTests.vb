@@ -102,6 +102,18 @@ Public Class ApiClientNamesTests
         root.Delete(True)
     End Sub
 
+    ''' <summary>A data item named as a reserved word in lower case (date) is escaped, so the VB client compiles.</summary>
+    <Fact>
+    Public Sub AReservedWordInLowerCaseIsEscapedInTheVisualBasicClient()
+        Dim root = Directory.CreateTempSubdirectory("sydadex-apiwords")
+        Dim catalog = New CatalogFile(ApiClientRouteTests.AuthorsCatalogFile(root, "library")).Catalog
+        CType(CType(catalog.ApiResourceRoot, ApiResource).Items.Single, ApiResource).Data = New ApiData With {.Name = "Authors",
+            .DirectoryKind = ApiDirectoryKind.ObjectArray, .EntityName = "Author",
+            .Items = {New ApiData With {.Name = "date", .Expression = "[Author Name]".ToExpression(catalog)}}}
+        Client(New ApiService(catalog))
+        root.Delete(True)
+    End Sub
+
     ''' <summary>A node of a tree, whose parent is a node too.</summary>
     Public Class TreeNode
         Public Property Name As String

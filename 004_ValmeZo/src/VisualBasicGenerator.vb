@@ -99,9 +99,9 @@ Public Class VisualBasicGenerator
 	End Sub
 
 	Private Function ValidName(name As String) As String
-		' Only these four words are escaped, and the match is case-sensitive, e.g. "Date" is
-		' escaped but "date" is not.
-		If ReservedWords().Contains(name) Then
+		' Only these four words are escaped, and the match ignores case, e.g. "Date" and
+		' "date" are both escaped.
+		If ReservedWords().Contains(name, StringComparer.OrdinalIgnoreCase) Then
 			Return name.AddBrackets()
 		Else
 			Return name
@@ -271,16 +271,17 @@ Public Class VisualBasicGenerator
 
 	Public Function GetTestService(method As MethodInfo) As String
 		Dim s As StringBuilder = New StringBuilder()
-		' A single parameter is taken as the body; SingleOrDefault throws if the method has
-		' more than one.
-		Dim type As String = method.GetParameters().SingleOrDefault()?.ParameterType.ToString()
 		Dim route As RouteAttribute = method.GetAttribute(Of RouteAttribute)()
+		' A single parameter that is not a route variable is taken as the body; SingleOrDefault
+		' throws if the method has more than one.
+		Dim bodyParameters = method.GetParameters().Where(Function(p) Not route.Variables().Contains(p.Name, StringComparer.OrdinalIgnoreCase))
+		Dim type As String = bodyParameters.SingleOrDefault()?.ParameterType.ToString()
 		Dim returnType As String
 
 		If method.ReturnType.IsEnumerableType() Then
-			returnType = ArrayType(GenericArgumentType(method.ReturnType).ToString())
+			returnType = ArrayType(VbTypeName(GenericArgumentType(method.ReturnType)))
 		Else
-			returnType = method.ReturnType.ToString()
+			returnType = VbTypeName(method.ReturnType)
 		End If
 
 		' Each endpoint needs a RouteAttribute; its variables become String parameters.
@@ -311,6 +312,13 @@ Public Class VisualBasicGenerator
 		s.AppendLine(Tab4(Tab4($"Return Me.{peticion}(Of {JoinComma(argtypes)})({ JoinComma(body)})")))
 		s.AppendLine(Tab4("End Function"))
 		Return s.ToString()
+	End Function
+
+	Private Function VbTypeName(t As Type) As String
+		If Not t.IsGenericType Then Return t.ToString()
+		Dim baseName As String = t.GetGenericTypeDefinition().FullName
+		baseName = baseName.Substring(0, baseName.IndexOf("`"c)).Replace("+", ".")
+		Return $"{baseName}(Of {String.Join(", ", t.GetGenericArguments().Select(Function(a) VbTypeName(a)))})"
 	End Function
 
 	Public Function SqlDatabase(cat As ICatalog) As String
