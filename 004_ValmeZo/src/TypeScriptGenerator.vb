@@ -153,18 +153,18 @@ Partial Public Class TypeScriptGenerator
         ' becomes Orders.
         Dim name = controller.Name.Replace("Controller", "")
         code.AppendLine($"{name}:" & "{")
-        ' Endpoints that return HttpResponseMessage or are marked Secret get no client function.
+        ' Endpoints that return HttpResponseMessage, are marked Secret or have more than one parameter get no client function.
         Dim method = controller.ApiControllerEndpoints _
             .Where(Function(endpoint) Not endpoint.ReturnType Is GetType(HttpResponseMessage) _
-                       And Not endpoint.HasAttribute(Of SecretAttribute))
+                       And Not endpoint.HasAttribute(Of SecretAttribute) And endpoint.GetParameters.Length < 2)
         code.AppendLine(method.Select(Function(endpoint) GetTestService(endpoint)).JoinCommaLines.Tab4)
         code.Append("}")
         Return code.ToString
     End Function
     Private Function GetTestService(method As MethodInfo) As String
         Dim code As New StringBuilder
-        ' An endpoint may have at most one parameter, which becomes the request body; with two or
-        ' more, SingleOrDefault throws, and with none no obj argument is generated.
+        ' An endpoint here has at most one parameter, which becomes the request body; with none no
+        ' obj argument is generated.
         Dim parameterType = method.GetParameters.SingleOrDefault?.ParameterType.Name
         Dim route = method.GetAttribute(Of RouteAttribute)
         Dim returnTypeName As String
