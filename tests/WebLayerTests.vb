@@ -158,4 +158,25 @@ Public Class WebLayerTests
         Assert.True(File.Exists(Path.Combine(output.FullName, "GenerationInfo.html")))
     End Sub
 
+    ''' <summary>An API whose endpoint takes two parameters.</summary>
+    <Microsoft.AspNetCore.Mvc.ApiController>
+    Public Class PairApp
+        <Microsoft.AspNetCore.Mvc.HttpPost, Microsoft.AspNetCore.Mvc.Route("api/pair")>
+        Public Shared Function Sum(a As Decimal, b As Decimal) As Decimal
+            Return a + b
+        End Function
+    End Class
+
+    ''' <summary>The TypeScript API of endpoints one of which takes two parameters is written, that endpoint skipped.</summary>
+    <Fact>
+    Public Sub TheTypescriptApiSkipsAnEndpointWithTwoParameters()
+        Dim endpoints = WebApp.Endpoints
+        WebApp.Endpoints = endpoints.Concat(GetType(PairApp).ApiControllerEndpoints).ToList
+        Try
+            Assert.Contains("import Web from '@/static/Web'", WebApp.TypescriptApi)
+        Finally
+            WebApp.Endpoints = endpoints
+        End Try
+    End Sub
+
 End Class

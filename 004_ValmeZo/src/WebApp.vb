@@ -66,9 +66,9 @@ Public MustInherit Class WebApp
                 builder.AppendLine()
                 builder.AppendLine()
             Next
-            ' Only endpoints with exactly one parameter contribute. SingleOrDefault throws if any
-            ' endpoint has more than one. Types already written as return types are skipped.
-            Dim parameterTypes = allEndpoints.Select(Function(e) New With {e, .singleType = e.GetParameters.SingleOrDefault?.ParameterType}).Where(Function(a) Not returnTypes.Contains(a.singleType)).Select(Function(a) a.singleType).SkipNulls.Distinct.OrderBy(Function(t) t.Name)
+            ' Only endpoints with exactly one parameter contribute. Endpoints with more than one
+            ' are skipped. Types already written as return types are skipped.
+            Dim parameterTypes = allEndpoints.Select(Function(e) New With {e, .singleType = If(e.GetParameters.Length = 1, e.GetParameters(0).ParameterType, Nothing)}).Where(Function(a) Not returnTypes.Contains(a.singleType)).Select(Function(a) a.singleType).SkipNulls.Distinct.OrderBy(Function(t) t.Name)
             For Each t In parameterTypes
                 builder.AppendLine(t.TypeScriptInterface)
                 builder.AppendLine()
