@@ -213,7 +213,9 @@ Namespace View
         ''' </summary>
         Friend Overloads Sub AbrirFichero(fi As IO.FileInfo, numLinea As Integer?)
             AbrirFichero(fi)
-            IrALinea(numLinea)
+            If fi Is Nothing OrElse TabSeleccionado Is BuscarEditor(fi) Then
+                IrALinea(numLinea)
+            End If
         End Sub
 
         ''' <summary>
