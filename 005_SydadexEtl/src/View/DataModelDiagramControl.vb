@@ -70,7 +70,7 @@ Public Class DataModelDiagramControl : Inherits Control
     ''' OneWayToSource.
     ''' </summary>
     Private Shared Sub OnSelectedItemPropertyChanged(dmdc As DataModelDiagramControl, e As DependencyPropertyChangedEventArgs)
-        If e.NewValue IsNot dmdc.PrivateSelectedItem Then dmdc.SelectedItem = e.NewValue
+        If e.NewValue IsNot dmdc.PrivateSelectedItem Then dmdc.SelectedItem = dmdc.PrivateSelectedItem
     End Sub
 
     Private _PrivateSelectedItem As ITableModel
