@@ -131,7 +131,7 @@ Namespace View
 			Dim bloque As New List(Of String)
 			Dim index = point.Y
 			Dim lineBreaks = 0
-			While index > 0 AndAlso lineBreaks < MaxBlockLineBreaks 'Miramos si esta en un bloque vacio
+			While index >= 0 AndAlso lineBreaks < MaxBlockLineBreaks 'Miramos si esta en un bloque vacio
 				Dim linea = Lines(index)
 				bloque.Insert(0, linea)
 				If linea.IsNullOrEmpty OrElse linea = vbCrLf Then
@@ -141,7 +141,7 @@ Namespace View
 				End If
 				index -= 1
 			End While
-			Dim desde As Integer = bloque.Count, hasta = index - 1
+			Dim desde As Integer = bloque.Count, hasta = index + 1
 			' Empty lines right at the cursor already count toward the downward limit, so a gap
 			' split across the cursor still closes the block.
 			lineBreaks = bloque.TakeWhileFromEnd(Function(line) line.IsNullOrEmpty OrElse line = vbCrLf).Count
