@@ -234,8 +234,8 @@ Public Class EtlReportGanttControl
 
     Private Sub OnCustomRowAppearance(sender As Object, e As CustomRowAppearanceEventArgs)
         ' The error column is checked again here because the handler stays attached when a later
-        ' report has no error column. RowHandle is used directly as the DataTable row index.
-        If DataTable IsNot Nothing AndAlso e.Property.Name = "Foreground" AndAlso GanttOptions.ErrorColumn.IsNotNullOrEmpty AndAlso Not DataTable.Rows(e.RowHandle).IsNull(GanttOptions.ErrorColumn) Then
+        ' report has no error column. The source row is obtained from the control for the RowHandle.
+        If DataTable IsNot Nothing AndAlso e.Property.Name = "Foreground" AndAlso GanttOptions.ErrorColumn.IsNotNullOrEmpty AndAlso TypeOf Gantt.GetRow(e.RowHandle) Is DataRowView AndAlso Not DirectCast(Gantt.GetRow(e.RowHandle), DataRowView).Row.IsNull(GanttOptions.ErrorColumn) Then
             e.Result = Brushes.Red
             e.Handled = True
         End If
@@ -248,7 +248,7 @@ Public Class EtlReportGanttControl
     ''' </summary>
     Private Sub SubscribeViewEvents()
         If Not IsViewSubscribedToEvents AndAlso Gantt?.View IsNot Nothing Then
-            If GanttOptions?.ErrorColumn.IsNotNullOrEmpty Then
+            If TryCast(EtlReport?.VisualizationOptions, GanttEtlOptions)?.ErrorColumn.IsNotNullOrEmpty Then
                 AddHandler Gantt.View.CustomRowAppearance, AddressOf OnCustomRowAppearance
                 IsViewSubscribedToEvents = True
             End If
