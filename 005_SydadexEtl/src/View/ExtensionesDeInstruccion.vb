@@ -28,9 +28,9 @@ Module ExtensionesDeInstruccion
             Yield New Comando("DROP PROCEDURE", Sub() p.ExecuteNonQuery($"DROP PROCEDURE {i.MainIdentifier.FullName}"))
 
         ElseIf i.Type = InstructionType.Select Then
-            ' The statement text goes directly after the select list.
-            Yield New Comando("SELECT TOP 1000", Sub() p.ExecuteQuery($"SELECT TOP 1000 * {i.SydadexSql}"))
-            Yield New Comando("SELECT count(*)", Sub() p.ExecuteQuery($"SELECT count(*) {i.SydadexSql}"))
+            ' The statement text is wrapped as a derived table after FROM.
+            Yield New Comando("SELECT TOP 1000", Sub() p.ExecuteQuery($"SELECT TOP 1000 * FROM ({vbCrLf}{i.SydadexSql}{vbCrLf}) AS T"))
+            Yield New Comando("SELECT count(*)", Sub() p.ExecuteQuery($"SELECT count(*) FROM ({vbCrLf}{i.SydadexSql}{vbCrLf}) AS T"))
 
 
             Yield New Comando(Literals.StatisticsOfTheResult, Sub()
