@@ -63,6 +63,7 @@ Public MustInherit Class FileEditorBase
         ' The colour is applied now only if an environment is active. Later switches arrive
         ' through OnEntornoActivoCambiado.
         If app?.Proyecto?.EntornoActivo IsNot Nothing Then
+            AddHandler app.Proyecto.EntornoActivo.BackgroundColorChanged, AddressOf ActualizarBackGround
             ActualizarBackGround(app.Proyecto.EntornoActivo.BackgroundColor)
         End If
         AddHandler app.Proyecto.Entornos.EntornoActivoCambiado, AddressOf OnEntornoActivoCambiado
