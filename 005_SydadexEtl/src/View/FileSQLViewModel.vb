@@ -441,7 +441,7 @@ Public Class FileSQLViewModel
 			' A newer run may have been added to ExecutedActions while this one was still going.
 			' Only the latest run may set the error or switch tabs; an older run's failure is
 			' dropped.
-			If LastAction Is data.Action Then
+			If data.Action Is Nothing OrElse LastAction Is data.Action Then
 				SelectedTab = TabsResultItem.Messages
 				CurrentError = ex
 				FileEditorSQL.TabsResultado.WriteMessage(ex.Message, MessageStyleEnum.Error)
@@ -454,7 +454,7 @@ Public Class FileSQLViewModel
 			' Same rule as in the Catch: only the latest run publishes its tables, SQL and status.
 			' A run that was superseded after cancelling just unsubscribes and leaves the view
 			' alone.
-			If LastAction Is action Then
+			If action Is Nothing OrElse LastAction Is action Then
 				' Tables must be set before OnStatusChanged so the row and column counts it raises
 				' reflect the new results.
 				Tables = action?.Tables
