@@ -238,6 +238,7 @@ Partial Public Class FileViewModel
 			End Try
 		End If
 		Me.Texto = txt
+		Modificado = False
 	End Sub
 
 	Public Property SoloLecturaCommand As New Comando(Sub() CambiarSoloLectura())
