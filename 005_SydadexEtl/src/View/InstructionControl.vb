@@ -40,7 +40,7 @@ Public Class InstructionControl
     ''' </summary>
     Private Shared Sub OnInstructionChanged(ic As InstructionControl, e As DependencyPropertyChangedEventArgs)
         Dim fsi = ic.Instruction?.SubInstrucciones?.FirstOrDefault
-        If fsi?.Type = InstructionType.Blocks AndAlso fsi.SubInstrucciones.Count = 1 Then
+        If fsi IsNot Nothing AndAlso fsi.Type = InstructionType.Blocks AndAlso fsi.SubInstrucciones.Count = 1 Then
             fsi = fsi.SubInstrucciones.Single
         End If
         ic.FirstSubInstruction = fsi
