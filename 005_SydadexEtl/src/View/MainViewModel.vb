@@ -581,7 +581,7 @@ Public Class MainViewModel
     ''' <summary>
     ''' The preview text is reloaded only when the file differs from the last one previewed and a
     ''' preview location is set. It is cleared when there is no file or the file is gone.
-    ''' PreviewFile is recorded in every case.
+    ''' PreviewFile is recorded only while a preview location is set.
     ''' </summary>
     Private Sub ChangePreviewInstruction()
         If SelectedFile Is Nothing OrElse Not SelectedFile.Exists Then
@@ -594,7 +594,7 @@ Public Class MainViewModel
         End If
         Dim position = LocationFromItem(SelectedItem)
         If position IsNot Nothing Then MainWindow.EditorPreview.GoToLine(position.LineNumber)
-        PreviewFile = SelectedFile
+        PreviewFile = If(PreviewLocation = Etl.PreviewLocation.None, Nothing, SelectedFile)
     End Sub
 
     Private Sub RaisePreviewFileChanged()
