@@ -56,7 +56,7 @@ Public Class NodoCarpetaArchivos : Inherits NodoCarpeta
     End Sub
 
     Public Sub ActualizaNodosSiToca()
-        If Not PendienteCargarHijos And 0 Then
+        If Not PendienteCargarHijos Then
             For Each node In Me.SubNodos()
                 If TypeOf node Is NodoArchivo Then
                     Dim n As NodoArchivo = node
