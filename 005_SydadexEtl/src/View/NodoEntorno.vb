@@ -51,9 +51,13 @@ Public Class NodoEntorno
 		ComandoDobleClick = PropiedadesEntornoCommand
 		RefreshIcon()
 		RefreshName()
-		' This keeps the text in sync when the environment is renamed elsewhere; the event holds a
-		' reference to this node.
-		AddHandler Entorno.NameChanged, Sub() RefreshName()
+		' This keeps the text in sync when the environment is renamed elsewhere; the event holds only
+		' a weak reference to this node.
+		Dim nodoDebil As New WeakReference(Of NodoEntorno)(Me)
+		AddHandler Entorno.NameChanged, Sub()
+											Dim n As NodoEntorno = Nothing
+											If nodoDebil.TryGetTarget(n) Then n.RefreshName()
+										End Sub
 	End Sub
 
 	Private Sub ShowProperties()
