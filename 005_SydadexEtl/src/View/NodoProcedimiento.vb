@@ -53,6 +53,10 @@ Public Class NodoProcedimiento
     End Sub
 
     Public Sub ActualizarProcedimiento()
+        If Procedimiento Is Nothing Then
+            Actualizar()
+            Return
+        End If
         Dim pyto = Procedimiento.Project
         ' Looks the procedure up again by name, so a renamed or deleted procedure leaves
         ' Procedimiento Nothing and Avisos reports it.
