@@ -107,6 +107,10 @@ Public Class PanelEngineContext
     End Function
 
     Public Async Sub ProbarServidor()
+        If MailAccount Is Nothing Then
+            UserInteraction.BoxError(ValmeZo.Language.Literals.CouldNotConnectMailServerCheckFieldAndRetry)
+            Return
+        End If
         ' Set first so the command is disabled before the test starts.
         ProbandoServidor = True
         ImagenSmtp = ImagenesAnimadas.LoadingAnimado
