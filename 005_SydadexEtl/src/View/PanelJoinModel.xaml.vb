@@ -36,14 +36,15 @@ Partial Public Class PanelJoinModel
 		End Set
 	End Property
 	''' <summary>
-	''' Each name adds the first column EsEquivalente matches, or Nothing when none does; a repeated
+	''' Each name adds the first column EsEquivalente matches and is skipped when none does; a repeated
 	''' name adds it twice. Nothing as values just clears the selection.
 	''' </summary>
 	Private Sub SetSelectedColumns(values As IEnumerable(Of String), allColumns As IEnumerable(Of ICommonTableColumn), list As IList(Of Object))
 		list.Clear()
 		If values IsNot Nothing Then
 			For Each colName In values
-				list.Add(allColumns.FirstOrDefault(Function(column) column.Name.EsEquivalente(colName)))
+				Dim match = allColumns.FirstOrDefault(Function(column) column.Name.EsEquivalente(colName))
+				If match IsNot Nothing Then list.Add(match)
 			Next
 		End If
 	End Sub
