@@ -38,6 +38,8 @@ Public Class PanelReport
                     ' A valid edit drops the old result, so the next Table, Graph or Gantt view
                     ' runs the new query.
                     DataTable = Nothing
+                    DataTableException = Nothing
+                    _Sql = Nothing
                 Else
                     value = _SelectedView
                 End If
@@ -76,9 +78,9 @@ Public Class PanelReport
     Private _Sql As String
     Public ReadOnly Property SQL As String
         Get
-            ' Transpiling happens once, on the first read while the Sql view is selected. A
-            ' failure becomes the commented stack trace, which is then shown as the SQL text
-            ' instead of being thrown.
+            ' Transpiling happens on the first read while the Sql view is selected, and again after
+            ' each valid edit. A failure becomes the commented stack trace, which is then shown as
+            ' the SQL text instead of being thrown.
             If SelectedView = PanelReportView.Sql AndAlso _Sql.IsNullOrEmpty Then
                 Try
                     Dim transpileDatas = SydadexSQL.ToStatements
