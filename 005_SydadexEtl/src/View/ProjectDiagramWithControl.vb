@@ -76,7 +76,7 @@ Namespace View
 			If e.OldValue IsNot Nothing Then
 				RemoveHandler DirectCast(e.OldValue, Proyecto).ProjectFilesChanged, AddressOf dmdc.OnProjectFilesChanged
 			End If
-			If e.NewValue IsNot Nothing Then
+			If e.NewValue IsNot Nothing AndAlso dmdc.IsLoaded Then
 				AddHandler DirectCast(e.NewValue, Proyecto).ProjectFilesChanged, AddressOf dmdc.OnProjectFilesChanged
 			End If
 
@@ -128,6 +128,27 @@ Namespace View
 				' The flag is cleared first, so a deferred refresh runs only once.
 				Me._NeedRefreshTables = False
 				RefreshTables()
+			End If
+
+		End Sub
+
+		Private Sub OnLoaded() Handles Me.Loaded
+
+			Dim p As Proyecto = Me.Project
+			If p IsNot Nothing Then
+				RemoveHandler p.ProjectFilesChanged, AddressOf OnProjectFilesChanged
+				AddHandler p.ProjectFilesChanged, AddressOf OnProjectFilesChanged
+			End If
+
+		End Sub
+
+		Private Sub OnUnloaded() Handles Me.Unloaded
+
+			Dim p As Proyecto = Me.Project
+			If p IsNot Nothing Then
+				RemoveHandler p.ProjectFilesChanged, AddressOf OnProjectFilesChanged
+				' Changes made while unloaded are not heard, so the tables are refreshed when shown again.
+				Me._NeedRefreshTables = True
 			End If
 
 		End Sub
