@@ -52,7 +52,7 @@ Public Module ExtensionesDeStatementInfo
             New Wpf.Comando(UsesInCatalogs, Sub() PanelTableReferencesInCatalogs.Show(t)),
             Nothing,
             New Wpf.Comando(Literals.ShowValues, Sub() executionOptions.CreateExecutionHandler.ExecuteQuery(t.MainIdentifier.SelectAllSql(Nothing))) With {.Icono = Wpf.Recursos.BitmapImage("/Resources/img/16x16/view.png")},
-            New Wpf.Comando(ShowValuesParenthesesOnlyThousandRows, Sub() executionOptions.CreateExecutionHandler.ExecuteQuery(t.MainIdentifier.SelectAllSql(Nothing))) With {.Icono = Wpf.Recursos.BitmapImage("/Resources/img/16x16/view.png")},
+            New Wpf.Comando(ShowValuesParenthesesOnlyThousandRows, Sub() executionOptions.CreateExecutionHandler.ExecuteQuery(t.MainIdentifier.SelectTopSql(1000))) With {.Icono = Wpf.Recursos.BitmapImage("/Resources/img/16x16/view.png")},
             New Wpf.Comando(CountValues, Sub() executionOptions.CreateExecutionHandler.ExecuteQuery(t.MainIdentifier.SelectCountSql)),
             New Wpf.Comando(ShowStatistics, Sub() executionOptions.CreateExecutionHandler.ShowStatistics(New Wpf.Paneles.PanelDataTableStatisticsOptions With {.TableName = t.MainIdentifier.FullName})) With {.Icono = Wpf.Recursos.BitmapImage("/Resources/img/16x16/document_pulse.png")},
             Nothing}
