@@ -171,9 +171,13 @@ Namespace View
 			If i.Type = InstructionType.CreateProcedure Then
 				Yield New Comando("DROP PROCEDURE", Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteNonQuery($"DROP PROCEDURE {i.MainIdentifier.FullName}"))
 			ElseIf i.Type = InstructionType.[Select] Then
-				Yield New Comando(Literals.ShowValues, Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery($"SELECT * {i.SydadexSql}".NoTranslate())) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
-				Yield New Comando(Literals.ShowValuesParenthesesOnlyThousandRows, Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery($"SELECT TOP 1000 * {i.SydadexSql}")) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
-				Yield New Comando(Literals.CountValues, Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery("SELECT count(*) " & i.SydadexSql))
+				Yield New Comando(Literals.ShowValues, Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery(i.SydadexSql)) With {
+					.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
+				Yield New Comando(Literals.ShowValuesParenthesesOnlyThousandRows,
+					Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery($"SELECT TOP 1000 * FROM ({vbCrLf}{i.SydadexSql}{vbCrLf}) AS T")) With {
+					.Icono = Recursos.BitmapImage("/Resources/img/16x16/view.png")}
+				Yield New Comando(Literals.CountValues,
+					Sub() ValidExecutionOptions.CreateExecutionHandler.ExecuteQuery($"SELECT count(*) FROM ({vbCrLf}{i.SydadexSql}{vbCrLf}) AS T"))
 				Yield New Comando(Literals.ShowStatistics, Sub() DorsaVel.Paneles.PanelDataTableStatistics.ShowDialog(i, ValidExecutionOptions.CreateExecutionHandler.CreateEngineContext())) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/document_pulse.png")}
 			End If
 			Yield New Comando(Literals.ShowDiagram, Sub() DorsaVel.Paneles.VentanaBase.MostrarVentana(New PanelDiagram(i, Me.Project)))
