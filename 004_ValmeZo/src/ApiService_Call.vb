@@ -15,14 +15,12 @@ Partial Public Class ApiService
     Public Function GetObjectArray(Of T)(path As String, user As AuthenticatedUser, Optional filter As Object = Nothing) As IEnumerable(Of T)
         Dim Result As IEnumerable(Of ObjectDictionary) = [Get](path, user, filter)
         Dim Json = Result.JsonSerialize
-        Dim Real = Json.JsonDeserialize(Of IEnumerable(Of T))
-        Return Real
+        Return Json.JsonDeserialize(Of IEnumerable(Of T))
     End Function
     Public Function GetObject(Of T)(path As String, user As AuthenticatedUser, Optional filter As Object = Nothing) As T
         ' Whatever the resource gives (an object, a scalar, a dictionary) is converted through JSON into T.
         Dim Json = ExtensionesDeObject_Common.JsonSerialize([Get](path, user, filter))
-        Dim Real = Json.JsonDeserialize(Of T)
-        Return Real
+        Return Json.JsonDeserialize(Of T)
     End Function
     Public Function GetJson(req As ApiRequest) As String
         Return ExtensionesDeObject_Common.JsonSerialize([Get](req))
@@ -75,8 +73,7 @@ Partial Public Class ApiService
         Context.ParseOptions.Variables = req.Variables.EmptyIfNull.SkipNulls.ToList
         Dim ExecutionRequest = New SydadexSqlExecutionRequest(sydadexSql, Context)
         req.ExecutedQueries.Add(ExecutionRequest)
-        Dim Result = Catalog.DataSourceEfectivo.ExecuteQuery(ExecutionRequest)
-        Return Result
+        Return Catalog.DataSourceEfectivo.ExecuteQuery(ExecutionRequest)
     End Function
     Public Function [Get](req As ApiRequest) As Object
         Return ApiContext.Get(Me, req)

@@ -55,8 +55,7 @@ Partial Public Class ApiService
 #Region "Find"
 
     Public Function GetEntityByName(name As String) As ApiData
-        Dim R = AllEntities.Where(Function(e) e.EntityName = name).FirstOrDefault
-        Return R
+        Return AllEntities.Where(Function(e) e.EntityName = name).FirstOrDefault
     End Function
 
 #End Region

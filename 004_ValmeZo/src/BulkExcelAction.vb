@@ -62,8 +62,7 @@ Public Class BulkExcelAction
 
   Protected Overloads Overrides Function CreateActions() As IEnumerable(Of Common.EngineAction)
     ' One action per ExcelTable, in the same order as Tables.
-    Dim actions As List(Of ValmeZo.BulkExcelTableAction) = Me.Tables.Select(Of Common.BulkExcelTableAction)(Function(ByVal t As ExcelTable) New ValmeZo.BulkExcelTableAction(Me, t)).ToList()
-    Return actions
+    Return Me.Tables.Select(Of Common.BulkExcelTableAction)(Function(ByVal t As ExcelTable) New ValmeZo.BulkExcelTableAction(Me, t)).ToList()
   End Function
 
   Public Overrides Function ToString() As String

@@ -72,8 +72,7 @@ Public ReadOnly Property SourceConnection() As DatasourceGeneric
 		' Each read builds a new data source, for example
 		' "Driver={...};Dbq=C:\in\sales.xlsx;".
 		Dim cadena As String = $"Driver={BulkExcelDirectory.Driver};Dbq={ExcelFile.FullName};"
-		Dim connection = New DatasourceGeneric With {.ConnectionString = cadena}
-		Return connection
+		Return New DatasourceGeneric With {.ConnectionString = cadena}
 	End Get
 End Property
 Public Property Parameters As IEnumerable(Of ISydadexConsulta)

@@ -36,8 +36,7 @@ Public Class CsvAction
     End Sub
 
     Public Function GetDataTable(engine As EngineContext) As DataTable
-        Dim dt = Query.ExecuteReturningAllRows(engine)
-        Return dt
+        Return Query.ExecuteReturningAllRows(engine)
     End Function
 
 

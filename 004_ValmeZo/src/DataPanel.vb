@@ -621,8 +621,7 @@ Public Class DataPanel
         Get
             If PanelQuery IsNot Nothing Then
                 Dim sql = SydadexSqlWithAdditionalFilters()
-                Dim variables = Catalogo.SqlVariablesEn(sql)
-                Return variables
+                Return Catalogo.SqlVariablesEn(sql)
             Else
                 Return {}
             End If

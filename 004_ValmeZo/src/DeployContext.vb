@@ -12,8 +12,7 @@ Public Class DeployContext
 
             If Not enviromentFile.Exists Then Throw New SydadexException(String.Format(Language.Literals.TheEnvironmentFileDoesNotExists, enviromentFile.FullName))
 
-            Dim rfa = enviromentFile.SydadexXmlHeader(Of DeployEnvironment)()
-            Return rfa
+            Return enviromentFile.SydadexXmlHeader(Of DeployEnvironment)()
         End Get
     End Property
 
