@@ -74,8 +74,8 @@ Public Class ApiContext
             Return EvaluateObject(data, dr?.SingleOrDefault())
 
         ElseIf directoryKind = ApiDirectoryKind.Scalar Then
-            Dim MyLambdaRowDr As DataRow = dr.SingleOrDefault()
-            Return If(MyLambdaRowDr Is Nothing, Nothing, MyLambdaRowDr.ItemOrNothing(0))
+            Dim row As DataRow = dr.SingleOrDefault()
+            Return If(row Is Nothing, Nothing, row.ItemOrNothing(0))
 
         Else
             Return Nothing

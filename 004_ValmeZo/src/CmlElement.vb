@@ -23,35 +23,35 @@ Public Class CmlElement
     Public Shared Function NewTableColumn() As CmlElement
         ' All five attributes start as serialized empty strings, so every column carries the same
         ' keys and the overloads below can use AddOrUpdate.
-        Dim ___ As New CmlElement With {.Name = "Table column", .Attributes = New Sql.StringDictionary(Of Sql.IExpression)}
-        ___.Attributes.Add("HeaderClass", String.Empty.SydadexSerialize.ToExpression)
-        ___.Attributes.Add("Class", String.Empty.SydadexSerialize.ToExpression)
-        ___.Attributes.Add("Format", String.Empty.SydadexSerialize.ToExpression)
-        ___.Attributes.Add("Header", String.Empty.SydadexSerialize.ToExpression)
-        ___.Attributes.Add("Value", String.Empty.SydadexSerialize.ToExpression)
-        Return ___
+        Dim tableColumn As New CmlElement With {.Name = "Table column", .Attributes = New Sql.StringDictionary(Of Sql.IExpression)}
+        tableColumn.Attributes.Add("HeaderClass", String.Empty.SydadexSerialize.ToExpression)
+        tableColumn.Attributes.Add("Class", String.Empty.SydadexSerialize.ToExpression)
+        tableColumn.Attributes.Add("Format", String.Empty.SydadexSerialize.ToExpression)
+        tableColumn.Attributes.Add("Header", String.Empty.SydadexSerialize.ToExpression)
+        tableColumn.Attributes.Add("Value", String.Empty.SydadexSerialize.ToExpression)
+        Return tableColumn
     End Function
 
     Public Shared Function NewTableColumn(colName As String) As CmlElement
-        Dim ___ As CmlElement = NewTableColumn()
+        Dim tableColumn As CmlElement = NewTableColumn()
         ' A null or empty name leaves the blank column. Otherwise Header holds the name as a
         ' serialized literal, and Value holds an "@" reference to the name after EncorchetaSiToca.
         If colName.NotIsNullOrEmpty Then
-            ___.Attributes.AddOrUpdate("Header", colName.SydadexSerialize.ToExpression)
-            ___.Attributes.AddOrUpdate("Value", $"@{colName.EncorchetaSiToca}".ToExpression)
+            tableColumn.Attributes.AddOrUpdate("Header", colName.SydadexSerialize.ToExpression)
+            tableColumn.Attributes.AddOrUpdate("Value", $"@{colName.EncorchetaSiToca}".ToExpression)
         End If
-        Return ___
+        Return tableColumn
     End Function
 
     Public Shared Function NewTableColumn(col As DataColumn) As CmlElement
-        Dim ___ As CmlElement = NewTableColumn()
+        Dim tableColumn As CmlElement = NewTableColumn()
         ' A Nothing column gives the blank column. Header and Value are filled as in the overload
         ' that takes a name.
         If col IsNot Nothing Then
-            ___.Attributes.AddOrUpdate("Header", col.ColumnName.SydadexSerialize.ToExpression)
-            ___.Attributes.AddOrUpdate("Value", $"@{col.ColumnName.EncorchetaSiToca}".ToExpression)
+            tableColumn.Attributes.AddOrUpdate("Header", col.ColumnName.SydadexSerialize.ToExpression)
+            tableColumn.Attributes.AddOrUpdate("Value", $"@{col.ColumnName.EncorchetaSiToca}".ToExpression)
         End If
-        Return ___
+        Return tableColumn
     End Function
 
     Public Overrides Function ToString() As String

@@ -10,7 +10,7 @@ Public Class CmlHttpContentCreator
     End Sub
 
     Public Function GetResponse(path As PathString, engine As EngineContext) As Net.Http.HttpResponseMessage Implements IHttpResponseCreator.GetResponse
-        Dim ___ As Net.Http.HttpResponseMessage
+        Dim response As Net.Http.HttpResponseMessage
 
         Dim req As ServerRequest = engine.CurrentRequest
         Dim listComponents = engine.CurrentComponents
@@ -18,7 +18,7 @@ Public Class CmlHttpContentCreator
         ' response and skip rendering.
         Dim conv As CmlConverter = Me.Element.GetCmlConverterById(req.RequestedId, engine)
         If TypeOf conv Is CmlActionConverter Then
-            ___ = conv.Cast(Of CmlActionConverter).Execute(engine)
+            response = conv.Cast(Of CmlActionConverter).Execute(engine)
         Else
 
             Dim mili = req.RequestTime.MilisecondsElapsed
@@ -26,7 +26,7 @@ Public Class CmlHttpContentCreator
             ' Single throws unless evaluation yields exactly one node.
             Dim singleElement As Xml.Linq.XNode = conv.Evaluate(engine).Single
             If singleElement.IsFileNode Then
-                ___ = CmlFileConverter.GetResponse(singleElement)
+                response = CmlFileConverter.GetResponse(singleElement)
             ElseIf TypeOf singleElement Is Xml.Linq.XElement Then
                 Dim root As Xml.Linq.XElement = DirectCast(singleElement, Xml.Linq.XElement)
                 ' Skipped while testing or with no request, so test markup has no data-queryCount
@@ -39,16 +39,16 @@ Public Class CmlHttpContentCreator
                 ' it.
                 Dim resDoc As Xml.Linq.XDocument = root.ToXDocument
                 resDoc.ApplyTransformations
-                ___ = resDoc.ToHtmlResponseMessage(Net.HttpStatusCode.OK)
+                response = resDoc.ToHtmlResponseMessage(Net.HttpStatusCode.OK)
             ElseIf TypeOf singleElement Is Xml.Linq.XText Then
-                ___ = singleElement.Cast(Of Xml.Linq.XText).ToTextResponseMessage(Net.HttpStatusCode.OK)
+                response = singleElement.Cast(Of Xml.Linq.XText).ToTextResponseMessage(Net.HttpStatusCode.OK)
             Else
                 ' Any other node kind, such as a comment, is rejected.
                 Throw New Sql.SydadexException(String.Format(Language.Literals.NotSupportedResponseParameterBetweenParentheses, singleElement.GetType.ToString))
             End If
         End If
 
-        Return ___
+        Return response
 
     End Function
 

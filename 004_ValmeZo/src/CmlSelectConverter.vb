@@ -26,11 +26,11 @@ Public Class CmlSelectConverter
 
         ' Unlike the generic converter, the element name is used as is, without replacing
         ' spaces.
-        Dim select1 As New XElement(Element.Name.ToXName)
-        select1.InitNotEmptyTag()
+        Dim selectElement As New XElement(Element.Name.ToXName)
+        selectElement.InitNotEmptyTag()
 
-        AddAttributes(select1, engine)
-        AddChilds(select1, engine)
+        AddAttributes(selectElement, engine)
+        AddChilds(selectElement, engine)
 
         ' Generated options are appended after any explicitly written children. A missing Data
         ' attribute or a Nothing table adds no options.
@@ -41,11 +41,11 @@ Public Class CmlSelectConverter
             If dt IsNot Nothing Then
 
                 For Each row As DataRow In dt.Rows
-                    Dim option1 As XElement = <option/>
+                    Dim optionElement As XElement = <option/>
                     ' Only the first column is read, and it becomes the option's text. For
                     ' example, a row ("Red", 5) yields an option with text "Red".
-                    option1.Value = row(0).ToString()
-                    select1.Add(option1)
+                    optionElement.Value = row(0).ToString()
+                    selectElement.Add(optionElement)
                 Next
 
             End If
@@ -53,23 +53,23 @@ Public Class CmlSelectConverter
 
 
         If Value IsNot Nothing Then
-            Dim value1 = Value.Evaluate(engine)
+            Dim selectedValue = Value.Evaluate(engine)
 
-            If value1 IsNot Nothing Then
+            If selectedValue IsNot Nothing Then
                 ' The search covers all options, written or generated. Only the first whose
                 ' text exactly equals the value is marked selected. If nothing matches,
                 ' nothing is selected.
-                Dim sop = select1.DescendantsNamed(<option/>).Where(Function(o)
-                                                                        Return o.Value = value1
+                Dim selectedOption = selectElement.DescendantsNamed(<option/>).Where(Function(o)
+                                                                        Return o.Value = selectedValue
                                                                     End Function).FirstOrDefault()
-                If sop IsNot Nothing Then
-                    sop.AddAttribute("selected", "selected")
+                If selectedOption IsNot Nothing Then
+                    selectedOption.AddAttribute("selected", "selected")
                 End If
             End If
 
         End If
 
-        Return {select1}
+        Return {selectElement}
     End Function
 
 

@@ -34,7 +34,7 @@ Public Module Constants
                                    New XAttribute(XName.Get("integrity"), "sha512-dTfge/zgoMYpP7QbHy4gWMEGsbsdZeCXz7irItjcC3sPUFtf0kuFbDz/ixG7ArTxmDjLXDmezHubeNikyKGVyQ=="),
                                    New XAttribute(XName.Get("crossorigin"), "anonymous"))
 
-        Dim cssFile2 = New XElement(XName.Get("link"),
+        Dim themeCssFile = New XElement(XName.Get("link"),
                          New XAttribute(XName.Get("rel"), "stylesheet"),
                          New XAttribute(XName.Get("href"), "https://maxcdn.bootstrapcdn.com/bootstrap/3.3.5/css/bootstrap-theme.min.css"),
                          New XAttribute(XName.Get("integrity"), "sha384-aUGj/X2zp5rLCbBxumKTCw2Z50WgIr1vs/PFN4praOTvYXWlVyh2UtNUU0KAUhAX"),
@@ -87,7 +87,7 @@ Public Module Constants
             ' The base Bootstrap CSS is added before its theme and the plugin styles, so the later
             ' sheets override it.
             result.Add(cssFile)
-            result.Add(cssFile2)
+            result.Add(themeCssFile)
             result.Add(aa_chartsCss)
             result.Add(dropDownCss)
             result.Add(dataTablesBfCss)
