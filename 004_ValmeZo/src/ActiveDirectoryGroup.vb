@@ -211,7 +211,7 @@ Public Class ActiveDirectoryGroup
 
 	Private Property GroupTypeName As String Implements IActiveDirectoryGroup.GroupType
 		Get
-			Return CType(Me, ActiveDirectoryGroup).GroupType.ToString
+			Return Me.GroupType.ToString
 		End Get
 		Set(value As String)
 			Throw New NotImplementedException

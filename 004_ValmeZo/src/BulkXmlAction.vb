@@ -59,7 +59,7 @@ Public Class BulkXmlAction
                 Dim targetTableName = Me.TablePrefix & " " & t.TableName
                 ' The prefix is joined with a space and then trimmed. With no prefix, " Clientes"
                 ' becomes "Clientes"; prefix "X" gives "X Clientes", bracketed when needed.
-                Dim fullTableName = $"{CStr(Me.TargetSchema).EncorchetaSiToca}.{targetTableName.Trim.EncorchetaSiToca}"
+                Dim fullTableName = $"{Me.TargetSchema.EncorchetaSiToca}.{targetTableName.Trim.EncorchetaSiToca}"
                 Dim bc = New BulkDataTableAction With {
                           .Data = t,
                           .CleanMode = Me.CleanMode,
