@@ -29,24 +29,20 @@ Partial Public Class ApiService
         Return GetJson(New ApiRequest(path, user))
     End Function
     Public Function [Get](path As String, Optional user As AuthenticatedUser = Nothing, Optional filter As Object = Nothing) As Object
-        Dim Req = New ApiRequest(path) With {.User = User, .Filter = Filter}
-        Return [Get](Req)
+        Return [Get](New ApiRequest(path) With {.User = User, .Filter = Filter})
     End Function
     Public Sub DeleteIfExists(path As String, Optional user As AuthenticatedUser = Nothing)
         If Not Exists(path, user) Then Return
         Delete(path, user)
     End Sub
     Public Function Delete(path As String, user As AuthenticatedUser) As String
-        Dim Request = New ApiRequest(path) With {.Method = HttpMethod.Delete, .User = user}
-        Return ExecuteVerb(Request)
+        Return ExecuteVerb(New ApiRequest(path) With {.Method = HttpMethod.Delete, .User = user})
     End Function
     Public Function Post(Of T)(path As String, obj As T, user As AuthenticatedUser) As String
-        Dim Request = New ApiRequest(path) With {.Method = HttpMethod.Post, .Body = obj.JsonSerialize, .User = user}
-        Return ExecuteVerb(Request)
+        Return ExecuteVerb(New ApiRequest(path) With {.Method = HttpMethod.Post, .Body = obj.JsonSerialize, .User = user})
     End Function
     Public Function Put(Of T)(path As String, obj As T, user As AuthenticatedUser) As String
-        Dim Request = New ApiRequest(path) With {.Method = HttpMethod.Put, .Body = obj.JsonSerialize, .User = user}
-        Return ExecuteVerb(Request)
+        Return ExecuteVerb(New ApiRequest(path) With {.Method = HttpMethod.Put, .Body = obj.JsonSerialize, .User = user})
     End Function
     Public Function ExecuteVerb(req As ApiRequest) As String
         Dim Path = req.Path
@@ -79,8 +75,7 @@ Partial Public Class ApiService
         Return ApiContext.Get(Me, req)
     End Function
     Public Function EvaluateSql(path As String, method As HttpMethod, body As String) As String
-        Dim Req = New ApiRequest(path) With {.Method = method, .Body = Body}
-        Return EvaluateSql(Req)
+        Return EvaluateSql(New ApiRequest(path) With {.Method = method, .Body = Body})
     End Function
     Public Function EvaluateSql(req As ApiRequest) As String
         Dim Method = req.Method

@@ -74,8 +74,7 @@ Public Class AuthenticatedUser
     ''' </summary>
     ''' <remarks>El sistema de autorizaciones se emplea para restringir acceso a este usuario a carpetas protegidas.</remarks>
     Public Function AutorizacionEfectiva(file As FileSystemInfo) As IAuthorization
-        Dim aus = file.TryAuthorizations
-        Return AutorizacionEfectiva(aus)
+        Return AutorizacionEfectiva(file.TryAuthorizations)
     End Function
     ''' <summary>
     ''' Permiso efectivo que el usuario tiene sobre la ubicación especificadas como parámetro.
@@ -83,8 +82,7 @@ Public Class AuthenticatedUser
     ''' <remarks>El sistema de autorizaciones lleva asociada cada ubicación de un fichero auto-autorizaciones.json que especifica los permisos que usuarios anónimos, autenticados y cada usuario o grupo concreto tiene sobre este elemento y sus descendientes.
     ''' Estas ubicaciones normalmente están restringidas a usuarios de la compañia; sin embargo mediante un parámetro configuramos ubicaciones que son también de acceso para usuarios anónimos en Internet, protegido por un password que deben suministrar en cada solicitud('Website-Key').</remarks>
     Public Function AutorizacionEfectiva(location As ILocation) As IAuthorization
-        Dim aus = location.TryAuthorizations
-        Return AutorizacionEfectiva(aus)
+        Return AutorizacionEfectiva(location.TryAuthorizations)
     End Function
 
     Public Function IsAuthorized(cat As ICommonCatalog) As Boolean

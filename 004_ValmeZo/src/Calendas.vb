@@ -10,8 +10,7 @@ Friend Class Calendas
     Implements ICalendas
 
     Public Function CreateEvent(projectId As String, ev As [Event], token As String) As [Event] Implements ICalendas.CreateEvent
-        Dim Calendas = New CalendasClient(token)
-        Return Calendas.CreateEvent(projectId, ev)
+        Return New CalendasClient(token).CreateEvent(projectId, ev)
     End Function
 
     Public Function UpsertEvent(ev As [Event], token As String) As [Event] Implements ICalendas.UpsertEvent
@@ -21,27 +20,22 @@ Friend Class Calendas
     End Function
 
     Public Function GetPageInfoProjectFromId(token As String, projectId As String) As ProjectInfo Implements ICalendas.GetPageInfoProjectFromId
-        Dim Calendas = New CalendasClient(token)
-        Return Calendas.GetPageInfoProjectFromId(projectId)
+        Return New CalendasClient(token).GetPageInfoProjectFromId(projectId)
     End Function
 
     Public Function GetPageInfoProject(token As String, username As String, shortName As String) As ProjectInfo Implements ICalendas.GetPageInfoProject
-        Dim Calendas = New CalendasClient(token)
-        Return Calendas.GetPageInfoProject(username, shortName)
+        Return New CalendasClient(token).GetPageInfoProject(username, shortName)
     End Function
 
     Public Function ValidateToken(token As String) As String Implements ICalendas.ValidateToken
-        Dim Calendas = New CalendasClient(token)
-        Return Calendas.ValidateToken
+        Return New CalendasClient(token).ValidateToken
     End Function
 
     Public Function DeleteEvent(token As String, ev As [Event]) As JsonMessage Implements ICalendas.DeleteEvent
-        Dim Calendas = New CalendasClient(token)
-        Return Calendas.DeleteEvent(ev)
+        Return New CalendasClient(token).DeleteEvent(ev)
     End Function
 
     Public Function ReadEvent(token As String, projectId As String, eventId As String) As [Event] Implements ICalendas.ReadEvent
-        Dim Calendas = New CalendasClient(token)
-        Return Calendas.ReadEvent(projectId, eventId)
+        Return New CalendasClient(token).ReadEvent(projectId, eventId)
     End Function
 End Class

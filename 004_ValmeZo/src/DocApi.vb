@@ -112,8 +112,7 @@ Public Class ApiData
 
 
     Public Function GetClassDefinition(lang As GeneratorLanguages) As String
-        Dim gen As LanguageGenerator = LanguageGenerator.Create(lang)
-        Return gen.GetClassDefinition(Me)
+        Return LanguageGenerator.Create(lang).GetClassDefinition(Me)
     End Function
 
     Public ReadOnly Property IsEntity As Boolean
