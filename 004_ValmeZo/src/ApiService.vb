@@ -41,9 +41,8 @@ Partial Public Class ApiService
     End Sub
 
     Function AllEntities() As IEnumerable(Of ApiData)
-        Dim R = AllDirectoryDatas() _
+        Return AllDirectoryDatas() _
                     .Where(Function(d) d.IsEntity)
-        Return R
     End Function
 
     Public Function GenerateClientCode(lang As GeneratorLanguages) As String
