@@ -74,7 +74,8 @@ Public Class BulkDbaseDatabaseAction
   Protected Overloads Overrides Function CreateActions() As IEnumerable(Of Common.EngineAction)
     ' The same name is used as the source table and as the target table. With the default
     ' schema, "Clientes" goes to "dbase.Clientes", with neither part bracketed.
-    Return TablesToLoad().Select(Of Common.BulkOdbcTableAction)(Function(ByVal t As String) New ValmeZo.BulkOdbcTableAction(Me, t, $"{TargetSchema}.{t}")).ToList()
+    Dim actions As List(Of ValmeZo.BulkOdbcTableAction) = TablesToLoad().Select(Of Common.BulkOdbcTableAction)(Function(ByVal t As String) New ValmeZo.BulkOdbcTableAction(Me, t, $"{TargetSchema}.{t}")).ToList()
+    Return actions
   End Function
 
   Public ReadOnly Property SourceConnection As Sql.IDataSource Implements IBulkAction.SourceConnection
