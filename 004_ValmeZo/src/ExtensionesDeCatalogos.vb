@@ -86,8 +86,7 @@ Public Module ExtensionesDeCatalogos
     Public Function TranspileSelect(ByVal cat As ICommonCatalog, ByVal sydadexSQL As String) As String
         ' Single throws when the transpiled text yields zero or several statements, so exactly
         ' one statement is accepted.
-        Dim st = sydadexSQL.Transpile(cat.EngineContext).Single
-        Return st
+        Return sydadexSQL.Transpile(cat.EngineContext).Single
     End Function
     ''' <summary>
     ''' Devuelve true si los usuarios anónimos están permitidos (o no restringidos)
@@ -673,8 +672,7 @@ Public Module ExtensionesDeCatalogos
 
     <Runtime.CompilerServices.Extension()> _
     Public Function Transpile(ByVal cat As ICommonCatalog, ByVal sydadexSql As String) As IEnumerable(Of String)
-        Dim res = sydadexSql.Transpile(cat.EngineContext)
-        Return res
+        Return sydadexSql.Transpile(cat.EngineContext)
     End Function
     <Runtime.CompilerServices.Extension()> _
     Public Function TranspileSingle(ByVal cat As ICommonCatalog, ByVal sydadexSql As String) As String

@@ -167,8 +167,7 @@ Public Module ExtensionesDeCmlElement
 	<Runtime.CompilerServices.Extension>
 	Public Function TargetIdAttribute(cml As ICmlElement) As IExpression
 		Dim key = "TargetId"
-		Dim att = cml.Attributes.GetIfExists(key)
-		Return att
+		Return cml.Attributes.GetIfExists(key)
 	End Function
 
 	<Runtime.CompilerServices.Extension>

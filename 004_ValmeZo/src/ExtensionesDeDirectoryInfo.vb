@@ -418,8 +418,7 @@ Public Module ExtensionesDeDirectoryInfo
     ' counting as inside C:\a. Example: carpeta C:\a and path C:\A\x\y.txt return "x\y.txt".
     If absoltePath.ToUpperInvariant().StartsWith(ruta1.ToUpperInvariant() + "\") Then
       ' Length + 1 skips the separator, and the path keeps its original casing.
-      Dim rutaFile2 = absoltePath.Substring(ruta1.Length + 1)
-      Return rutaFile2
+      Return absoltePath.Substring(ruta1.Length + 1)
     End If
     Return String.Empty
   End Function
@@ -650,8 +649,7 @@ Public Module ExtensionesDeDirectoryInfo
   <Runtime.CompilerServices.Extension()>
   Public Function CreateTempDirectory(dir As DirectoryInfo) As DirectoryInfo
     ' The "temp-" prefix plus CreateGuid(12) gives a random folder name under dir.
-    Dim tmp = "temp-" + Maths.CreateGuid(12)
-    Return dir.CombineExistingDirectory(tmp)
+    Return dir.CombineExistingDirectory("temp-" + Maths.CreateGuid(12))
   End Function
 
   <Runtime.CompilerServices.Extension()>
