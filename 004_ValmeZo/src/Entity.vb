@@ -317,16 +317,16 @@ Public MustInherit Class Entity : Implements IEntity
             Dim database = Me.Parent.Database
             Dim codeProperty As PropertyInfo = Me.EntityType.CodeProperty
             Dim leftToCompleteString = $"select zeroifnull(max(if(isnumeric({codeProperty.Name})=1,cast({codeProperty.Name} as integer)))) from {TableName} where {SibilingsFilter}"
-            Dim tn As Integer = database.ExecuteQuery(leftToCompleteString).FirstCellOrDefault()
+            Dim maxCode As Integer = database.ExecuteQuery(leftToCompleteString).FirstCellOrDefault()
 
             For Each Sibiling In database.Entities
                 ' Parent is compared by reference, not by key.
                 If Sibiling.GetType() Is Me.GetType() AndAlso Sibiling.Parent Is Me.Parent Then
                     Dim sibilingCode As Integer = codeProperty.GetValue(Sibiling).ToString().TryToInt()
-                    If sibilingCode > tn Then tn = sibilingCode
+                    If sibilingCode > maxCode Then maxCode = sibilingCode
                 End If
             Next
-            Return (tn + 1).ToString("0000")
+            Return (maxCode + 1).ToString("0000")
         End Get
     End Property
 

@@ -498,8 +498,8 @@ Public Module ExtensionesDeDataSource
         ' DB_ID is queried over a connection with no default database, so the check still works
         ' when the named database does not exist. DB_ID returns NULL for an unknown name, which
         ' arrives here as DBNull.Value.
-        Dim x = ds.CloneWithoutDefaultDatabase.ExecuteScalar(Of Object)($"SELECT DB_ID({name.CronoSerialize});")
-        Return x IsNot DBNull.Value
+        Dim dbId = ds.CloneWithoutDefaultDatabase.ExecuteScalar(Of Object)($"SELECT DB_ID({name.CronoSerialize});")
+        Return dbId IsNot DBNull.Value
     End Function
 
     <Runtime.CompilerServices.Extension>

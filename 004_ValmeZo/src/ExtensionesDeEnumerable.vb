@@ -205,9 +205,9 @@ Public Module ExtensionesDeEnumerable
   Public Function SingleIfOnlyOne(Of T)(enumeration As IEnumerable(Of T)) As T
     ' Take(2) reads at most two items, which is enough to tell one from many. Both an empty
     ' sequence and two or more items give Nothing.
-    Dim idL = enumeration.Take(2).Select(Function(i) i).ToList
-    If idL.Count = 1 Then
-      Return idL.Single
+    Dim firstTwo = enumeration.Take(2).Select(Function(i) i).ToList
+    If firstTwo.Count = 1 Then
+      Return firstTwo.Single
     Else
       Return Nothing
     End If

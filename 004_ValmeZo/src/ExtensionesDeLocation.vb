@@ -160,8 +160,8 @@ Public Module ExtensionesDeLocation
     <Extension()>
     Public Function TryAuthorizations(location As ILocation) As IEnumerable(Of IAuthorization)
         ' On any failure this returns a single DefaultDeny entry rather than an empty list.
-        Dim nada = New List(Of IAuthorization)({AuthenticatedUser.DefaultDeny})
-        Return [Try](Of List(Of IAuthorization))(Function() location.Authorizations.ToList, nada)
+        Dim defaultDeny = New List(Of IAuthorization)({AuthenticatedUser.DefaultDeny})
+        Return [Try](Of List(Of IAuthorization))(Function() location.Authorizations.ToList, defaultDeny)
     End Function
 
     <Extension()> Public Function OwnAuthorizations(location As ILocation) As IEnumerable(Of IAuthorization)

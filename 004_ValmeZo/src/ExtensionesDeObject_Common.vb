@@ -187,17 +187,17 @@ Public Module ExtensionesDeObject_Common
         ' Any other non-string is written as indented JSON.
         If Not GetType(T) Is GetType(String) Then Return JsonSerialize(value)
 
-        Dim temp As String = DirectCast(CType(value, Object), String)
+        Dim text As String = DirectCast(CType(value, Object), String)
         ' Flattened to one line before the quoting rules are applied.
-        temp = temp.EnUnaLinea
+        text = text.EnUnaLinea
         ' All-digit text is quoted so that YAML reads "0123" as a string, not the number 123.
-        If temp.AreAllDigits Then Return temp.EntrecomillaDoble
-        If temp.AreAllLettersOrDigits Then Return temp
-        If Not temp.Contains("""") Then Return temp.EntrecomillaDoble
-        If Not temp.Contains("'") Then Return temp.EntrecomillaSimple
+        If text.AreAllDigits Then Return text.EntrecomillaDoble
+        If text.AreAllLettersOrDigits Then Return text
+        If Not text.Contains("""") Then Return text.EntrecomillaDoble
+        If Not text.Contains("'") Then Return text.EntrecomillaSimple
         ' When both quote kinds appear, double quotes become single ones, which changes the text:
         ' a"b'c is written as "a'b'c".
-        Return temp.Replace("""", "'").EntrecomillaDoble
+        Return text.Replace("""", "'").EntrecomillaDoble
     End Function
 
     <Extension>

@@ -17,11 +17,11 @@ Public Module ExtensionesDeStatement
     <System.Runtime.CompilerServices.Extension>
     Public Function ReferencedTables(load As IEtlStatement) As IEnumerable(Of String)
         If load Is Nothing Then Return {}
-        Dim tt = load.TargetTable?.FullName
-        Dim ii = load?.Identifiers()
+        Dim targetTableName = load.TargetTable?.FullName
+        Dim identifiers = load?.Identifiers()
         ' The load's own target table is left out, so only other identifiers remain, distinct and
         ' sorted.
-        Return ii.EmptyIfNull.Select(Function(i) i.FullName).Distinct.ExceptOne(tt).Ordered
+        Return identifiers.EmptyIfNull.Select(Function(i) i.FullName).Distinct.ExceptOne(targetTableName).Ordered
     End Function
 
 End Module
