@@ -20,9 +20,9 @@ Public Module ExtensionesDeStatusCode
         ' 401 gets formatted text, 404 and 500 fixed HTML pages, other codes their number and name
         ' as text.
         Select Case code
-            Case 401 : Return String.Format(Language.Literals.ErrorParameterParameter, code, msg).ToTextResponse(status)
-            Case 404 : Return CommonResources.Response404.ToHtmlResponseMessage(status)
-            Case 500 : Return CommonResources.Response500.ToHtmlResponseMessage(status)
+            Case HttpStatusCode.Unauthorized : Return String.Format(Language.Literals.ErrorParameterParameter, code, msg).ToTextResponse(status)
+            Case HttpStatusCode.NotFound : Return CommonResources.Response404.ToHtmlResponseMessage(status)
+            Case HttpStatusCode.InternalServerError : Return CommonResources.Response500.ToHtmlResponseMessage(status)
             Case Else : Return status.NumberAndText().ToTextResponse(status)
         End Select
     End Function
