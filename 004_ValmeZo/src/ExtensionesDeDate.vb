@@ -122,7 +122,7 @@ Public Module ExtensionesDeDate
     ''' <returns></returns>
     <Runtime.CompilerServices.Extension>
     Public Function IsDateWithTime(value As Date) As Boolean
-        Dim zerohours = New TimeSpan(0, 0, 0)
+        Dim zerohours = TimeSpan.Zero
         If value.TimeOfDay <> zerohours Then Return True
         If value.Millisecond <> 0 Then Return True
         Return False

@@ -107,7 +107,7 @@ Public Module ExtensionesDeSydadexXml
     Public Function ReadExpressionDictionaryHeader(header As String, Optional localizator As Object = Nothing) As ExpressionDictionary
         If header Is Nothing Then Return Nothing
         Dim dic As New ExpressionDictionary
-        For Each rawLine In header.Split({ChrW(13), ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
+        For Each rawLine In header.Split({ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
             Dim line = rawLine.Trim
             If line.Length = 0 OrElse line.StartsWith("#") OrElse line = "---" Then Continue For
             Dim eq = line.IndexOf("="c)
