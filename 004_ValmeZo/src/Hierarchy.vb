@@ -89,7 +89,7 @@ Public Class Hierarchy
         If levels.Count() = 0 Then Return
         Dim column = levels.First()
         Dim colAlias = column.AliasInterno
-        Dim distinct As IEnumerable(Of Object) = DirectCast(rows.DistinctValues(colAlias), List(Of Object)).Ordered()
+        Dim distinct As IEnumerable(Of Object) = rows.DistinctValues(colAlias).Ordered()
 
         If column.BusinessItem()?.LovOrderBy IsNot Nothing AndAlso column.ListOfValues() IsNot Nothing Then
             Dim lov As List(Of Object) = column.ListOfValues()
@@ -104,7 +104,7 @@ Public Class Hierarchy
             Dim matches = rows.Where(Function(r) r(colAlias).Equals(distinctValue)).ToList()
             Dim node = New HierarchyItem(Me) With {
                 .Name = distinctValue,
-                .Items = DirectCast(CreateBalancedHierarchy(matches, levels.Skip(1)).ToList().NullIfEmpty(), List(Of HierarchyItem))
+                .Items = CreateBalancedHierarchy(matches, levels.Skip(1)).ToList().NullIfEmpty()
             }
             ' Only leaves hold rows. NullIfEmpty leaves Items as Nothing when no deeper level
             ' produced nodes.

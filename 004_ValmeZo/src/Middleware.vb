@@ -105,7 +105,7 @@ Public Class JsonExceptionMessage
         Me.Error = code.NumberAndText
 
         Me.Method = If(req Is Nothing, Nothing, req.Method.ToString)
-        Me.Path = If(req Is Nothing, Nothing, CType(req.Path.ToString, String).TrimStartingSlash)
+        Me.Path = If(req Is Nothing, Nothing, req.Path.ToString.TrimStartingSlash)
 
         ex = If(ex Is Nothing, Nothing, ex.RelevantException)
         Me.Exception = If(ex Is Nothing, Nothing, ex.GetType.FullName)

@@ -107,7 +107,7 @@ Partial Public Class SydadexExpression
     Public ReadOnly Property IsSelectAll As Boolean
         Get
             If TypeOf Me.Value Is IExpression Then
-                Return DirectCast(Me.Cast(Of IExpression), IExpression).IsSelectAll
+                Return Me.Cast(Of IExpression).IsSelectAll
             Else
                 ' Reference comparison with the SelectAll.Value instance.
                 Return Me.Value Is Sydadex.Sql.SelectAll.Value
