@@ -28,8 +28,7 @@ Public MustInherit Class LanguageGenerator
     Public Shared Function Create(Lang As GeneratorLanguages) As LanguageGenerator
         Dim ActualType = GetType(LanguageGenerator).ConcreteTypeWithMark(Lang)
         If ActualType Is Nothing Then Throw New NotImplementedException
-        Dim R = ActualType.Create(Nothing)
-        Return R
+        Return ActualType.Create(Nothing)
     End Function
 
     Public MustOverride Function GetClassDefinition(t As Type) As String

@@ -25,8 +25,7 @@ Friend Class ResourceBuilder
     Public Function Entries() As IEnumerable(Of ResourceEntry)
         ' Without the manifest the list is empty, so CopyTo writes nothing.
         If Me.ResourcesNames.Contains(ResourcesEntriesName) Then
-            Dim s = Me.ReadResource(ResourcesEntriesName).ReadString
-            Return s.SydadexDeserializeList(Of ResourceEntry)
+            Return Me.ReadResource(ResourcesEntriesName).ReadString.SydadexDeserializeList(Of ResourceEntry)
         End If
         Return {}
     End Function
@@ -49,8 +48,7 @@ Friend Class ResourceBuilder
     Private Function ResourceReader() As ResourceReader
         ' Uses the "<assembly name>.g.resources" naming for compiled resources.
         Dim resource = $"{Me.Assembly.GetName.Name}.g.resources"
-        Dim strm = Me.Assembly.GetManifestResourceStream(resource)
-        Return New ResourceReader(strm)
+        Return New ResourceReader(Me.Assembly.GetManifestResourceStream(resource))
     End Function
 
     Public Function ReadResource(ByVal resourceName As String) As MemoryStream

@@ -257,8 +257,7 @@ Public Class RouteFile
     End Function
 
     Public Function GetResponse(req As ServerRequest, Optional dic As StringDictionary(Of String) = Nothing) As Net.Http.HttpResponseMessage
-        Dim resp = GetRouteResponse(req, dic)
-        Return resp?.ResponseMessage
+        Return GetRouteResponse(req, dic)?.ResponseMessage
     End Function
 
     Public Overrides Function ToString() As String

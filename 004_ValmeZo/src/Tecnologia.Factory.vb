@@ -80,8 +80,7 @@ Public MustInherit Class Tecnologia
         Dim numericPrecision As Integer = ObjectoATypeProvider(esquemaRow(SchemaNumericPrecision))
         Dim numericScale As Integer = ObjectoATypeProvider(esquemaRow(SchemaNumericScale))
 
-        Dim sql = ExtensionesDeString.FullSqlType(typeName, SqlDbType, columnSize, numericPrecision, numericScale)
-        Return sql
+        Return ExtensionesDeString.FullSqlType(typeName, SqlDbType, columnSize, numericPrecision, numericScale)
     End Function
 
 End Class

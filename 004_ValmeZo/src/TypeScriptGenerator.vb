@@ -102,8 +102,7 @@ Partial Public Class TypeScriptGenerator
             Return "any"
         ElseIf t.IsNullableType Then
             ' Integer? gives "number | null".
-            Dim x = t.GetGenericArguments.Single
-            Return Nullable(GetLanguageType(x))
+            Return Nullable(GetLanguageType(t.GetGenericArguments.Single))
         ElseIf t.IsNumericType Then
             Return "number"
         ElseIf t.Implements(Of IDictionary)() Then
