@@ -7,7 +7,7 @@ Public Class Message
     ''' <summary>
     ''' The text shown to the user.
     ''' </summary>
-    Public Property evc As String
+    Public Property Text As String
 
     Public Property MessageType As MessageType
 
@@ -32,7 +32,7 @@ Public Class Message
     Public Property MostrarNo As Boolean = True
 
     Public Sub New(msg As String, type As MessageType, Optional cancelable As Boolean = False, Optional mostrarNo As Boolean = True)
-        Me.evc = msg
+        Me.Text = msg
         Me.MessageType = type
         Me.Cancelable = cancelable
         Me.MostrarNo = mostrarNo
@@ -61,7 +61,7 @@ Public Class Message
     Public ReadOnly Property FullMessage As String
         Get
             Dim parts As New List(Of String)
-            If Not String.IsNullOrWhiteSpace(evc) Then parts.Add(evc.Trim)
+            If Not String.IsNullOrWhiteSpace(Text) Then parts.Add(Text.Trim)
             If Excepcion IsNot Nothing Then
                 Dim exMessage = Excepcion.EfectiveMessage?.Trim
                 If Not String.IsNullOrEmpty(exMessage) AndAlso Not parts.Contains(exMessage) Then parts.Add(exMessage)

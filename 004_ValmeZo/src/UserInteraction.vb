@@ -20,7 +20,8 @@ Public MustInherit Class UserInteraction
         If MessageBox Is Nothing Then
             ' With no box, warnings and errors become a CronoException, so they fail a test. Info
             ' is traced only while testing and dropped otherwise.
-            If msg.MessageType <> MessageType.Info Then Throw New CronoException(msg.evc, msg.Excepcion, False) Else If CurrentDomain.IsTesting Then Trace.WriteLine(msg.evc, msg.MessageType.ToString)
+            If msg.MessageType <> MessageType.Info Then Throw New CronoException(msg.Text, msg.Excepcion, False) _
+                Else If CurrentDomain.IsTesting Then Trace.WriteLine(msg.Text, msg.MessageType.ToString)
         Else
             MessageBox.Message(msg)
         End If
@@ -29,8 +30,7 @@ Public MustInherit Class UserInteraction
     Private Shared Function Question(msg As Message) As QuestionResult
         ' A question has no default answer, so without a box it always throws, in tests too.
         If MessageBox Is Nothing Then Throw New CronoException(Language.Literals.MessageOutputNotSet)
-        Dim qr As QuestionResult = MessageBox.Question(msg)
-        Return qr
+        Return MessageBox.Question(msg)
     End Function
 
     Public Shared Function BoxCancelable(msg As String) As Boolean
