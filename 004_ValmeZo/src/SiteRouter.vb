@@ -204,13 +204,13 @@ Public Class SiteRouter
         End If
 
         Dim AbsolutePath As String = Req_RequestedUri.GetAbsolutePath
-        Dim Tup = Me.TupleMatch(AbsolutePath)
-        Dim Pf = Tup?.Item1
-        Dim Ps = Tup?.Item2
+        Dim Matched = Me.TupleMatch(AbsolutePath)
+        Dim Route = Matched?.Item1
+        Dim Parameters = Matched?.Item2
 
         ' On a miss, the cached routes are dropped and the lookup runs once more, so new or
         ' changed files are found. retry:=False stops any further recursion.
-        If Pf Is Nothing And retry Then
+        If Route Is Nothing And retry Then
 
             _Routes = Nothing
 
@@ -218,7 +218,7 @@ Public Class SiteRouter
 
         End If
 
-        If Pf Is Nothing Then
+        If Route Is Nothing Then
 
             Return HttpStatusCode.NotFound.ToHttpResponseMessage(Nothing)
 
@@ -226,12 +226,12 @@ Public Class SiteRouter
 
         ' Authorization is checked only after a route matches. CurrentServer and AuthorizationTime
         ' are set only when access is granted.
-        If Me.IsAuthorized(Pf, Req_CurrentUser) Then
+        If Me.IsAuthorized(Route, Req_CurrentUser) Then
 
             req.CurrentServer = Me
             req.AuthorizationTime = Date.Now
 
-            Return Pf.GetResponse(req, Ps)
+            Return Route.GetResponse(req, Parameters)
 
         Else
 
@@ -242,21 +242,22 @@ Public Class SiteRouter
     End Function
 
     Public Function IsAuthorized(path As String, user As AuthenticatedUser) As Boolean
-        Dim Tup = Me.TupleMatch(path)
-        Dim Pf = Tup?.Item1
-        If Pf Is Nothing Then Return False
-        Return Me.IsAuthorized(Pf, user)
+        Dim Matched = Me.TupleMatch(path)
+        Dim Route = Matched?.Item1
+        If Route Is Nothing Then Return False
+        Return Me.IsAuthorized(Route, user)
     End Function
 
     Friend Function TupleMatch(path As String) As Tuple(Of RouteFile, StringDictionary(Of String))
 
         ' Routes whose file has changed are skipped. A lookup that finds only stale routes returns
         ' Nothing, which triggers the reload in GetResponse.
-        Dim Dics = Me.Routes.EmptyIfNull.[Select](Function(route) New With {.route = route, .dic = route.MatchDictionary(path)}).Where(Function(a) a.dic IsNot Nothing AndAlso a.route.FileHasChanged = False)
-        Dim Pf = Dics.[Select](Function(a) New Tuple(Of RouteFile, StringDictionary(Of String))(a.route, a.dic)).FirstOrDefault
-        If Pf Is Nothing Then Return Nothing
-        If Pf.Item1.FileHasChanged Then Return Nothing 'Muy pocas veces hay que buscarlo
-        Return Pf
+        Dim Matches = Me.Routes.EmptyIfNull.[Select](Function(route) New With {.route = route, .dic = route.MatchDictionary(path)}).Where(
+            Function(a) a.dic IsNot Nothing AndAlso a.route.FileHasChanged = False)
+        Dim Matched = Matches.[Select](Function(a) New Tuple(Of RouteFile, StringDictionary(Of String))(a.route, a.dic)).FirstOrDefault
+        If Matched Is Nothing Then Return Nothing
+        If Matched.Item1.FileHasChanged Then Return Nothing 'Muy pocas veces hay que buscarlo
+        Return Matched
 
     End Function
 
@@ -301,9 +302,8 @@ Public Class SiteRouter
         ' A normal route exists just by matching. A resource directory route exists only if the
         ' requested file is actually inside that directory.
         If Not Ruta.IsResourcesDirectory Then Return True
-        Dim Enc As New CmlResourceHttpContentCreator(Ruta.Handler.Directory, Ruta.Route)
-        Dim rp = Enc.File(path)
-        Return rp.Exists
+        Dim Creator As New CmlResourceHttpContentCreator(Ruta.Handler.Directory, Ruta.Route)
+        Return Creator.File(path).Exists
 
     End Function
 
