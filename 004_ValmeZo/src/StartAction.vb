@@ -36,16 +36,16 @@ Public Class StartAction
             p.Start()
             ' Standard error is drained meanwhile: a full error pipe would stall the program.
             Dim stdErr = p.StandardError.ReadToEndAsync()
-            Dim error1 = p.StandardOutput.ReadToEnd()
-            Dim error2 = stdErr.Result
+            Dim output = p.StandardOutput.ReadToEnd()
+            Dim errorText = stdErr.Result
 
             p.WaitForExit()
             ' The exit code is never checked; only standard error text decides failure.
-            If Not String.IsNullOrEmpty(error2) Then
-                Throw New SydadexException(error2)
+            If Not String.IsNullOrEmpty(errorText) Then
+                Throw New SydadexException(errorText)
             End If
 
-            Logger.WriteLine(error1)
+            Logger.WriteLine(output)
 
         End Using
         Logger.WriteLine(Literals.Executed)
