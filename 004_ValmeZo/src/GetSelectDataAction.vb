@@ -12,10 +12,10 @@ Public Class GetSelectDataAction : Inherits EngineAction
     ''' <summary>
     ''' The description is only what ToString returns; it defaults to "SELECT DATA".
     ''' </summary>
-    Public Sub New(catalog As ICommonCatalog, cronoSql As String, Optional descriptino As String = "SELECT DATA")
+    Public Sub New(catalog As ICommonCatalog, cronoSql As String, Optional description As String = "SELECT DATA")
         Me.Catalog = catalog
         CronoSqlCode = cronoSql
-        Me.Description = descriptino
+        Me.Description = description
     End Sub
     ''' <summary>
     ''' Reads the query through the catalog, so its dialect, server endpoints and authorization

@@ -32,11 +32,11 @@ Public Class LogDatabase
     Public ReadOnly Property Status As String
         Get
             Dim Conn As IDataSource = Connection
-            Dim Tmp As String = Conn?.ConnectionError
+            Dim ConnectionError As String = Conn?.ConnectionError
             ' A connection error is reported before any structure check. The structure check reads
             ' from the database.
             If Not ReferenceEquals(Conn, Nothing) Then
-                If Not Tmp.IsNullOrEmpty Then Return Tmp
+                If Not ConnectionError.IsNullOrEmpty Then Return ConnectionError
                 If IsDataModelUpdated Then
                     Return Literals.TheLogDatabaseIsAccessibleAndHasTheCorrectStructure
                 Else

@@ -64,14 +64,14 @@ Public Class ReleaseItem
 
     Public Sub UnzipNugetInto(dir As DirectoryInfo)
 
-        Dim nupgk = NugetFileUrl.DownloadInTempDirectory
+        Dim nupkg = NugetFileUrl.DownloadInTempDirectory
 
-        If Not HashMatches(nupgk) Then
-            nupgk.Delete()
-            Throw New InvalidDataException($"El paquete descargado {nupgk.Name} no coincide con el hash esperado.")
+        If Not HashMatches(nupkg) Then
+            nupkg.Delete()
+            Throw New InvalidDataException($"El paquete descargado {nupkg.Name} no coincide con el hash esperado.")
         End If
 
-        nupgk.UnzipNugetTo(dir, Nothing)
+        nupkg.UnzipNugetTo(dir, Nothing)
 
     End Sub
 

@@ -19,14 +19,14 @@ Public Class RestoreDatabaseWithReplaceAction
         Dim bak = GetDatabaseBakFile(engine)
         ' The restore runs over a connection with no default database, so this session is not
         ' itself using the database being replaced.
-        Dim target2 = Target.CloneWithoutDefaultDatabase
+        Dim targetWithoutDatabase = Target.CloneWithoutDefaultDatabase
         Dim restoreCommand = RestoreCronoSqlCommand(bak)
         Logger.WriteLine(SQL)
         ' Other sessions are dropped first because SQL Server will not restore over a database
         ' that is in use.
-        Execute(New DisconnectEveryoneAction With {.Connection = target2, .DatabaseName = Target.DbName}, engine)
+        Execute(New DisconnectEveryoneAction With {.Connection = targetWithoutDatabase, .DatabaseName = Target.DbName}, engine)
         Logger.WriteLine(Language.Literals.RestoringDatabase)
-        ExecuteNonQuery(target2, CStr(restoreCommand), engine)
+        ExecuteNonQuery(targetWithoutDatabase, CStr(restoreCommand), engine)
         Logger.WriteLine(Language.Literals.DatabaseRestorationHasBeenCompleted)
     End Sub
 

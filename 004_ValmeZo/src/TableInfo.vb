@@ -274,11 +274,11 @@ Partial Public Class TableInfo
                     ' A missing column is added with its type, nullability and optional
                     ' default.
                     If tablacol Is Nothing Then
-                        Dim defx As New List(Of String)({c.TypeNullableDefinition})
+                        Dim newColumnDefinition As New List(Of String)({c.TypeNullableDefinition})
                         If c.DefaultValue IsNot Nothing Then
-                            defx.Add($"DEFAULT {c.DefaultValue }".NoTranslate)
+                            newColumnDefinition.Add($"DEFAULT {c.DefaultValue }".NoTranslate)
                         End If
-                        sb.AppendLine($"ALTER TABLE {tbl.FullName } ADD {defx.JoinSpace}")
+                        sb.AppendLine($"ALTER TABLE {tbl.FullName } ADD {newColumnDefinition.JoinSpace}")
 
                     ElseIf tablacol.NeedsAlteration(Me, c) Then
                         ' SQL Server rejects ALTER COLUMN while an index or a default
@@ -287,14 +287,14 @@ Partial Public Class TableInfo
                         If defIndx IsNot Nothing Then
                             sb.AppendLine(defIndx.DropSql)
                         End If
-                        Dim defy As New List(Of String)({c.TypeNullableDefinition})
+                        Dim alteredColumnDefinition As New List(Of String)({c.TypeNullableDefinition})
 
                         If tablacol.DefaultConstraintName IsNot Nothing Then
                             sb.AppendLine($"ALTER TABLE {tbl.FullName } DROP CONSTRAINT [{tablacol.DefaultConstraintName }]")
                         End If
 
                         If c.UniqueIndexType IsNot Nothing Then
-                            defy.Add(c.UniqueIndexType)
+                            alteredColumnDefinition.Add(c.UniqueIndexType)
                         End If
 
                         If c.IsFK Then
@@ -306,9 +306,9 @@ Partial Public Class TableInfo
                                 sb.AppendLine($"ALTER TABLE {tbl.FullName } DROP CONSTRAINT [{fkname }]")
                             End If
 
-                            defy.Add(c.ForeignKey.CronoSQL())
+                            alteredColumnDefinition.Add(c.ForeignKey.CronoSQL())
                         End If
-                        sb.AppendLine($"ALTER TABLE {tbl.FullName } ALTER COLUMN {defy.JoinSpace}")
+                        sb.AppendLine($"ALTER TABLE {tbl.FullName } ALTER COLUMN {alteredColumnDefinition.JoinSpace}")
                         If c.DefaultValue IsNot Nothing Then
                             ' The default dropped above is re-created after the column has its
                             ' new type.

@@ -35,21 +35,21 @@ Public Class TopFilter
 		p.Add($"TOP {Limit}".NoTranslate)
 		If IsPercent Then p.Add("PERCENT".NoTranslate)
 
-		Dim p2 As New List(Of String)
+		Dim overParts As New List(Of String)
 		If GroupBy.IsNotNullOrEmpty Then
 			Dim grouplist = (From colName As String In GroupBy.EmptyIfNull Select colName.EncorchetaSiToca).ToList
-			p2.Add($"PARTITION BY {grouplist.JoinComma}".NoTranslate)
+			overParts.Add($"PARTITION BY {grouplist.JoinComma}".NoTranslate)
 		End If
 		If OrderBy.IsNotNullOrEmpty Then
 			Dim orderBylist = (From colMode As IColumnOrder In OrderBy.EmptyIfNull Select OrderByClause(colMode.ColumnName, colMode.OrderMode)).ToList
-			p2.Add($"ORDER BY {orderBylist.JoinComma}".NoTranslate)
+			overParts.Add($"ORDER BY {orderBylist.JoinComma}".NoTranslate)
 		End If
 
-		If p2.IsNotEmpty Then
+		If overParts.IsNotEmpty Then
 			' OVER is added only when there is a partition or an order. For example, Limit 10,
 			' IsPercent, one GroupBy column and one descending OrderBy column give "TOP 10 PERCENT
 			' OVER (PARTITION BY g ORDER BY o DESC)".
-			p.Add($"OVER ({p2.JoinSpace})".NoTranslate)
+			p.Add($"OVER ({overParts.JoinSpace})".NoTranslate)
 		End If
 		Return p.JoinSpace
 	End Function

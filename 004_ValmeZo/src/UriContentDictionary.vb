@@ -25,8 +25,8 @@ Public Class UriContentDictionary
     End Function
 
     Public Sub Remove(key As Uri)
-        Dim tt As Tuple(Of Date, Object) = Nothing
-        Me.Dictionary.TryRemove(key, tt)
+        Dim removed As Tuple(Of Date, Object) = Nothing
+        Me.Dictionary.TryRemove(key, removed)
     End Sub
 
 End Class

@@ -54,44 +54,44 @@ Public Class VisualBasicGenerator
 		s.AppendLine()
 		' Null Items produce a class with no properties.
 		For Each dt As ApiData In If(data.Items, Array.Empty(Of ApiData)()).EmptyIfNull()
-			Dim nt As String = Nothing
+			Dim propertyType As String = Nothing
 			'File
 			If dt.IsDirectory = False Then
-				nt = GetTypeName(dt)
+				propertyType = GetTypeName(dt)
 			Else
 
 				'Involucre scalar arrays
 				If dt.DirectoryKind = ApiDirectoryKind.Scalar Then
 					' A scalar array is typed from its first item; First() throws when the
 					' directory has no items.
-					nt = GetTypeName(dt.ActualItems.First())
+					propertyType = GetTypeName(dt.ActualItems.First())
 				ElseIf dt.DirectoryKind = ApiDirectoryKind.Array OrElse dt.DirectoryKind = ApiDirectoryKind.Dictionary Then
-					nt = GetTypeName(dt)
+					propertyType = GetTypeName(dt)
 				Else
 					'Object arrays or simple reference to others entities
 					If dt.ReferencedEntityName Is Nothing = False Then
 						' A referenced entity is used by name and gets no nested class.
-						nt = dt.ReferencedEntityName
+						propertyType = dt.ReferencedEntityName
 
 						If dt.DirectoryKind = ApiDirectoryKind.ObjectArray Then
-							nt = ArrayType(nt)
+							propertyType = ArrayType(propertyType)
 						End If
 					Else
 						'New class
-						nt = String.Format("{0}_{1}", name, dt.Name)
+						propertyType = String.Format("{0}_{1}", name, dt.Name)
 						' Recursing before this class is pushed keeps the nested classes below
 						' their owner on the stack.
-						AddClassesDefinition(dt, nt, stack)
+						AddClassesDefinition(dt, propertyType, stack)
 
 						If dt.DirectoryKind = ApiDirectoryKind.ObjectArray Then
-							nt = ArrayType(nt)
+							propertyType = ArrayType(propertyType)
 						End If
 					End If
 				End If
 			End If
 
 			' Only the property name is escaped; the type name is written as is.
-			s.AppendLine(Tab4(String.Format("Property {0} As {1}", ValidName(dt.Name), nt)))
+			s.AppendLine(Tab4(String.Format("Property {0} As {1}", ValidName(dt.Name), propertyType)))
 		Next
 		s.AppendLine()
 		s.AppendLine("End Class")
@@ -165,16 +165,16 @@ Public Class VisualBasicGenerator
 		s.AppendLine(Tab4("End Sub"))
 		s.AppendLine()
 
-		Dim protec As List(Of String) = New List(Of String)()
+		Dim apiFunctions As List(Of String) = New List(Of String)()
 
 		For Each resource As ApiResource In service.AllResources()
 			' One function is generated per allowed HTTP method of each resource.
-			protec.AddRange(resource.AllowedMethods.Select(Function(m) GetAPI(resource, m)))
+			apiFunctions.AddRange(resource.AllowedMethods.Select(Function(m) GetAPI(resource, m)))
 		Next
 
 		' SkipNulls drops the Nothing results for methods that aren't allowed or resources
 		' with no entity name.
-		s.AppendLine(Tab4TalCual(protec.SkipNulls().JoinSpacedLines()))
+		s.AppendLine(Tab4TalCual(apiFunctions.SkipNulls().JoinSpacedLines()))
 		s.AppendLine("End Class")
 		Return s.ToString().TrimEmptyLines()
 	End Function
