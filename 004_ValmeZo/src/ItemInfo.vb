@@ -20,10 +20,10 @@ Public MustInherit Class ItemInfo(Of T)
 
             If row.ContainsColumn(n) Then
 
-                Dim miPropiedadSiguientePaso As Reflection.PropertyInfo = Me.GetType.GetPropertyByName(n)
-                If row.IsNull(n) = False And miPropiedadSiguientePaso IsNot Nothing Then
-                    Dim valor = CreateFrom(miPropiedadSiguientePaso.PropertyType, row.Item(n), Nothing)
-                    miPropiedadSiguientePaso.SetValue(Me, valor)
+                Dim propiedad As Reflection.PropertyInfo = Me.GetType.GetPropertyByName(n)
+                If row.IsNull(n) = False And propiedad IsNot Nothing Then
+                    Dim valor = CreateFrom(propiedad.PropertyType, row.Item(n), Nothing)
+                    propiedad.SetValue(Me, valor)
                 End If
 
             End If
