@@ -69,8 +69,7 @@ Public Class HierarchyItem
 
     Public Function MatchRow(row As DataRow) As Boolean
         If IdValues.IsNullOrEmpty Then Return False
-        Dim colnames = Hierachy.HierarchyColumns
-        Return row.MatchColumns(colnames, IdValues)
+        Return row.MatchColumns(Hierachy.HierarchyColumns, IdValues)
     End Function
 
     Public Function EvaluateTotal(col As QueryColumn)

@@ -101,8 +101,7 @@ Public Class JobAction
 
     sb.AppendLineUnderlined(ValmeZo.Language.Literals.LogInDatabase)
     Try
-      Dim dt = Me.QueryLog.Execute(engine)
-      sb.AppendLine(dt.TableToText)
+      sb.AppendLine(Me.QueryLog.Execute(engine).TableToText)
       sb.AppendLine()
     Catch ex As Exception
       sb.AppendLine(ex.RelevantException().Message)

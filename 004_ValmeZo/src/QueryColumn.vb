@@ -1036,8 +1036,7 @@ Public Class QueryColumn
             ' names. If the table has no such column, the total is Nothing.
             Dim column = rows.First().Table.GetColumnByName(AliasInterno)
             If column IsNot Nothing Then
-                Dim aggr = ActualAggregationFunction
-                Return column.Aggregate(aggr, rows)
+                Return column.Aggregate(ActualAggregationFunction, rows)
             Else
                 Return Nothing
             End If

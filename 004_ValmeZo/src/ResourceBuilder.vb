@@ -33,8 +33,7 @@ Friend Class ResourceBuilder
     Public Sub CopyTo(ByVal dir As DirectoryInfo)
         For Each entry In Me.Entries
             ' Entry paths are relative to dir.
-            Dim fi = dir.Combine(entry.Path)
-            Me.CopyTo(fi, entry)
+            Me.CopyTo(dir.Combine(entry.Path), entry)
         Next
     End Sub
 

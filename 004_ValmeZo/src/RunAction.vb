@@ -31,8 +31,7 @@ Public Class RunAction
     End Function
 
     Protected Overrides Iterator Function CreateActions() As IEnumerable(Of EngineAction)
-        Dim action = File.CronoDeserialize(Of EngineAction)()
-        Yield action
+        Yield File.CronoDeserialize(Of EngineAction)()
     End Function
 
 End Class

@@ -70,8 +70,7 @@ Public MustInherit Class Tecnologia
             SqlDbType = esquemaRow(SchemaProviderType)
         Else
             ' Dataset
-            Dim key As String = "DataType"
-            SqlDbType = TryCast(esquemaRow(key), Type).SqlDbType
+            SqlDbType = TryCast(esquemaRow("DataType"), Type).SqlDbType
             typeName = SqlDbType.ToString.Split(".").Last.ToLowerInvariant
         End If
         If typeName Is Nothing Then typeName = "unkonwnType"

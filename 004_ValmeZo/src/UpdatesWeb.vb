@@ -4,8 +4,7 @@ Public MustInherit Class UpdatesWeb : Implements Sydadex.Sql.IStatic
 
     Public Shared Function GetLastVersionTxt(releaseName As String) As Version
         ' Paths are relative to Uris.UpdateBase, e.g. "releaseName/last.txt".
-        Dim TxtContent As String = ReadString(String.Format("{0}/{1}", releaseName, "last.txt"))
-        Return TxtContent.TryToVersion
+        Return ReadString(String.Format("{0}/{1}", releaseName, "last.txt")).TryToVersion
     End Function
 
     Public Shared Function GetLastReleaseItem(releaseName As String) As ReleaseItem
@@ -22,8 +21,7 @@ Public MustInherit Class UpdatesWeb : Implements Sydadex.Sql.IStatic
     End Function
 
     Public Shared Function GetFromWeb(Of T)(path As String) As T
-        Dim jsonContent As String = ReadString(path)
-        Return jsonContent.TryJsonDeserialize(Of T)
+        Return ReadString(path).TryJsonDeserialize(Of T)
     End Function
 
     Public Shared Function ReadString(path As String) As String

@@ -131,8 +131,7 @@ Public MustInherit Class CognitoApplicationClient
 		If ClientSecret IsNot Nothing Then
 			d.Add("client_secret", ClientSecret)
 		End If
-		Dim json = url.PostFormUrlEncoded(Of JsonElement)(d)
-		Return New WebToken(json)
+		Return New WebToken(url.PostFormUrlEncoded(Of JsonElement)(d))
 	End Function
 
 	Public ReadOnly Property LoginUri As Uri
@@ -143,8 +142,7 @@ Public MustInherit Class CognitoApplicationClient
 				{"scope", "email openid phone"},
 				{"redirect_uri", LoginCallback.ToString}
 			}
-			Dim url = CognitoUri.CombineUrl("login")
-			Return url.AddQuery(params)
+			Return CognitoUri.CombineUrl("login").AddQuery(params)
 		End Get
 	End Property
 

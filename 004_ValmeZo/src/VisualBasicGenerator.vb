@@ -17,8 +17,7 @@ Public Class VisualBasicGenerator
 		s.AppendLine(String.Format("Namespace Global.Sydadex.API.{0}", name.CamelCase()))
 		s.AppendLine()
 		For Each e As ApiData In api.AllEntities()
-			Dim atualData As ApiData = api.GetEntityByName(e.EntityName)
-			s.AppendLine(atualData.GetClassDefinition(language).TabuladoTalCual())
+			s.AppendLine(api.GetEntityByName(e.EntityName).GetClassDefinition(language).TabuladoTalCual())
 			s.AppendLine()
 		Next
 		s.AppendLine()
