@@ -9,7 +9,7 @@ Public MustInherit Class Random : Implements Sydadex.Sql.IStatic
     ''' Masking with 2147483647 keeps the low 31 bits of the ticks, giving a non-negative Int32
     ''' seed.
     ''' </summary>
-    Private Shared Rdm As New System.Random(Convert.ToInt32(Date.Now.Ticks And 2147483647))
+    Private Shared Rdm As New System.Random(Convert.ToInt32(Date.Now.Ticks And Integer.MaxValue))
 
     Public Shared Function NextInteger(maxValue As Integer) As Integer
         ' Zero or negative bounds go to System.Random: 0 returns 0 and a negative bound throws
