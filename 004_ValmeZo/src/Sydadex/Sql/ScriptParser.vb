@@ -412,8 +412,7 @@ Namespace Global.Sydadex.Sql
         End Function
 
         Private Function ParseSelect() As ScriptNode
-            Dim n = ParseSimple(InstructionType.Select, New SelectStm)
-            Return n
+            Return ParseSimple(InstructionType.Select, New SelectStm)
         End Function
 
         Private Function ParseBlock() As ScriptNode
