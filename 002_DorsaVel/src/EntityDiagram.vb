@@ -27,7 +27,7 @@ Public Class EntityDiagram
 
     Public ReadOnly Property TableIdentifier As IIdentifier
         Get
-            If TypeOf Table Is ITableModel Then Return DirectCast(Table, ITableModel).Identifier
+            If TypeOf Table Is ITableModel Then Return Table.Identifier
             If TypeOf Table Is TableInfo Then Return DirectCast(Table, TableInfo).FullTableName.ToIdentifier
             Return TryCast(Table, IIdentifier)
         End Get
@@ -36,7 +36,7 @@ Public Class EntityDiagram
     ''' <summary>The table of the model this entity stands for.</summary>
     Public ReadOnly Property TableModel As ITableModel
         Get
-            Return If(TryCast(Table, ITableModel), DataModel.FindTable(TableIdentifier))
+            Return If(Table, DataModel.FindTable(TableIdentifier))
         End Get
     End Property
 

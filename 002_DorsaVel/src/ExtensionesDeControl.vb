@@ -6,7 +6,7 @@ Public Module ExtensionesDeControl
     Public Function FindTemplateElement(Of T)(ByVal control As Control, ByVal elementName As String) As T
         ' Looks up the name in the template's namescope, with the control as templated parent; a
         ' null Template throws.
-        Return CType(CType(control.Template, System.Windows.Controls.ControlTemplate).FindName(elementName, control), T)
+        Return CType(control.Template.FindName(elementName, control), T)
     End Function
 
 End Module

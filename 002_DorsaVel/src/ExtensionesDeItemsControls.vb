@@ -50,9 +50,9 @@ Public Module ExtensionesDeItemsControls
     Public Function SubNodos(Of T As Nodo)(itemsControl As ItemsControl) As IEnumerable(Of T)
         ' Items that are not T are skipped. The copy into a list lets callers change Items while
         ' iterating the result.
-        Return DirectCast((From item In itemsControl.Items.Cast(Of Object)
-                           Where TypeOf item Is T
-                           Select CType(item, T)), IEnumerable(Of T)).ToList
+        Return (From item In itemsControl.Items.Cast(Of Object)
+                Where TypeOf item Is T
+                Select CType(item, T)).ToList
     End Function
 
     <Runtime.CompilerServices.Extension()>

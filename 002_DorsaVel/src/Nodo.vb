@@ -937,7 +937,7 @@ Partial Public MustInherit Class Nodo
         ' Expanding or collapsing works on this node's container, so siblings are affected too.
         Dim contenedor = {PadreReal(), TreeViewDeRepresentacion}.FirstNotNull
         If contenedor IsNot Nothing Then
-            DirectCast(contenedor, ItemsControl).ExpandChildren()
+            contenedor.ExpandChildren()
         End If
     End Sub
 
@@ -952,7 +952,7 @@ Partial Public MustInherit Class Nodo
             Dim vst = tree.VisualTreeDescendants(Of VirtualizingStackPanel)().FirstOrDefault
             If vst IsNot Nothing Then
                 Dim posicion = TranslatePoint(New Point(0, 0), vst)
-                DirectCast(vst.ScrollOwner, ScrollViewer).ScrollToVerticalOffset(posicion.Y)
+                vst.ScrollOwner.ScrollToVerticalOffset(posicion.Y)
             End If
         End If
     End Sub

@@ -70,7 +70,7 @@ Public NotInheritable Class RibbonAttachedProperties
         Dim lst = RightClickIgnoreOnElements.GetIfExists(CType(sender, DevExpress.Xpf.Ribbon.RibbonControl), Nothing)
         ' Hit test at the current mouse position. The menu is cancelled if the hit visual or any
         ' visual ancestor is marked.
-        Dim chk = CType(Media.VisualTreeHelper.HitTest(sender, Input.Mouse.GetPosition(sender))?.VisualHit, DependencyObject)
+        Dim chk = Media.VisualTreeHelper.HitTest(sender, Input.Mouse.GetPosition(sender))?.VisualHit
         ''''''''''''''''' Codigo para cancelar El ShowMenu si es popup's
         If lst IsNot Nothing AndAlso TypeOf chk Is DependencyObject AndAlso (New DependencyObject() {chk}).Concat(chk.VisualTreeAncestors(Of DependencyObject)()).ToList().Any(Function(anc) lst.Contains(anc)) Then e.Cancel = True
     End Sub

@@ -200,7 +200,7 @@ Namespace Controls
 
                             If [Object] IsNot Nothing AndAlso [Object].HasListOfValues Then
 
-                                values = CType([Object].TryListOfValues, List(Of Object))
+                                values = [Object].TryListOfValues
 
                             Else
 

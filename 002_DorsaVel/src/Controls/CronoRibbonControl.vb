@@ -120,7 +120,7 @@ Public Class CronoRibbonControl
 
                                        Dim groupsWidth As Integer = 0
                                        If TypeOf page Is RibbonPageGroupControl Then
-                                           For Each h In CType(page, RibbonPageGroupControl).PageGroupsControl.VisualTreeChilds(Of RibbonPageGroupControl)
+                                           For Each h In page.PageGroupsControl.VisualTreeChilds(Of RibbonPageGroupControl)
                                                ' Collapsed groups count their desired width, the
                                                ' others their actual width, and the element's own
                                                ' group is skipped.

@@ -86,7 +86,7 @@ Namespace Controls
 		Public Sub ButtonNewClicked()
 			' Once a demo server exists, the only choice left is a new server, so no menu is
 			' shown.
-			If DirectCast(DataTarget.EmptyIfNull.SkipNulls, IEnumerable(Of RegisteredServer)).Any(Function(rs) rs.IsDemo) Then
+			If DataTarget.EmptyIfNull.SkipNulls.Any(Function(rs) rs.IsDemo) Then
 				NewItem()
 			Else
 				BarManager.SetDXContextMenu(_ButtonNew, PopupNew)

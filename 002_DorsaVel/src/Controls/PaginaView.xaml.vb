@@ -21,7 +21,7 @@ Namespace Controls
 				Dim defaultItem As Object = pv.SelectedPage
 				' A page whose DataContext is its own, not the view's inherited one, is selected
 				' through that DataContext. Otherwise the page object itself is the selected item.
-				If pv.SelectedPage.DataContext IsNot pv.DataContext AndAlso pv.SelectedPage.DataContext IsNot Nothing Then defaultItem = DirectCast(pv.SelectedPage.DataContext, Object)
+				If pv.SelectedPage.DataContext IsNot pv.DataContext AndAlso pv.SelectedPage.DataContext IsNot Nothing Then defaultItem = pv.SelectedPage.DataContext
 
 				pv.SelectedItem = defaultItem
 

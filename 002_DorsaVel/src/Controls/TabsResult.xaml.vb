@@ -240,8 +240,8 @@ Namespace Controls
         ''' </summary>
         Private Sub RemoveCustomTabs()
             For Each item In _TabControl.Items.ToList(Of DXTabItem)
-                If TypeOf CType(item, DXTabItem).Tag Is TabsResultItem Then
-                    If Not CType(CType(item, DXTabItem).Tag, TabsResultItem).IsCustom Then
+                If TypeOf item.Tag Is TabsResultItem Then
+                    If Not CType(item.Tag, TabsResultItem).IsCustom Then
                         Continue For
                     End If
                 End If
