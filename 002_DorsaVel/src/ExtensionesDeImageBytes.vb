@@ -5,7 +5,6 @@ Imports System.Runtime.CompilerServices
 Public Module ExtensionesDeImageBytes
     <Extension()> Public Function ToImageSource(img As IImageBytes) As BitmapImage
         ' Returns Nothing instead of throwing when img or its Data is Nothing.
-        Dim values = img?.Data?.ToImageSource
-        Return values
+        Return img?.Data?.ToImageSource
     End Function
 End Module

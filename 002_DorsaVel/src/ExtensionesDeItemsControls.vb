@@ -141,8 +141,7 @@ Public Module ExtensionesDeItemsControls
             Dim lista = tv.SelectedItems
             If lista IsNot Nothing Then
                 For Each item In lista.Cast(Of Object).Where(Function(it) TypeOf it Is T)
-                    Dim subItem = CType(item, T)
-                    Yield subItem
+                    Yield CType(item, T)
                 Next
             End If
         End If

@@ -22,8 +22,7 @@ Partial Public MustInherit Class Nodo
     Private Shared Function GetIconsPresenterStyle() As Style
         Dim direccion = New Uri("pack://application:,,,/DorsaVel;component/Themes/NodeIconsPresenterStyle.xaml", UriKind.Absolute)
         Dim resDict As New ResourceDictionary With {.Source = direccion}
-        Dim theStyle As Style = resDict(GetType(ItemsControl))
-        Return theStyle
+        Return resDict(GetType(ItemsControl))
     End Function
 
     Protected Sub New()

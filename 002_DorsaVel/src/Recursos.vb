@@ -21,8 +21,7 @@ Public Module Recursos
         If filePath.IsNotNullOrEmpty AndAlso filePath.StartsWith("pack://application:,,,/") Then
             Return New Uri(filePath, UriKind.Absolute)
         Else
-            Dim completeUri = $"pack://application:,,,/{assemblyName};component/{filePath.TrimStart("/"c)}"
-            Return New Uri(completeUri, UriKind.Absolute)
+            Return New Uri($"pack://application:,,,/{assemblyName};component/{filePath.TrimStart("/"c)}", UriKind.Absolute)
         End If
 
     End Function

@@ -149,8 +149,7 @@ Public NotInheritable Class ListViewItemCommandBehavior
 		Private Sub OnListViewItemMouseDoubleClick(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
 
 			' A double-click outside any item gives Nothing here.
-			Dim lviSender = TryCast(e.OriginalSource, DependencyObject)?.VisualTreeAncestor(Of ListBoxItem)
-			Dim lvi As ListBoxItem = lviSender
+			Dim lvi As ListBoxItem = TryCast(e.OriginalSource, DependencyObject)?.VisualTreeAncestor(Of ListBoxItem)
 			' The fallback parameter is the item itself, or Nothing when no item was hit.
 			Dim commandParameter As Object = lvi
 

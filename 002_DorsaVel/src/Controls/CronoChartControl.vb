@@ -264,8 +264,7 @@ Public Class CronoChartControl
             _ChartControl.Diagram = ChartFactory.CreateDiagramBySeriesType(type)
 
             For Each series In Chart.Series
-                Dim dxSerie = CreateSerie(series)
-                _ChartControl.Diagram.Series.Add(dxSerie)
+                _ChartControl.Diagram.Series.Add(CreateSerie(series))
             Next
 
         End If

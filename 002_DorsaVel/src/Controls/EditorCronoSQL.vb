@@ -108,8 +108,7 @@ Namespace Controls
       EditorContextMenu.Items.Clear()
       ' The point is in text coordinates: X is the column, Y is the line.
       Dim pt = ScreenToText(e.GetPosition(Me))
-      Dim ti = New EditorPopupMenuInfo(EditorContextMenu, GetTextAt(pt), pt)
-      OnPreparePopupMenu(ti)
+      OnPreparePopupMenu(New EditorPopupMenuInfo(EditorContextMenu, GetTextAt(pt), pt))
     End Sub
 
     ''' <summary>
@@ -156,8 +155,7 @@ Namespace Controls
 
     Public Function GetTextAt(point As Point) As String
       ' point.Y must be a valid line index.
-      Dim iden = Lines(point.Y).IdentificadorEnLaPosicion(point.X)
-      Return iden.ToIdentifier.FullName
+      Return Lines(point.Y).IdentificadorEnLaPosicion(point.X).ToIdentifier.FullName
     End Function
 
     Private Sub CustomOnKeyUp(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles Me.KeyUp

@@ -54,8 +54,7 @@ Public Class GridDataProfile
             ' ORDER BY 2 sorts on the Recuento column. The statement goes through
             ' Catalog.TranspileSelect before it is stored.
             Dim sql As String = $"SELECT {gdp.ColumnName.EncorchetaSiToca} AS Valores, COUNT(*) AS Recuento FROM {gdp.TableName.ToIdentifier.FullName} GROUP BY ALL ORDER BY 2 DESC"
-            Dim td As String = gdp.Catalog.TranspileSelect(sql)
-            gdp.SqlDataProfile = td
+            gdp.SqlDataProfile = gdp.Catalog.TranspileSelect(sql)
         Else
             gdp.SqlDataProfile = Nothing
         End If

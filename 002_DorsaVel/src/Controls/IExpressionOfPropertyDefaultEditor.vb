@@ -257,8 +257,7 @@ Namespace Controls
             ' Double-clicking an empty setting sets it to the constant expression True; otherwise
             ' the click goes to the nested editor.
             If Value Is Nothing Then
-                Dim tru As Boolean = True
-                SetValue(New ExpressionOf(Of Boolean)(CronoConvert.CreateExpression(tru)))
+                SetValue(New ExpressionOf(Of Boolean)(CronoConvert.CreateExpression(True)))
             Else
                 ArgumentTypeEditor?.OnDoubleClick()
             End If

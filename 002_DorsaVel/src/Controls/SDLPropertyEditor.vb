@@ -28,8 +28,7 @@ Namespace Controls
         Private Sub NewSDLObject()
             ' Always builds the first creator class. While the value is empty, Type is the
             ' declared property type, or Object when there is no property.
-            Dim o = Sql.ExtensionesDeType.InvokeConstructor(Me.CreatorClases.First)
-            Me.SetValue(o)
+            Me.SetValue(Sql.ExtensionesDeType.InvokeConstructor(Me.CreatorClases.First))
         End Sub
 
         Public Overrides ReadOnly Property Type As Type

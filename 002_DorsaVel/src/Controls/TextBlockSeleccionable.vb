@@ -33,8 +33,7 @@ Namespace Controls
       Dim tb = DirectCast(obj, TextBlockSeleccionable)
       If tb.ItemsSource IsNot Nothing Then
         ' Nothing elements yield Nothing commands.
-        Dim c = DXFunctions.CrearPopUpMenu(From ele In tb.ItemsSource Select tb.CrearComandoSeleccionable(ele))
-        tb.ChangePopUpMenu(c)
+        tb.ChangePopUpMenu(DXFunctions.CrearPopUpMenu(From ele In tb.ItemsSource Select tb.CrearComandoSeleccionable(ele)))
 
         ' The text is recomputed here because the new paths or items can change the text shown for
         ' the same SelectedValue.

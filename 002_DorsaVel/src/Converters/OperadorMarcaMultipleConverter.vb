@@ -11,8 +11,7 @@ Public Class OperadorMarcaMultipleConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         If Not TypeOf value Is OperatorType Then Return False
-        Dim o = CType(value, OperatorType)
-        Return o.EsLista
+        Return CType(value, OperatorType).EsLista
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack

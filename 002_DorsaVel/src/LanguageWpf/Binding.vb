@@ -45,8 +45,7 @@ Public Class Binding
         Dim culture = Cultura()
         If Esp IsNot Nothing AndAlso culture.TwoLetterISOLanguageName = "es" Then Return Esp
         If Key = String.Empty Then Return If(Esp, String.Empty)
-        Dim text = ValmeZo.Language.Literals.ResourceManager.GetString(Key, culture)
-        Return If(text, If(Esp, Key))
+        Return If(ValmeZo.Language.Literals.ResourceManager.GetString(Key, culture), If(Esp, Key))
     End Function
 End Class
 End Namespace
