@@ -46,13 +46,13 @@ Public Module ChartFactory
     End Function
 #End Region
 
-    Private seriesTypes_renamed As Dictionary(Of Type, Type)
+    Private _SeriesTypes As Dictionary(Of Type, Type)
     Public ReadOnly Property SeriesTypes As Dictionary(Of Type, Type)
         Get
-            If seriesTypes_renamed Is Nothing Then
-                seriesTypes_renamed = CreateSeriesTypes()
+            If _SeriesTypes Is Nothing Then
+                _SeriesTypes = CreateSeriesTypes()
             End If
-            Return seriesTypes_renamed
+            Return _SeriesTypes
         End Get
     End Property
 

@@ -62,10 +62,10 @@ Public Module Exportacion
 
         ' Width and Height are captured before resizing because assigning them replaces any
         ' binding; CreateDocumentFinished restores either the binding or the old value.
-        Dim bW = controlToExport.GetBindingExpression(FrameworkElement.WidthProperty)
-        Dim bH = controlToExport.GetBindingExpression(FrameworkElement.HeightProperty)
-        Dim bWa As Double = controlToExport.Width
-        Dim bHa As Double = controlToExport.Height
+        Dim widthBinding = controlToExport.GetBindingExpression(FrameworkElement.WidthProperty)
+        Dim heightBinding = controlToExport.GetBindingExpression(FrameworkElement.HeightProperty)
+        Dim oldWidth As Double = controlToExport.Width
+        Dim oldHeight As Double = controlToExport.Height
 
         ' Taller than wide prints portrait inside 600x900; otherwise landscape inside 900x600.
         If controlToExport.ActualHeight > controlToExport.ActualWidth Then
@@ -79,16 +79,16 @@ Public Module Exportacion
         ' The page image is taken from the element after it has been resized.
         AddHandler print.CreateDetail, Sub(s As Object, e As CreateAreaEventArgs) CrearPreviewPrintFrameworkElement(controlToExport, e)
         AddHandler print.CreateDocumentFinished, Sub()
-                                                     If bW Is Nothing Then
-                                                         controlToExport.Width = bWa
+                                                     If widthBinding Is Nothing Then
+                                                         controlToExport.Width = oldWidth
                                                      Else
-                                                         controlToExport.SetBinding(FrameworkElement.WidthProperty, bW.ParentBindingBase)
+                                                         controlToExport.SetBinding(FrameworkElement.WidthProperty, widthBinding.ParentBindingBase)
                                                      End If
 
-                                                     If bH Is Nothing Then
-                                                         controlToExport.Height = bHa
+                                                     If heightBinding Is Nothing Then
+                                                         controlToExport.Height = oldHeight
                                                      Else
-                                                         controlToExport.SetBinding(FrameworkElement.HeightProperty, bH.ParentBindingBase)
+                                                         controlToExport.SetBinding(FrameworkElement.HeightProperty, heightBinding.ParentBindingBase)
                                                      End If
                                                  End Sub
         If configurarDocumento Then

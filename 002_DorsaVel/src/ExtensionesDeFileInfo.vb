@@ -95,16 +95,16 @@ Public Module ExtensionesDeFileInfo
 
     <Runtime.CompilerServices.Extension()>
     Public Function ToBitmapImage(File As FileInfo) As BitmapImage
-        Dim bi3 As New BitmapImage()
-        bi3.BeginInit()
+        Dim bitmap As New BitmapImage()
+        bitmap.BeginInit()
         ' The file is opened read-only. Freeze makes the image usable from other threads.
         Using stream As New FileStream(File.ToString, FileMode.Open, FileAccess.Read)
-            bi3.CacheOption = BitmapCacheOption.OnLoad
-            bi3.StreamSource = stream
-            bi3.EndInit()
+            bitmap.CacheOption = BitmapCacheOption.OnLoad
+            bitmap.StreamSource = stream
+            bitmap.EndInit()
         End Using
-        bi3.Freeze()
-        Return bi3
+        bitmap.Freeze()
+        Return bitmap
     End Function
 
     <Runtime.CompilerServices.Extension()>

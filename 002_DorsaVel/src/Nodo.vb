@@ -569,12 +569,12 @@ Partial Public MustInherit Class Nodo
             ' Only a sequence that implements INotifyCollectionChanged is subscribed. Any other
             ' result unsubscribes the previous collection.
             ObservableCollection = If(GetType(INotifyCollectionChanged).IsAssignableFrom(hijos.GetType), hijos, Nothing)
-            For Each ndf In hijos
+            For Each hijo In hijos
                 Dim n As Object
                 If ConstructorNodos Is Nothing Then
-                    n = ndf
+                    n = hijo
                 Else
-                    n = ConstructorNodos(ndf)
+                    n = ConstructorNodos(hijo)
                 End If
                 ' Results that are not Nodo become a NodoError naming their type. A Nothing
                 ' element would fail on GetType.

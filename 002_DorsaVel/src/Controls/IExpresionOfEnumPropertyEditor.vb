@@ -27,8 +27,8 @@ Namespace Controls
             If Me.Value Is Nothing Then
                 ' Seeds the first non-null value of the property's enum type. This needs Property
                 ' to be set, which the single-argument constructor does not do.
-                Dim firs = Sql.ExtensionesDeEnumerable.FirstNotNull(Of Object)(Me.Property.PropertyType.GetGenericArguments()(0).GetEnumValues)
-                Me.SetValue(New Sydadex.Sql.ExpressionOf(Of System.Enum)(Sql.CronoConvert.CreateExpression(firs)))
+                Dim first = Sql.ExtensionesDeEnumerable.FirstNotNull(Of Object)(Me.Property.PropertyType.GetGenericArguments()(0).GetEnumValues)
+                Me.SetValue(New Sydadex.Sql.ExpressionOf(Of System.Enum)(Sql.CronoConvert.CreateExpression(first)))
             Else
                 If Me.ArgumentTypeEditor IsNot Nothing Then
                     Me.ArgumentTypeEditor.OnDoubleClick()
