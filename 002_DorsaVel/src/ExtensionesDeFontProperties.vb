@@ -74,8 +74,8 @@ Public Module ExtensionesDeFontProperties
         fontProperties.IsBold = If(cp.Bold.HasValue, cp.Bold, False)
         fontProperties.IsItalic = If(cp.Italic.HasValue, cp.Italic, False)
         ' Mapped by name; a name with no match falls back to enum value 0.
-        If cp.Underline.HasValue Then fontProperties.UnderlineType = cp.Underline.Value.ToString.ToEnum(Of Common.UnderlineTypes)(CType(0, Common.UnderlineTypes))
-        If cp.Strikeout.HasValue Then fontProperties.StrikeoutType = cp.Strikeout.Value.ToString.ToEnum(Of Common.StrikeoutTypes)(CType(0, Common.StrikeoutTypes))
+        If cp.Underline.HasValue Then fontProperties.UnderlineType = cp.Underline.Value.ToString.ToEnum(Of Common.UnderlineTypes)(Common.UnderlineTypes.None)
+        If cp.Strikeout.HasValue Then fontProperties.StrikeoutType = cp.Strikeout.Value.ToString.ToEnum(Of Common.StrikeoutTypes)(Common.StrikeoutTypes.None)
         If cp.UnderlineColor.HasValue Then fontProperties.UnderlineColor = cp.UnderlineColor.Value.ToNamedColor
     End Sub
 
@@ -84,7 +84,7 @@ Public Module ExtensionesDeFontProperties
         Dim list As New List(Of TextDecoration)
         ' Value 0 means no strikeout. Doble draws two strikethrough lines at offsets +0.5 and
         ' -0.5.
-        If fontProperties.StrikeoutType <> 0 Then
+        If fontProperties.StrikeoutType <> Common.StrikeoutTypes.None Then
             If fontProperties.StrikeoutType = Common.StrikeoutTypes.[Double] Then
                 list.Add(New TextDecoration() With {.Location = TextDecorationLocation.Strikethrough, .PenOffset = 0.5})
                 list.Add(New TextDecoration() With {.Location = TextDecorationLocation.Strikethrough, .PenOffset = -0.5})
@@ -93,7 +93,7 @@ Public Module ExtensionesDeFontProperties
             End If
         End If
 
-        If fontProperties.UnderlineType <> 0 Then
+        If fontProperties.UnderlineType <> Common.UnderlineTypes.None Then
             Dim und As New TextDecoration() With {.Location = TextDecorationLocation.Underline}
             Dim pn As New Pen
             ' Default pen thickness is 1.25. "Thick" types with a known dash style get 3.
