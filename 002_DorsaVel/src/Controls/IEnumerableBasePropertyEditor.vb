@@ -135,8 +135,7 @@ Namespace Controls
                 ' The array has one Nothing element (upper bound 0), so the single-argument (obj)
                 ' constructor is the one invoked.
                 Dim pe = CType(gt.InvokeConstructor(New Object(0) {}), PropertyEditor)
-                Dim o = pe?.ShowEditor(itemType)
-                Return Crono.Sql.ExtensionesDeType.CreateFrom(genericType, o, Nothing)
+                Return Crono.Sql.ExtensionesDeType.CreateFrom(genericType, pe?.ShowEditor(itemType), Nothing)
             End If
         End Function
 
