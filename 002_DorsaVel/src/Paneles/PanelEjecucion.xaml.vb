@@ -89,8 +89,7 @@ Public Partial Class PanelEjecucion
     End Sub
 
     Public Shared Function ShowDialog(ByVal cronoSql As String, ByVal engine As EngineContext) As ExecutionStatus
-        Dim accion = New ExecuteNonQueryAction(cronoSql)
-        Return ShowDialog(accion, engine)
+        Return ShowDialog(New ExecuteNonQueryAction(cronoSql), engine)
     End Function
 
     Public Shared Function ShowDialog(ByVal action As EngineAction, ByVal engine As EngineContext) As ExecutionStatus
@@ -108,8 +107,7 @@ Public Partial Class PanelEjecucion
         ' A file that deserializes to Nothing is reported with the same message as a read failure.
         If Action Is Nothing Then Throw New CronoException(String.Format(ValmeZo.Language.Literals.CouldNotOpenJobColonParameter, file.Name))
 
-        Dim FileDirectory = file.Directory.EngineContext
-        Show(Action, FileDirectory)
+        Show(Action, file.Directory.EngineContext)
     End Sub
 
     Public Shared Sub Show(ByVal action As EngineAction, ByVal engineContext As EngineContext)
@@ -141,7 +139,7 @@ Public Partial Class PanelEjecucion
             If PanelEditValue.Show(Action?.Action, EngineContext) Then Me.UpdateAction()
         ElseIf TypeOf Action.Action Is ExecuteTelviZoCodeAction Then
             Dim Etl = CType(Action.Action, ExecuteTelviZoCodeAction)
-            EngineAction = CType(Etl.Code.ToString.TryCronoDeserialize(Of EngineAction)(), EngineAction)
+            EngineAction = Etl.Code.ToString.TryCronoDeserialize(Of EngineAction)()
             If EngineAction?.GetType.SerializationType IsNot Nothing Then
                 If PanelEditValue.Show(EngineAction, EngineContext) Then
                     Etl.ChangeSydadexSql(EngineAction.CronoSerialize)
