@@ -31,8 +31,7 @@ Public Class PanelActionLog : Inherits PanelBase
 	End Sub
 
 	Private Sub Save()
-		Dim opc = NEW SaveFileDialogOptions With {.DefaultFileName = Action.ToString, .Extensions = {FileExtensions.Html}}
-		Dim archivo = SaveFileDialog.SelectFile(opc)
+		Dim archivo = SaveFileDialog.SelectFile(NEW SaveFileDialogOptions With {.DefaultFileName = Action.ToString, .Extensions = {FileExtensions.Html}})
 		' Nothing means the dialog was cancelled, so no file is written.
 		If archivo IsNot Nothing Then archivo.WriteText(Action.TextLog(EngineContext.Default, True))
 	End Sub

@@ -52,9 +52,9 @@ Partial Public Class PanelCalendasProjectProperties
 
     Public ReadOnly Property LastEventStart As String
         Get
-            Dim date1 = {Me.LastEventDetailed?.StartDate, Me.LastEvent?.StartDate}.FirstNotNull
-            If date1 Is Nothing Then Return Nothing
-            Return date1.Value.LocalDateTime.ToLocalDateTimeString
+            Dim startDate = {Me.LastEventDetailed?.StartDate, Me.LastEvent?.StartDate}.FirstNotNull
+            If startDate Is Nothing Then Return Nothing
+            Return startDate.Value.LocalDateTime.ToLocalDateTimeString
         End Get
     End Property
 

@@ -55,8 +55,7 @@ Namespace Paneles
             End If
 
             Dim pa As New PanelEditValue(value?.GetType, value, Nothing)
-            Dim mostrado = VentanaBase.MostrarVentana(pa)
-            Return mostrado
+            Return VentanaBase.MostrarVentana(pa)
         End Function
 
         Public Shared Function ShowAction(element As ICmlElement, ByVal engine As EngineContext) As Boolean
@@ -64,12 +63,12 @@ Namespace Paneles
             ' accepted.
             Dim act = element.CronoXml().CronoDeserialize(Of EngineAction)()
             If Show(act, engine) Then
-                Dim elem2 = act.CronoSerialize().ToCronoXml()
+                Dim editedElement = act.CronoSerialize().ToCronoXml()
                 ' The edited copy is written back into the existing element, so callers holding it
                 ' see the change.
-                element.Name = elem2.Name
-                element.Attributes = elem2.Attributes
-                element.Items = elem2.Items
+                element.Name = editedElement.Name
+                element.Attributes = editedElement.Attributes
+                element.Items = editedElement.Items
                 Return True
             End If
             Return False

@@ -27,11 +27,11 @@ Public Class PanelManageNetworkCredentials
     End Sub
 
     Public Shared Function Show(networkCredentials As IEnumerable(Of HostNetworkCredentials)) As IEnumerable(Of HostNetworkCredentials)
-        Dim hn = New PanelManageNetworkCredentials(networkCredentials)
+        Dim panel = New PanelManageNetworkCredentials(networkCredentials)
 
         ' If the dialog is accepted, this returns the edited collection. If it is cancelled, the
         ' caller gets back its original sequence unchanged.
-        Return If(VentanaBase.MostrarVentana(hn), hn.NetworkCredentials, networkCredentials)
+        Return If(VentanaBase.MostrarVentana(panel), panel.NetworkCredentials, networkCredentials)
     End Function
 
 End Class
