@@ -62,8 +62,7 @@ Public Class ControlListaValoresParaPropiedadesFiltro
         ' The template must contain ListaValores, btnAgregar, btnQuitar and txtBusqueda. If one is
         ' missing, wiring its handler fails.
         ControlListValores = Template.FindName("ListaValores", Me)
-        Dim b = DirectCast(Template.FindName("btnAgregar", Me), Button)
-        AddHandler b.Click, AddressOf AgregarSeleccionados
+        AddHandler DirectCast(Template.FindName("btnAgregar", Me), Button).Click, AddressOf AgregarSeleccionados
         AddHandler DirectCast(Template.FindName("btnQuitar", Me), Button).Click, AddressOf QuitarValores
         AddHandler DirectCast(Template.FindName("txtBusqueda", Me), TextBox).KeyUp, AddressOf TextBox_KeyUp
     End Sub

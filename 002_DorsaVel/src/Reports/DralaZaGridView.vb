@@ -846,8 +846,7 @@ Public Class DralaZaGridView
             If copyType = CopyTypes.Text Or copyType = CopyTypes.All Then
                 Using s As New MemoryStream
                     DataGrid.View.ExportToText(s)
-                    Dim text = s.ReadString
-                    obj.SetText(text)
+                    obj.SetText(s.ReadString)
                 End Using
             End If
 

@@ -234,8 +234,7 @@ Public Class GridViewHelperForQueries
                 Next
 
                 'Y a continuación, un separador
-                Dim sep = New BarItemSeparator
-                menu.Items.Insert(idx, sep)
+                menu.Items.Insert(idx, New BarItemSeparator)
 
                 ' Multi-column commands appear only when more than one query column is selected.
                 If columns.Count > 1 Then
@@ -465,8 +464,7 @@ Public Class GridViewHelperForQueries
         End If
         ' The operator pattern receives the internal alias, bracketed if needed, and the value as
         ' an SQL literal.
-        Dim s = String.Format(op.Pattern(), col.AliasInterno.EncorchetaSiToca(), ExtensionesGenerales.ObjectToSqlFormat(value))
-        PanelFinalFilter.Show(q, s)
+        PanelFinalFilter.Show(q, String.Format(op.Pattern(), col.AliasInterno.EncorchetaSiToca(), ExtensionesGenerales.ObjectToSqlFormat(value)))
 
     End Sub
 

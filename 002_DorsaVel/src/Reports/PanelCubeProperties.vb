@@ -196,8 +196,7 @@ Namespace Reports
                 {
                     .Connection = cube.Connection
                 }
-                Dim cr = New CreateCubeDataBaseAction(cube)
-                Dim peje As New PanelEjecucion(cr, ctx) With
+                Dim peje As New PanelEjecucion(New CreateCubeDataBaseAction(cube), ctx) With
                     {
                         .StartOnLoad = True,
                         .CloseOnFinish = True

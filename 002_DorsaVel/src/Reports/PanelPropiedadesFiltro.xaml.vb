@@ -199,8 +199,7 @@ Partial Public Class PanelPropiedadesFiltro
     Public Shared Function Edit(p As PredicateBase, parentExpression As CronoExpression, report As IReport)
         Dim panel As New PanelPropiedadesFiltro(p, parentExpression, report)
         If VentanaBase.MostrarVentana(panel) Then
-            Dim final = panel.ViewModel.CurrentPredicate
-            ModificarFiltro(p, final)
+            ModificarFiltro(p, panel.ViewModel.CurrentPredicate)
 
             ' The parent's filter type is written back only when editing a column filter.
             If parentExpression IsNot Nothing Then

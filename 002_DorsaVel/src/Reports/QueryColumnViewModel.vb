@@ -33,7 +33,7 @@ Public Class QueryColumnViewModel
 #End Region
 
 #Region "Commands"
-    Private Shared _AbrirDataInputWindowCommand As New Comando(Sub(a0) AbrirDataInputWindow(a0))
+    Private Shared _AbrirDataInputWindowCommand As New Comando(Sub(editor) AbrirDataInputWindow(editor))
     Public ReadOnly PropiedadesColumnaCommand As Comando
     Public ReadOnly PropiedadesFiltroColumnaCommand As Comando
     Public ReadOnly CreateFinalFilterCommand As Comando
@@ -587,8 +587,7 @@ Public Class QueryColumnViewModel
         Dim animation = New ObjectAnimationUsingKeyFrames()
         Storyboard.SetTargetProperty(animation, New PropertyPath($"({NameOf(TextBlock)}.{NameOf(TextBlock.TextDecorations)})"))
         animation.Duration = New Duration(New TimeSpan(0))
-        Dim keyFrame = New DiscreteObjectKeyFrame(value, KeyTime.FromTimeSpan(New TimeSpan(0)))
-        animation.KeyFrames.Add(keyFrame)
+        animation.KeyFrames.Add(New DiscreteObjectKeyFrame(value, KeyTime.FromTimeSpan(New TimeSpan(0))))
         board.Children.Add(animation)
         beginBoard.Storyboard = board
         Return beginBoard
@@ -725,8 +724,7 @@ Public Class QueryColumnViewModel
     Private Sub CreateFinalFilter()
         ' Builds an equality expression on this column with an empty right-hand side, for the user
         ' to complete in the final filter window.
-        Dim expr = String.Format(OperatorType.Equals.Pattern, AliasInterno.EncorchetaSiToca, String.Empty)
-        PanelFinalFilter.Show(Query, expr)
+        PanelFinalFilter.Show(Query, String.Format(OperatorType.Equals.Pattern, AliasInterno.EncorchetaSiToca, String.Empty))
     End Sub
 
     Private Sub NewCalculatedColumn()
