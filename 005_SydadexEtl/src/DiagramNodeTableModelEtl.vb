@@ -32,7 +32,7 @@ Public Class DiagramNodeTableModelEtl
         If table IsNot Nothing Then
             comandos = ExtensionesDeStatementInfo.Comandos(table, executionOptions)
         Else
-            comandos = DirectCast(ExtensionesDeTabla.CreateDefaultTextCommands(Me, executionOptions, diagramNode.TableIdentifier.ToString()), IEnumerable(Of Comando))
+            comandos = ExtensionesDeTabla.CreateDefaultTextCommands(Me, executionOptions, diagramNode.TableIdentifier.ToString())
         End If
         ' For BulkAction models the node actions go before the table commands, with a Nothing
         ' entry between the two groups.

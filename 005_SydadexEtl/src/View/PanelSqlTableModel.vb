@@ -57,7 +57,7 @@ Partial Public Class PanelSqlTableModel
 	Private Sub UpdateColumns()
 		Dim sqlTable As New SqlTableModel With {
 			.SydadexSql = SydadexSql,
-			.TargetTableName = CStr(TargetTableName).EmptyIfNull,
+			.TargetTableName = TargetTableName.EmptyIfNull,
 			.Joins = Joins
 		}
 		' Columns are recomputed from the current query against this data source, then set on the
@@ -81,7 +81,7 @@ Partial Public Class PanelSqlTableModel
 
 	Public Overrides Function GuardarCambios() As Boolean
 		' An empty target name blocks saving with a message, and the base save is skipped.
-		If CStr(TargetTableName).IsNullOrEmpty Then
+		If TargetTableName.IsNullOrEmpty Then
 			UserInteraction.Box(Literals.TheTargetTableNameMustBeSpecified)
 			Return False
 		End If

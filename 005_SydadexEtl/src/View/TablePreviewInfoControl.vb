@@ -103,7 +103,7 @@ Public Class TablePreviewInfoControl
     Private Shared Sub OnCurrentFilePropertyChanged(dmdc As TablePreviewInfoControl, e As DependencyPropertyChangedEventArgs)
         ' A null or missing file leaves the editor's previous text in place. The edit command is
         ' re-evaluated either way.
-        If dmdc.TextEditor IsNot Nothing AndAlso CType(dmdc.CurrentFile, FileInfo).IsNotNullAndExists Then
+        If dmdc.TextEditor IsNot Nothing AndAlso dmdc.CurrentFile.IsNotNullAndExists Then
             dmdc.TextEditor.Text = dmdc.CurrentFile.ReadAllText
             dmdc.TextEditor.UpdateLayout()
         End If
