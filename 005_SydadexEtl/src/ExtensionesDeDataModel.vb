@@ -61,8 +61,7 @@ Public Module ExtensionesDeDataModel
             Dim lt = r.Value.Select(Function(t)
                                         ' TableName is the target name and FullTableName is the
                                         ' source name, so the two can differ.
-                                        Dim nt As New NameTableModel With {.SourceName = ds.Name, .TableName = t.FullTableName, .TargetTableName = t.TableName}
-                                        Return nt
+                                        Return New NameTableModel With {.SourceName = ds.Name, .TableName = t.FullTableName, .TargetTableName = t.TableName}
                                     End Function).ToList
             ' ForEach stops at the first failure, so later tables in the list are added without
             ' their columns. The error is shown, not rethrown.

@@ -77,8 +77,7 @@ Namespace View
                 .Joins = Me.Joins
             End With
 
-            Dim nt = ntx
-            Me.TableColumnsNode = New NodeTableModelWithColumnsAndJoins(nt, Project)
+            Me.TableColumnsNode = New NodeTableModelWithColumnsAndJoins(ntx, Project)
         End Sub
 
         Public ReadOnly Property ShowValuesCommand As Wpf.Comando = New Comando(Sub(a) ShowValues())
