@@ -457,7 +457,7 @@ Namespace View
 
 #Region "Controladores de eventos"
 
-        Private Sub tabFicheros_SelectionChanged _
+        Private Sub tabControl_SelectionChanged _
             (ByVal sender As Object,
              ByVal e As DevExpress.Xpf.Core.TabControlSelectionChangedEventArgs) Handles tabControl.SelectionChanged
 

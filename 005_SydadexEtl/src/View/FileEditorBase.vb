@@ -121,14 +121,14 @@ Public MustInherit Class FileEditorBase
 
 #Region "Editor Events"
 
-    Private Sub markdownEditor_ModifiedChanged(sender As Object, e As EventArgs) Handles Editor.ModifiedChanged
+    Private Sub Editor_ModifiedChanged(sender As Object, e As EventArgs) Handles Editor.ModifiedChanged
         ' Modified changes raised before the control is loaded never reach the view model.
         If IsLoaded Then
             ViewModel.Modificado = CType(Editor.Source, IEdit).Modified
         End If
     End Sub
 
-    Private Sub markdownEditor_SelectionCahnged() Handles Editor.SourceStateChanged
+    Private Sub Editor_SourceStateChanged() Handles Editor.SourceStateChanged
         RaiseEvent CursorMovido()
     End Sub
 

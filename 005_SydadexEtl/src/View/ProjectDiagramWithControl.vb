@@ -153,7 +153,7 @@ Namespace View
 
 		End Sub
 
-		Private Sub OnTablePreviewInfoControl() Handles TablePreviewInfoControl.ColumnsAndRowsChanged
+		Private Sub OnTablePreviewColumnsAndRowsChanged() Handles TablePreviewInfoControl.ColumnsAndRowsChanged
 
 			' WithEvents moves this handler to whichever preview control the latest template
 			' supplies.
