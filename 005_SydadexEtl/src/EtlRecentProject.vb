@@ -26,7 +26,7 @@ Public Class EtlRecentProject
 	
 	Public Sub Initialize() Implements IInitialize.Initialize
 		If TypeOf Location Is FileLocation Then
-			' Example: a stored file location of C:\jobs\a.yrj becomes the folder C:\jobs.
+			' Example: a stored file location of C:\jobs\Sydadex.etlproj becomes the folder C:\jobs.
 			Location = Location.Localizator.ToFileInfo.Directory.ToDirectoryLocation
 		End If
 	End Sub
