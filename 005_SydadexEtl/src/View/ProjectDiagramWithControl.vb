@@ -69,15 +69,15 @@ Namespace View
 			End Set
 		End Property
 
-		Private Shared Sub OnProjectPropertyChanged(dmdc As ProjectDiagramWithControl, e As DependencyPropertyChangedEventArgs)
+		Private Shared Sub OnProjectPropertyChanged(pdwc As ProjectDiagramWithControl, e As DependencyPropertyChangedEventArgs)
 
 			' Unhooking the old project stops it from refreshing this control, and its handler no
 			' longer keeps the control referenced.
 			If e.OldValue IsNot Nothing Then
-				RemoveHandler DirectCast(e.OldValue, Proyecto).ProjectFilesChanged, AddressOf dmdc.OnProjectFilesChanged
+				RemoveHandler DirectCast(e.OldValue, Proyecto).ProjectFilesChanged, AddressOf pdwc.OnProjectFilesChanged
 			End If
-			If e.NewValue IsNot Nothing AndAlso dmdc.IsLoaded Then
-				AddHandler DirectCast(e.NewValue, Proyecto).ProjectFilesChanged, AddressOf dmdc.OnProjectFilesChanged
+			If e.NewValue IsNot Nothing AndAlso pdwc.IsLoaded Then
+				AddHandler DirectCast(e.NewValue, Proyecto).ProjectFilesChanged, AddressOf pdwc.OnProjectFilesChanged
 			End If
 
 		End Sub

@@ -68,23 +68,23 @@ Public Class TablePreviewInfoControl
     End Property
 
 
-    Private Shared Sub OnSelectedTablePropertyChanged(dmdc As TablePreviewInfoControl, e As DependencyPropertyChangedEventArgs)
+    Private Shared Sub OnSelectedTablePropertyChanged(tpic As TablePreviewInfoControl, e As DependencyPropertyChangedEventArgs)
         If e.NewValue IsNot Nothing Then
 
             ' CurrentFile is set first so its change handler loads the file text before the editor
             ' jumps to the item's line.
-            dmdc.CurrentFile = View.MainViewModel.FileInfoFromItem(e.NewValue)
+            tpic.CurrentFile = View.MainViewModel.FileInfoFromItem(e.NewValue)
             Dim loc = View.MainViewModel.LocationFromItem(e.NewValue)
-            If loc IsNot Nothing AndAlso dmdc.TextEditor IsNot Nothing Then
-                dmdc.TextEditor.GoToLine(loc.LineNumber)
+            If loc IsNot Nothing AndAlso tpic.TextEditor IsNot Nothing Then
+                tpic.TextEditor.GoToLine(loc.LineNumber)
             End If
         Else
-            dmdc.CurrentFile = Nothing
+            tpic.CurrentFile = Nothing
         End If
         ' Refreshes the grid for the view now shown, then re-evaluates whether the load procedure
         ' can run.
-        dmdc.OnSelectedViewChanged()
-        dmdc.ExecuteCommand.RaiseCanExecuteChanged()
+        tpic.OnSelectedViewChanged()
+        tpic.ExecuteCommand.RaiseCanExecuteChanged()
     End Sub
 
 #End Region
@@ -100,14 +100,14 @@ Public Class TablePreviewInfoControl
         End Set
     End Property
 
-    Private Shared Sub OnCurrentFilePropertyChanged(dmdc As TablePreviewInfoControl, e As DependencyPropertyChangedEventArgs)
+    Private Shared Sub OnCurrentFilePropertyChanged(tpic As TablePreviewInfoControl, e As DependencyPropertyChangedEventArgs)
         ' A null or missing file leaves the editor's previous text in place. The edit command is
         ' re-evaluated either way.
-        If dmdc.TextEditor IsNot Nothing AndAlso dmdc.CurrentFile.IsNotNullAndExists Then
-            dmdc.TextEditor.Text = dmdc.CurrentFile.ReadAllText
-            dmdc.TextEditor.UpdateLayout()
+        If tpic.TextEditor IsNot Nothing AndAlso tpic.CurrentFile.IsNotNullAndExists Then
+            tpic.TextEditor.Text = tpic.CurrentFile.ReadAllText
+            tpic.TextEditor.UpdateLayout()
         End If
-        dmdc.EditFileCommand.RaiseCanExecuteChanged()
+        tpic.EditFileCommand.RaiseCanExecuteChanged()
     End Sub
 
 #End Region
@@ -123,8 +123,8 @@ Public Class TablePreviewInfoControl
         End Set
     End Property
 
-    Private Shared Sub OnSelectedViewPropertyChanged(dmdc As TablePreviewInfoControl, e As DependencyPropertyChangedEventArgs)
-        dmdc.OnSelectedViewChanged()
+    Private Shared Sub OnSelectedViewPropertyChanged(tpic As TablePreviewInfoControl, e As DependencyPropertyChangedEventArgs)
+        tpic.OnSelectedViewChanged()
     End Sub
 
 #End Region
