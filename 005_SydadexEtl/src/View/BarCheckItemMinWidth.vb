@@ -44,10 +44,10 @@ Public Class BarCheckItemMinWidth
     ''' picked up in OnLoaded instead.
     ''' </summary>
     Private Shared Sub OnMinWidthChanged(
-            bbimw As BarCheckItemMinWidth,
+            bcimw As BarCheckItemMinWidth,
             e As DependencyPropertyChangedEventArgs)
-        If bbimw.LinkControl IsNot Nothing Then
-            bbimw.LinkControl.MinWidth = bbimw.MinWidth
+        If bcimw.LinkControl IsNot Nothing Then
+            bcimw.LinkControl.MinWidth = bcimw.MinWidth
         End If
     End Sub
 
@@ -62,7 +62,7 @@ Public Class BarCheckItemMinWidth
     Private Class BarCheckItemMinWidthLinkControl
         Inherits BarCheckItemLinkControl
 
-        Private ReadOnly Property BarButtonItemMinWidth As BarCheckItemMinWidth
+        Private ReadOnly Property BarCheckItemMinWidth As BarCheckItemMinWidth
             Get
                 Return TryCast(Me.ButtonItem, BarCheckItemMinWidth)
             End Get
@@ -76,8 +76,8 @@ Public Class BarCheckItemMinWidth
                 sender As Object,
                 e As RoutedEventArgs)
             MyBase.OnLoaded(sender, e)
-            Me.BarButtonItemMinWidth.LinkControl = Me
-            Me.MinWidth = Me.BarButtonItemMinWidth.MinWidth
+            Me.BarCheckItemMinWidth.LinkControl = Me
+            Me.MinWidth = Me.BarCheckItemMinWidth.MinWidth
         End Sub
     End Class
 End Class
