@@ -1,6 +1,6 @@
 Namespace View
 
-    Partial Public Class RibbonAccionesEjectuarMD
+    Partial Public Class RibbonAccionesEjecutarSDL
         Inherits TabCustomRibbonBase
 
         Public Sub New(tab As TabBase)

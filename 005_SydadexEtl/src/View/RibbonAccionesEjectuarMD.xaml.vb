@@ -1,6 +1,6 @@
 Namespace View
 
-    Partial Public Class RibbonAccionesEjecutarSDL
+    Partial Public Class RibbonAccionesEjectuarMD
         Inherits TabCustomRibbonBase
 
         Public Sub New(tab As TabBase)
