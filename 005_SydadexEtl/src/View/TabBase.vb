@@ -60,11 +60,11 @@ Public MustInherit Class TabBase
 
     Friend Sub CerrarTodosMenosEste()
         Dim hermanos = TabsHermanos()
-        Dim cerrados = hermanos.Where(Function(t) Not t.EstaModificado()).ToList()
-        Dim abiertos = hermanos.Except(cerrados).ToList()
+        Dim sinModificar = hermanos.Where(Function(t) Not t.EstaModificado()).ToList()
+        Dim modificados = hermanos.Except(sinModificar).ToList()
         ' Unmodified tabs close first, so listeners see the modified ones last.
-        CerrarTabs(cerrados, TabCloseMode.All)
-        CerrarTabs(abiertos, TabCloseMode.All)
+        CerrarTabs(sinModificar, TabCloseMode.All)
+        CerrarTabs(modificados, TabCloseMode.All)
     End Sub
 
     Friend Sub CerrarTodosLosGuardados()
