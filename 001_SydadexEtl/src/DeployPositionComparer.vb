@@ -13,28 +13,28 @@ Public Class DeployPositionComparer
         If x.FileInfo.IsSameFile(y.FileInfo) Then Return 0
         ' Names are counted distinctly without regard to case, so an object declared twice counts
         ' once.
-        Dim ConteoTablasX = CType(x.Tablas.
+        Dim ConteoTablasX = x.Tablas.
                 Select(Function(t) t.Name).
-                DistinctCaseInsensitive.ToList, List(Of String)).Count
-        Dim ConteoProcedimientosX = CType(x.Procedures.
+                DistinctCaseInsensitive.ToList.Count
+        Dim ConteoProcedimientosX = x.Procedures.
                 Select(Function(t) t.CreateProcedureName).
-                DistinctCaseInsensitive.ToList, List(Of String)).Count
-        Dim ConteoVistasX = CType(x.Vistas.
+                DistinctCaseInsensitive.ToList.Count
+        Dim ConteoVistasX = x.Vistas.
                 Select(Function(t) t.Name).
-                DistinctCaseInsensitive.ToList, List(Of String)).Count
+                DistinctCaseInsensitive.ToList.Count
         Dim ConteoObjetosX = ConteoTablasX +
                 ConteoProcedimientosX +
                 ConteoVistasX
 
-        Dim ConteoTablasY = CType(y.Tablas.
+        Dim ConteoTablasY = y.Tablas.
             Select(Function(t) t.Name).
-            DistinctCaseInsensitive.ToList, List(Of String)).Count
-        Dim ConteoProcedimientosY = CType(y.Procedures.
+            DistinctCaseInsensitive.ToList.Count
+        Dim ConteoProcedimientosY = y.Procedures.
                 Select(Function(t) t.CreateProcedureName).
-                DistinctCaseInsensitive.ToList, List(Of String)).Count
-        Dim ConteoVistasY = CType(y.Vistas.
+                DistinctCaseInsensitive.ToList.Count
+        Dim ConteoVistasY = y.Vistas.
                 Select(Function(t) t.Name).
-                DistinctCaseInsensitive.ToList, List(Of String)).Count
+                DistinctCaseInsensitive.ToList.Count
         Dim ConteoObjetosY = ConteoTablasY +
                 ConteoProcedimientosY +
                 ConteoVistasY

@@ -199,7 +199,7 @@ Public Class SydadexFile
         Dim t1 As Type = GetType(T)
         If Not DicInstrucciones.ContainsKey(t1) Then
             'Busco el atributo del tipo para poder obtener las diferentes instrucciones
-            Dim att As TipoCreateAttribute = CType(t1, Type).GetAttribute(Of TipoCreateAttribute)
+            Dim att As TipoCreateAttribute = t1.GetAttribute(Of TipoCreateAttribute)
             'Busco el constructor para poder instanciar el nuevo objeto
             Dim ctor = t1.GetConstructor({GetType(SydadexFile), GetType(IStatement)})
             'Realizo una consulta en la instrucciones del archivo en busca de todas las instrucciones 
