@@ -71,8 +71,7 @@ Public Class EtlEnvironments
     ''' The copy goes through Add, so InsertItem sets its back-reference.
     ''' </summary>
     Public Sub Duplicar(e As EtlEnvironment)
-        Dim dup = e.Duplicar
-        MyBase.Add(dup)
+        MyBase.Add(e.Duplicar)
     End Sub
 
     Friend Sub RaiseCollectionChanged()

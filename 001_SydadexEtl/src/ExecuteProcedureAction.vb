@@ -23,8 +23,7 @@ Public Class ExecuteProcedureAction
 
     Public Overrides Sub Invoke(engine As EngineContext)
         ' The name goes into the statement unquoted, and no parameters are passed.
-        Dim consulta = "EXEC " & If(Procedure?.Name, Name)
-        Call New ExecuteNonQueryAction(consulta).Execute(engine)
+        Call New ExecuteNonQueryAction("EXEC " & If(Procedure?.Name, Name)).Execute(engine)
     End Sub
 
 End Class

@@ -35,8 +35,7 @@ Public Class Translate
                     .ApiKey = apiKey}
 
         Dim service = New TranslateService(baseClientServiceIniatializer)
-        Dim Client = New Google.Cloud.Translation.V2.TranslationClientImpl(service)
-        Return Client
+        Return New Google.Cloud.Translation.V2.TranslationClientImpl(service)
     End Function
 
     ''' <summary>
@@ -93,9 +92,7 @@ Public Class Translate
     ''' Runs the blocking translation on a thread-pool thread so callers can await it.
     ''' </summary>
     Public Shared Async Function TranslateTextAsync(text As String, targetLanguage As Common.Languages, sourceLanguage As Common.Languages) As Task(Of String)
-        Dim result = Await Task.Run(Function() Common.Statics.Translate.TranslateText(text, targetLanguage, sourceLanguage))
-
-        Return result
+        Return Await Task.Run(Function() Common.Statics.Translate.TranslateText(text, targetLanguage, sourceLanguage))
 
     End Function
 
