@@ -474,7 +474,7 @@ Public Class ReleaseProjectAction
             Dim v As String = Project.Name
             Dim r As SydadexProducts = v.ToEnum(Of SydadexProducts)()
             ' Returns 0 unless the project name is exactly the name of an SydadexProducts member.
-            If r.ToString <> v Then Return 0
+            If r.ToString <> v Then Return SydadexProducts.None
             Return r
         End Get
     End Property
