@@ -26,12 +26,12 @@ Public Class ExecuteChildrenProceduresAction
         ' Calls before the first one equivalent to ProcedureFrom's name are skipped, and that call
         ' and all later calls run in order. If no call matches, no action is produced.
         ' ProcedureFrom must be set.
-        For Each nmp In Procedure.Llamadas.SkipWhile(Function(p) Not p.EsEquivalente(ProcedureFrom.Name))
-            Dim pto = Procedure.Project.BuscarProcedimiento(nmp)
+        For Each llamada In Procedure.Llamadas.SkipWhile(Function(p) Not p.EsEquivalente(ProcedureFrom.Name))
+            Dim llamado = Procedure.Project.BuscarProcedimiento(llamada)
             ' A call name that does not resolve stops the enumeration, but actions yielded before
             ' it were already produced.
-            If pto Is Nothing Then Throw New CronoException(String.Format(Literals.TheProcedureParameterBetweenQuotesHasNotBeenFoundCheckNoErrorInFileWhereIsDefined, nmp))
-            Yield New ExecuteProcedureAction(pto)
+            If llamado Is Nothing Then Throw New CronoException(String.Format(Literals.TheProcedureParameterBetweenQuotesHasNotBeenFoundCheckNoErrorInFileWhereIsDefined, llamada))
+            Yield New ExecuteProcedureAction(llamado)
         Next
     End Function
 End Class

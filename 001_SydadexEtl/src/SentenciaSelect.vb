@@ -14,11 +14,11 @@ Public Class SentenciaSelect
     Public Shadows Function Origenes() As List(Of String)
         If _Origenes Is Nothing Then
             Dim e = Me.Referencias
-            Dim repeats = e _
+            Dim names = e _
                 .Where(Function(r) r.Type = Sql.IdentifierType.Table Or r.Type = Sql.IdentifierType.AdHocTable) _
                 .Select(Function(r) r.FullName).Distinct
             ' A Nothing from Buscar means no project object carries that name.
-            _Origenes = (From r In repeats Where Project.Buscar(r) Is Nothing).ToList
+            _Origenes = (From r In names Where Project.Buscar(r) Is Nothing).ToList
 
         End If
         Return _Origenes

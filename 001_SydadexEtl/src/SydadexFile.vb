@@ -196,12 +196,12 @@ Public Class SydadexFile
     ''' emptied by ClearInstructions.
     ''' </summary>
     Private Function GetInstructionsInternal(Of T As {StatementInfo})() As IEnumerable(Of T)
-        Dim t1 As Type = GetType(T)
-        If Not DicInstrucciones.ContainsKey(t1) Then
+        Dim tipo As Type = GetType(T)
+        If Not DicInstrucciones.ContainsKey(tipo) Then
             'Busco el atributo del tipo para poder obtener las diferentes instrucciones
-            Dim att As TipoCreateAttribute = t1.GetAttribute(Of TipoCreateAttribute)
+            Dim att As TipoCreateAttribute = tipo.GetAttribute(Of TipoCreateAttribute)
             'Busco el constructor para poder instanciar el nuevo objeto
-            Dim ctor = t1.GetConstructor({GetType(SydadexFile), GetType(IStatement)})
+            Dim ctor = tipo.GetConstructor({GetType(SydadexFile), GetType(IStatement)})
             'Realizo una consulta en la instrucciones del archivo en busca de todas las instrucciones 
             '    del tipo actual para disparar el contructor e ir agregando instancias a una colección
             Dim li = Instrucciones.
@@ -210,7 +210,7 @@ Public Class SydadexFile
                     ToList
             ' Tables also include those declared by loads inside procedures. A load's CreateTable
             ' becomes a table, or the load itself does when AddCreateTable is set.
-            If t1 Is GetType(Tabla) Then
+            If tipo Is GetType(Tabla) Then
                 Dim etlS = Me.GetInstructionsInternal(Of Procedimiento)().SelectMany(Function(p) p.Loads)
                 For Each etl As IEtlStatement In etlS
                     If etl.CreateTable IsNot Nothing Then
@@ -220,9 +220,9 @@ Public Class SydadexFile
                     End If
                 Next
             End If
-            DicInstrucciones.Add(t1, li)
+            DicInstrucciones.Add(tipo, li)
         End If
-        Return DicInstrucciones(t1).Cast(Of T)
+        Return DicInstrucciones(tipo).Cast(Of T)
     End Function
 
     Public Iterator Function GetInstrucciones(Of T As {StatementInfo})() As IEnumerable(Of T)

@@ -107,8 +107,8 @@ Public Class Tabla
             If TypeOf dependencia Is Tabla Then
                 ' Passes False so each dependent table is yielded once, by the line below, not
                 ' also by its own call.
-                For Each t2 In CType(dependencia, Tabla).TodasLasTablasDependientes(incluirRoot:=False)
-                    Yield t2
+                For Each dependiente In CType(dependencia, Tabla).TodasLasTablasDependientes(incluirRoot:=False)
+                    Yield dependiente
                 Next
                 Yield CType(dependencia, Tabla)
             End If
