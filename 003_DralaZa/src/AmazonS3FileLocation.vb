@@ -78,16 +78,16 @@ Public Class AmazonS3FileLocation
         Dim bytes() As Byte
         ' Text is stored as UTF-8 with a byte-order mark.
         bytes = content.GetBytesUTF8WithBom
-        Dim engine2 As EngineContext
-        engine2 = If(engine, EngineContext.Default)
+        Dim actualEngine As EngineContext
+        actualEngine = If(engine, EngineContext.Default)
         Dim ae As UploadToS3Action
         ' This goes through an engine action rather than Bucket.Upload, so the engine needs the
         ' bucket's key. When no engine is passed, EngineContext.Default has its AmazonKey set.
         If Not Bucket.Credentials Is Nothing Then
-            engine2.AmazonKey = Bucket.Credentials
+            actualEngine.AmazonKey = Bucket.Credentials
         End If
         ae = New UploadToS3Action(bytes, Path, Bucket, UploadToS3Action.PrivateACL)
-        engine2.Execute(ae)
+        actualEngine.Execute(ae)
     End Sub
 
 #Region "Interfaces"

@@ -16,7 +16,7 @@ Imports Sydadex.Sql
 Public Class AmazonSimpleMailAction
     Inherits EngineAction
 
-    Private Const SesActionKey = "SES_ACCESS_KEY_PLACEHOLDER"
+    Private Const SesAccessKey = "SES_ACCESS_KEY_PLACEHOLDER"
     Private Const SesSecretKey = "SES_SECRET_KEY_PLACEHOLDER"
     Private Const Subdomain = "notify.example"
 
@@ -24,7 +24,7 @@ Public Class AmazonSimpleMailAction
     ''' Key starts from the class constants. Assign Key after construction to use other credentials.
     ''' </summary>
     Public Sub New()
-        Me.Key = New AmazonKey With {.AccessKey = SesActionKey, .SecretKey = SesSecretKey}
+        Me.Key = New AmazonKey With {.AccessKey = SesAccessKey, .SecretKey = SesSecretKey}
     End Sub
 
     Private _Key As AmazonKey

@@ -99,22 +99,22 @@ Public Class CreateMsiAction
         Dim release = ReleaseAction
         Dim wix_object As New WixModel
 
-        Dim sb As String = release.Description
+        Dim productName As String = release.Description
 
         ' A 32-bit build appends "32" to the product name. That name also names the install
         ' folder and starts the description, e.g. "Crono" becomes "Crono32" and "Crono32
         ' 1.2.3".
         If ReleaseAction.Architecture32 Then
-            sb += "32"
+            productName += "32"
         End If
 
-        wix_object.ProductName = sb
+        wix_object.ProductName = productName
 
         wix_object.Manufacturer = release.Project.Company
         wix_object.Version = release.Version.Version3
         wix_object.Comment = String.Format("{0}  is a registered trademark of Example Corp.", wix_object.ProductName)
-        wix_object.ProductDescription = sb & " " & wix_object.Version
-        wix_object.InstallDirName = sb
+        wix_object.ProductDescription = productName & " " & wix_object.Version
+        wix_object.InstallDirName = productName
         wix_object.PerMachine = False
         wix_object.UpgradeCode = release.UpgradeCode
         wix_object.Keywords = release.UpgradeCode

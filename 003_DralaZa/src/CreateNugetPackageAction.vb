@@ -20,11 +20,11 @@ Public Class CreateNugetPackageAction
         ' The old spec and package are removed first, so the existence check after packing
         ' only passes if this run created the package.
         nugetSpecFile.DeleteIfExists()
-        Dim nuspotText = NugetSpec.ToString()
+        Dim nuspecText = NugetSpec.ToString()
         ' The serialized spec must contain the release version's string form, and it is
         ' rejected before anything is written.
-        If Not nuspotText.Contains(Release.Version.ToString()) Then Throw New SydadexException(Language.Literals.NugetSpecDoesNotHaveTheExpectedFormat)
-        nugetSpecFile.WriteText(nuspotText)
+        If Not nuspecText.Contains(Release.Version.ToString()) Then Throw New SydadexException(Language.Literals.NugetSpecDoesNotHaveTheExpectedFormat)
+        nugetSpecFile.WriteText(nuspecText)
         Dim f = Release.NugetPackage
         f.DeleteIfExists()
         ' nuget pack writes to the current directory, so this puts the .nupkg where
@@ -63,14 +63,14 @@ Public Class CreateNugetPackageAction
             ' element and also packed at the package root through an empty target.
             If config.NugetEULA.Exists Then
 
-                Dim x = New XElement(XName.Get("license", ""))
-                x.Add(New XAttribute(XName.Get("type", ""), "file"))
-                p = x
+                Dim license = New XElement(XName.Get("license", ""))
+                license.Add(New XAttribute(XName.Get("type", ""), "file"))
+                p = license
                 p.AddText(config.NugetEULA.Name)
                 metadata.AddElement(p)
-                Dim xx = files.AddElement(New XElement(XName.Get("file", "")))
-                xx.AddAttribute("src", config.NugetEULA.FullName)
-                xx.AddAttribute("target", String.Empty)
+                Dim eula = files.AddElement(New XElement(XName.Get("file", "")))
+                eula.AddAttribute("src", config.NugetEULA.FullName)
+                eula.AddAttribute("target", String.Empty)
             End If
             metadata.AddElement("summary", Release.Description)
             ' Only the last path segment names the icon, so "images/icon.png" gives
@@ -99,9 +99,9 @@ Public Class CreateNugetPackageAction
                     Dim group = dependencies.AddElement(New XElement(XName.Get("group", "")))
                     group.AddAttribute("targetFramework", Me.TargetWithoutPlatform(target))
                     For Each pack In project.AllPackageReferences
-                        Dim xxx = group.AddElement(New XElement(XName.Get("dependency", "")))
-                        xxx.AddAttribute("id", pack.Name)
-                        xxx.AddAttribute("version", pack.Version)
+                        Dim dependency = group.AddElement(New XElement(XName.Get("dependency", "")))
+                        dependency.AddAttribute("id", pack.Name)
+                        dependency.AddAttribute("version", pack.Version)
                     Next
                 Next
             End If

@@ -55,10 +55,10 @@ Public Module ExtensionesDeXtraReport
             If TypeOf dxband Is XtraReportBase Then
                 Dim descBand = DirectCast(dxband, XtraReportBase)
                 setValueService.SetValue(descBand, Function(b) b.DataSource, dxReport.DataSource)
-                Dim xbands = bandList.Descendants().FirstOrDefault(Function(node) node.GetAttribute("Name") = descBand.Name)
+                Dim bandNode = bandList.Descendants().FirstOrDefault(Function(node) node.GetAttribute("Name") = descBand.Name)
 
-                If xbands IsNot Nothing Then
-                    setValueService.SetValue(descBand, Function(b) b.DataMember, xbands.GetAttribute("DataMember"))
+                If bandNode IsNot Nothing Then
+                    setValueService.SetValue(descBand, Function(b) b.DataMember, bandNode.GetAttribute("DataMember"))
                 End If
             End If
         Next

@@ -172,8 +172,8 @@ Public Class GitDirectory
 
         Dim logMessage = String.Empty
 
-        Dim ro = repo.Network.Remotes(RemoteName)
-        Commands.Fetch(repo, ro.Name, ro.FetchRefSpecs.Select(Function(x) x.Specification), credentials.PullOptions().FetchOptions, logMessage)
+        Dim remote = repo.Network.Remotes(RemoteName)
+        Commands.Fetch(repo, remote.Name, remote.FetchRefSpecs.Select(Function(x) x.Specification), credentials.PullOptions().FetchOptions, logMessage)
 
         ' Discards local commits and working changes by moving to the newest fetched commit of the
         ' tracked branch.
@@ -221,9 +221,9 @@ Public Class GitDirectory
     End Function
 
     Function FilesInStage() As Integer
-        Dim stt = Repository.RetrieveStatus
+        Dim status = Repository.RetrieveStatus
         ' Counts staged modifications, additions and removals. An empty count makes Commit throw.
-        Return stt.Staged.Count + stt.Added.Count + stt.Removed.Count
+        Return status.Staged.Count + status.Added.Count + status.Removed.Count
     End Function
 
     Public Sub Fetch(credentials As GitHubToken)

@@ -204,13 +204,13 @@ Public Class GitHubDrive
         Return blobRef.Sha
     End Function
 
-    Public Sub WriteText(fileLocation As GitHubFileLocation, convertContentToBase64 As String) Implements IDriveFileWritable.WriteText
+    Public Sub WriteText(fileLocation As GitHubFileLocation, content As String) Implements IDriveFileWritable.WriteText
         Dim cliente = CreateClient()
         Dim loc_sha = TryGetLocationSha(fileLocation, cliente)
         fileLocation.Sha = loc_sha
 
         Try
-            fileLocation.Sha = WriteText(fileLocation.Path(), loc_sha, convertContentToBase64, cliente)
+            fileLocation.Sha = WriteText(fileLocation.Path(), loc_sha, content, cliente)
         Catch ex As AggregateException
             Throw ex.RelevantException
         End Try

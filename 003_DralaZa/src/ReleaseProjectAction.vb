@@ -267,11 +267,11 @@ Public Class ReleaseProjectAction
             Dim r As New List(Of VisualStudioProject)
             ' A deferred query over r, so each Contains sees the projects added so far and skips
             ' assembly names that are already listed.
-            Dim militar As IEnumerable(Of String) = r.Select(Function(i) i.AssemblyName)
+            Dim assemblyNames As IEnumerable(Of String) = r.Select(Function(i) i.AssemblyName)
             For Each i In Sydadex.Sql.ExtensionesDeEnumerable.SkipNulls({Project})
-                If Not militar.Contains(i.AssemblyName) Then r.Add(i)
+                If Not assemblyNames.Contains(i.AssemblyName) Then r.Add(i)
                 For Each j In i.AllReferences
-                    If Not militar.Contains(j.AssemblyName) Then
+                    If Not assemblyNames.Contains(j.AssemblyName) Then
                         r.Add(j)
                     End If
                 Next
@@ -509,18 +509,18 @@ Public Class ReleaseProjectAction
         Dim releasify As New SquirrelReleasifyAction(Me)
         If ReleaseMode = ReleaseMode.Nuget Then
             ''''''''NUGET'''''''''
-            Dim fullLocation0 = releasify.FullFile
+            Dim fullFile = releasify.FullFile
             Yield New CreateNugetPackageAction(Me)
             Yield New NugetPushAction(NugetPackage, NugetFeed)
-            Yield New SquirrelUploadReleasesAction(Me, NugetPackage, fullLocation0.Name)
+            Yield New SquirrelUploadReleasesAction(Me, NugetPackage, fullFile.Name)
         ElseIf ReleaseMode = ReleaseMode.SydadexPackage Then
             '''''''''Descargas''''''''''
             '''''''''Actualizaciones''''''''''
-            Dim fullLocation1 As IO.FileInfo = releasify.FullFile
+            Dim fullFile As IO.FileInfo = releasify.FullFile
             Yield New CreateNugetPackageAction(Me)
-            Yield New CopyAction(NugetPackage, fullLocation1)
-            Yield New SquirrelUploadS3Action(UpdatesAmazonLocation, fullLocation1)
-            Yield New SquirrelUploadReleasesAction(Me, fullLocation1)
+            Yield New CopyAction(NugetPackage, fullFile)
+            Yield New SquirrelUploadS3Action(UpdatesAmazonLocation, fullFile)
+            Yield New SquirrelUploadReleasesAction(Me, fullFile)
         ElseIf ReleaseMode = ReleaseMode.Squirrel Then
             Dim installer As New CreateNugetPackageAction(Me)
             Yield installer
@@ -539,12 +539,12 @@ Public Class ReleaseProjectAction
             Dim msiAction As New CreateMsiAction(Me)
             ' Only MsiFile is read here, so the upload action can be built before the MSI exists;
             ' it is yielded after signing so the uploaded file is the signed one.
-            Dim loadSetupAsyncAction As New SquirrelUploadS3Action(UpdatesAmazonLocation, msiAction.MsiFile)
+            Dim uploadMsiAction As New SquirrelUploadS3Action(UpdatesAmazonLocation, msiAction.MsiFile)
             Yield msiAction
             Yield New SignAction(msiAction.MsiFile, CertificateName)
-            Yield loadSetupAsyncAction
+            Yield uploadMsiAction
             ' Gives the MSI the same fixed download name that the Squirrel branch gives its setup.
-            Yield New CopyFileFromS3ToS3Action With {.Bucket = Config.AmazonBucket, .SourcePath = loadSetupAsyncAction.DestinationLocation.Path, .TargetPath = InvariantSetupUri.GetFilename}
+            Yield New CopyFileFromS3ToS3Action With {.Bucket = Config.AmazonBucket, .SourcePath = uploadMsiAction.DestinationLocation.Path, .TargetPath = InvariantSetupUri.GetFilename}
             Yield New SquirrelUploadReleasesAction(Me, msiAction.MsiFile)
         Else
             Throw New NotImplementedException
