@@ -7,7 +7,7 @@ Imports ValmeZo
 ''' where reports send them to the database, run in a catalog query on the ODBC source.
 ''' </summary>
 <Collection("ODBC database")>
-Public Class ExpressionGapsTests
+Public Class WrittenExpressionsTests
     Inherits OdbcDatabaseTests
 
     <Theory>
