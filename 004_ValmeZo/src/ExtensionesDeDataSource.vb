@@ -699,10 +699,10 @@ Public Module ExtensionesDeDataSource
         ' The same filter is applied to both views. The constraint-column rows are read first and
         ' passed to every ConstraintInfo.
         Dim rows = ds.GetMetadataRows(CronoViewName.ConstraintsColumns, filter)
-        Dim ColumnsRows = ds.GetMetadataRows(CronoViewName.Constraints, filter)
+        Dim constraintRows = ds.GetMetadataRows(CronoViewName.Constraints, filter)
 
         Dim constraintColumns = rows.Select(Function(row) New With {row, .item = New ConstraintColumnsInfo(row)}).Select(Function(a) a.item).ToList
-        Dim constraints = ColumnsRows.Select(Function(row) New With {row, .item = New ConstraintInfo(row, constraintColumns)}).OrderBy(Function(a) a.item.ConstraintName).Select(Function(a) a.item).ToList
+        Dim constraints = constraintRows.Select(Function(row) New With {row, .item = New ConstraintInfo(row, constraintColumns)}).OrderBy(Function(a) a.item.ConstraintName).Select(Function(a) a.item).ToList
         Return constraints
     End Function
 
