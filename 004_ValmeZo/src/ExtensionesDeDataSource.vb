@@ -702,22 +702,19 @@ Public Module ExtensionesDeDataSource
         Dim constraintRows = ds.GetMetadataRows(CronoViewName.Constraints, filter)
 
         Dim constraintColumns = rows.Select(Function(row) New With {row, .item = New ConstraintColumnsInfo(row)}).Select(Function(a) a.item).ToList
-        Dim constraints = constraintRows.Select(Function(row) New With {row, .item = New ConstraintInfo(row, constraintColumns)}).OrderBy(Function(a) a.item.ConstraintName).Select(Function(a) a.item).ToList
-        Return constraints
+        Return constraintRows.Select(Function(row) New With {row, .item = New ConstraintInfo(row, constraintColumns)}).OrderBy(Function(a) a.item.ConstraintName).Select(Function(a) a.item).ToList
     End Function
 
     <System.Runtime.CompilerServices.Extension>
     Public Function GetIndexesInfo(ds As IDataSource, Optional filter As String = Nothing) As List(Of IndexInfo)
         Dim rows = ds.GetMetadataRows(CronoViewName.Indexes, filter)
-        Dim constraints = rows.Select(Function(row) New With {row, .item = New IndexInfo(row)}).OrderBy(Function(a) a.item.SchemaName).ThenBy(Function(a) a.item.TableName).ThenBy(Function(a) a.item.IndexName).Select(Function(a) a.item).ToList
-        Return constraints
+        Return rows.Select(Function(row) New With {row, .item = New IndexInfo(row)}).OrderBy(Function(a) a.item.SchemaName).ThenBy(Function(a) a.item.TableName).ThenBy(Function(a) a.item.IndexName).Select(Function(a) a.item).ToList
     End Function
 
     <System.Runtime.CompilerServices.Extension>
     Public Function GetColumnsInfo(ds As IDataSource, Optional filter As String = Nothing) As List(Of ColumnInfo)
         Dim rows = ds.GetMetadataRows(CronoViewName.Columns, filter)
-        Dim columns = rows.Select(Function(row) New With {row, .item = New ColumnInfo(row)}).OrderBy(Function(a) a.item.SchemaName).ThenBy(Function(a) a.item.TableName).ThenBy(Function(a) a.item.Position).Select(Function(a) a.item).ToList
-        Return columns
+        Return rows.Select(Function(row) New With {row, .item = New ColumnInfo(row)}).OrderBy(Function(a) a.item.SchemaName).ThenBy(Function(a) a.item.TableName).ThenBy(Function(a) a.item.Position).Select(Function(a) a.item).ToList
     End Function
 
     <System.Runtime.CompilerServices.Extension>
@@ -726,8 +723,7 @@ Public Module ExtensionesDeDataSource
         ' The same filter also applies to parameters; system routines are dropped after building.
         Dim paramsrows = ds.GetMetadataRows(CronoViewName.RoutineParameters, filter)
         Dim parameters = paramsrows.Select(Function(row) New RoutineParameterInfo(row)).ToList
-        Dim routines = rows.Select(Function(row) New With {row, .item = New RoutineInfo(row, parameters)}).Where(Function(a) Not a.item.IsSystemRoutine).OrderBy(Function(a) a.item.RoutineName).Select(Function(a) a.item).ToList
-        Return routines
+        Return rows.Select(Function(row) New With {row, .item = New RoutineInfo(row, parameters)}).Where(Function(a) Not a.item.IsSystemRoutine).OrderBy(Function(a) a.item.RoutineName).Select(Function(a) a.item).ToList
     End Function
 
 
