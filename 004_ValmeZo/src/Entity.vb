@@ -316,8 +316,8 @@ Public MustInherit Class Entity : Implements IEntity
         Get
             Dim database = Me.Parent.Database
             Dim codeProperty As PropertyInfo = Me.EntityType.CodeProperty
-            Dim leftToCompleteString = $"select zeroifnull(max(if(isnumeric({codeProperty.Name})=1,cast({codeProperty.Name} as integer)))) from {TableName} where {SibilingsFilter}"
-            Dim maxCode As Integer = database.ExecuteQuery(leftToCompleteString).FirstCellOrDefault()
+            Dim maxCodeQuery = $"select zeroifnull(max(if(isnumeric({codeProperty.Name})=1,cast({codeProperty.Name} as integer)))) from {TableName} where {SibilingsFilter}"
+            Dim maxCode As Integer = database.ExecuteQuery(maxCodeQuery).FirstCellOrDefault()
 
             For Each Sibiling In database.Entities
                 ' Parent is compared by reference, not by key.
