@@ -135,9 +135,9 @@ Public Module ExtensionesDeExpression
 
         ' Last resort: a string result is tried as query text.
         If query Is Nothing Then
-            Dim temp = source.Evaluate(engine)
-            If TypeOf temp Is DataTable Then Return DirectCast(temp, T)
-            If TypeOf temp Is String Then query = CType([Try](Of Object)(Function() GetType(ISydadexConsulta).CreateFrom(temp, Nothing), Nothing), ISydadexConsulta)
+            Dim result = source.Evaluate(engine)
+            If TypeOf result Is DataTable Then Return DirectCast(result, T)
+            If TypeOf result Is String Then query = CType([Try](Of Object)(Function() GetType(ISydadexConsulta).CreateFrom(result, Nothing), Nothing), ISydadexConsulta)
         End If
 
         ' With no query found, Nothing is cast to T.
