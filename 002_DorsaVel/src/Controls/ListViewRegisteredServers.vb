@@ -47,7 +47,7 @@ Namespace Controls
 		''' and null entries are skipped. Because this depends on the list contents, every method
 		''' here that changes the list raises CanExecuteChanged afterwards.
 		''' </summary>
-		Public ReadOnly Property AddDemoServerCommand As Comando = New Comando(ValmeZo.Language.Literals.AddServerSydadexExamples, Sub() AddDemoServer(), Function() DirectCast(DataTarget.EmptyIfNull.SkipNulls, IEnumerable(Of RegisteredServer)).Any(Function(rs) rs.IsDemo) = False) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/server_unknown.png")}
+		Public ReadOnly Property AddDemoServerCommand As Comando = New Comando(ValmeZo.Language.Literals.AddServerSydadexExamples, Sub() AddDemoServer(), Function() DataTarget.EmptyIfNull.SkipNulls.Any(Function(rs) rs.IsDemo) = False) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/server_unknown.png")}
 
 		Public Overrides ReadOnly Property Caption As String
 			Get

@@ -10,7 +10,7 @@ Namespace Controls
         ''' <summary>
         ''' Read-only to callers; it changes only in response to the execution status event.
         ''' </summary>
-        Private Shared ReadOnly IsBusyPropertyKey As DependencyPropertyKey = DependencyProperty.RegisterReadOnly("IsBusy", GetType(Boolean), GetType(ExecutionHistoryBarButton), New FrameworkPropertyMetadata(CType(False, Boolean)))
+        Private Shared ReadOnly IsBusyPropertyKey As DependencyPropertyKey = DependencyProperty.RegisterReadOnly("IsBusy", GetType(Boolean), GetType(ExecutionHistoryBarButton), New FrameworkPropertyMetadata(False))
         Public Shared ReadOnly IsBusyProperty As DependencyProperty = IsBusyPropertyKey.DependencyProperty
 
         Public Property IsBusy As Boolean

@@ -928,7 +928,7 @@ Public Class DralaZaGridView
             Else
                 ' Values, not display text, are exported. Cell merging follows AllowCellMerge, and
                 ' grid lines are turned off.
-                Dim options As DevExpress.Export.IDataAwareExportOptions = New DevExpress.XtraPrinting.XlsxExportOptionsEx(DevExpress.XtraPrinting.TextExportMode.Value) With {.AllowCellMerge = CType(If(Me.AllowCellMerge, DevExpress.Utils.DefaultBoolean.True, DevExpress.Utils.DefaultBoolean.False), DevExpress.Utils.DefaultBoolean)}
+                Dim options As DevExpress.Export.IDataAwareExportOptions = New DevExpress.XtraPrinting.XlsxExportOptionsEx(DevExpress.XtraPrinting.TextExportMode.Value) With {.AllowCellMerge = If(Me.AllowCellMerge, DevExpress.Utils.DefaultBoolean.True, DevExpress.Utils.DefaultBoolean.False)}
                 options.AllowHorzLines = DevExpress.Utils.DefaultBoolean.False
                 options.AllowVertLines = DevExpress.Utils.DefaultBoolean.False
                 Me.DataGrid.View.ExportToXlsx(file.FullName, CType(options, DevExpress.XtraPrinting.XlsxExportOptions))
