@@ -119,20 +119,20 @@ Public Class DiagramNodeTableModelEtl
     Protected Overrides Sub OnDrop(e As DragEventArgs)
         ' GetData returns Nothing when the drag does not carry a TableModel, and the check below
         ' skips that case.
-        Dim t2 As TableModel = DirectCast(e.Data.GetData(GetType(TableModel)), TableModel)
-        If TypeOf Me.EntityDiagram.Table Is TableModel AndAlso t2 IsNot Nothing Then
+        Dim droppedTable As TableModel = DirectCast(e.Data.GetData(GetType(TableModel)), TableModel)
+        If TypeOf Me.EntityDiagram.Table Is TableModel AndAlso droppedTable IsNot Nothing Then
             Try
                 ' The dropped table's name becomes ParentName, which is the same key GetParentJoin
                 ' later uses to find this join.
-                Dim join As JoinModel = New JoinModel With {.ParentName = t2.Identifier.FullName}
+                Dim join As JoinModel = New JoinModel With {.ParentName = droppedTable.Identifier.FullName}
                 ' If the dropped table has no columns, they are loaded from its source so the join
                 ' dialog has columns to pair.
-                If t2.Columns.IsNullOrEmpty Then
-                    t2.UpdateColumnsFromSource(CType(Me.DataModel, BulkAction))
+                If droppedTable.Columns.IsNullOrEmpty Then
+                    droppedTable.UpdateColumnsFromSource(CType(Me.DataModel, BulkAction))
                 End If
                 ' The join is added only if columns exist and the dialog is confirmed. A cancelled
                 ' dialog leaves Joins unchanged.
-                If t2.Columns.IsNotNullOrEmpty AndAlso PanelJoinModel.Show(join, CType(Me.EntityDiagram.Table, TableModel), t2, CType(Me.DataModel, BulkAction)) Then
+                If droppedTable.Columns.IsNotNullOrEmpty AndAlso PanelJoinModel.Show(join, CType(Me.EntityDiagram.Table, TableModel), droppedTable, CType(Me.DataModel, BulkAction)) Then
                     Dim table As TableModel = Me.EntityDiagram.Table.Cast(Of TableModel)
                     table.Joins = table.Joins.ConcatOne(join).ToList
                     Me.EntityDiagram.RefreshDiagram()

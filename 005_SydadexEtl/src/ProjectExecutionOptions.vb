@@ -166,10 +166,10 @@ Public Class ProjectExecutionHandler
 		If routines Is Nothing Then Exit Sub
 		
 		Dim dataTemplate As Object = New ResourceDictionary() With {.Source = New Uri("pack://application:,,,/DorsaVel;component/Themes/RoutineInfoItemTemplate.xaml", UriKind.Absolute)}(GetType(RoutineInfo))
-		Dim selectedTables As IEnumerable(Of RoutineInfo) = Paneles.PanelSeleccionObjeto.SelectMultipleResultOrDefaultSelected(New Paneles.PanelSeleccionObjetoOptions(Of RoutineInfo)(routines) With {.Title = Language.Literals.SelectTheProceduresToDelete, .ItemTemplate = dataTemplate, .ShowAllItem = True})
-		If selectedTables.IsNullOrEmpty Then Exit Sub
+		Dim selectedRoutines As IEnumerable(Of RoutineInfo) = Paneles.PanelSeleccionObjeto.SelectMultipleResultOrDefaultSelected(New Paneles.PanelSeleccionObjetoOptions(Of RoutineInfo)(routines) With {.Title = Language.Literals.SelectTheProceduresToDelete, .ItemTemplate = dataTemplate, .ShowAllItem = True})
+		If selectedRoutines.IsNullOrEmpty Then Exit Sub
 		
-		ExecuteInteractive(New DropMultipleRoutinesAction(selectedTables))
+		ExecuteInteractive(New DropMultipleRoutinesAction(selectedRoutines))
 	End Sub
 	
 	Public Sub DropTableIndexes(instruccion As TableStatementInfo)

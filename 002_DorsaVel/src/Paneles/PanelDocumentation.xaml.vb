@@ -110,10 +110,10 @@ Public Class PanelDocumentation : Inherits PanelBase
             ' Yes saves and moves on, and No drops the edits. Cancel restores the previous
             ' selection and marks the event handled, so the current document stays loaded.
             If IsDocumentationModified Then
-                Dim pro = Common.UserInteraction.PreguntaCancelable(String.Format(Common.Language.Literals.AskWantSaveChangesToTheDocumentationOfParameterBetweenQuotes, Documentable.Name))
-                If pro = QuestionResult.Yes Then
+                Dim answer = Common.UserInteraction.PreguntaCancelable(String.Format(Common.Language.Literals.AskWantSaveChangesToTheDocumentationOfParameterBetweenQuotes, Documentable.Name))
+                If answer = QuestionResult.Yes Then
                     Documentable.WriteDocumentation(Text)
-                ElseIf pro = QuestionResult.Cancel Then
+                ElseIf answer = QuestionResult.Cancel Then
                     TreeView.BindableSelectedValue = Documentable
                     e.Handled = True
                     Exit Sub

@@ -91,8 +91,8 @@ Namespace View
 					End If
 					'Añadimos la opción de insertar snippets
 					If menuInfo.Text.IsNullOrEmpty AndAlso Not Project.Reports.IsNullOrEmpty Then
-						Dim extensiones = From rep In Project.Reports Select New Comando(rep.Name, Sub() Me.Source.InsertBlock(rep.SydadexSql.Lines().ToArray(), True, False))
-						Dim comandoSnippets As New Comando(Literals.InsertCodeSnippet, extensiones) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/text_code_colored.png")}
+						Dim snippets = From rep In Project.Reports Select New Comando(rep.Name, Sub() Me.Source.InsertBlock(rep.SydadexSql.Lines().ToArray(), True, False))
+						Dim comandoSnippets As New Comando(Literals.InsertCodeSnippet, snippets) With {.Icono = Recursos.BitmapImage("/Resources/img/16x16/text_code_colored.png")}
 						menuInfo.Menu.Items.Add(DXFunctions.CrearBarItem(comandoSnippets))
 					End If
 				ElseIf ParserScheme = SydadexSqlEditorParserScheme.Markdown Then
