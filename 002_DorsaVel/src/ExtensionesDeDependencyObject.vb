@@ -23,8 +23,7 @@ Public Module ExtensionesDeDependencyObject
         Else
             ' The layout is always left-to-right in the current culture, and PixelsPerDip keeps
             ' the width in device-independent units for the current display scaling.
-            Dim ft = New FormattedText(text, Globalization.CultureInfo.CurrentCulture, FlowDirection.LeftToRight, New Typeface(TextBlock.GetFontFamily(dp), TextBlock.GetFontStyle(dp), TextBlock.GetFontWeight(dp), TextBlock.GetFontStretch(dp)), TextBlock.GetFontSize(dp), TextBlock.GetForeground(dp), CronoApplication.PixelsPerDip)
-            Return ft.Width
+            Return New FormattedText(text, Globalization.CultureInfo.CurrentCulture, FlowDirection.LeftToRight, New Typeface(TextBlock.GetFontFamily(dp), TextBlock.GetFontStyle(dp), TextBlock.GetFontWeight(dp), TextBlock.GetFontStretch(dp)), TextBlock.GetFontSize(dp), TextBlock.GetForeground(dp), CronoApplication.PixelsPerDip).Width
         End If
     End Function
 

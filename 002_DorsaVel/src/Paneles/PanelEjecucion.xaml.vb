@@ -166,8 +166,7 @@ Public Partial Class PanelEjecucion
     Private Sub ActualizarDuracion(ByVal sender As Object, ByVal e As EventArgs)
         ' Ticks every 50 ms. Only steps still Executing get a Duration refresh.
         CType(DataContext, Clon).NotifyPropertyChanged("TimeElapsed")
-        Dim La = Me.Action.AllSubActions()
-        Call (From action In La Where action.Status = ExecutionStatus.Executing).ToList.ForEach(Sub(action) action.RaisePropertyChanged(NameOf(ActionViewModel.Duration)))
+        Call (From action In Me.Action.AllSubActions() Where action.Status = ExecutionStatus.Executing).ToList.ForEach(Sub(action) action.RaisePropertyChanged(NameOf(ActionViewModel.Duration)))
     End Sub
 
     Private Async Sub Ejecutar()
