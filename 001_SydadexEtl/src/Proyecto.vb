@@ -513,7 +513,7 @@ Partial Public Class Proyecto
 
         ' Replacements run in list order, each on the output of the previous one, ignoring case.
         ' With "A"→"B" and then "B"→"C", an "a" ends up as "C".
-        Return replacements.Aggregate(codigo, Function(current, var) CStr(current.ReplaceCaseInsensitive(var.Key, var.Value)))
+        Return replacements.Aggregate(codigo, Function(current, var) current.ReplaceCaseInsensitive(var.Key, var.Value))
 
     End Function
 
