@@ -66,7 +66,7 @@ Partial Public Class PanelParametro
             View = PanelParametroViews.BusinessItem
         ElseIf Parameter.DataType = ParametersDataType.Expression Then
             View = PanelParametroViews.Expression
-        ElseIf DirectCast(Parameter.Value, IExpression).IsConstant() Then
+        ElseIf Parameter.Value.IsConstant() Then
             View = PanelParametroViews.Constant
         Else
             View = PanelParametroViews.Expression
