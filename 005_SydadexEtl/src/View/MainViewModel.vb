@@ -832,7 +832,7 @@ Public Class MainViewModel
         If e.MenuType = GridMenuType.RowCell Then
             ' Recuperar instrucción de negocio del menú
             Dim gridCellMenuInfo = TryCast(e.MenuInfo, GridCellMenuInfo)
-            Dim element = CType(gridCellMenuInfo.Row.Row, Object)
+            Dim element = gridCellMenuInfo.Row.Row
             Dim commands As IEnumerable(Of Comando) = Nothing
             If TypeOf element Is StatementInfo Then
                 commands = DirectCast(element, StatementInfo).Comandos
