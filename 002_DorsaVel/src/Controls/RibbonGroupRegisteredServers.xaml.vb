@@ -59,9 +59,9 @@ Public Class RibbonGroupRegisteredServers
     Private Shared ReadOnly RegisteredServersCountPropertyKey As DependencyPropertyKey =
         DependencyProperty.RegisterReadOnly("RegisteredServersCount", GetType(Integer), GetType(RibbonGroupRegisteredServers), New FrameworkPropertyMetadata(0))
     Public Shared ReadOnly RegisteredServersCountProperty As DependencyProperty = RegisteredServersCountPropertyKey.DependencyProperty
-    Public ReadOnly Property RegisteredServersCount As IEnumerable(Of RegisteredServer)
+    Public ReadOnly Property RegisteredServersCount As Integer
         Get
-            Return CType(GetValue(RegisteredServersCountProperty), IEnumerable(Of RegisteredServer))
+            Return CType(GetValue(RegisteredServersCountProperty), Integer)
         End Get
     End Property
 
