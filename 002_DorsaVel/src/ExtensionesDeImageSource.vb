@@ -143,12 +143,12 @@ Public Module ExtensionesDeImageSource
 
     ''' <summary>
     ''' Scales a size designed for a 32-wide image. For width 16: factor 2 - 0.5 = 1.5, and 11 / 32
-    ''' * 16 * 1.5 = 8.25. For width 48: factor 0.5, and 11 / 32 * 48 * 0.5 = 8.25. At width 64 the
-    ''' factor is 0, and above 64 it is negative.
+    ''' * 16 * 1.5 = 8.25. For width 48: factor 0.5, and 11 / 32 * 48 * 0.5 = 8.25. From width 48 on
+    ''' the factor stays 0.5, so sizes keep growing with the image instead of reaching 0 at 64.
     ''' </summary>
     Private Function CalculateRelativeSize(imageWidth As Double, imageBaseWidthForCalc As Double, relativeNumber As Double) As Double
         If imageWidth <> imageBaseWidthForCalc Then
-            Dim diff = (Math.Round(2 - (imageWidth / imageBaseWidthForCalc), 2))
+            Dim diff = Math.Max(Math.Round(2 - (imageWidth / imageBaseWidthForCalc), 2), 0.5)
             Return (((relativeNumber / imageBaseWidthForCalc) * imageWidth)) * diff
         Else
             Return relativeNumber
