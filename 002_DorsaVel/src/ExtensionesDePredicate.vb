@@ -314,7 +314,7 @@ Public Module ExtensionesDePredicate
     End Function
 
     <Runtime.CompilerServices.Extension>
-    Friend Function SelectedPanels(pred As PredicateBase, sheet As ISheet) As IEnumerable(Of ISheet)
+    Friend Function SelectedPanels(pred As PredicateBase, sheet As ISheet) As IEnumerable(Of IPanel)
         Return sheet.Panels.Where(Function(panel) sheet.IsAffectedBy(pred))
     End Function
 
