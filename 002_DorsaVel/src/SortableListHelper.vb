@@ -64,10 +64,12 @@ Public Class SortableListHelper(Of T)
             Dim objects = CType(data, IList)
             Dim dropPosition = GetNewPosition(e)
             Dim dropObjects = objects.ToList(Of Object)()
-            ' Moving the items last to first to the same index makes each later move land ahead of
-            ' the earlier ones, keeping the selection's order.
+            ' Moving the items last to first, each just ahead of the ones already moved, keeps the
+            ' selection's order. After the first, an item from before that index frees a place as it
+            ' leaves, so it goes one index lower.
             dropObjects.Reverse()
             For Each dataObject In dropObjects
+                If dataObject IsNot dropObjects(0) AndAlso Control.DataTarget.Contains(dataObject) AndAlso Control.DataTarget.IndexOf(dataObject) < dropPosition Then dropPosition -= 1
                 PerformAction(dataObject, dropPosition)
             Next
         End If
