@@ -319,6 +319,10 @@ Public Class ControlUpdates
             ' Only Yes runs the updater. Copying alone starts nothing.
             If MessageBoxResult.Yes = DorsaVelMessajeBox.AskQuestion(AskMessage, New DorsaVelMessageBoxComandInfo() {CopiarACL.ToDorsaVelMessageBoxComandInfo(False)}) Then
 
+                If Files.UpdateExe Is Nothing Then
+                    UserInteraction.BoxError(ValmeZo.Language.Literals.TheUpdateHasNotBeenExecutedBecauseTheCurrentInstallationIsNotCorrectDotCheckIfTheUpdateExeFileExists)
+                    Return
+                End If
                 Files.UpdateExe.CmdStart(Params)
                 UserInteraction.Box(ValmeZo.Language.Literals.TheUpdateSearchHasStartedIfANewerVersionIsFoundItWillBeDownloadedAndInstalled & " " & ValmeZo.Language.Literals.TheProcessIsSilentAndMayTakeAFewMinutesDependingOnYourConnectionSpeed)
 
