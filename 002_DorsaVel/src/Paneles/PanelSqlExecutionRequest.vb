@@ -16,7 +16,7 @@ Public Class PanelSqlExecutionRequest
     ''' <summary>
     ''' The status checked here is the copy taken in Update, not the request's live status.
     ''' </summary>
-    Public ReadOnly Property UpdateCommand As Comando = New Comando(Sub() Update(), Function() ActionCurrentStatus = ExecutionStatus.Correct)
+    Public ReadOnly Property UpdateCommand As Comando = New Comando(Sub() Update(), Function() ActionCurrentStatus = ExecutionStatus.Waiting OrElse ActionCurrentStatus = ExecutionStatus.Executing)
     ''' <summary>
     ''' The constructor is private, so callers open this panel through Show.
     ''' </summary>
