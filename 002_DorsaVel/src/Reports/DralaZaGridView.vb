@@ -894,7 +894,7 @@ Public Class DralaZaGridView
             cardFac.SetValue(FrameworkElement.HeightProperty, 200.0)
             cardFac.SetValue(Panel.BackgroundProperty, Brushes.Red)
             Dim cardPrintTemplate = New DataTemplate() With {.VisualTree = cardFac}
-            Resources.Add("cardPrintTemplate", cardPrintTemplate)
+            Resources("cardPrintTemplate") = cardPrintTemplate
             sl.DetailTemplate = cardPrintTemplate
             ' One detail area per item in the card view's root container, each fed the matching
             ' item by index.
