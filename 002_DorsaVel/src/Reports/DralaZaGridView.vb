@@ -880,8 +880,9 @@ Public Class DralaZaGridView
         Using s As New MemoryStream
             DataGrid.View.ExportToHtml(s, opts)
             ' The margin attributes have unquoted values, which XML parsing rejects, so that run
-            ' is removed and entities are decoded before parsing.
-            Return XDocument.Parse(HtmlDecode(s.ReadString.Replace("leftMargin=10 topMargin=10 rightMargin=10 bottomMargin=10", String.Empty)))
+            ' is removed and entities are decoded before parsing. The escapes of & and < in cell
+            ' text are kept escaped, or the decoded text would break the markup.
+            Return XDocument.Parse(HtmlDecode(s.ReadString.Replace("leftMargin=10 topMargin=10 rightMargin=10 bottomMargin=10", String.Empty).Replace("&amp;", "&amp;amp;").Replace("&lt;", "&amp;lt;")))
         End Using
     End Function
 #End Region
