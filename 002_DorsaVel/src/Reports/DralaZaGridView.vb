@@ -857,7 +857,7 @@ Public Class DralaZaGridView
 
                 ' Only the first table and the first style element of the export go into the
                 ' clipboard HTML.
-                obj.SetText(innerHtml.ToString.ToHtmlClipboardFormat(style.ToString), TextDataFormat.Html)
+                obj.SetText(innerHtml.ToString.ToHtmlClipboardFormat(style?.ToString), TextDataFormat.Html)
             End If
 
             If copyType = CopyTypes.Image Or copyType = CopyTypes.All Then
