@@ -313,6 +313,17 @@ Public Class ReleaseJobsBuildStepsTests
     End Sub
 
     <Fact>
+    Public Sub LegacyProjectWithoutAssemblyInfoHasNoAssemblyValues()
+        Dim project As New VisualStudioProject(NewFile("src/Bare/Bare.vbproj", "<Project ToolsVersion=""15.0""><PropertyGroup><AssemblyName>Bare</AssemblyName></PropertyGroup></Project>"))
+        Assert.Null(project.Title)
+        Assert.Null(project.Copyright)
+        Assert.Null(project.AssemblyVersion)
+        Assert.Empty(project.VisualStudioAssembly.AssemblyMetadata)
+        ' With nowhere to write it, setting a value fails as a property not found.
+        Assert.Throws(Of SydadexException)(Sub() project.Copyright = "Copyright Acme 2026")
+    End Sub
+
+    <Fact>
     Public Sub SignPushAndReleasifyCommands()
         Dim release = NewRelease(Of ReleaseProjectAction)(ReleaseMode.Squirrel, "Exe")
         release.IsInitialRelease = True

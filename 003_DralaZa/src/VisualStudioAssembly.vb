@@ -91,9 +91,9 @@ Public Class VisualStudioAssembly
 
     Private Function GetValue(name As String) As String
         Dim rx = RegExFor(name)
-        Dim s = File.ReadAllText
-        ' Zero or several matches give Nothing. The pattern also matches inside longer names, so
-        ' Title matches AssemblyTitle("x") and Company matches AssemblyCompany.
+        Dim s = EmptyIfNull(File?.ReadAllText)
+        ' No file, or zero or several matches, give Nothing. The pattern also matches inside longer
+        ' names, so Title matches AssemblyTitle("x") and Company matches AssemblyCompany.
         If rx.Matches(s).Count = 1 Then
             Return rx.Match(s).Groups.Item(1).Value
         Else
@@ -105,7 +105,7 @@ Public Class VisualStudioAssembly
     Friend Sub SetProperty(name As String, value As String)
 
         Dim rx = RegExFor(name)
-        Dim contenido = File.ReadAllText
+        Dim contenido = EmptyIfNull(File?.ReadAllText)
         If rx.Matches(contenido).Count = 1 Then
             ' value is used as a Regex replacement string, so "$" in it is doubled to be written
             ' literally.
@@ -115,7 +115,7 @@ Public Class VisualStudioAssembly
             ' outside the capture class cannot be read back and throws.
             If GetValue(name) <> value Then Throw New SydadexException(String.Format(Literals.PropertyPArameterBetweenQuotesasNotBeenProperlyAssignedInParameter, name, File.FullName))
         Else
-            Throw New SydadexException(String.Format(Literals.PropertyParameterBetweenQuotesNotFoundInParameter, name, File.FullName))
+            Throw New SydadexException(String.Format(Literals.PropertyParameterBetweenQuotesNotFoundInParameter, name, If(File?.FullName, "AssemblyInfo")))
         End If
 
     End Sub
@@ -123,7 +123,7 @@ Public Class VisualStudioAssembly
     ReadOnly Property AssemblyMetadata As Dictionary(Of String, String)
         Get
             Dim dictionary = New Dictionary(Of String, String)
-            For Each linea As String In File.ReadAllText.Lineas
+            For Each linea As String In (File?.ReadAllText).Lineas
                 If linea.Contains("AssemblyMetadata") Then
                     ' Only lines in the exact Visual Basic attribute form are parsed. A repeated
                     ' key makes Dictionary.Add throw.
