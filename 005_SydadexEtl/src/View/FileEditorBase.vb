@@ -83,6 +83,15 @@ Public MustInherit Class FileEditorBase
         End If
     End Sub
 
+    ''' <summary>
+    ''' The view model calls this when the tab closes, so the project no longer holds and recolours
+    ''' this editor.
+    ''' </summary>
+    Friend Sub ClearResources()
+        RemoveHandler ViewModel.Project.Entornos.EntornoActivoCambiado, AddressOf OnEntornoActivoCambiado
+        If ViewModel.Project.EntornoActivo IsNot Nothing Then RemoveHandler ViewModel.Project.EntornoActivo.BackgroundColorChanged, AddressOf ActualizarBackGround
+    End Sub
+
     Protected Overridable Sub ActualizarBackGround(newColor As NamedColor)
         ' Does nothing until a subclass's Inicializar has assigned Editor.
         If Editor IsNot Nothing Then Editor.Background = New SolidColorBrush(newColor.ToMediaColor)

@@ -505,6 +505,7 @@ noa:
 	End Sub
 	Public Overrides Sub ClearResources()
 		MyBase.ClearResources()
+		TryCast(_TabBase, FileEditorBase)?.ClearResources()
 		FinalizarWatcher()
 		RemoveHandler _TabBase.PreviewClosing, AddressOf OnTabPreviewClosing
 		_BackupTimer.Stop()
