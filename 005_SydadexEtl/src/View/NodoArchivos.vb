@@ -22,6 +22,14 @@ Public Class NodoArchivos : Inherits NodoCarpeta
         ObtenedorHijos = Function(o) {New NodoCarpetaArchivos(pyto, pyto.Carpeta)}
     End Sub
 
+    ''' <summary>
+    ''' The rebuild drops the folder nodes shown in the tree, so they stop listening to the project.
+    ''' </summary>
+    Public Overrides Sub Actualizar()
+        NodoCarpetaArchivos.DetachFromProject(Me.TreeView.SubNodos)
+        MyBase.Actualizar()
+    End Sub
+
 End Class
 
 ''' <summary>
@@ -46,6 +54,26 @@ Public Class NodoCarpetaArchivos : Inherits NodoCarpeta
         ObtenedorHijos = Function(f) Contenido()
         ' Only the project's root folder opens by itself.
         AutoExpandir = d.EsIgualA(pyto.Carpeta)
+    End Sub
+
+    ''' <summary>
+    ''' The rebuild drops every node below this one, so the folder nodes among them stop listening
+    ''' to the project.
+    ''' </summary>
+    Public Overrides Sub Actualizar()
+        DetachFromProject(Me.SubNodos)
+        MyBase.Actualizar()
+    End Sub
+
+    ''' <summary>
+    ''' Folder nodes that leave the tree, and the folder nodes below them, no longer receive the
+    ''' project's file changes.
+    ''' </summary>
+    Friend Shared Sub DetachFromProject(nodos As IEnumerable(Of Nodo))
+        For Each n In nodos.OfType(Of NodoCarpetaArchivos)
+            n.Project = Nothing
+            DetachFromProject(n.SubNodos)
+        Next
     End Sub
 
     Private Sub Project_ProjectFilesChanged(sender As Object, e As EventArgs) Handles Project.ProjectFilesChanged
@@ -75,6 +103,7 @@ Public Class NodoCarpetaArchivos : Inherits NodoCarpeta
     Public Sub DeleteNodeIfNotExists()
         If Not Directory.ExistsNow Then
             RemoveNode()
+            DetachFromProject({Me})
         End If
     End Sub
 
