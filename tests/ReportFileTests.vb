@@ -6,7 +6,8 @@ Imports ValmeZo
 ''' <summary>
 ''' A report (dashboard file, .rep) with a data panel over a catalog query and a user item, saved as the report
 ''' designer saves it and opened again through its report definition; the load of a cube's table, and a FILTER
-''' around a TABLE of catalog columns, over the same catalog.
+''' around a TABLE of catalog columns, over the same catalog; the shared flag that lets dashboards execute at
+''' initialization, back once every open has ended.
 ''' </summary>
 <Collection("ODBC database")>
 Public Class ReportFileTests
@@ -64,5 +65,22 @@ Public Class ReportFileTests
         catalogFile.Delete()
         Assert.Equal({"Amparo|12.00", "Andrés|15.00", "Luis|60.00"}, rows)
     End Sub
+
+    <Fact>
+    Public Async Function DashboardsExecuteAtInitializationAgainOnceEveryOpenHasEndedEvenAFailedOne() As Task
+        Dim missing As New ReportDefinition(New FileInfo(Path.Combine(Path.GetTempPath(), $"{Guid.NewGuid():N}.rep")).ToFileLocation)
+        Await Assert.ThrowsAnyAsync(Of Exception)(Function() Dashboard.AbrirAsync(missing, Threading.CancellationToken.None))
+        Assert.True(Dashboard.EjecutarAlInicializar)
+        ' A report read from a pipe stays open until the pipe is written, while another open fails.
+        Dim pipe = Path.Combine(Path.GetTempPath(), $"{Guid.NewGuid():N}.rep")
+        Process.Start("mkfifo", pipe).WaitForExit()
+        Dim slow = Dashboard.AbrirAsync(New ReportDefinition(New FileInfo(pipe).ToFileLocation), Threading.CancellationToken.None)
+        Await Assert.ThrowsAnyAsync(Of Exception)(Function() Dashboard.AbrirAsync(missing, Threading.CancellationToken.None))
+        Assert.False(Dashboard.EjecutarAlInicializar)
+        IO.File.WriteAllText(pipe, "not a report")
+        Await Assert.ThrowsAnyAsync(Of Exception)(Function() slow)
+        IO.File.Delete(pipe)
+        Assert.True(Dashboard.EjecutarAlInicializar)
+    End Function
 
 End Class

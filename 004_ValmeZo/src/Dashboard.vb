@@ -9,6 +9,8 @@ Partial Public Class Dashboard
     Public Shared ReadOnly Extension As FileExtensions = FileExtensions.rep
 
     Public Shared EjecutarAlInicializar As Boolean
+    Private Shared ReadOnly OpeningLock As New Object
+    Private Shared OpensUnderWay As Integer
 
     ''' <summary>
     ''' This flag is shared by all instances and starts True. AbrirAsync lowers it while
@@ -424,14 +426,25 @@ Partial Public Class Dashboard
     End Function
 
     Public Shared Async Function AbrirAsync(reportDefinition As ReportDefinition, token As CancellationToken) As Task(Of Dashboard)
-        ' This shared flag affects every dashboard while the document opens on a worker
-        ' thread. It is set back to True only when the token is not cancelled.
-        EjecutarAlInicializar = False
-        Dim report = Await Task.Run(Function() [Dashboard].Abrir(reportDefinition))
+        ' This shared flag affects every dashboard while a document opens on a worker
+        ' thread. It is set back to True when the last open under way ends, also when it is
+        ' cancelled or fails.
+        SyncLock OpeningLock
+            OpensUnderWay += 1
+            EjecutarAlInicializar = False
+        End SyncLock
+        Dim report As Dashboard
+        Try
+            report = Await Task.Run(Function() [Dashboard].Abrir(reportDefinition))
+        Finally
+            SyncLock OpeningLock
+                OpensUnderWay -= 1
+                EjecutarAlInicializar = OpensUnderWay = 0
+            End SyncLock
+        End Try
         ' Cancellation is checked only after Abrir has finished, so opening itself is never
         ' interrupted.
         If Not token.IsCancellationRequested Then
-            EjecutarAlInicializar = True
             ' Pending panels are executed automatically only when the document has exactly one
             ' report.
             If report.ActualReports.Count = 1 Then
