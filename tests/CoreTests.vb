@@ -52,4 +52,21 @@ Public Class CoreTests
         Assert.Equal({"Ventas|", "Coste|4", "Margen|6"}, pivot.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
     End Sub
 
+    <Fact>
+    Public Sub AFolderReplacingAnotherTakesItsPlaceAndIsKeptWhenItCannotMove()
+        Dim dir = Directory.CreateTempSubdirectory("replace")
+        Dim source = dir.CreateSubdirectory("new")
+        Dim target = dir.CreateSubdirectory("old")
+        IO.File.WriteAllText(Path.Combine(source.FullName, "a.txt"), "new")
+        IO.File.WriteAllText(Path.Combine(target.FullName, "b.txt"), "old")
+        target.TryDeleteAndMove(source)
+        Assert.Equal({"a.txt"}, Directory.GetFiles(target.FullName).Select(AddressOf Path.GetFileName))
+        ' A target in a folder that does not exist: the move fails and the folder to move stays.
+        Dim other = dir.CreateSubdirectory("other")
+        Dim nowhere As New DirectoryInfo(Path.Combine(dir.FullName, "missing", "old"))
+        Assert.ThrowsAny(Of IOException)(Sub() nowhere.TryDeleteAndMove(other))
+        Assert.True(Directory.Exists(other.FullName))
+        dir.Delete(True)
+    End Sub
+
 End Class

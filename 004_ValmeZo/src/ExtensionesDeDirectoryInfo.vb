@@ -631,9 +631,10 @@ Public Module ExtensionesDeDirectoryInfo
   <Runtime.CompilerServices.Extension()>
   Public Sub TryDeleteAndMove(
                                  target As DirectoryInfo, source As DirectoryInfo)
-    ' The target is deleted first because MoveTo will not move onto an existing folder.
+    ' The target is deleted first because a folder is not moved onto an existing one. The move
+    ' goes by path, so source still names where it was, and a failed move throws and keeps it.
     target.DeleteIfExists()
-    source.TryMove(target)
+    IO.Directory.Move(source.FullName, target.FullName)
     source.DeleteIfExists()
   End Sub
 
