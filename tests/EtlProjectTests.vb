@@ -275,6 +275,15 @@ Public Class EtlProjectTests
     End Sub
 
     <Fact>
+    Public Sub DependentTablesOfTablesReferencingThemselvesOrEachOtherEnd()
+        Dim p = Projects.DefaultProject(New Dictionary(Of String, String) From {
+            {"Tables/dwh.Employees.sql", "CREATE TABLE dwh.Employees (Id int PRIMARY KEY, BossId int REFERENCES dwh.Employees (Id), TeamId int REFERENCES dwh.Teams (Id));"},
+            {"Tables/dwh.Teams.sql", "CREATE TABLE dwh.Teams (Id int PRIMARY KEY, LeadId int REFERENCES dwh.Employees (Id));"}})
+        Dim names = p.BuscarTabla("[dwh].[Teams]").TodasLasTablasDependientes(incluirRoot:=True).Select(Function(t) t.Name)
+        Assert.Equal({"[dwh].[Employees]", "[dwh].[Teams]"}, names)
+    End Sub
+
+    <Fact>
     Public Sub ExcludedFileIsNotDeployed()
         Dim p = Projects.DefaultProject()
         p.SydadexFiles.Single(Function(f) f.FileInfo.Name = "dwh.DimDates.sql").Exclude()

@@ -94,9 +94,10 @@ Public Class Tabla
     ''' <summary>
     ''' Depth first: each dependent table's own dependents come before it, and the root comes
     ''' last only when incluirRoot is set. Nothing is deduplicated, so a table reached by two
-    ''' paths appears twice.
+    ''' paths appears twice; a table already on the path (a key to itself or back to a table
+    ''' before it) is not followed again.
     ''' </summary>
-    Public Iterator Function TodasLasTablasDependientes(incluirRoot As Boolean) As IEnumerable(Of Tabla)
+    Public Iterator Function TodasLasTablasDependientes(incluirRoot As Boolean, Optional camino As IEnumerable(Of Tabla) = Nothing) As IEnumerable(Of Tabla)
 
         'Tal vez sean lo mismo. Nos quedamos con Dependencias, pero, el objetivo inicial de esta función es
         'añadir esta hoja a todas las que dependen de ella.
@@ -104,10 +105,10 @@ Public Class Tabla
 
         For Each dependencia In Me.Dependencias()
             ' Procedures and functions from Dependencias are skipped.
-            If TypeOf dependencia Is Tabla Then
+            If TypeOf dependencia Is Tabla AndAlso dependencia IsNot Me AndAlso Not camino.EmptyIfNull.Contains(dependencia) Then
                 ' Passes False so each dependent table is yielded once, by the line below, not
                 ' also by its own call.
-                For Each dependiente In CType(dependencia, Tabla).TodasLasTablasDependientes(incluirRoot:=False)
+                For Each dependiente In CType(dependencia, Tabla).TodasLasTablasDependientes(incluirRoot:=False, camino.EmptyIfNull.Append(Me))
                     Yield dependiente
                 Next
                 Yield CType(dependencia, Tabla)
