@@ -64,4 +64,20 @@ Public Class SettingsProbeTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheCredentialsOfAProxyWithoutSchemeGoToNoOtherProxy()
+        Dim before = Config.Common.Environment
+        Try
+            Config.Common.Environment = New EngineContext With {.Proxy = New NetworkProxy With {.ProxyType = ProxyTypes.Auto}}
+            Config.Common.Save()
+            Config.Common.Environment.Proxy = New NetworkProxy With {.ProxyType = ProxyTypes.Proxy, .Address = "10.0.0.1", .Port = 8080, .Username = "u", .Password = "p"}
+            Config.Common.Save()
+
+            Assert.Null(Net.WebRequest.DefaultWebProxy.Credentials)
+        Finally
+            Config.Common.Environment = before
+            Config.Common.Save()
+        End Try
+    End Sub
+
 End Class

@@ -43,13 +43,13 @@ Public Class NetworkProxy
         WebRequest.DefaultWebProxy = WebRequest.GetSystemWebProxy
       ElseIf .ProxyType = ProxyTypes.Proxy Then
         Dim direccion = .Address & ":" & .Port
-        ' If the address is malformed, the previous DefaultWebProxy stays in place, and the
-        ' credentials below are set on it (if there is one).
+        ' If the address is malformed, the previous DefaultWebProxy stays in place, without
+        ' the credentials below.
         If Uri.IsWellFormedUriString(direccion, UriKind.Absolute) Then
           ' True is BypassOnLocal, so local addresses skip the proxy.
           WebRequest.DefaultWebProxy = New WebProxy(direccion, True)
+          WebRequest.DefaultWebProxy.Credentials = New NetworkCredential(.Username, .Password, .Domain)
         End If
-        If WebRequest.DefaultWebProxy IsNot Nothing Then WebRequest.DefaultWebProxy.Credentials = New NetworkCredential(.Username, .Password, .Domain)
       Else
         'Sin proxy:
         WebRequest.DefaultWebProxy = Nothing
