@@ -45,4 +45,10 @@ Public Class WebProbeTests
         Assert.Equal("river/C%C3%A1diz.html", XElement.Parse(response.Content.ReadAsStringAsync.Result).Element("a").Attribute("href").Value)
     End Sub
 
+    ''' <summary>A protocol-relative link (//host/path) gives its path, query and anchor.</summary>
+    <Fact>
+    Public Sub AProtocolRelativeLinkGivesItsPathQueryAndAnchor()
+        Assert.Equal("/docs/a.html?x=1#top", "//cdn.example/docs/a.html?x=1#top".ToUri.GetPathQueryAndAnchor)
+    End Sub
+
 End Class

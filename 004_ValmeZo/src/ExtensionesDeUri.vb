@@ -185,7 +185,7 @@ Public Module ExtensionesDeUri
 
     <Extension>
     Public Function GetPathQueryAndAnchor(url As Uri) As String
-        If url.IsAbsolute Then
+        If url.IsAbsoluteUri Then
             Dim anchor = ""
             If url.ToString.Contains("#"c) Then
                 anchor = url.ToString.Substring(url.ToString.FindString("#") - 1)
