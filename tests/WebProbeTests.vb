@@ -51,4 +51,10 @@ Public Class WebProbeTests
         Assert.Equal("/docs/a.html?x=1#top", "//cdn.example/docs/a.html?x=1#top".ToUri.GetPathQueryAndAnchor)
     End Sub
 
+    ''' <summary>A query value is added to a protocol-relative link, which stays protocol-relative.</summary>
+    <Fact>
+    Public Sub AQueryValueIsAddedToAProtocolRelativeLink()
+        Assert.Equal("//cdn.example/docs/a.html?k=v", "//cdn.example/docs/a.html".ToUri.AddQuery("k", "v").ToString)
+    End Sub
+
 End Class

@@ -70,7 +70,7 @@ Public Module ExtensionesDeUri
 
     <Extension()>
     Function AddQuery(uri As Uri, name As String, value As String) As Uri
-        If uri.IsAbsolute = False Then
+        If uri.IsAbsoluteUri = False Then
             Dim b = "http://xx.com/"
             ' The placeholder host is prefixed and then exactly its 14 characters are cut off
             ' again. This only works while the absolute form still begins with that same prefix.
