@@ -57,4 +57,10 @@ Public Class WebProbeTests
         Assert.Equal("//cdn.example/docs/a.html?k=v", "//cdn.example/docs/a.html".ToUri.AddQuery("k", "v").ToString)
     End Sub
 
+    ''' <summary>A protocol-relative link names no drive, so it is no file location.</summary>
+    <Fact>
+    Public Sub AProtocolRelativeLinkIsNoFileLocation()
+        Assert.Null("//cdn.example/docs/a.html".ToUri.ToLocation)
+    End Sub
+
 End Class

@@ -414,7 +414,7 @@ Public Module ExtensionesDeUri
 
     <Extension()>
     Public Function ToDrive(uri As Uri) As IDrive
-        If uri.IsAbsolute() = False Then Return Nothing
+        If uri.IsAbsoluteUri = False Then Return Nothing
         ' Only the s3 and github schemes map to drives. Any other scheme gives Nothing, and
         ' ReadAllBytes then falls back to a plain download.
         If uri.Scheme = CustomProtocols.s3.ToString Then
