@@ -40,7 +40,7 @@ Public Class ApiClientRouteTests
     End Function
 
     Private Shared Function SentWith(text As String) As String
-        Dim sql = CronoSqlExecutionRequest.AllRequests.Last(Function(r) r.SQL IsNot Nothing AndAlso r.SQL.Contains(text)).SQL
+        Dim sql = CronoSqlExecutionRequest.AllRequests.Last(Function(r) r.IsEnded AndAlso r.SQL IsNot Nothing AndAlso r.SQL.Contains(text)).SQL
         Return Regex.Replace(Regex.Replace(sql, "'[0-9T:. -]+'", "'date'"), "\s+", " ").Trim
     End Function
 

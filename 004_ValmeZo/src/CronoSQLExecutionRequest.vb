@@ -103,23 +103,28 @@ Public Class CronoSqlExecutionRequest
     End Sub
 
     Private _Items As List(Of SqlExecutionRequest)
+    Private ReadOnly ItemsLock As New Object
 
     ''' <summary>
     ''' SQL is translated only on first access and then cached. ParseTimeSpan is measured here, so
-    ''' it stays zero until Items is read.
+    ''' it stays zero until Items is read. Another thread reading the request meanwhile (the
+    ''' execution history lists every request) waits for the translation instead of taking the
+    ''' list while it is still empty.
     ''' </summary>
     Friend ReadOnly Property Items As List(Of SqlExecutionRequest)
         Get
-            If Me._Items Is Nothing Then
-                Dim started = Date.Now
-                Me._Items = New List(Of SqlExecutionRequest)
-                For Each sentence In Me.Sentences.EmptyIfNull
-                    Dim expandedSentence = Me.TranspilingContext.ApplyValues(sentence)
-                    Me._Items.AddRange(expandedSentence.Transpile(Me.TranspilingContext).Select(
-                            Function(s) New SqlExecutionRequest(Me, s)))
-                Next
-                Me.ParseTimeSpan = Date.Now.Subtract(started)
-            End If
+            SyncLock ItemsLock
+                If Me._Items Is Nothing Then
+                    Dim started = Date.Now
+                    Me._Items = New List(Of SqlExecutionRequest)
+                    For Each sentence In Me.Sentences.EmptyIfNull
+                        Dim expandedSentence = Me.TranspilingContext.ApplyValues(sentence)
+                        Me._Items.AddRange(expandedSentence.Transpile(Me.TranspilingContext).Select(
+                                Function(s) New SqlExecutionRequest(Me, s)))
+                    Next
+                    Me.ParseTimeSpan = Date.Now.Subtract(started)
+                End If
+            End SyncLock
             Return Me._Items
         End Get
     End Property
