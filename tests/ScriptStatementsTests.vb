@@ -24,11 +24,16 @@ Public Class ScriptStatementsTests
     <Fact>
     Public Sub BackupSendsTheTextBetweenTheBackquotes()
         Dim dir = Projects.NewFolder()
-        Dim backup As New BackupDatabaseAction(New BackupAction With {.Connection = Unreachable(), .OutDirectory = dir, .ZipFiles = False}, "Ventas")
-        Assert.ThrowsAny(Of Exception)(Sub() Unreachable().NewEngineContext().Execute(backup))
+        ' Without its own connection, a backup goes to the engine's.
+        Dim all As New BackupAction With {.OutDirectory = dir, .ZipFiles = False}
+        Dim backup As New BackupDatabaseAction(all, "Ventas")
+        Assert.IsType(Of Data.Odbc.OdbcException)(Assert.ThrowsAny(Of Exception)(Sub() Unreachable().NewEngineContext().Execute(backup)))
         Dim bak = BackupDatabaseAction.GetFilename(dir, "Ventas", Date.Today, "bak").FullName
         Dim request = Assert.Single(CronoSqlExecutionRequest.AllRequests, Function(r) r.CronoSql IsNot Nothing AndAlso r.CronoSql.Contains(dir.FullName))
         Assert.Equal($"BACKUP DATABASE Ventas TO DISK='{bak}' WITH INIT,CHECKSUM", request.SQL)
+        ' So the databases to back up are listed there too.
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() Unreachable().NewEngineContext().Execute(all))
+        Assert.Equal(ValmeZo.Language.Literals.AProblemOccurredWhileQueryingTheDatabaseStructure, ex.Message)
     End Sub
 
     <Fact>

@@ -56,9 +56,21 @@ Public Class BackupAction
         End Get
     End Property
 
+    ''' <summary>
+    ''' The engine of the run under way. Without a Connection, the databases are listed through it.
+    ''' </summary>
+    Private CurrentEngine As EngineContext
+
     Public Overrides Sub Invoke(engine As EngineContext)
         ' This check runs before anything is logged and before any database is backed up.
         If ActualOutputDirectory(engine) Is Nothing Then Throw New QueryException(Language.Literals.BakDirectoryNotSpecified)
+        CurrentEngine = engine
+        ' A job makes the sub-actions of its actions before it runs them, when no engine is known
+        ' yet. Without a Connection, they are made again now from the engine's connection.
+        If Connection Is Nothing Then
+            ForgetSubActions()
+            SetChilds()
+        End If
         Logger.WriteLine(Language.Literals.BackupStartsAtColon & " " & ActualOutputDirectory(engine).FullName)
         Logger.WriteLine(Language.Literals.ServerNameColon & " " & Me(engine).ServerName)
         Logger.WriteLine(Language.Literals.DataBasePatternBetweenParenthesesColon & " " & DatabasePattern)
@@ -73,11 +85,14 @@ Public Class BackupAction
     End Sub
 
     Friend Function Databases() As IEnumerable(Of String)
-        ' Connection must be set. The default pattern "*" matches every database.
-        Return Connection.Databases().Where(Function(db) db.MatchWildCards(DatabasePattern))
+        ' The engine's connection is used when Connection is not set. The default pattern "*"
+        ' matches every database.
+        Return Me(CurrentEngine).Databases().Where(Function(db) db.MatchWildCards(DatabasePattern))
     End Function
 
     Protected Overrides Function CreateActions() As IEnumerable(Of EngineAction)
+        ' Before a run, without a Connection, there is no engine to list the databases from.
+        If Connection Is Nothing AndAlso CurrentEngine Is Nothing Then Return {}
         ' ToList fixes the database list at the moment the sub-actions are created.
         Return Databases().Select(Function(db) New BackupDatabaseAction(Me, db)).ToList
     End Function

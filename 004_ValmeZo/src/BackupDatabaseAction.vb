@@ -39,7 +39,7 @@ Public Class BackupDatabaseAction
         ' path are doubled for the SQL literal.
         Dim sql As String = $"BACKUP DATABASE {DatabaseName.EncorchetaSiToca} TO DISK='{output.FullName.Replace("'", "''")}' WITH INIT,CHECKSUM"
         sql = $"SQL `{sql}`"
-        BackupAction.Connection.ExecuteNonQuery(sql, engine)
+        BackupAction(engine).ExecuteNonQuery(sql, engine)
         Me.Logger.WriteLine(String.Format(Language.Literals.TheBackUpHasBeenCreatedColonParameter, output.Name))
     End Sub
 
