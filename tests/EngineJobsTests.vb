@@ -335,6 +335,10 @@ Public Class EngineJobsTests
         engine.Execute(New UnzipToAction With {.Source = New FileInfo(zip.FullName), .Target = target})
 
         Assert.Equal(File.ReadAllText(source.FullName), File.ReadAllText(Path.Combine(target.FullName, "data.csv")))
+
+        ' A target that is no zip is refused and kept.
+        Assert.ThrowsAny(Of SydadexException)(Sub() engine.Execute(New ZipToAction With {.Source = zip, .Target = source}))
+        Assert.True(File.Exists(source.FullName))
     End Sub
 
     <Fact>

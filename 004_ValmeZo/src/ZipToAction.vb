@@ -13,11 +13,11 @@ Public Class ZipToAction
         Logger.WriteLine(String.Format(Literals.CompressingParameter, Source.Name))
         ExtensionesDeFileInfo.VerifyExistence(Source)
 
-        ' These run before the extension check, so the delete and folder creation happen even
-        ' when the check throws.
+        ' The extension check runs first, so a target that is no zip is neither deleted nor
+        ' given a folder.
+        If Not ExtensionesDeFileInfo.IsZip(Me.Target) Then Throw New SydadexException(Literals.TheFileMustHaveZipExtension)
         Me.Target.DeleteIfExists()
         Me.Target.Directory.CreateIfNotExists()
-        If Not ExtensionesDeFileInfo.IsZip(Me.Target) Then Throw New SydadexException(Literals.TheFileMustHaveZipExtension)
 
         ' The archive holds only the single Source file.
         ExtensionesDeFileInfo.CreateZipArchive(Me.Target, {Source})
