@@ -63,4 +63,16 @@ Public Class WebProbeTests
         Assert.Null("//cdn.example/docs/a.html".ToUri.ToLocation)
     End Sub
 
+    ''' <summary>A page joined to a protocol-relative folder keeps the folder's host.</summary>
+    <Fact>
+    Public Sub APageJoinedToAProtocolRelativeFolderKeepsItsHost()
+        Assert.Equal("//cdn.example/docs/a.html", "//cdn.example/docs".ToUri.CombineUrl("a.html").ToString)
+    End Sub
+
+    ''' <summary>A page name without a leading slash makes a request for that page.</summary>
+    <Fact>
+    Public Sub APageNameMakesARequestForThePage()
+        Assert.Equal("/a.html", "a.html".ToUri.ToHttpContext("test", Net.Http.HttpMethod.Get).Request.Path.Value)
+    End Sub
+
 End Class

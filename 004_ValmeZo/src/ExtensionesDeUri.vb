@@ -230,7 +230,7 @@ Public Module ExtensionesDeUri
 
     <Extension()>
     Public Function CombineUrl(url As Uri, path As String) As Uri
-        If url.IsAbsolute Then
+        If url.IsAbsoluteUri Then
             Return New Uri(url.ToDirectoryUri, path)
         End If
 
@@ -243,6 +243,8 @@ Public Module ExtensionesDeUri
         If url.ToString.StartsWith("/") = False Then
             Return New Uri(aux.GetPathQueryAndAnchor.TrimStart("/"c), UriKind.Relative)
         End If
+        ' A protocol-relative url ("//host/a") keeps its host: "//host/a" plus "c" gives "//host/a/c".
+        If url.ToString.StartsWith("//") Then Return New Uri("//" & aux.Authority & aux.GetPathQueryAndAnchor, UriKind.Relative)
 
         Return New Uri(aux.GetPathQueryAndAnchor, UriKind.Relative)
 
@@ -680,7 +682,8 @@ Public Module ExtensionesDeUri
                 Return httpContext
             End If
         Else
-            request.Path = uri.ToString
+            ' A request path starts with "/", so a page name such as "a.html" becomes "/a.html".
+            request.Path = If(uri.ToString.StartsWith("/"), uri.ToString, "/" & uri.ToString)
         End If
         Return httpContext
     End Function
