@@ -69,4 +69,14 @@ Public Class CoreTests
         dir.Delete(True)
     End Sub
 
+    <Fact>
+    Public Sub AFolderHoldingOnlyEmptyFoldersIsEmpty()
+        Dim dir = Directory.CreateTempSubdirectory("empty")
+        Dim inner = dir.CreateSubdirectory("a").CreateSubdirectory("b")
+        Assert.True(dir.IsEmpty)
+        IO.File.WriteAllText(Path.Combine(inner.FullName, "c.txt"), "c")
+        Assert.False(dir.IsEmpty)
+        dir.Delete(True)
+    End Sub
+
 End Class

@@ -33,12 +33,12 @@ Public Module ExtensionesDeDirectoryInfo
   Public Function GetAllVisibleFiles(
                                         dir As DirectoryInfo,
       ext As FileExtensions) As IEnumerable(Of FileInfo)
-    ' Any failure while listing, such as an unreadable subfolder, gives an empty result instead of
-    ' a partial list.
+    ' A subfolder that cannot be read is skipped. Any other failure while listing gives an empty
+    ' result.
     Try
       ' Only each file's own Hidden() is tested. The list is built at once and sorted by full
       ' path, so repeated calls return the same order.
-      Return dir.GetFiles(ext.Pattern, SearchOption.AllDirectories).Where(Function(f) Not f.Hidden()).OrderBy(Function(f) f.FullName).ToList()
+      Return dir.GetFiles(ext.Pattern, New EnumerationOptions With {.RecurseSubdirectories = True, .IgnoreInaccessible = True, .AttributesToSkip = 0, .MatchType = MatchType.Win32}).Where(Function(f) Not f.Hidden()).OrderBy(Function(f) f.FullName).ToList()
     Catch ex As Exception
       ' Returns an empty array, not Nothing, so callers can enumerate without a null check.
       Return {}
@@ -374,8 +374,8 @@ Public Module ExtensionesDeDirectoryInfo
   ''' <param name="dir">Directorio a comprobar.</param>
   <Runtime.CompilerServices.Extension()>
   Public Function IsEmpty(dir As DirectoryInfo) As Boolean
-    ' True only when no file exists at any depth and dir has no direct subfolders at all.
-    Return dir.GetFilesAllDirectories("*").Count = 0 And dir.GetDirectories.Count = 0
+    ' True when no file exists at any depth and every subfolder is empty in the same sense.
+    Return dir.GetFilesAllDirectories("*").Count = 0 And dir.GetDirectories.All(Function(d) d.IsEmpty)
   End Function
 
   ''' <summary>
