@@ -38,6 +38,7 @@ Partial Public Class ReleaseJobsTests
 
         location.Delete()
         Assert.False(location.Exists)
+        Assert.False(location.GitHub.Exists(location))
     End Sub
 
     <Fact>

@@ -275,7 +275,8 @@ Public Class GitHubDrive
             ' TryExists turns into False.
             resultado = GetFiles(client, location.ParentDirectory(), IO.SearchOption.TopDirectoryOnly) IsNot Nothing
         Else
-            resultado = GetLocationSha(location, client).IsNotNullOrEmpty()
+            ' A path that is not found gives Nothing here, and so False.
+            resultado = TryGetLocationSha(location, client).IsNotNullOrEmpty()
         End If
         Return resultado
     End Function
