@@ -375,7 +375,7 @@ Public Module ExtensionesDeDirectoryInfo
   <Runtime.CompilerServices.Extension()>
   Public Function IsEmpty(dir As DirectoryInfo) As Boolean
     ' True when no file exists at any depth and every subfolder is empty in the same sense.
-    Return dir.GetFilesAllDirectories("*").Count = 0 And dir.GetDirectories.All(Function(d) d.IsEmpty)
+    Return dir.GetFilesAllDirectories("*").Count = 0 AndAlso dir.GetDirectories.All(Function(d) d.IsEmpty)
   End Function
 
   ''' <summary>
